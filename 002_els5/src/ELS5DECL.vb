@@ -1,0 +1,6 @@
+Option Strict On
+Option Explicit On
+
+Partial Module ELS5DECL
+
+End Module

@@ -1,0 +1,50 @@
+Partial Class els5F
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents picELS As System.Windows.Forms.PictureBox
+    Public WithEvents cbVonBis As cyvilor.ctrl_cb
+    Public WithEvents sc2 As System.Windows.Forms.SplitContainer
+    Public WithEvents sc1 As System.Windows.Forms.SplitContainer
+    Public WithEvents tv1 As cyvilor.ctrl_tv
+    Public WithEvents lv1 As cyvilor.ctrl_lv
+    Public WithEvents lv2 As cyvilor.ctrl_lv
+    Public WithEvents _sb2_Panel1 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel2 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel3 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel4 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel5 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel6 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents _sb2_Panel7 As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents sb2 As System.Windows.Forms.StatusStrip
+    Public WithEvents Timer3 As System.Windows.Forms.Timer
+    Public WithEvents Timer1 As System.Windows.Forms.Timer
+    Public WithEvents lvX As cyvilor.ctrl_lv
+    Public WithEvents lvCol As cyvilor.ctrl_lv
+    Public WithEvents Timer2 As System.Windows.Forms.Timer
+    Public WithEvents imgSmallIcons As System.Windows.Forms.ImageList
+    Public WithEvents imgLargeIcons As System.Windows.Forms.ImageList
+    Public WithEvents imgButtonIcons As System.Windows.Forms.ImageList
+	Public WithEvents _tbToolBar_Button0 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button1 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button2 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button3 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button4 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button5 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button6 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button7 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button8 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button9 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button10 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button11 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button12 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button13 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button14 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button15 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button16 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button17 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button18 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button19 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button20 As System.Windows.Forms.ToolStripButton
+	Public WithEvents _tbToolBar_Button21 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents _tbToolBar_Button25 As System.Windows.Forms.ToolStripButton
+End Class

@@ -1,0 +1,60 @@
+Partial Class stammF
+	Inherits System.Windows.Forms.Form
+#Region "Windows Form Designer generated code "
+	Public WithEvents Timer2 As System.Windows.Forms.Timer
+	Public WithEvents Timer1 As System.Windows.Forms.Timer
+	Public WithEvents cmdPicUser As System.Windows.Forms.Button
+	Public WithEvents picTemp As System.Windows.Forms.PictureBox
+	Public WithEvents _txtEdit_1 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_2 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_3 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_5 As cyvilor.ctrl_txt
+	Public WithEvents cmdAbt As System.Windows.Forms.Button
+	Public WithEvents _txtEdit_4 As cyvilor.ctrl_txt
+	Public WithEvents cmdGUX As System.Windows.Forms.Button
+	Public WithEvents cmdFkt As System.Windows.Forms.Button
+	Public WithEvents cmdPaste As System.Windows.Forms.Button
+	Public WithEvents cmdCopy As System.Windows.Forms.Button
+	Public WithEvents cmdOk As System.Windows.Forms.Button
+	Public WithEvents cmdEsc As System.Windows.Forms.Button
+	Public WithEvents Frame2 As System.Windows.Forms.GroupBox
+	Public WithEvents lblAction As System.Windows.Forms.Label
+	Public WithEvents Frame1 As System.Windows.Forms.GroupBox
+	Public WithEvents _txtEdit_0 As cyvilor.ctrl_txt
+	Public WithEvents _lblEdit_7 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_5 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_6 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_8 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_9 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_15 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_16 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_17 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_18 As System.Windows.Forms.Label
+	Public WithEvents _txtEdit_11 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_10 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_9 As cyvilor.ctrl_txt
+	Public WithEvents _txtEdit_8 As cyvilor.ctrl_txt
+	Public WithEvents chkGesperrt As System.Windows.Forms.CheckBox
+	Public WithEvents txtBemerk As cyvilor.ctrl_rtb
+	Public WithEvents picGesperrt As System.Windows.Forms.PictureBox
+	Public WithEvents _txtEdit_7 As cyvilor.ctrl_txt
+	Public WithEvents picNichtGueltig As System.Windows.Forms.PictureBox
+	Public WithEvents _txtEdit_6 As cyvilor.ctrl_txt
+	Public WithEvents chkZEBuc As System.Windows.Forms.CheckBox
+	Public WithEvents chkSetToFF As System.Windows.Forms.CheckBox
+	Public WithEvents cbDADZ As cyvilor.ctrl_cb
+	Public WithEvents _TabStamm_TabPage0 As System.Windows.Forms.TabPage
+	Public WithEvents _cmdGrpZuo_1 As System.Windows.Forms.Button
+	Public WithEvents _cmdGrpZuo_0 As System.Windows.Forms.Button
+	Public WithEvents _lvGroup_1 As cyvilor.ctrl_lv
+	Public WithEvents _lvGroup_0 As cyvilor.ctrl_lv
+	Public WithEvents _lblEdit_11 As System.Windows.Forms.Label
+	Public WithEvents _lblEdit_12 As System.Windows.Forms.Label
+	Public WithEvents _TabStamm_TabPage1 As System.Windows.Forms.TabPage
+	Public WithEvents lvZzone As cyvilor.ctrl_lv
+	Public WithEvents lvRechte As cyvilor.ctrl_lv
+	Public WithEvents cmdZzoneZuo As System.Windows.Forms.Button
+	Public WithEvents cbZzone As cyvilor.ctrl_cb
+	Public WithEvents lstSort As cyvilor.ctrl_lst
+#End Region 
+End Class

@@ -1,0 +1,262 @@
+Imports cyvilor.ctrl_lv
+Imports System.Windows.Forms.ListView
+Imports System.Math
+
+Partial Friend Class stammF
+    Inherits System.Windows.Forms.Form
+
+    Dim cm As Boolean
+
+    Private Sub cmdFkt_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFkt.Click
+
+        MousePointer = MousePointerConstants.vbHourglass
+        xSetFocus(Me.cmdEsc)
+        cmdFkt.Enabled = False
+
+        ' The current field text goes to the function dialog through its Tag.
+        funktionF.Tag = txtEdit(4).Text
+
+        DoEvents()
+        Dim res As System.Windows.Forms.DialogResult = funktionF.ShowDialog()
+        DoEvents()
+
+        If res = Windows.Forms.DialogResult.OK Then
+            With funktionF
+                ' On OK, the entry selected in the dialog's list replaces the field text.
+                txtEdit(4).Text = .lstFound.List(.lstFound.ListIndex)
+            End With
+        End If
+
+        cmdFkt.Enabled = True
+        xSetFocus(txtEdit(4))
+        MousePointer = MousePointerConstants.vbDefault
+
+    End Sub
+
+    Private Sub cmdGrpZuo_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdGrpZuo.Click
+
+        Dim Index As Short = Me.cmdGrpZuo.GetIndex(eventSender)
+        Dim i As Integer
+        Dim emptyLV As Boolean
+
+        ZuoErr = False
+        ' Another operation shows the hourglass, so the click is refused. During a paste the
+        ' hourglass is expected and is not checked.
+        If (ExecutingPaste = False) And (MousePointer <> MousePointerConstants.vbDefault) Then BeepZ() : Exit Sub
+
+        ' With nothing selected, ZuoErr is set so a caller can tell that this move did nothing. It
+        ' is cleared at the start of every click.
+        If CType(lvGroup(Index), cyvilor.ctrl_lv).SelectCount = 0 Then
+            TabStamm.SelectedTab = _TabStamm_TabPage1
+            If Index = 0 Then
+                MsgBox1(LG(894), MsgBoxStyle.Information, "")
+            Else
+                MsgBox1(LG(895), MsgBoxStyle.Information, "")
+            End If
+            xSetFocus(lvGroup(Index), False)
+            ZuoErr = True
+            Exit Sub
+        End If
+
+        cmdCopy.Enabled = False
+        cmdPaste.Enabled = False
+        cmdForm01.Enabled = False
+        cmdHTSPrgChk.Enabled = False
+
+        MousePointer = MousePointerConstants.vbHourglass
+
+        If Index = 0 Then
+            Dim lviNew As ListViewItem
+
+            If (_lvGroup_1.SortKey >= 0) Then _lvGroup_1.SortKey = -1
+
+            With lvGroup(Index)
+                i = 1
+                ' The counter only advances on unselected entries. RemoveAt shifts the next entry
+                ' into the same position, so that position is checked again.
+                While i <= .Items.Count
+                    itmGr = Me.lvGroup(Index).Items(i - 1)
+                    If itmGr.Selected Then
+
+                        ' If an insert fails, no further entries are moved. Entries already moved
+                        ' stay in the assigned list.
+                        If GRUPPE1.Insert_Gruppen_Rechte_f(valI(itmGr.SubItems(1).Text, False)) = False Then _
+                         Exit While
+                        lviNew = _lvGroup_1.ListItems.Add(itmGr.Text, 18)
+                        With lviNew
+                            .SubItems.Add(itmGr.SubItems(1).Text)
+                            .SubItems.Add(itmGr.SubItems(2).Text)
+                            .Tag = itmGr.Tag
+                            xSetFocused(lviNew, True)
+                        End With
+                        .Items.RemoveAt(itmGr.Index)
+                        emptyLV = True
+                    Else : i = i + 1
+                    End If
+
+                End While
+
+            End With
+
+        Else
+            Dim lviNew As ListViewItem
+
+            If (_lvGroup_0.SortKey >= 0) Then _lvGroup_0.SortKey = -1
+
+            With lvGroup(Index)
+                i = 1
+                While i <= .Items.Count
+                    itmGr = .Items(i - 1)
+                    If itmGr.Selected Then
+                        ' If a delete fails, no further entries are moved. Entries already moved
+                        ' back stay in the available list.
+                        If GRUPPE1.Delete_Gruppen_Rechte_f(StammNr, valI(itmGr.SubItems(1).Text, False)) = False Then _
+                         Exit While
+                        lviNew = _lvGroup_0.ListItems.Add(itmGr.Text, 19)
+                        With lviNew
+                            .SubItems.Add(itmGr.SubItems(1).Text)
+                            .SubItems.Add(itmGr.SubItems(2).Text)
+                            .Tag = itmGr.Tag
+                            xSetFocused(lviNew, True)
+                        End With
+                        .Items.RemoveAt(itmGr.Index)
+                        emptyLV = True
+                    Else : i = i + 1
+                    End If
+                End While
+            End With
+
+        End If
+
+        If emptyLV Then
+            ' After a removal, remaining assigned entries whose Tag is "0" get their group rights
+            ' inserted again. The loop stops at the first failed insert.
+            If Index = 1 Then
+                With lvGroup(Index)
+                    For i = 0 To .Items.Count - 1
+                        itmGr = .Items(i)
+                        If CStr(itmGr.Tag) = "0" Then _
+                         If GRUPPE1.Insert_Gruppen_Rechte_f(valI(itmGr.SubItems(1).Text, False)) = False Then _
+                         Exit For
+                    Next
+                End With
+            End If
+
+
+            If ExecutingPaste = False Then
+                If Index = 0 Then
+                    xSetFocus(Me.lvGroup(1), False)
+                Else
+                    xSetFocus(Me.lvGroup(0), False)
+                End If
+            End If
+
+
+            ' Any change to the groups marks the zone and rights lists with a highlight colour. It
+            ' also disables their assign buttons and clears their selections.
+            If CType(lvRechte, System.Windows.Forms.Control).Enabled Then
+                ' FromOle reads &HC0FFFF in BGR order: red C0, green FF, blue FF.
+                CType(lvZzone, System.Windows.Forms.ListView).BackColor = System.Drawing.ColorTranslator.FromOle(CInt(&HC0FFFF))
+                CType(lvRechte, System.Windows.Forms.ListView).BackColor = System.Drawing.ColorTranslator.FromOle(CInt(&HC0FFFF))
+
+                Me.cmdZzoneZuo.Enabled = False
+                Me.cmdSBitsZuo.Enabled = False
+                Me.cmdABZuo.Enabled = False
+                lvRechte.UnSelectAll()
+                lvZzone.UnSelectAll()
+            End If
+
+        End If
+
+        ' A move button is only enabled while its source list still has entries.
+        Me.cmdGrpZuo(0).Enabled = _lvGroup_0.Count > 0
+        Me.cmdGrpZuo(1).Enabled = _lvGroup_1.Count > 0
+
+        ' During a paste the hourglass is left on. Resetting it here would let a click interrupt
+        ' the remaining paste steps.
+        If ExecutingPaste = False Then
+            MousePointer = MousePointerConstants.vbDefault
+        End If
+
+    End Sub
+
+    Private Sub cmdHTSPrgChk_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdHTSPrgChk.Click
+
+        Dim txt As String
+        Dim r As Integer
+
+        txt = ""
+        MousePointer = MousePointerConstants.vbHourglass
+        xSetFocus(cmdEsc, False)
+        cmdHTSPrgChk.Enabled = False
+
+        If GRUPPE1.HitagSTrsProgCheck(StammNr, True, txt, r) Then
+            ' A zero result is shown as information and a negative one as a warning. A positive
+            ' result writes the text to a file and opens it in Notepad.
+            If r = 0 Then
+                MsgBox1(txt, MsgBoxStyle.Information, "")
+            ElseIf r < 0 Then
+                MsgBox1(txt, MsgBoxStyle.Exclamation, "")
+            Else
+
+                Dim FileNam As String
+                FileNam = TS_SESSION_ID & "HitagSTrsProgCheck.txt"
+
+                Try
+                    Dim f As Integer
+                    f = FreeFile()
+
+                    ' Output mode replaces any file left by an earlier check.
+                    FileOpen(f, FileNam, OpenMode.Output)
+                    Print(f, txt)
+                    FileClose(f)
+
+                    StartProgramm(Me, "Notepad.exe", " " & FileNam, True)
+
+                    pause(1000)
+
+                Catch ex As System.Exception
+                    ' The message shows the file name together with the error from writing or
+                    ' starting Notepad.
+                    MsgBox1(FileNam & vbCrLf & "(" & ex.Message & ")", MsgBoxStyle.Exclamation, "")
+                End Try
+
+            End If
+        End If
+
+        cmdHTSPrgChk.Enabled = True
+        xSetFocus(Me.cmdHTSPrgChk, False)
+        MousePointer = MousePointerConstants.vbDefault
+
+    End Sub
+
+    Private Sub cmdGrpZuo_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles cmdGrpZuo.KeyDown
+
+        Dim Index As Short = Me.cmdGrpZuo.GetIndex(eventSender)
+        Dim KeyCode As Integer = eventArgs.KeyCode
+        Dim Shift As Integer
+
+        ' Keys pressed with Shift, Ctrl or Alt are ignored. The Shift value passed on is always 0.
+        If eventArgs.Shift Or eventArgs.Control Or eventArgs.Alt Then
+            Exit Sub
+        ElseIf Index = 0 Then
+            _lvGroup_0_KeyDownX(KeyCode, Shift)
+        Else
+            _lvGroup_1_KeyDownX(KeyCode, Shift)
+        End If
+
+    End Sub
+
+    Private Sub cmdOk_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOk.Click
+        ' cm blocks a second OK click while cmdOkX_Click is still running.
+        If Not cm Then
+            cm = True
+
+            LastTabIndex = TabStamm.SelectedIndex
+            cmdOkX_Click()
+
+            cm = False
+        End If
+    End Sub
+
+End Class

@@ -1,0 +1,56 @@
+Partial Class userF
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents tsb6_Button4 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb6 As System.Windows.Forms.ToolStrip
+    Public WithEvents tsb7_Button1 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb7_x1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents tsb7_Button2 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb7_Button3 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb7_Button4 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb7 As System.Windows.Forms.ToolStrip
+    Public WithEvents tsb8_Button1 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb8_x1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents tsb8_Button2 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb8_Button3 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb8_Button4 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb8 As System.Windows.Forms.ToolStrip
+    Public WithEvents tsb9_Button1 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb9_x1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents tsb9_Button2 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb9_Button3 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tsb9_Button4 As System.Windows.Forms.ToolStripButton
+    Public WithEvents tb9 As System.Windows.Forms.ToolStrip
+    Public WithEvents _TabX_TabSystem As System.Windows.Forms.TabPage
+    Public WithEvents _chkDevice_6 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_5 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_4 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_3 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_2 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_1 As System.Windows.Forms.CheckBox
+    Public WithEvents _chkDevice_0 As System.Windows.Forms.CheckBox
+    Public WithEvents _Line1_2 As System.Windows.Forms.Label
+    Public WithEvents _Line1_1 As System.Windows.Forms.Label
+    Public WithEvents _Line1_0 As System.Windows.Forms.Label
+    Public WithEvents _TabX_TabDevice As System.Windows.Forms.TabPage
+    Public WithEvents _chkOther_0 As System.Windows.Forms.CheckBox
+    Public WithEvents _TabX_TabJournal As System.Windows.Forms.TabPage
+    Public WithEvents _chkOther_1 As System.Windows.Forms.CheckBox
+    Public WithEvents _TabX_TabZeitausw As System.Windows.Forms.TabPage
+    Public WithEvents cbMandant As cyvilor.ctrl_cb
+    Public WithEvents _lblEdit_5 As System.Windows.Forms.Label
+    Public WithEvents _TabX_TabMandant As System.Windows.Forms.TabPage
+    Public WithEvents TabX As System.Windows.Forms.TabControl
+    Public WithEvents _lblEdit_1 As System.Windows.Forms.Label
+    Public WithEvents _lblEdit_2 As System.Windows.Forms.Label
+    Public WithEvents _lblEdit_3 As System.Windows.Forms.Label
+    Public WithEvents _lblEdit_4 As System.Windows.Forms.Label
+    Public WithEvents _lblEdit_0 As System.Windows.Forms.Label
+    Public WithEvents lblLastChanged As System.Windows.Forms.Label
+    Public WithEvents lblChanged As System.Windows.Forms.Label
+    Public WithEvents Line1 As Microsoft.VisualBasic.Compatibility.VB6.LabelArray
+    Public WithEvents chkDevice As Microsoft.VisualBasic.Compatibility.VB6.CheckBoxArray
+    Public WithEvents chkOther As Microsoft.VisualBasic.Compatibility.VB6.CheckBoxArray
+    Public WithEvents lblEdit As Microsoft.VisualBasic.Compatibility.VB6.LabelArray
+    Public WithEvents txtEdit As Microsoft.VisualBasic.Compatibility.VB6.TextBoxArray
+End Class

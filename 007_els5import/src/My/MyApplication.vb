@@ -1,0 +1,14 @@
+Namespace My
+    Partial Friend Class MyApplication
+
+        Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
+            ' A failed MainInit cancels startup, so the main form is never shown.
+            If Not els5import.IMPORT1.MainInit Then
+                e.Cancel = True
+            End If
+        End Sub
+
+    End Class
+
+
+End Namespace

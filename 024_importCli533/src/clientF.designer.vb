@@ -1,0 +1,164 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class clientF
+    Inherits System.Windows.Forms.Form
+
+    'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Wird vom Windows Form-Designer benötigt.
+    Private components As System.ComponentModel.IContainer
+
+    'Hinweis: Die folgende Prozedur ist für den Windows Form-Designer erforderlich.
+    'Das Bearbeiten ist mit dem Windows Form-Designer möglich.  
+    'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(clientF))
+        Me.lv1 = New galrarel.ctrl_lv
+        Me.cmdOpenCSV = New System.Windows.Forms.Button
+        Me.cmdEsc = New System.Windows.Forms.Button
+        Me.dlgOpenCSV = New System.Windows.Forms.OpenFileDialog
+        Me.cmdImp = New System.Windows.Forms.Button
+        Me.lstTrsp = New galrarel.ctrl_lst
+        Me.imgSmallIcons = New System.Windows.Forms.ImageList(Me.components)
+        Me.lblCount = New System.Windows.Forms.Label
+        Me.SuspendLayout()
+        '
+        'lv1
+        '
+        Me.lv1.AllowDrag = False
+        Me.lv1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lv1.AutoFocus = False
+        Me.lv1.BackColor = System.Drawing.Color.Ivory
+        Me.lv1.BackColorDefault = System.Drawing.Color.Ivory
+        Me.lv1.DisableBackColorAutoSet = False
+        Me.lv1.DisplayFind = True
+        Me.lv1.EditBackColor = System.Drawing.SystemColors.Window
+        Me.lv1.FullRowSelect = True
+        Me.lv1.HideSelection = False
+        Me.lv1.Icons = Nothing
+        Me.lv1.lKey = Nothing
+        Me.lv1.Location = New System.Drawing.Point(8, 20)
+        Me.lv1.Name = "lv1"
+        Me.lv1.Size = New System.Drawing.Size(755, 346)
+        Me.lv1.SmallIcons = Nothing
+        Me.lv1.SortKey = -1
+        Me.lv1.TabIndex = 4
+        Me.lv1.ToolTipText = ""
+        Me.lv1.UseCompatibleStateImageBehavior = False
+        Me.lv1.View = System.Windows.Forms.View.Details
+        '
+        'cmdOpenCSV
+        '
+        Me.cmdOpenCSV.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdOpenCSV.Location = New System.Drawing.Point(312, 372)
+        Me.cmdOpenCSV.Name = "cmdOpenCSV"
+        Me.cmdOpenCSV.Size = New System.Drawing.Size(200, 28)
+        Me.cmdOpenCSV.TabIndex = 0
+        Me.cmdOpenCSV.Text = "cmdOpenCSV"
+        Me.cmdOpenCSV.UseVisualStyleBackColor = True
+        '
+        'cmdEsc
+        '
+        Me.cmdEsc.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdEsc.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.cmdEsc.Location = New System.Drawing.Point(641, 372)
+        Me.cmdEsc.Name = "cmdEsc"
+        Me.cmdEsc.Size = New System.Drawing.Size(122, 28)
+        Me.cmdEsc.TabIndex = 2
+        Me.cmdEsc.Text = "cmdEsc"
+        Me.cmdEsc.UseVisualStyleBackColor = True
+        '
+        'dlgOpenCSV
+        '
+        Me.dlgOpenCSV.DefaultExt = "csv"
+        Me.dlgOpenCSV.Filter = "CSV-Dateien|*.csv|Alle Dateien|*.*"
+        Me.dlgOpenCSV.ShowReadOnly = True
+        Me.dlgOpenCSV.SupportMultiDottedExtensions = True
+        '
+        'cmdImp
+        '
+        Me.cmdImp.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.cmdImp.Location = New System.Drawing.Point(516, 372)
+        Me.cmdImp.Name = "cmdImp"
+        Me.cmdImp.Size = New System.Drawing.Size(122, 28)
+        Me.cmdImp.TabIndex = 1
+        Me.cmdImp.Text = "cmdImp"
+        Me.cmdImp.UseVisualStyleBackColor = True
+        '
+        'lstTrsp
+        '
+        Me.lstTrsp.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.lstTrsp.AutoFocus = False
+        Me.lstTrsp.BackColor = System.Drawing.Color.Ivory
+        Me.lstTrsp.BackColorDefault = System.Drawing.Color.Ivory
+        Me.lstTrsp.EditBackColor = System.Drawing.SystemColors.Window
+        Me.lstTrsp.FormattingEnabled = True
+        Me.lstTrsp.ListIndex = -1
+        Me.lstTrsp.Location = New System.Drawing.Point(116, 370)
+        Me.lstTrsp.Name = "lstTrsp"
+        Me.lstTrsp.Size = New System.Drawing.Size(102, 30)
+        Me.lstTrsp.TabIndex = 5
+        Me.lstTrsp.ToolTipText = ""
+        '
+        'imgSmallIcons
+        '
+        Me.imgSmallIcons.ImageStream = CType(resources.GetObject("imgSmallIcons.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.imgSmallIcons.TransparentColor = System.Drawing.Color.Transparent
+        Me.imgSmallIcons.Images.SetKeyName(0, "sort-asc.ico")
+        Me.imgSmallIcons.Images.SetKeyName(1, "sort-des.ico")
+        Me.imgSmallIcons.Images.SetKeyName(2, "new.ico")
+        Me.imgSmallIcons.Images.SetKeyName(3, "stop.ico")
+        Me.imgSmallIcons.Images.SetKeyName(4, "Attention.ico")
+        Me.imgSmallIcons.Images.SetKeyName(5, "hitagFF.ico")
+        Me.imgSmallIcons.Images.SetKeyName(6, "checkmrk.ico")
+        '
+        'lblCount
+        '
+        Me.lblCount.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblCount.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
+        Me.lblCount.Location = New System.Drawing.Point(558, 4)
+        Me.lblCount.Name = "lblCount"
+        Me.lblCount.Size = New System.Drawing.Size(180, 14)
+        Me.lblCount.TabIndex = 3
+        Me.lblCount.Text = "lblCount"
+        Me.lblCount.TextAlign = System.Drawing.ContentAlignment.TopRight
+        '
+        'clientF
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.cmdEsc
+        Me.ClientSize = New System.Drawing.Size(773, 405)
+        Me.Controls.Add(Me.lblCount)
+        Me.Controls.Add(Me.lstTrsp)
+        Me.Controls.Add(Me.cmdImp)
+        Me.Controls.Add(Me.cmdEsc)
+        Me.Controls.Add(Me.cmdOpenCSV)
+        Me.Controls.Add(Me.lv1)
+        Me.DoubleBuffered = True
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.Name = "clientF"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "frm_Client"
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lv1 As galrarel.ctrl_lv
+    Friend WithEvents cmdOpenCSV As System.Windows.Forms.Button
+    Friend WithEvents cmdEsc As System.Windows.Forms.Button
+    Friend WithEvents dlgOpenCSV As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents cmdImp As System.Windows.Forms.Button
+    Friend WithEvents lstTrsp As galrarel.ctrl_lst
+    Friend WithEvents imgSmallIcons As System.Windows.Forms.ImageList
+    Friend WithEvents lblCount As System.Windows.Forms.Label
+End Class
