@@ -266,6 +266,7 @@ Module ConstsAndFunctions
     Public Const LVM_GETSELECTEDCOUNT As Integer = (LVM_FIRST + 50)
     Public Const LVNI_SELECTED As Integer = &H2
     Public Const LVM_SUBITEMHITTEST As Integer = (LVM_FIRST + 57)
+    Public Const LVIHT_ONITEM As Integer = &HE
 
     Public Const WM_MOUSEMOVE As Integer = &H200
     Public Const WM_LBUTTONDOWN As Integer = &H201
@@ -283,6 +284,8 @@ Module ConstsAndFunctions
     Public Const HDM_GETITEMRECT As Integer = (HDM_FIRST + 7)
     Public Const HDM_GETITEM As Integer = (HDM_FIRST + 11)
     Public Const HDM_SETITEM As Integer = (HDM_FIRST + 12)
+    Public Const HHT_ONHEADER As Integer = &H2
+    Public Const HHT_ONDIVIDER As Integer = &H4
 
 
     <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)> _
