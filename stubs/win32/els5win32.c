@@ -475,8 +475,6 @@ EXPORT int GetDriveTypeA(const char *root)
     return stat(path[0] ? path : "/", &st) == 0 && S_ISDIR(st.st_mode) ? 3 : 1;
 }
 
-EXPORT int SetDllDirectoryA(const char *dir) { (void)dir; return 1; }
-
 /* ---------------------------------------------------------------- device CRC */
 
 /* CRC-16, reflected polynomial 0x8408, one byte into the running value */

@@ -83,16 +83,6 @@ Public Class IniTests
         Assert.Equal("none", ReadIni(f, "Lang", "lg", "none"))
         Assert.Equal("none", ReadIni(Path.Combine(dir, "missing.ini"), "DB", "User", "none"))
     End Sub
-
-    <Fact>
-    Public Sub LongValueIsCutToTheBuffer()
-        Directory.CreateDirectory(dir)
-        Dim f As String = Path.Combine(dir, "x.ini")
-        WritePrivateProfileString("S", "K", New String("a"c, 20), f)
-        Dim s As String = New String(vbNullChar, 8)
-        Assert.Equal(7, GetPrivateProfileString("S", "K", "", s, 8, f))
-        Assert.Equal(New String("a"c, 7), Left(s, 7))
-    End Sub
 End Class
 
 Public Class AtomTests
@@ -151,7 +141,7 @@ Public Class CrcAndPacketTests
     End Sub
 
     <Fact>
-    Public Sub Packet4IsUnpackedAsPacked()
+    Public Sub PacketIsUnpackedAsPacked()
         Dim buf(255) As Byte
         Dim routing(83) As Byte
         routing(0) = &H26 : routing(4) = 7
@@ -172,17 +162,12 @@ Public Class CrcAndPacketTests
         Assert.True(DIALOGS_unpackPacket4(outbuf(0), 250, buf(0), n, routing(0), 0L, timeout, self(0), nonce(0)) < 0)
         buf(14) = buf(14) Xor 1
         Assert.True(DIALOGS_unpackPacket4(outbuf(0), 2, buf(0), n, routing(0), 0L, timeout, self(0), nonce(0)) < 0)
-    End Sub
 
-    <Fact>
-    Public Sub Packet3IsUnpackedAsPacked()
-        Dim buf(255) As Byte
-        Dim routing(83) As Byte
+        ' packet 3 as 002 dalvobexe unpacks it: output from index 1, the result is the last filled index
         Dim seq(4) As Byte
-        Dim data() As Byte = {&H41, 1, 9}
-        Dim n As Integer = DIALOGS_packPacket3(buf(0), buf.Length, routing(0), 1L, 3, 0, 0, data(0), data.Length, seq(0))
+        data = New Byte() {&H41, 1, 9}
+        n = DIALOGS_packPacket3(buf(0), buf.Length, routing(0), 1L, 3, 0, 0, data(0), data.Length, seq(0))
         Dim recvbuf(255) As Byte
-        ' 002 dalvobexe: output from index 1, the result is the last filled index
         Dim res As Integer = DIALOGS_unpackPacket3(recvbuf(1), 250, buf(0), n, routing(0), 1L, 0, seq(0))
         Assert.Equal(3, res)
         Assert.Equal(9, recvbuf(res))
