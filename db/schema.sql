@@ -5,7 +5,10 @@
 -- the column order of their tables; where a position is filled only with null and no statement
 -- names it, the column carries a made-up name (marked "unnamed"). Types follow how the code uses
 -- each value. The owners quadalin and domtronic are databases here. Needs lower_case_table_names=1.
+-- Checked by running about 2,000 of the statements extracted from the parts against it.
 -- Run as the server's root: mysql < db/schema.sql (it can be run again: nothing is dropped).
+-- The quadalin tables take the ELS 5 form. 042 PELSAZO's ITT database also names
+-- quadalin.Zeitzonen/Feiertage/Ferientage, in a three-column form; that form lives in domtronic.
 
 CREATE DATABASE IF NOT EXISTS quadalin CHARACTER SET utf8mb4;
 CREATE DATABASE IF NOT EXISTS domtronic CHARACTER SET utf8mb4;
@@ -485,18 +488,22 @@ CREATE TABLE IF NOT EXISTS quadalin.stamm_otherdata (
   MandantNr           INT DEFAULT 0
 );
 
+-- The picture as hex text, in up to eight blocks of 8192 characters (SQL Anywhere form);
+-- the MSSQL/Firebird form keeps the blocks as rows of Stamm_PicDataX.
 CREATE TABLE IF NOT EXISTS quadalin.stamm_picdata (
   StammNr             INT NOT NULL PRIMARY KEY,
   PicFile_Name        VARCHAR(255),
   PicFile_Len         INT,
   LetzteAenderung_am  DATETIME,
-  LetzteAenderung_von VARCHAR(128)
+  LetzteAenderung_von VARCHAR(128),
+  PicData_01 TEXT, PicData_02 TEXT, PicData_03 TEXT, PicData_04 TEXT,
+  PicData_05 TEXT, PicData_06 TEXT, PicData_07 TEXT, PicData_08 TEXT
 );
 
 CREATE TABLE IF NOT EXISTS quadalin.stamm_picdatax (
   StammNr INT NOT NULL,
   BlockNr INT NOT NULL,
-  PicData LONGBLOB,
+  PicData MEDIUMTEXT,
   PRIMARY KEY (StammNr, BlockNr)
 );
 
@@ -650,8 +657,10 @@ CREATE TABLE IF NOT EXISTS quadalin.ze_buchungen (
   Beschreibung VARCHAR(60)
 );
 
+-- One fixed-width record string per booking (komgeh export); the column name is made up.
 CREATE TABLE IF NOT EXISTS quadalin.ze_transferdaten (
-  LfdNr INT
+  LfdNr INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Daten VARCHAR(255)
 );
 
 -- ---------------------------------------------------------------- ITT (transponder programming)
@@ -857,7 +866,7 @@ CREATE OR REPLACE VIEW quadalin.vstamms_be_gpzuordnung AS
   FROM quadalin.gruppen_zuordnung gz JOIN quadalin.device_gpzuordnung dg ON dg.GruppenNr = gz.GruppenNr;
 
 CREATE OR REPLACE VIEW quadalin.vstamms_gueltigx AS
-  SELECT s.StammNr, s.TransponderTyp, s.gesperrt, s.Gueltig_von AS StammGueltigVon,
+  SELECT s.StammNr, s.TransponderTyp, s.gesperrt, s.MandantNr, s.Gueltig_von AS StammGueltigVon,
          s.Gueltig_bis AS StammGueltigBis, x.Gueltig_von AS GueltigXVon, x.Gueltig_bis AS GueltigXBis
   FROM quadalin.stamms s JOIN quadalin.stamm_gueltigx x ON x.StammNr = s.StammNr;
 
