@@ -8,6 +8,7 @@ Module HLI2ODBC4
         Dim rLen As Integer
         Dim bLen As Integer
         Dim sqlType As Short
+        Dim Pin As GCHandle
     End Structure
     ''' <summary>
     ''' There is no bLen field, so the usable size of this buffer comes from the bounds of b alone.
@@ -15,9 +16,10 @@ Module HLI2ODBC4
     Public Structure BufType_8k
         Dim b() As Byte
         Dim rLen As Integer
+        Dim Pin As GCHandle
     End Structure
     Public Structure StmtType
-        Dim SqlStmt As Integer
+        Dim SqlStmt As IntPtr
         Dim Cols As Short
         Dim Stmt As String
         Dim Curs As String
@@ -46,6 +48,7 @@ Module HLI2ODBC4
     ''' means a keyset of that many rows.
     ''' </summary>
     Public Const SQL_SCROLL_KEYSET_DRIVEN As Short = -1
+    Public Const SQL_KEYSET_DRIVEN As Short = SQL_SCROLL_KEYSET_DRIVEN
     Public Const SQL_SCROLL_DYNAMIC As Short = -2
     Public Const SQL_DRIVER_NAME As Short = 6
     Public Const SQL_DATABASE_NAME As Short = 16
@@ -119,6 +122,7 @@ Module HLI2ODBC4
     Public Const SQL_TYPE_MAX As Short = 12
     Public Const SQL_ALL_TYPES As Short = 0
     Public Const SQL_C_CHAR As Short = 1
+    Public Const SQL_C_WCHAR As Short = SQL_WCHAR
     Public Const SQL_C_LONG As Short = 4
     Public Const SQL_C_SHORT As Short = 5
     Public Const SQL_C_FLOAT As Short = 7
@@ -164,12 +168,14 @@ Module HLI2ODBC4
     ''' Length counts bytes. xString must already hold at least that many bytes, and xArray is
     ''' passed as its first element so the copy starts there.
     ''' </summary>
-    Public Declare Sub CopyArrayToString Lib "kernel32" Alias "RtlMoveMemory" (ByVal xString As String, ByRef xArray As Byte, ByVal Length As Integer)
+    Public Sub CopyArrayToString(ByRef xString As String, ByVal xArray() As Byte, ByVal Length As Integer)
+        Mid$(xString, 1, Length) = Encoding.GetEncoding(1252).GetString(xArray, 0, Length)
+    End Sub
     ''' <summary>
     ''' Only this entry point is declared Unicode, so CmdLen counts characters. The other String
     ''' arguments in this module are passed as ANSI.
     ''' </summary>
-    Public Declare Unicode Function SQLExecDirect Lib "odbc32.dll" Alias "SQLExecDirectW" (ByVal hstmt As Integer, ByVal SqlCmd As String, ByVal CmdLen As Integer) As Short
+    Public Declare Unicode Function SQLExecDirect Lib "odbc32.dll" Alias "SQLExecDirectW" (ByVal hstmt As IntPtr, ByVal SqlCmd As String, ByVal CmdLen As Integer) As Short
     Public Declare Function hli_wsqlexec Lib "wsqlcalt.dll" Alias "wsqlexec" (ByVal cmd As String) As Integer
     ''' <summary>
     ''' buf must be pre-sized to at least BufLen characters before the call, because the library
@@ -181,47 +187,47 @@ Module HLI2ODBC4
     ''' rgfRowStatus takes one status per rowset row. A single Short is enough only when the rowset
     ''' size is 1.
     ''' </summary>
-    Public Declare Function SQLExtendedFetch Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal fFetchType As Short, ByVal irow As Integer, ByRef pcrow As Integer, ByRef rgfRowStatus As Short) As Short
-    Public Declare Function SQLSetScrollOptions Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal fConcurrency As Short, ByVal crowKeySet As Integer, ByVal crowRowSet As Short) As Short
-    Public Declare Function SQLTables Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal szTableQualifier As String, ByVal cbTableQualifier As Short, ByVal szTableOwner As String, ByVal cbTableOwner As Short, ByVal szTableName As String, ByVal cbTableName As Short, ByVal szTableType As String, ByVal cbTableType As Short) As Short
+    Public Declare Function SQLExtendedFetch Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal fFetchType As Short, ByVal irow As Long, ByRef pcrow As Long, ByRef rgfRowStatus As Short) As Short
+    Public Declare Function SQLSetScrollOptions Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal fConcurrency As Short, ByVal crowKeySet As Long, ByVal crowRowSet As Short) As Short
+    Public Declare Function SQLTables Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal szTableQualifier As String, ByVal cbTableQualifier As Short, ByVal szTableOwner As String, ByVal cbTableOwner As Short, ByVal szTableName As String, ByVal cbTableName As Short, ByVal szTableType As String, ByVal cbTableType As Short) As Short
 
     'Handle management functions
-    Declare Function SQLAllocEnv Lib "odbc32.dll" (ByRef phenv As Integer) As Short
-    Declare Function SQLFreeEnv Lib "odbc32.dll" (ByVal henv As Integer) As Short
-    Declare Function SQLAllocConnect Lib "odbc32.dll" (ByVal henv As Integer, ByRef phdbc As Integer) As Short
-    Declare Function SQLFreeConnect Lib "odbc32.dll" (ByVal hdbc As Integer) As Short
-    Declare Function SQLConnect Lib "odbc32.dll" (ByVal hdbc As Integer, ByVal DbaseName As String, ByVal para1 As Short, ByVal UserId As String, ByVal para2 As Short, ByVal PWord As String, ByVal para3 As Short) As Short
-    Declare Function SQLSetConnectOption Lib "odbc32.dll" (ByVal hdbc As Integer, ByVal fOption As Short, ByVal vParam As Integer) As Short
-    Declare Function SQLDisconnect Lib "odbc32.dll" (ByVal hdbc As Integer) As Short
-    Declare Function SQLAllocStmt Lib "odbc32.dll" (ByVal hdbc As Integer, ByRef phstmt As Integer) As Short
+    Declare Function SQLAllocEnv Lib "odbc32.dll" (ByRef phenv As IntPtr) As Short
+    Declare Function SQLFreeEnv Lib "odbc32.dll" (ByVal henv As IntPtr) As Short
+    Declare Function SQLAllocConnect Lib "odbc32.dll" (ByVal henv As IntPtr, ByRef phdbc As IntPtr) As Short
+    Declare Function SQLFreeConnect Lib "odbc32.dll" (ByVal hdbc As IntPtr) As Short
+    Declare Function SQLConnect Lib "odbc32.dll" (ByVal hdbc As IntPtr, ByVal DbaseName As String, ByVal para1 As Short, ByVal UserId As String, ByVal para2 As Short, ByVal PWord As String, ByVal para3 As Short) As Short
+    Declare Function SQLSetConnectOption Lib "odbc32.dll" (ByVal hdbc As IntPtr, ByVal fOption As Short, ByVal vParam As Long) As Short
+    Declare Function SQLDisconnect Lib "odbc32.dll" (ByVal hdbc As IntPtr) As Short
+    Declare Function SQLAllocStmt Lib "odbc32.dll" (ByVal hdbc As IntPtr, ByRef phstmt As IntPtr) As Short
     ''' <summary>
     ''' para1 takes SQL_CLOSE, SQL_DROP, SQL_UNBIND or SQL_RESET_PARAMS. After SQL_DROP the handle
     ''' is freed and must not be used again.
     ''' </summary>
-    Declare Function SQLFreeStmt Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal para1 As Short) As Short
+    Declare Function SQLFreeStmt Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal para1 As Short) As Short
 
     ' binding cursor
-    Declare Function SQLBindCol Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal icol As Short, ByVal iCType As Short, ByRef ValuePtr As Byte, ByVal ValueMax As Integer, ByRef RetValue As Integer) As Short
-    Declare Function SQLFetch Lib "odbc32.dll" (ByVal hstmt As Integer) As Short
+    Declare Function SQLBindCol Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal icol As Short, ByVal iCType As Short, ByVal ValuePtr As IntPtr, ByVal ValueMax As Long, ByVal RetValue As IntPtr) As Short
+    Declare Function SQLFetch Lib "odbc32.dll" (ByVal hstmt As IntPtr) As Short
 
     ' Preparing & executing SQL
-    Declare Function SQLNumResultCols Lib "odbc32.dll" (ByVal hstmt As Integer, ByRef cCol As Short) As Short
-    Declare Function SQLPrepare Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal szSqlStr As String, ByVal cbSqlStr As Integer) As Short
-    Declare Function SQLExecute Lib "odbc32.dll" (ByVal hstmt As Integer) As Short
+    Declare Function SQLNumResultCols Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByRef cCol As Short) As Short
+    Declare Function SQLPrepare Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal szSqlStr As String, ByVal cbSqlStr As Integer) As Short
+    Declare Function SQLExecute Lib "odbc32.dll" (ByVal hstmt As IntPtr) As Short
     ''' <summary>
     ''' Passing 0 as hdbc applies the commit or rollback to every connection on henv.
     ''' </summary>
-    Declare Function SQLTransact Lib "odbc32.dll" (ByVal henv As Integer, ByVal hdbc As Integer, ByVal fType As Short) As Short
+    Declare Function SQLTransact Lib "odbc32.dll" (ByVal henv As IntPtr, ByVal hdbc As IntPtr, ByVal fType As Short) As Short
     ''' <summary>
     ''' SqlState needs room for five characters plus a terminator. ErrMsg must be pre-sized to
     ''' ErrMsgMax characters. SQL_NO_DATA_FOUND is returned once no more messages remain.
     ''' </summary>
-    Declare Function SqlError Lib "odbc32.dll" Alias "SQLError" (ByVal henv As Integer, ByVal hdbc As Integer, ByVal hstmt As Integer, ByVal SqlState As String, ByRef NativeError As Integer, ByVal ErrMsg As String, ByVal ErrMsgMax As Short, ByRef ErrMsgRet As Short) As Short
+    Declare Function SqlError Lib "odbc32.dll" Alias "SQLError" (ByVal henv As IntPtr, ByVal hdbc As IntPtr, ByVal hstmt As IntPtr, ByVal SqlState As String, ByRef NativeError As Integer, ByVal ErrMsg As String, ByVal ErrMsgMax As Short, ByRef ErrMsgRet As Short) As Short
 
     ' Results processing functions
-    Declare Function SQLDescribeCol Lib "odbc32.dll" (ByVal hstmt As Integer, ByVal icol As Short, ByVal szColName As String, ByVal cbColNameMax As Short, ByRef cbColName As Short, ByRef fSqlType As Short, ByRef cbColDef As Integer, ByRef ibScale As Short, ByRef fNullable As Short) As Short
-    Declare Function SQLGetInfo Lib "odbc32.dll" (ByVal hdbc As Integer, ByVal fInfoType As Short, ByVal rgbInfoValue As String, ByVal cbInfoValueMax As Short, ByRef pcbInfoValue As Short) As Short
+    Declare Function SQLDescribeCol Lib "odbc32.dll" (ByVal hstmt As IntPtr, ByVal icol As Short, ByVal szColName As String, ByVal cbColNameMax As Short, ByRef cbColName As Short, ByRef fSqlType As Short, ByRef cbColDef As Long, ByRef ibScale As Short, ByRef fNullable As Short) As Short
+    Declare Function SQLGetInfo Lib "odbc32.dll" (ByVal hdbc As IntPtr, ByVal fInfoType As Short, ByVal rgbInfoValue As String, ByVal cbInfoValueMax As Short, ByRef pcbInfoValue As Short) As Short
 
     ' User login
-    Declare Function SQLDriverConnect Lib "odbc32.dll" (ByVal hdbc As Integer, ByVal hwnd As Integer, ByVal szConnStrIn As String, ByVal cbConnStrIn As Short, ByVal szConnStrOut As String, ByVal cbConnStrOutMax As Short, ByRef pcbConnStrOut As Short, ByVal fDriverCompletion As Short) As Short
+    Declare Function SQLDriverConnect Lib "odbc32.dll" (ByVal hdbc As IntPtr, ByVal hwnd As IntPtr, ByVal szConnStrIn As String, ByVal cbConnStrIn As Short, ByVal szConnStrOut As String, ByVal cbConnStrOutMax As Short, ByRef pcbConnStrOut As Short, ByVal fDriverCompletion As Short) As Short
 End Module

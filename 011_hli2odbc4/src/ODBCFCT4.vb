@@ -24,11 +24,11 @@ Friend Class ODBCFCT4
     Private xSqlErr As String = ""
     Private xSqlStateX As String = ""
     Private LastSqlErrMsg As String = ""
-    Private SqlEnv As Integer = 0
-    Private SqlDbc As Integer = 0
+    Private SqlEnv As IntPtr = IntPtr.Zero
+    Private SqlDbc As IntPtr = IntPtr.Zero
     Private LastSqlNErr As Integer = 0
-    Private SQL_NULL_DBC As Integer = 0
-    Private SQL_NULL_STMT As Integer = 0
+    Private SQL_NULL_DBC As IntPtr = IntPtr.Zero
+    Private SQL_NULL_STMT As IntPtr = IntPtr.Zero
     Private ErrMsgCnt As Integer = 0
     Private DbConnected As Boolean = False
     Private USE_MSSQL As Boolean = False
@@ -93,7 +93,7 @@ Friend Class ODBCFCT4
     End Function
 
 
-    Private Function Set_ErrInfo(ByVal rcode As Short, ByVal dbc As Integer, ByVal Stmt As Integer, ByVal SqlFct As String, Optional ByVal IgnoreState As String = "") As Integer
+    Private Function Set_ErrInfo(ByVal rcode As Short, ByVal dbc As IntPtr, ByVal Stmt As IntPtr, ByVal SqlFct As String, Optional ByVal IgnoreState As String = "") As Integer
         Dim errState, errMeldung As String
         Dim errRc As Short
         Dim errBuf As New VB6.FixedLengthString(6)
@@ -282,7 +282,7 @@ Friend Class ODBCFCT4
             EbcBuf = BufLen
         End If
         If SqlStmt(iStmt).Curs = "C3" And SqlStmt(iStmt).Cols = 1 Then
-            CopyArrayToString(buf, buf_8k.b(0), EbcBuf)
+            CopyArrayToString(buf, buf_8k.b, EbcBuf)
         ElseIf IsUnicode = True Then
             Dim nrByte As Integer = 2 * EbcBuf
             Dim j As Integer = 1
@@ -298,7 +298,7 @@ Friend Class ODBCFCT4
                 j = j + 2
             Loop
         Else
-            CopyArrayToString(buf, SqlStmt(iStmt).buf(cCol).b(0), EbcBuf)
+            CopyArrayToString(buf, SqlStmt(iStmt).buf(cCol).b, EbcBuf)
         End If
         ' When the caller's string is exactly full, the terminator overwrites its last character,
         ' because Mid$ cannot write past the end.
@@ -344,7 +344,7 @@ Friend Class ODBCFCT4
                 rc = 101
                 EbcBuf = BufLen
             End If
-            CopyArrayToString(BufArray(i), SqlStmt(iStmt).buf(i).b(0), EbcBuf)
+            CopyArrayToString(BufArray(i), SqlStmt(iStmt).buf(i).b, EbcBuf)
             If EbcBuf = BufLen Then
                 Mid$(BufArray(i), EbcBuf, 1) = vbNullChar
             Else
@@ -390,7 +390,7 @@ Friend Class ODBCFCT4
         End Set
     End Property
 
-    Private Function Sql_CloseStmt(ByVal Stmt As Integer) As Integer
+    Private Function Sql_CloseStmt(ByVal Stmt As IntPtr) As Integer
         Dim SqlRes As Short
         'SQLFreeStmt(SQL_CLOSE)
         'Closes the cursor associated with Stmt (if any) and discards all pending results. 
@@ -414,7 +414,7 @@ Friend Class ODBCFCT4
         Return 0
     End Function
 
-    Private Function Sql_DropStmt(ByRef Stmt As Integer, Optional ByVal IgnoreState As String = "") As Integer
+    Private Function Sql_DropStmt(ByRef Stmt As IntPtr, Optional ByVal IgnoreState As String = "") As Integer
         Dim SqlRes As Short
         'SQLFreeStmt(SQL_DROP)
 
@@ -433,7 +433,7 @@ Friend Class ODBCFCT4
     ''' information, which is queued as messages.
     ''' </summary>
     Public Function ExecuteStatement(ByVal xsql As String) As Integer
-        Dim SqlStmt1 As Integer
+        Dim SqlStmt1 As IntPtr
         Dim SqlRes As Short
         SqlRes = SQLAllocStmt(SqlDbc, SqlStmt1)
         If SqlRes <> 0 Then
@@ -578,6 +578,39 @@ Friend Class ODBCFCT4
         Return ByteArraysToBufArrays(StmtIndex, FieldCount, BufArray, BufLen)
     End Function
 
+    ''' <summary>
+    ''' The driver keeps a bound buffer's address until the statement is dropped, so the buffer is
+    ''' pinned, with 8 bytes after the data for the driver's length; ReadBoundLengths copies that
+    ''' into rLen after each fetch.
+    ''' </summary>
+    Private Function BindPinned(ByVal Stmt As IntPtr, ByVal iCol As Short, ByVal ColType As Short, ByRef b() As Byte, ByVal xlen As Integer, ByRef Pin As GCHandle) As Short
+        If Pin.IsAllocated Then Pin.Free()
+        If b.Length < xlen + 8 Then ReDim Preserve b(xlen + 7)
+        Pin = GCHandle.Alloc(b, GCHandleType.Pinned)
+        Dim p As IntPtr = Pin.AddrOfPinnedObject()
+        Return SQLBindCol(Stmt, iCol, ColType, p, xlen, p + xlen)
+    End Function
+
+    Private Sub ReadBoundLengths(ByVal iStmt As Integer)
+        If SqlStmt(iStmt).Curs = "C3" And SqlStmt(iStmt).Cols = 1 Then
+            If buf_8k.Pin.IsAllocated Then buf_8k.rLen = BitConverter.ToInt32(buf_8k.b, MAX_BUFLEN_8k)
+        ElseIf Not SqlStmt(iStmt).buf Is Nothing Then
+            For i As Integer = 1 To SqlStmt(iStmt).Cols
+                With SqlStmt(iStmt).buf(i)
+                    If .Pin.IsAllocated Then .rLen = BitConverter.ToInt32(.b, .bLen)
+                End With
+            Next
+        End If
+    End Sub
+
+    Private Sub ReleasePins(ByVal iStmt As Integer)
+        If buf_8k.Pin.IsAllocated Then buf_8k.Pin.Free()
+        If SqlStmt(iStmt).buf Is Nothing Then Exit Sub
+        For i As Integer = 0 To UBound(SqlStmt(iStmt).buf)
+            If SqlStmt(iStmt).buf(i).Pin.IsAllocated Then SqlStmt(iStmt).buf(i).Pin.Free()
+        Next
+    End Sub
+
     Private Function BindColumns(ByVal StmtIndex As Integer) As Integer
         Dim SqlFct As String
         Dim xlen As Integer
@@ -594,7 +627,7 @@ Friend Class ODBCFCT4
             xlen = MAX_BUFLEN_8k
             i = 1
             ColType = SQL_C_CHAR
-            SqlRes = SQLBindCol(SqlStmt(iStmt).SqlStmt, i, ColType, buf_8k.b(0), xlen, buf_8k.rLen)
+            SqlRes = BindPinned(SqlStmt(iStmt).SqlStmt, i, ColType, buf_8k.b, xlen, buf_8k.Pin)
             If SqlRes <> 0 Then
                 SqlFct = "SQLBindCol(" & i & ")"
                 Return Set_ErrInfo(SqlRes, SqlDbc, SqlStmt(iStmt).SqlStmt, SqlFct)
@@ -612,7 +645,7 @@ Friend Class ODBCFCT4
                     Case Else
                         ColType = SQL_C_CHAR
                 End Select
-                SqlRes = SQLBindCol(SqlStmt(iStmt).SqlStmt, i, ColType, SqlStmt(iStmt).buf(i).b(0), xlen, SqlStmt(iStmt).buf(i).rLen)
+                SqlRes = BindPinned(SqlStmt(iStmt).SqlStmt, i, ColType, SqlStmt(iStmt).buf(i).b, xlen, SqlStmt(iStmt).buf(i).Pin)
                 If SqlRes <> 0 Then
                     SqlFct = "SQLBindCol(" & i & ")"
                     Return Set_ErrInfo(SqlRes, SqlDbc, SqlStmt(iStmt).SqlStmt, SqlFct)
@@ -635,7 +668,8 @@ Friend Class ODBCFCT4
         Dim SqlRes As Short
         Dim i As Integer
         Dim iStmt As Integer = StmtIndex
-        Dim ColTypeLen, TypeBufLen As Integer
+        Dim ColTypeLen As Long
+        Dim TypeBufLen As Integer
         If SqlStmt(iStmt).Cols < 1 Then
             SqlFct = "SQLDescribeCol(" & CStr(SqlStmt(iStmt).Cols) & ")"
             TypeLen = -86
@@ -700,7 +734,7 @@ Friend Class ODBCFCT4
 
 
     Public Function FetchCursorAbsolute(ByVal Curs As String, ByVal xRow As Integer) As Integer
-        Dim RowsFetched As Integer
+        Dim RowsFetched As Long
         Dim StmtIndex, RcBind As Integer
         Dim res1 As Short
         StmtIndex = 1
@@ -721,6 +755,7 @@ Friend Class ODBCFCT4
         RcBind = BindColumns(StmtIndex)
         If RcBind <> 0 Then Return RcBind
         res1 = SQLExtendedFetch(SqlStmt(StmtIndex).SqlStmt, SQL_FETCH_ABSOLUTE, xRow, RowsFetched, -1)
+        ReadBoundLengths(StmtIndex)
         If res1 <> 0 Then
             Return Set_ErrInfo(res1, SqlDbc, SqlStmt(StmtIndex).SqlStmt, "SQLExtendedFetch()")
         End If
@@ -746,6 +781,7 @@ Friend Class ODBCFCT4
         SqlBind = BindColumns(StmtIndex)
         If SqlBind <> 0 Then Return (SqlBind)
         SqlRes = SQLFetch(SqlStmt(StmtIndex).SqlStmt)
+        ReadBoundLengths(StmtIndex)
         If SqlRes <> 0 Then
             Return Set_ErrInfo(SqlRes, SqlDbc, SqlStmt(StmtIndex).SqlStmt, "SQLFetch()")
         End If
@@ -793,6 +829,7 @@ Friend Class ODBCFCT4
             Return (-170)
         End If
         SqlRes = Sql_DropStmt(SqlStmt(i).SqlStmt)
+        ReleasePins(i)
         If SqlStmt(i).Cols <> 0 Then
             If Not buf_8k.b Is Nothing Then Erase buf_8k.b
             If Not SqlStmt(i).buf Is Nothing Then Erase SqlStmt(i).buf
@@ -833,7 +870,7 @@ Friend Class ODBCFCT4
         Dim j As Integer
         Dim SqlRes As Short
         Dim i, ColType, CLen, FieldNum, Nullable1 As Short
-        Dim CharLen As Integer
+        Dim CharLen As Long
         Dim CharName As String
         Dim BindLen1 As Integer
         Dim SqlFct As String
@@ -1088,6 +1125,7 @@ Friend Class ODBCFCT4
 
         For i = 1 To MAX_STMT
             If SqlStmt(i).SqlStmt <> 0 Then Sql_DropStmt(SqlStmt(i).SqlStmt, "S1000")
+            ReleasePins(i)
         Next
 
         If DbConnected Then

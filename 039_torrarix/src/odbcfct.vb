@@ -112,11 +112,11 @@ Imports Microsoft.VisualBasic.Compatibility
 
 	Dim LastSqlState As String
 
-	Dim SQL_NULL_DBC         As Integer
-	Dim SQL_NULL_STMT        As Integer
-	Dim sqlenv               As Integer
-	Dim sqldbc               As Integer
-	Dim xstmt                As Integer
+	Dim SQL_NULL_DBC         As IntPtr
+	Dim SQL_NULL_STMT        As IntPtr
+	Dim sqlenv               As IntPtr
+	Dim sqldbc               As IntPtr
+	Dim xstmt                As IntPtr
 	Dim SQL_AllocEnv         As Boolean
 	Dim SQL_PassAllocConnect As Boolean
 	Dim SQL_PassConnect      As Boolean
@@ -125,6 +125,7 @@ Imports Microsoft.VisualBasic.Compatibility
 	Private Structure cString
 		<VBFixedArray(cStrLen)> Public x() As Byte
 		Public rlen As Integer
+		Public Pin As GCHandle
         Public Sub Initialize()
             ReDim x(cStrLen)
         End Sub
@@ -145,60 +146,60 @@ Imports Microsoft.VisualBasic.Compatibility
 	End Structure
 
     Private Declare Function SQLTables Lib "odbc32.dll" (
-     hstmt As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableQualifier As String, cbTableQualifier As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableOwner As String, cbTableOwner As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableName As String, cbTableName As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableType As String, cbTableType As Short) As Short
+     hstmt As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableQualifier As String, cbTableQualifier As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableOwner As String, cbTableOwner As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableName As String, cbTableName As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szTableType As String, cbTableType As Short) As Short
     Private Declare Function SQLAllocEnv Lib "odbc32.dll" (
-     ByRef phenv As Integer) As Short
+     ByRef phenv As IntPtr) As Short
     Private Declare Function SQLFreeEnv Lib "odbc32.dll" (
-     henv As Integer) As Short
+     henv As IntPtr) As Short
     Private Declare Function SQLAllocConnect Lib "odbc32.dll" (
-     henv As Integer, ByRef phdbc As Integer) As Short
+     henv As IntPtr, ByRef phdbc As IntPtr) As Short
 
     Private Declare Function SQLFreeConnect Lib "odbc32.dll" (
-     hdbc As Integer) As Short
+     hdbc As IntPtr) As Short
 
     Private Declare Function SQLConnect Lib "odbc32.dll" (
-     hdbc As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef DbaseName As String, para1 As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef UserId As String, para2 As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef PWord As String, para3 As Short) As Short
+     hdbc As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef DbaseName As String, para1 As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef UserId As String, para2 As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef PWord As String, para3 As Short) As Short
 
     Private Declare Function SQLSetConnectOption Lib "odbc32.dll" (
-      hdbc As Integer, fOption As Short, vParam As Integer) As Short
+      hdbc As IntPtr, fOption As Short, vParam As Long) As Short
 
     Private Declare Function SQLDisconnect Lib "odbc32.dll" (
-     hdbc As Integer) As Short
+     hdbc As IntPtr) As Short
 
     Private Declare Function SQLAllocStmt Lib "odbc32.dll" ( _
-    hdbc As Integer, ByRef phstmt As Integer) As Short
+    hdbc As IntPtr, ByRef phstmt As IntPtr) As Short
     Private Declare Function SQLFreeStmt Lib "odbc32.dll" ( _
-    hstmt As Integer, para1 As Short) As Short
+    hstmt As IntPtr, para1 As Short) As Short
 
     Private Declare Function SQLExecDirect Lib "odbc32.dll" ( _
-    hstmt As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef SqlCmd As String, CmdLen As Integer) As Short
+    hstmt As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef SqlCmd As String, CmdLen As Integer) As Short
 
     Public Declare Function SQLBindCol Lib "odbc32.dll" (
-     hstmt As Integer, icol As Short, iCType As Short, ByRef ValuePtr As Byte, ValueMax As Integer, ByRef RetValue As Integer) As Short
+     hstmt As IntPtr, icol As Short, iCType As Short, ValuePtr As IntPtr, ValueMax As Long, RetValue As IntPtr) As Short
 
     Private Declare Function SQLBindParameter Lib "odbc32.dll" (
-     hstmt As Integer, ipar As Short, ioType As Short, vType As Short, pType As Short, cSize As Integer, dDigits As Short, ByRef ValuePtr As Byte, ValueMax As Integer, ByRef RetValue As Integer) As Short
+     hstmt As IntPtr, ipar As Short, ioType As Short, vType As Short, pType As Short, cSize As Long, dDigits As Short, ValuePtr As IntPtr, ValueMax As Long, RetValue As IntPtr) As Short
 
     Private Declare Function SQLFetch Lib "odbc32.dll" ( _
-    hstmt As Integer) As Short
+    hstmt As IntPtr) As Short
     Private Declare Function SQLNumResultCols Lib "odbc32.dll" ( _
-    hstmt As Integer, ByRef ccol As Short) As Short
+    hstmt As IntPtr, ByRef ccol As Short) As Short
 
     Private Declare Function SQLPrepare Lib "odbc32.dll" ( _
-    hstmt As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szSqlStr As String, cbSqlStr As Integer) As Short
+    hstmt As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szSqlStr As String, cbSqlStr As Integer) As Short
     Private Declare Function SQLSetParam Lib "odbc32.dll" ( _
-    hstmt As Integer, ipar As Short, fCType As Short, fSqlType As Short, cbColDef As Integer, ibScale As Short, ByRef rgbValue As Byte, ByRef pcbValue As Integer) As Short
+    hstmt As IntPtr, ipar As Short, fCType As Short, fSqlType As Short, cbColDef As Long, ibScale As Short, rgbValue As IntPtr, pcbValue As IntPtr) As Short
     Private Declare Function SQLExecute Lib "odbc32.dll" ( _
-    hstmt As Integer) As Short
+    hstmt As IntPtr) As Short
 
 
     Private Declare Function SQLTransact Lib "odbc32.dll" ( _
-    henv As Integer, hdbc As Integer, fType As Short) As Short
+    henv As IntPtr, hdbc As IntPtr, fType As Short) As Short
     Private Declare Function SqlError Lib "odbc32.dll" Alias "SQLError" (
-    henv As Integer, hdbc As Integer, hstmt As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef SqlState As String, ByRef NativeError As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef ErrMsg As String, ErrMsgMax As Short, ByRef ErrMsgRet As Short) As Short
+    henv As IntPtr, hdbc As IntPtr, hstmt As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef SqlState As String, ByRef NativeError As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef ErrMsg As String, ErrMsgMax As Short, ByRef ErrMsgRet As Short) As Short
     Private Declare Function SQLDescribeCol Lib "odbc32.dll" (
-     hstmt As Integer, icol As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szColName As String, cbColNameMax As Short, ByRef cbColName As Short, ByRef fSqlType As Short, ByRef cbColDef As Integer, ByRef ibScale As Short, ByRef fNullable As Short) As Short
-    Public Declare Function SQLGetInfo Lib "odbc32.dll" (hdbc As Integer, fInfoType As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef rgbInfoValue As String, cbInfoValueMax As Short, ByRef pcbInfoValue As Short) As Short
+     hstmt As IntPtr, icol As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef szColName As String, cbColNameMax As Short, ByRef cbColName As Short, ByRef fSqlType As Short, ByRef cbColDef As Long, ByRef ibScale As Short, ByRef fNullable As Short) As Short
+    Public Declare Function SQLGetInfo Lib "odbc32.dll" (hdbc As IntPtr, fInfoType As Short, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef rgbInfoValue As String, cbInfoValueMax As Short, ByRef pcbInfoValue As Short) As Short
 
 	Public Sub New()
 	End Sub
@@ -312,7 +313,7 @@ Imports Microsoft.VisualBasic.Compatibility
                 Dim c_len As String
                 Dim c_rename As String
 
-                Dim c_len1 As Integer
+                Dim c_len1 As Long
 
                 Dim c_trenn1 As Short
                 For satz = 1 To maxcolumn
@@ -348,6 +349,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
                     'schicke Sql-Anweisung ab
                     sqlrc = SQLFetch(xstmt)
+                    ReadBoundLengths(cRecord, maxcolumn)
                     Select Case sqlrc
                         Case SQL_SUCCESS
                             ' nix.
@@ -377,7 +379,7 @@ Imports Microsoft.VisualBasic.Compatibility
     Public Function SQL_Get_BinData(xtable As String, xfield As String, xwhere As String, ByRef bindata As Byte(), binlen As Integer, ByRef DataTruncated As Boolean) As Boolean
         Dim fct As String = sp_0
         Dim xwhere2 As String
-        Dim sqlstmt As Integer
+        Dim sqlstmt As IntPtr
         Dim insert_len As Integer
         Dim sqlrc As Short
         Dim GetBusy As Boolean
@@ -396,13 +398,15 @@ Imports Microsoft.VisualBasic.Compatibility
             Exit Function
         End If
 
+        Dim DataPin As GCHandle = GCHandle.Alloc(bindata, GCHandleType.Pinned)
+        Dim LenPin As GCHandle = GCHandle.Alloc(New Long(0) {}, GCHandleType.Pinned)
         fct = using2S("select # from # ", xfield, xtable) + xwhere
-        sqlrc = SQLExecDirect(sqlstmt, fct + Chr$(0), SQL_NTS)
+        sqlrc = SQLExecDirect(sqlstmt, fct + Chr(0), SQL_NTS)
         If sqlrc Then
             fct = "SQLExecDirect(" + fct + ")"
             ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
         Else
-            sqlrc = SQLBindCol(sqlstmt, 1, SQL_C_BINARY, bindata(1), binlen, insert_len)
+            sqlrc = SQLBindCol(sqlstmt, 1, SQL_C_BINARY, Marshal.UnsafeAddrOfPinnedArrayElement(bindata, 1), binlen, LenPin.AddrOfPinnedObject())
             If sqlrc Then
                 fct = "SQLBindCol(" + fct + ")"
                 ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
@@ -427,6 +431,8 @@ Imports Microsoft.VisualBasic.Compatibility
             End If
         End If
         ODBC_DropStmt(xwhere2, sqlstmt)
+        DataPin.Free()
+        LenPin.Free()
         GetBusy = False
 
     End Function
@@ -446,7 +452,7 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim xmandant As cStr1
         xmandant.Initialize()
 
-        Dim sqlstmt As Integer
+        Dim sqlstmt As IntPtr
         Dim sqlrc As Short
         Dim cbValue As Integer
         Dim xint As Integer
@@ -472,42 +478,48 @@ Imports Microsoft.VisualBasic.Compatibility
             Exit Function
         End If
 
-        sqlrc = SQLPrepare(sqlstmt, fct + Chr$(0), SQL_NTS)
+        ' SQLExecute reads the bound values and lengths, so each sits pinned until the drop.
+        Dim ParVal() As Integer = {keyNr, binLen}
+        Dim ParLen() As Long = {0, Len(FileName), 0, 1, binLen}
+        Dim Pins() As GCHandle = {GCHandle.Alloc(ParVal, GCHandleType.Pinned), GCHandle.Alloc(ParLen, GCHandleType.Pinned),
+            GCHandle.Alloc(xFileName.x, GCHandleType.Pinned), GCHandle.Alloc(xmandant.x, GCHandleType.Pinned), GCHandle.Alloc(bindata, GCHandleType.Pinned)}
+        Dim LenPtr As IntPtr = Pins(1).AddrOfPinnedObject()
+        sqlrc = SQLPrepare(sqlstmt, fct + Chr(0), SQL_NTS)
         If sqlrc Then
             fct = "SQLPrepare()"
             ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
         Else
             cbValue = 0
             sqlrc = SQLBindParameter(
-            sqlstmt, 1, SQL_PARAM_INPUT, SQL_C_ULONG, SQL_INTEGER, 0, 0, keyNr, 0, cbValue)
+            sqlstmt, 1, SQL_PARAM_INPUT, SQL_C_ULONG, SQL_INTEGER, 0, 0, Pins(0).AddrOfPinnedObject(), 0, LenPtr)
             If sqlrc Then
                 fct = "SQLBindParameter(heinnr)"
                 ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
             Else
                 xint = Len(FileName)
                 sqlrc = SQLBindParameter(
-                sqlstmt, 2, SQL_PARAM_INPUT, SQL_C_CHAR, SQL_CHAR, 256, 0, xFileName.x(0), 0, xint)
+                sqlstmt, 2, SQL_PARAM_INPUT, SQL_C_CHAR, SQL_CHAR, 256, 0, Pins(2).AddrOfPinnedObject(), 0, LenPtr + 8)
                 If sqlrc Then
                     fct = "SQLBindParameter(BinFile_Name)"
                     ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
                 Else
                     cbValue = 0
                     sqlrc = SQLBindParameter(
-                    sqlstmt, 3, SQL_PARAM_INPUT, SQL_C_ULONG, SQL_INTEGER, 0, 0, binLen, 0, cbValue)
+                    sqlstmt, 3, SQL_PARAM_INPUT, SQL_C_ULONG, SQL_INTEGER, 0, 0, Pins(0).AddrOfPinnedObject() + 4, 0, LenPtr + 16)
                     If sqlrc Then
                         fct = "SQLBindParameter(BinFile_Len)"
                         ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
                     Else
                         xint = 1
                         sqlrc = SQLBindParameter(
-                        sqlstmt, 4, SQL_PARAM_INPUT, SQL_C_CHAR, SQL_CHAR, 1, 0, xmandant.x(0), 0, xint)
+                        sqlstmt, 4, SQL_PARAM_INPUT, SQL_C_CHAR, SQL_CHAR, 1, 0, Pins(3).AddrOfPinnedObject(), 0, LenPtr + 24)
                         If sqlrc Then
                             fct = "SQLBindParameter(mandant)"
                             ODBC_ErrInfo(sqlrc, sqldbc, sqlstmt, fct, sp_0)
                         Else
                             xint = binLen
                             sqlrc = SQLBindParameter(
-                                    sqlstmt, 5, SQL_PARAM_INPUT, SQL_C_BINARY, SQL_LONGVARBINARY, binLen, 0, bindata(1), 0, xint)
+                                    sqlstmt, 5, SQL_PARAM_INPUT, SQL_C_BINARY, SQL_LONGVARBINARY, binLen, 0, Marshal.UnsafeAddrOfPinnedArrayElement(bindata, 1), 0, LenPtr + 32)
 
                             If sqlrc Then
                                 fct = "SQLBindParameter(bindata)"
@@ -534,6 +546,9 @@ Imports Microsoft.VisualBasic.Compatibility
         End If
 
         ODBC_DropStmt(fct1, sqlstmt)
+        For Each Pin As GCHandle In Pins
+            Pin.Free()
+        Next
         PutBusy = False
     End Function
 
@@ -562,11 +577,13 @@ Imports Microsoft.VisualBasic.Compatibility
         Next cc
 
         If Not (SQLExec(mode, sel, max_colmn, cRecord, rRecord, max_field, recnr, anzcolumn, DataTruncated)) Then
+            ReleasePins(cRecord)
             HandleSQLExec = -1
             ExecBusy = False
             Exit Function
         End If
 
+        ReleasePins(cRecord)
         cRecord = Nothing
         HandleSQLExec = recnr
         ExecBusy = False
@@ -587,7 +604,7 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim snr As Short
         Dim lenx As Integer
         Dim satz As Integer
-        Dim sqlstmt As Integer
+        Dim sqlstmt As IntPtr
 
         Dim fSqlType As Short
         Dim ibScale As Short
@@ -637,6 +654,7 @@ Imports Microsoft.VisualBasic.Compatibility
                 System.Windows.Forms.Application.DoEvents()
                 satz = satz + 1
                 sqlrc = SQLFetch(sqlstmt)
+                ReadBoundLengths(cRecord, maxcolumn)
                 If sqlrc Then
                     Select Case sqlrc
                         Case (SQL_NO_DATA_FOUND)
@@ -792,7 +810,9 @@ Imports Microsoft.VisualBasic.Compatibility
         For cc = 0 To max_colmn
             cRecord(cc).Initialize()
         Next cc
-        If Not ReadUserTable(xuser, xtable, max_colmn, cRecord, rRecord, max_field, recnr, anzcolumn) AndAlso LastSqlState <> "S1C00" Then
+        Dim UserTableRead As Boolean = ReadUserTable(xuser, xtable, max_colmn, cRecord, rRecord, max_field, recnr, anzcolumn)
+        ReleasePins(cRecord)
+        If Not UserTableRead AndAlso LastSqlState <> "S1C00" Then
             Array.Clear(cRecord, 0, cRecord.Length)   'daher Loeschen aller Strings
             GetFromUserTable = -1
         Else
@@ -802,7 +822,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
     End Function
 
-    Private Function ODBC_ErrInfo(rcode As Short, dbc As Integer, stmt As Integer, xsql As String, IgnoreState As String) As Boolean
+    Private Function ODBC_ErrInfo(rcode As Short, dbc As IntPtr, stmt As IntPtr, xsql As String, IgnoreState As String) As Boolean
         ' IgnoreState gibt einen SqlState an, der nicht als Fehler
         ' gewertet werden soll.
 
@@ -884,7 +904,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_Rollback = True
         End If
     End Function
-    Private Function ODBC_AllocStmt(ByRef fct As String, ByRef stmt As Integer) As Boolean
+    Private Function ODBC_AllocStmt(ByRef fct As String, ByRef stmt As IntPtr) As Boolean
         Dim fct1 As String
         Dim sqlrc As Short
 
@@ -896,7 +916,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_AllocStmt = True
         End If
     End Function
-    Private Function ODBC_BindCol(fct As String, stmt As Integer, ccol As Short, fSqlType As Short, ByRef xfield As cString) As Boolean
+    Private Function ODBC_BindCol(fct As String, stmt As IntPtr, ccol As Short, fSqlType As Short, ByRef xfield As cString) As Boolean
         Dim fct1 As String
         Dim sqlrc As Short
         Dim ObjectSqlType As Short
@@ -907,7 +927,12 @@ Imports Microsoft.VisualBasic.Compatibility
                 ObjectSqlType = SQL_C_CHAR
         End Select
 
-        sqlrc = SQLBindCol(stmt, ccol, ObjectSqlType, xfield.x(0), cStrLen1, xfield.rlen)
+        ' The driver keeps the address until the statement is dropped: the buffer is pinned, with
+        ' 8 bytes after the data for the length that ReadBoundLengths copies into rlen.
+        If xfield.Pin.IsAllocated Then xfield.Pin.Free()
+        If UBound(xfield.x) < cStrLen1 + 7 Then ReDim Preserve xfield.x(cStrLen1 + 7)
+        xfield.Pin = GCHandle.Alloc(xfield.x, GCHandleType.Pinned)
+        sqlrc = SQLBindCol(stmt, ccol, ObjectSqlType, xfield.Pin.AddrOfPinnedObject(), cStrLen1, xfield.Pin.AddrOfPinnedObject() + cStrLen1)
         If sqlrc Then
             fct1 = using1I16("SQLBindCol(#)", ccol)
             ODBC_ErrInfo(sqlrc, sqldbc, stmt, fct, sp_0)
@@ -915,12 +940,22 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_BindCol = True
         End If
     End Function
+    Private Sub ReadBoundLengths(ByRef cRecord() As cString, maxcolumn As Integer)
+        For i As Integer = 1 To maxcolumn
+            If cRecord(i).Pin.IsAllocated Then cRecord(i).rlen = BitConverter.ToInt32(cRecord(i).x, cStrLen1)
+        Next
+    End Sub
+    Private Sub ReleasePins(ByRef cRecord() As cString)
+        For i As Integer = 0 To UBound(cRecord)
+            If cRecord(i).Pin.IsAllocated Then cRecord(i).Pin.Free()
+        Next
+    End Sub
     Private Function ODBC_DescribeCol(
             fct As String,
-            stmt As Integer,
+            stmt As IntPtr,
             ccol As Short,
             ByRef ColName As String,
-            ByRef cbColDef As Integer,
+            ByRef cbColDef As Long,
             ByRef fSqlType As Short,
             ByRef ibScale As Short) As Boolean
 
@@ -938,7 +973,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_DescribeCol = True
         End If
     End Function
-    Private Function ODBC_NumResultCols(fct As String, stmt As Integer, ByRef ccol As Short) As Boolean
+    Private Function ODBC_NumResultCols(fct As String, stmt As IntPtr, ByRef ccol As Short) As Boolean
         Dim sqlrc As Short
         sqlrc = SQLNumResultCols(stmt, ccol)
         If sqlrc Then
@@ -947,7 +982,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_NumResultCols = True
         End If
     End Function
-    Private Function ODBC_CloseStmt(ByRef fct As String, stmt As Integer) As Boolean
+    Private Function ODBC_CloseStmt(ByRef fct As String, stmt As IntPtr) As Boolean
         Dim fct1 As String
         Dim sqlrc As Short
 
@@ -959,7 +994,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ODBC_CloseStmt = True
         End If
     End Function
-    Private Function ODBC_DropStmt(fct As String, ByRef stmt As Integer) As Boolean
+    Private Function ODBC_DropStmt(fct As String, ByRef stmt As IntPtr) As Boolean
         Dim fct1 As String
         Dim sqlrc As Short
         sqlrc = SQLFreeStmt(stmt, SQL_DROP)
@@ -991,7 +1026,7 @@ Imports Microsoft.VisualBasic.Compatibility
     Public Function ODBC_ExecXStmt(fct As String, sel As String) As Boolean
         Dim sqlrc As Short
 
-        If xstmt Then ODBC_DropStmt(fct, xstmt)
+        If xstmt <> 0 Then ODBC_DropStmt(fct, xstmt)
 
         sqlrc = SQLAllocStmt(sqldbc, xstmt)
         If sqlrc Then
@@ -1000,7 +1035,7 @@ Imports Microsoft.VisualBasic.Compatibility
         End If
 
         Dim c_msg As String
-        sqlrc = SQLExecDirect(xstmt, sel + Chr$(0), SQL_NTS)
+        sqlrc = SQLExecDirect(xstmt, sel + Chr(0), SQL_NTS)
         If sqlrc Then
             c_msg = "SQLExecDirect(" + sel + ")"
             ODBC_ErrInfo(sqlrc, sqldbc, xstmt, c_msg, sp_0)
@@ -1026,7 +1061,7 @@ Imports Microsoft.VisualBasic.Compatibility
             Else
                 SQL_PassAllocConnect = True
 
-                sqlrc = SQLConnect(sqldbc, odbcname + Chr$(0), SQL_NTS, uid + Chr$(0), SQL_NTS, pwd + Chr$(0), SQL_NTS)
+                sqlrc = SQLConnect(sqldbc, odbcname + Chr(0), SQL_NTS, uid + Chr(0), SQL_NTS, pwd + Chr(0), SQL_NTS)
                 Select Case sqlrc
                     Case SQL_SUCCESS
                         ODBC_Connect = True
@@ -1073,7 +1108,7 @@ Imports Microsoft.VisualBasic.Compatibility
             Else
                 SQL_PassAllocConnect = True
 
-                sqlrc = SQLConnect(sqldbc, odbcname + Chr$(0), SQL_NTS, uid + Chr$(0), SQL_NTS, pwd + Chr$(0), SQL_NTS)
+                sqlrc = SQLConnect(sqldbc, odbcname + Chr(0), SQL_NTS, uid + Chr(0), SQL_NTS, pwd + Chr(0), SQL_NTS)
                 Select Case sqlrc
                     Case SQL_SUCCESS
                         ODBC_Connect_X = True
@@ -1106,7 +1141,7 @@ Imports Microsoft.VisualBasic.Compatibility
         If SQL_PassConnect Then
             ODBC_Commit("ODBC_Disconnect()")
         End If
-        If xstmt Then ODBC_DropStmt("xstmt", xstmt)
+        If xstmt <> 0 Then ODBC_DropStmt("xstmt", xstmt)
 
         If SQL_PassConnect Then
             SQL_PassConnect = False
