@@ -173,9 +173,10 @@ Module HLI2ODBC4
     End Sub
     ''' <summary>
     ''' Only this entry point is declared Unicode, so CmdLen counts characters. The other String
-    ''' arguments in this module are passed as ANSI.
+    ''' arguments in this module are passed as ANSI. Mono passes a Declare's ByVal String as ANSI
+    ''' whatever the Declare says, hence the MarshalAs.
     ''' </summary>
-    Public Declare Unicode Function SQLExecDirect Lib "odbc32.dll" Alias "SQLExecDirectW" (ByVal hstmt As IntPtr, ByVal SqlCmd As String, ByVal CmdLen As Integer) As Short
+    Public Declare Unicode Function SQLExecDirect Lib "odbc32.dll" Alias "SQLExecDirectW" (ByVal hstmt As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal SqlCmd As String, ByVal CmdLen As Integer) As Short
     Public Declare Function hli_wsqlexec Lib "wsqlcalt.dll" Alias "wsqlexec" (ByVal cmd As String) As Integer
     ''' <summary>
     ''' buf must be pre-sized to at least BufLen characters before the call, because the library

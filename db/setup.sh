@@ -1,0 +1,43 @@
+#!/bin/bash
+# The database of this machine: MariaDB stands in for the SQL Anywhere server. Configures and
+# starts the installed MariaDB (see .ci/run for the packages), creates the databases quadalin and
+# domtronic with db/schema.sql, the SQL Anywhere user list sys.sysuserperms, the first els5 user
+# and the ODBC DSN ELSSRV-els5 that els5.ini names. Run as root; quick once all is there.
+set -e
+cd "$(dirname "$0")"
+DSN=ELSSRV-els5
+FIRST_USER=ADMIN          # els5 upper-cases the name typed at its login
+FIRST_PWD=els5admin
+
+# Server settings. MariaDB takes lower_case_table_names=1 on a data dir made without it, as long
+# as no table there has upper-case letters in its name, so a fresh install needs no re-init.
+CNF=/etc/mysql/mariadb.conf.d/90-els5.cnf
+WANT=$'[mysqld]\nlower_case_table_names=1\ntransaction-isolation=READ-COMMITTED'
+if [ "$(cat $CNF 2>/dev/null)" != "$WANT" ]; then
+  echo "$WANT" > $CNF
+  mariadb-admin ping --silent >/dev/null 2>&1 && /etc/init.d/mariadb stop >/dev/null
+fi
+mariadb-admin ping --silent >/dev/null 2>&1 || /etc/init.d/mariadb start >/dev/null
+[ "$(mariadb -N -e 'select @@lower_case_table_names')" = 1 ] || { echo "lower_case_table_names is not 1" >&2; exit 1; }
+
+mariadb <<SQL
+CREATE DATABASE IF NOT EXISTS quadalin;
+CREATE DATABASE IF NOT EXISTS domtronic;
+CREATE DATABASE IF NOT EXISTS sys;
+-- SQL Anywhere's user list as the callers read it: DBA is a login that may grant on.
+CREATE OR REPLACE VIEW sys.sysuserperms AS
+  SELECT User AS user_name, IF(Grant_priv = 'Y', 'Y', 'N') AS dbaauth, 'N' AS user_group
+  FROM mysql.user WHERE Host = '%';
+GRANT SELECT ON sys.sysuserperms TO PUBLIC;
+CREATE USER IF NOT EXISTS '$FIRST_USER'@'%' IDENTIFIED BY '$FIRST_PWD';
+GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
+SQL
+
+if [ -f schema.sql ] && [ "$(mariadb -N -e "select count(*) from information_schema.tables where table_schema='quadalin'")" = 0 ]; then
+  mariadb < schema.sql
+fi
+
+DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
+if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
+  printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=quadalin\nCHARSET=latin1\n' "$DSN" "$DRIVER" >> /etc/odbc.ini
+fi
