@@ -33,9 +33,7 @@ CREATE USER IF NOT EXISTS '$FIRST_USER'@'%' IDENTIFIED BY '$FIRST_PWD';
 GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
 SQL
 
-if [ -f schema.sql ] && [ "$(mariadb -N -e "select count(*) from information_schema.tables where table_schema='quadalin'")" = 0 ]; then
-  mariadb < schema.sql
-fi
+mariadb < schema.sql
 
 DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
 if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
