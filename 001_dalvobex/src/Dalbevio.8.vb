@@ -4,17 +4,13 @@ Option Explicit On
 
 Imports System.Windows.Forms
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
 #Region "Btr_ceGlobals"
 
 #Region "Private-Declarations"
 
-    Private Const TYP_ACM3_PELSAZO As Integer = &H3F
 
-    Private Const BI_CMD_READ_IDG_SW_VERSION As Integer = &H52
-    Private Const BI_CMD_WRITE_MASTER_ID As Integer = &H65
-    Private Const BI_CMD_READ_MASTER_ID As Integer = &H66
 
 #End Region
 

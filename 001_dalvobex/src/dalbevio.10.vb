@@ -11,7 +11,7 @@ Imports System.Runtime.CompilerServices
 Imports Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 
-Partial Public Class dalbevio
+Partial Public Class domcom
     Inherits Object
 
 

@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
     '        --------------------------------------------------------
     '        |                                                      |

@@ -13,17 +13,8 @@ Imports System.Math
 Imports System.Net.Sockets
 Imports System.Threading.Thread
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
-    Const BI_CMD_SET_DOORSTATE_AC As Integer = &H1A
-    Const BI_CMD_TESTMODE_STG_OFF As Integer = &H41
-    Const BI_CMD_TESTMODE_RDR_ON As Integer = &H42
-    Const BI_CMD_TESTMODE_RDR_OFF As Integer = &H43
-    Const BI_CMD_WRITE_IDG_PRODDATA As Integer = &H50
-    Const BI_CMD_READ_IDG_PRODDATA As Integer = &H51
-    Const BI_CMD_WRITE_IDG_TYP As Integer = &H55
-    Const BI_CMD_READ_IDG_TYP As Integer = &H56
-    Const BI_CMD_WRITE_OBJECT_ID As Integer = &H5C
 
     Dim u As Stopwatch
 

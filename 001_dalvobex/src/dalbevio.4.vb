@@ -4,17 +4,11 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
 
-    Private Const TYP_PRO_F As Integer = 79
 
-    Private Const BI_CMD_SET_DOORSTATE As Integer = &H19% 'DV_MOT
-    Private Const BI_CMD_SET_DOORSTATE_AC As Integer = &H1A% 'SET_SA
-    Private Const BI_CMD_TESTMODE_STG_OFF As Integer = &H41  'dec 65 Bytes
 
-    Private Const BI_CMD_READ_RDR_SW_VERSION As Integer = &H72% 'Read MFC-version
-    Private Const BI_CMD_INITIALIZE_RDR As Integer = &H79
 
     ''' <summary>
     ''' A frame has its length L in byte 0, a checksum at L-1 and a carriage return at L. With L =

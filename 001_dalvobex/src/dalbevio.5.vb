@@ -4,15 +4,11 @@ Option Explicit On
 Imports skwcomm4.xcomm
 Imports sylevio.xsock
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
 
 #Region "shared vars jetzt"
-    Private Const TYP_ISDN_TA As Integer = &HB                          '11
-    Private Const TYP_BUTLER_READER As Integer = &HE                    '14
-    Private Const TYP_BSL_PRO_20 As Integer = &H20                      '32
 
-    Private Const BI_CMD_TESTMODE_RDR_ON As Integer = &H42
 #End Region
 
 #Region "owncom"

@@ -4,12 +4,11 @@ Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
     '-------------------------------------------------------------------------------
     'Konstanten und Initialisierungen
     '-------------------------------------------------------------------------------
-    Const TYP_DALLEVEX_0 = 192
     'Konstanten: Intern verwendete Kommandos
     'Weitere Variablen und Objekte die zum Device gehören
 

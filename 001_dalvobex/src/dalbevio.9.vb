@@ -7,7 +7,7 @@ Imports System.IO.Ports
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Runtime.InteropServices
 
-Partial Public Class dalbevio
+Partial Public Class domcom
 
 #Region "dalbevio intern functions (part12)"
 

@@ -1,6 +1,6 @@
 Option Compare Text
 <System.Runtime.InteropServices.ProgId("dalbevio_NET.dalbevio")> _
-Partial Public Class dalbevio
+Partial Public Class domcom
 #Region "dalbevio interface"
 
     Public Event BI_BeforeSendData As BI_BeforeSendDataEventHandler

@@ -5,30 +5,9 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class domcom
 
-    Private Const TYP_ZYLINDER As Integer = 17
-    Private Const TYP_BSL_PRO_20 As Integer = 32
-    Private Const TYP_ACM3_PELSAZO As Integer = 63
-    Private Const TYP_DALLEVEX_F As Integer = 207
 
-    Private Const BI_CMD_SET_DOORSTATE As Integer = &H19
-    Private Const BI_CMD_TESTMODE_STG_OFF As Integer = &H41
-    Private Const BI_CMD_READ_STG_VERSION As Integer = &H46
-    Private Const WAIT_OK As Integer = 2000
-    Private sendbuf() As Byte
-    Private sendbufX() As Byte
-    Private recvbuf() As Byte
-    Private Eprom_dBuf() As Byte
 
-    Private SequenceNr As Integer
-    Private IsTCP As Boolean
-    Private IsProDevice As Boolean
-    Private ProTestModeEnabled As Boolean
-    Private Eprom_dLen As Byte
-    Private RFSequenceNr As Int32
 
-    <DllImport("vbntsvc.dll", EntryPoint:="M16C_crc16", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
-    Private Shared Function M16C_crc16(ByVal bInput As Byte, ByVal iCrc_buff As Int16) As Int16
-    End Function
     ''' <summary>
     ''' Builds a test frame in sendbuf: length byte (the index of the terminator), command,
     ''' subcommand, data length, data, CRC, then 13. sendbuf must hold at least sendbuf(0) + 1

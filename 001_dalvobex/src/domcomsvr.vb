@@ -7,23 +7,11 @@ Imports System.Windows.Forms
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class domcom
-    Const TYP_ISDN_TA As Integer = 11
-    Const TYP_BUTLER_READER As Integer = 14
-    Const TYP_READER_UNIT As Integer = 19
-    Const TYP_ACM1_READER As Integer = 49
-    Const BI_CMD_TESTMODE_STG_OFF As Integer = 65 ' &H41
 
-    Dim TcpObject As sylevio.xsock
 
-    Dim AES As AES128
 
-    Dim DallevexAESKey16Buf() As String
-    Dim eventbuf() As String
 
-    Dim ProtectorAESKey As String
-    Dim DallevexAESIndex As Integer
 
-    Dim DisableProSNrCheck As Boolean
 
     Private Function Send_PTG_HighCmd(ByVal xwait As Integer, ByRef retcode As Integer, ByRef retinfo As String) As Boolean
         Dim ok As Boolean
@@ -502,6 +490,89 @@ Partial Public Class domcom
             End Select
         End If
         Return ok
+    End Function
+
+    ''' <summary>
+    ''' NetManager exchange: the hex command text goes out as bytes in AES "1_15" blocks, framed
+    ''' 02 | LEN | blocks | CRC lo | CRC hi | 03 (LEN = blocks + 2, CRC-16 over the encrypted
+    ''' blocks). The reply has the same frame; its first byte is the command with bit 5 flipped,
+    ''' or "e" with type, serial number and a three-letter error. retinfo gets the reply bytes
+    ''' after the command byte as hex text, or the error text.
+    ''' </summary>
+    Private Function Send_THK_Command(ByVal cmd As String, ByVal cmdStr As String, ByVal xwait As Integer, ByRef retcode As Integer, ByRef retinfo As String) As Boolean
+        Dim plain As String = ""
+        Dim i As Integer
+        For i = 1 To Len(cmdStr) - 1 Step 2
+            plain &= Chr(valHexStrB(Mid(cmdStr, i, 2)))
+        Next
+        Dim blocks As String = THK_Encode_1_15(plain)
+        Dim crc As Short = 0
+        For i = 1 To Len(blocks)
+            crc = M16C_crc16(CByte(Asc(Mid(blocks, i, 1))), crc)
+        Next
+        Dim crcHex As String = hex0(crc, 4)
+        If Not Comm_PortOpen Then
+            If Not Open_Comm(retinfo) Then
+                retcode = -6
+                Return False
+            End If
+        End If
+        Clear_Comm()
+        Comm_Output = Chr(2) & Chr(Len(blocks) + 2) & blocks & Chr(valHexStrB(Mid(crcHex, 3, 2))) & Chr(valHexStrB(Mid(crcHex, 1, 2))) & Chr(3)
+
+        ' Collects until the frame that LEN announces is complete, or xwait ms pass without data.
+        Dim recv As String = ""
+        Dim n As Integer
+        xTimer(xwait, 1)
+        Do
+            n = Get_CommData(recv)
+            If n < 0 Then
+                retinfo = recv : retcode = n
+                Return False
+            ElseIf n > 0 Then
+                If Len(recv) >= 2 AndAlso Len(recv) >= Asc(Mid(recv, 2, 1)) + 3 Then Exit Do
+                xTimer(xwait, 1)
+            Else
+                Application.DoEvents()
+            End If
+            If xTimer(0, 2) Then
+                retinfo = HexAsciiStr(recv) : retcode = -5
+                Return False
+            End If
+        Loop
+        Dim rlen As Integer = Asc(Mid(recv, 2, 1))
+        If Asc(Mid(recv, 1, 1)) <> 2 OrElse Asc(Mid(recv, rlen + 3, 1)) <> 3 OrElse (rlen - 2) Mod 16 <> 0 Then
+            retinfo = HexAsciiStr(recv) : retcode = -3
+            Return False
+        End If
+        crc = 0
+        For i = 3 To rlen + 2
+            crc = M16C_crc16(CByte(Asc(Mid(recv, i, 1))), crc)
+        Next
+        If crc <> 0 Then
+            retinfo = "CRC " & HexAsciiStr(recv) : retcode = -3
+            Return False
+        End If
+        Dim done As Boolean
+        Dim reply As String = THK_Decode_1_15(Mid(recv, 3, rlen - 2), done)
+        If reply = "" Then
+            retinfo = "AES " & HexAsciiStr(recv) : retcode = -10
+            Return False
+        End If
+        If Mid(reply, 1, 1) = "e" AndAlso Len(reply) >= 9 Then
+            retinfo = "Error message: <" & Mid(reply, 7, 3) & "> received.!" : retcode = 2
+            Return False
+        End If
+        If Asc(Mid(reply, 1, 1)) <> (Asc(cmd) Xor &H20) Then
+            retinfo = HexAsciiStr(reply) : retcode = -8
+            Return False
+        End If
+        retinfo = ""
+        For i = 2 To Len(reply)
+            retinfo &= hex0(Asc(Mid(reply, i, 1)), 2)
+        Next
+        retcode = 0
+        Return True
     End Function
 
     Private Function valHexStrB(ByVal v As String) As Byte

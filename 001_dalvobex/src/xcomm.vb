@@ -1,0 +1,146 @@
+Option Strict On
+Option Explicit On
+
+Imports System.IO.Ports
+
+Namespace Global.skwcomm4
+
+    ''' <summary>
+    ''' Serial port object of the device links: COM port number, settings "baud,parity,data,stop"
+    ''' ("9600,e,8,1"), open/close, and raw bytes in and out, one character a byte. On Linux,
+    ''' COMn is the device /dev/ttyS(n-1).
+    ''' </summary>
+    Public Class xcomm
+
+        Public Enum HandshakeEnum
+            None = 0
+            comNone = 0
+            RTS = 2
+            RtsCts = 2
+        End Enum
+
+        Private ReadOnly Port As New SerialPort()
+        Private xCommPort As Integer = 1
+        Private xSettings As String = "9600,n,8,1"
+
+        Public Property CommPort() As Integer
+            Get
+                Return xCommPort
+            End Get
+            Set(ByVal value As Integer)
+                xCommPort = value
+            End Set
+        End Property
+
+        Public Property Settings() As String
+            Get
+                Return xSettings
+            End Get
+            Set(ByVal value As String)
+                Dim p() As String = Split(value, ",")
+                If UBound(p) < 3 Then Err.Raise(380, "xcomm", "Invalid property value: " & value)
+                Port.BaudRate = CInt(p(0))
+                Select Case LCase(Trim(p(1)))
+                    Case "e" : Port.Parity = Parity.Even
+                    Case "o" : Port.Parity = Parity.Odd
+                    Case "m" : Port.Parity = Parity.Mark
+                    Case "s" : Port.Parity = Parity.Space
+                    Case Else : Port.Parity = Parity.None
+                End Select
+                Port.DataBits = CInt(p(2))
+                Select Case Trim(p(3))
+                    Case "2" : Port.StopBits = StopBits.Two
+                    Case "1.5" : Port.StopBits = StopBits.OnePointFive
+                    Case Else : Port.StopBits = StopBits.One
+                End Select
+                xSettings = value
+            End Set
+        End Property
+
+        Public Property Handshaking() As HandshakeEnum
+            Get
+                If Port.Handshake = Handshake.RequestToSend Then Return HandshakeEnum.RtsCts
+                Return HandshakeEnum.None
+            End Get
+            Set(ByVal value As HandshakeEnum)
+                If value = HandshakeEnum.RtsCts Then
+                    Port.Handshake = Handshake.RequestToSend
+                Else
+                    Port.Handshake = Handshake.None
+                End If
+            End Set
+        End Property
+
+        Public Property DTREnable() As Boolean
+            Get
+                Return Port.DtrEnable
+            End Get
+            Set(ByVal value As Boolean)
+                Port.DtrEnable = value
+            End Set
+        End Property
+
+        Public Property RTSEnable() As Boolean
+            Get
+                Return Port.RtsEnable
+            End Get
+            Set(ByVal value As Boolean)
+                Port.RtsEnable = value
+            End Set
+        End Property
+
+        Public Property PortOpen() As Boolean
+            Get
+                Return Port.IsOpen
+            End Get
+            Set(ByVal value As Boolean)
+                If value = Port.IsOpen Then Exit Property
+                If value Then
+                    If Environment.OSVersion.Platform = PlatformID.Unix Then
+                        Port.PortName = "/dev/ttyS" & (xCommPort - 1)
+                    Else
+                        Port.PortName = "COM" & xCommPort
+                    End If
+                    Port.Open()
+                Else
+                    Port.Close()
+                End If
+            End Set
+        End Property
+
+        ''' <summary>Number of received bytes not yet read.</summary>
+        Public ReadOnly Property InBufferCount() As Integer
+            Get
+                Return Port.BytesToRead
+            End Get
+        End Property
+
+        ''' <summary>All received bytes, one character each.</summary>
+        Public ReadOnly Property Input() As String
+            Get
+                Dim n As Integer = Port.BytesToRead
+                If n = 0 Then Return ""
+                Dim b(n - 1) As Byte
+                n = Port.Read(b, 0, n)
+                Dim s As New System.Text.StringBuilder(n)
+                For i As Integer = 0 To n - 1
+                    s.Append(Chr(b(i)))
+                Next
+                Return s.ToString()
+            End Get
+        End Property
+
+        ''' <summary>Sends the characters, one byte each.</summary>
+        Public WriteOnly Property Output() As String
+            Set(ByVal value As String)
+                Dim b(Len(value) - 1) As Byte
+                For i As Integer = 0 To Len(value) - 1
+                    b(i) = CByte(Asc(value(i)) And &HFF)
+                Next
+                Port.Write(b, 0, b.Length)
+            End Set
+        End Property
+
+    End Class
+
+End Namespace
