@@ -26,6 +26,9 @@ Public Class winsock
         ssConnected
         ssListening
         ssUndefined
+        Closed = ssClosed
+        sckClosed = ssClosed
+        sckListening = ssListening
     End Enum
 
     Public Event Connect()

@@ -35,7 +35,23 @@ Public Class xsock
     Public Enum ProtocolEnum
         sckTCPProtocol = 0
         sckUDPProtocol = 1
+        TCP_NONBLOCK = 0
+        TCPClient = 0
+        pTCP = 0
+        Protocol_TCP = 0
+        skConnected = 0
+        UDP = 1
+        Protocol_UDP = 1
+        ' TCP link whose frames the caller encrypts (ELS devices).
+        ELS = 2
     End Enum
+
+    ''' <summary>Local port the socket is bound to (0: the system picks one).</summary>
+    Public Property LocalBindPort As Integer
+    ''' <summary>With SendUdpViaPSrv, UDP goes to the protocol server PSrvIPAddr:PSrvIPPort.</summary>
+    Public Property PSrvIPAddr As String = ""
+    Public Property PSrvIPPort As Integer
+    Public Property SendUdpViaPSrv As Boolean
 
     Private sckProtocol As ProtocolEnum
 
@@ -265,7 +281,11 @@ Public Class xsock
                     Exit Property
                 End If
 
-                sConnected = ConnectIP(sRemoteHostname, sRemotePort)
+                If SendUdpViaPSrv And sckProtocol = ProtocolEnum.sckUDPProtocol Then
+                    sConnected = ConnectIP(PSrvIPAddr, PSrvIPPort)
+                Else
+                    sConnected = ConnectIP(sRemoteHostname, sRemotePort)
+                End If
                 If Not sConnected Then
                     'connection could not be established
                     RaiseError(ErrNumber, ErrDesc)
@@ -539,7 +559,7 @@ Public Class xsock
 
 
         Try
-            If sckProtocol = ProtocolEnum.sckTCPProtocol Then
+            If sckProtocol <> ProtocolEnum.sckUDPProtocol Then
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             Else
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
@@ -568,11 +588,11 @@ Public Class xsock
             GoTo ConnectIP_Exit
         End Try
 
-        ' Port 0 lets the system pick the local port, so only the local address is fixed.
-        If LocalIP2 <> "" Then
+        ' LocalBindPort 0 lets the system pick the local port.
+        If LocalIP2 <> "" Or LocalBindPort > 0 Then
             Try
-                ipAdr = IPAddress.Parse(LocalIP2)
-                localEndPoint = New IPEndPoint(ipAdr, 0)
+                ipAdr = If(LocalIP2 = "", IPAddress.Any, IPAddress.Parse(LocalIP2))
+                localEndPoint = New IPEndPoint(ipAdr, LocalBindPort)
                 IPsock.Bind(localEndPoint)
                 localEndPoint = Nothing
             Catch winsockex As SocketException
