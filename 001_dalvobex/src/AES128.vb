@@ -72,9 +72,11 @@ Namespace Global
         End Function
 
         ''' <summary>Standard key of a NetManager (IP bridge) that has no key of its own yet.</summary>
-        Public Function Key(ByVal AsHex As Boolean) As String
-            Return KeyText(OwnKey("Key"), AsHex)
-        End Function
+        Default Public ReadOnly Property Key(ByVal AsHex As Boolean) As String
+            Get
+                Return KeyText(OwnKey("Key"), AsHex)
+            End Get
+        End Property
 
         ''' <summary>
         ''' Key that is set into a NetManager with its K_ command. With PerDevice, it is the block
