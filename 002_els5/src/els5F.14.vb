@@ -1,0 +1,60 @@
+Partial Friend Class els5F
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Runs once after Load (a remote start without a window calls it from Load): the mandant
+    ''' caption, the person types, the menus that depend on files and rights, then the tree.
+    ''' </summary>
+    Private Sub els5F_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        Dim FenvoLioCliFound As Boolean
+        Dim SearchIsVisible As Boolean
+        If els5F_ShownDone Then Exit Sub
+        els5F_ShownDone = True
+        MousePointer = 11
+        Me.Tag = AppTitle
+        Display_MandantInfo(True)
+        Get_Stamm_Typen(SearchIsVisible)
+        CheckDLLClientMenuItems()
+        CheckELSClientMenuItems(FenvoLioCliFound)
+        CheckLicenseFile()
+        Display_LineAndAufenthalt()
+        If xLG_PG = 1 Then AppHelpFile = AppDir & "els5-gr.chm" Else AppHelpFile = AppDir & "els5-uk.chm"
+        If Not FileExists(AppHelpFile, False) Then AppHelpFile = ""
+        Add_RootItems(RootNode)
+        LoadingForm = False
+        tv1X_Click(False, False)
+        MousePointer = 0
+        ' From here a click on the close button unloads through the timer (els5F_FormClosing).
+        UnloadMode = UnloadModeEnum.ulUser
+    End Sub
+
+    ''' <summary>
+    ''' F1 in every window: the help file at the topic ContextID, its contents for 0. Without a help
+    ''' file nothing happens.
+    ''' </summary>
+    Public Sub ShowHelpContextID(ByVal ContextID As Integer)
+        If AppHelpFile = "" Then Exit Sub
+        On Error Resume Next
+        If ContextID = 0 Then
+            Help.ShowHelp(Me, AppHelpFile, HelpNavigator.TableOfContents)
+        Else
+            Help.ShowHelp(Me, AppHelpFile, HelpNavigator.TopicId, CStr(ContextID))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' F9: the detail list lv2 fills the window (tree and list hidden), and back.
+    ''' </summary>
+    Private Sub mView_lv2Maximized_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mView_lv2Maximized.Click
+        lv2_Maximized = Not lv2_Maximized
+        mView_lv2Maximized.Checked = lv2_Maximized
+        If lv2_Maximized Then
+            sc2.Panel2Collapsed = False
+            sc2.Panel1Collapsed = True
+        Else
+            sc2.Panel1Collapsed = False
+            sc2.Panel2Collapsed = Not lv2_Ok
+        End If
+    End Sub
+
+End Class
