@@ -12,7 +12,7 @@ Partial Friend Class els5F
         els5F_ShownDone = True
         MousePointer = 11
         Me.Tag = AppTitle
-        Display_MandantInfo(True)
+        If MANDANTEN_VERSION Then Display_MandantInfo(True)
         Get_Stamm_Typen(SearchIsVisible)
         CheckDLLClientMenuItems()
         CheckELSClientMenuItems(FenvoLioCliFound)
