@@ -1,9 +1,13 @@
-' Stand-in for an ELS NetManager (IP bridge, device types C0-CF) on 127.0.0.1, TCP port 19000:
+' Device stand-in: the locks, readers and NetManagers (IP bridges) of a line, on 127.0.0.1 over TCP.
+' One port serves the devices given at the start; each answers only frames for its own type and
+' serial number. Locks and readers are in Device.vb. The NetManager (device types C0-CF):
 ' it decodes each frame (02 | LEN | AES "1_15" blocks | CRC lo | CRC hi | 03, CRC-16 over the
 ' blocks) with the project's AES128 and answers from its own state: what T_, Q_, K_, L_, S_ and
 ' 1_ write is read back by H_, R_, J_ and G_; K_ sets the key it uses after the next logout.
 ' A frame with a wrong CRC or for another type/serial number is not answered.
-' Start: mono devices.exe [port] [type hex2] [serial hex8]   (19000 C0 00000001)
+' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
+'   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
+' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -25,22 +29,77 @@ Public Module NetManager
     Private DbServerNames As Byte() = {}
     Private ReadOnly ProKey As Byte() = Guid.NewGuid().ToByteArray()
 
+    Private ReadOnly AllDevices As New List(Of Device)
+
     Public Sub Main(ByVal args() As String)
-        Dim port As Integer = If(args.Length > 0, CInt(args(0)), 19000)
-        If args.Length > 1 Then Typ = Convert.ToByte(args(1), 16)
-        If args.Length > 2 Then SNr = Convert.ToUInt32(args(2), 16)
-        Dim l As New TcpListener(IPAddress.Loopback, port)
-        l.Start()
-        Console.WriteLine("NetManager {0:X2}{1:X8} on 127.0.0.1:{2}", Typ, SNr, port)
+        Start(args)
         Do
-            Dim c As TcpClient = l.AcceptTcpClient()
-            Dim t As New Thread(Sub() Serve(c))
-            t.IsBackground = True
-            t.Start()
+            Dim p() As String = Split(Trim(Console.ReadLine() & ""), " ")
+            If p.Length = 5 AndAlso p(0) = "key" Then
+                Dim d As Device = Find(Convert.ToByte(p(1), 16), Convert.ToUInt32(p(2), 16))
+                If d IsNot Nothing Then d.Present(Convert.ToByte(p(3), 16), Convert.ToUInt32(p(4), 16))
+            ElseIf p(0) = "" Then
+                Thread.Sleep(200)
+            End If
         Loop
     End Sub
 
-    Private Sub Serve(ByVal c As TcpClient)
+    ' Listens on args(0) (0: a free port) for the devices args(1..); returns the port.
+    Public Function Start(ByVal args() As String) As Integer
+        Dim devs As New List(Of Device)
+        For Each a As String In args.Skip(1)
+            Dim p() As String = Split(a, ":")
+            Dim t As Byte = Convert.ToByte(p(0), 16)
+            If t >= &HC0 And t <= &HCF Then
+                Typ = t : SNr = Convert.ToUInt32(p(1), 16)
+            Else
+                devs.Add(New Device(t, Convert.ToUInt32(p(1), 16), If(p.Length > 2, p(2), "")))
+            End If
+        Next
+        SyncLock Lock
+            AllDevices.AddRange(devs)
+        End SyncLock
+        Dim l As New TcpListener(IPAddress.Loopback, If(args.Length > 0, CInt(args(0)), 19000))
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        Console.WriteLine("NetManager {0:X2}{1:X8}, {2} devices on 127.0.0.1:{3}", Typ, SNr, devs.Count, port)
+        Dim th As New Thread(Sub()
+                                 Do
+                                     Dim c As TcpClient = l.AcceptTcpClient()
+                                     Dim t As New Thread(Sub() Serve(c, devs))
+                                     t.IsBackground = True
+                                     t.Start()
+                                 Loop
+                             End Sub)
+        th.IsBackground = True
+        th.Start()
+        Return port
+    End Function
+
+    Public Function Find(ByVal t As Byte, ByVal s As UInteger) As Device
+        SyncLock Lock
+            Return AllDevices.FirstOrDefault(Function(d) d.Typ = t And d.SNr = s)
+        End SyncLock
+    End Function
+
+    ' Length of the frame at the start of buf: 0 while incomplete, -1 if buf starts with no frame.
+    Private Function FrameLength(ByVal buf As List(Of Byte), ByVal devs As List(Of Device)) As Integer
+        If buf.Count = 0 Then Return 0
+        Dim n As Integer = -1
+        If buf(0) = 2 AndAlso buf.Count >= 2 Then n = buf(1) + 3
+        If buf(0) = 2 AndAlso buf.Count < 2 Then Return 0
+        If buf(0) = &H41 Then
+            If buf.Count < 8 Then Return 0
+            n = buf(7) + 10
+            For Each d As Device In devs
+                If d.ProLength(buf) > 0 Then n = d.ProLength(buf)
+            Next
+        End If
+        If n > 0 AndAlso buf.Count < n Then Return 0
+        Return n
+    End Function
+
+    Private Sub Serve(ByVal c As TcpClient, ByVal devs As List(Of Device))
         Dim s As NetworkStream = c.GetStream()
         Dim buf As New List(Of Byte)
         Dim b(511) As Byte
@@ -49,16 +108,24 @@ Public Module NetManager
                 Dim n As Integer = s.Read(b, 0, b.Length)
                 If n <= 0 Then Exit Do
                 buf.AddRange(b.Take(n))
-                Do While buf.Count >= 2 AndAlso buf.Count >= buf(1) + 3
-                    Dim frame() As Byte = buf.Take(buf(1) + 3).ToArray()
-                    buf.RemoveRange(0, frame.Length)
+                Do
+                    Dim fl As Integer = FrameLength(buf, devs)
+                    If fl < 0 Then buf.Clear()
+                    If fl <= 0 Then Exit Do
+                    Dim frame() As Byte = buf.Take(fl).ToArray()
+                    buf.RemoveRange(0, fl)
                     Dim reply() As Byte = Nothing
-                    SyncLock Lock
-                        reply = Answer(frame, c)
-                    End SyncLock
+                    If frame(0) = 2 Then
+                        SyncLock Lock
+                            reply = Answer(frame, c)
+                        End SyncLock
+                    Else
+                        For Each d As Device In devs
+                            If reply Is Nothing Then reply = d.Answer(frame)
+                        Next
+                    End If
                     If reply IsNot Nothing Then s.Write(reply, 0, reply.Length)
                 Loop
-                If buf.Count > 0 AndAlso buf(0) <> 2 Then buf.Clear()
             Loop
         Catch ex As Exception
         End Try
@@ -151,7 +218,7 @@ Public Module NetManager
     End Function
 
     ' CRC-16, reflected polynomial 8408h, start 0, as the NetManager frames use it.
-    Private Function Crc(ByVal b() As Byte, ByVal start As Integer, ByVal count As Integer) As Integer
+    Friend Function Crc(ByVal b() As Byte, ByVal start As Integer, ByVal count As Integer) As Integer
         Dim c As Integer = 0
         For i As Integer = start To start + count - 1
             Dim x As Integer = b(i)

@@ -1,0 +1,237 @@
+' Stand-in for an ELS lock or reader on a line (part of the device stand-in program, see
+' NetManager.vb for its start). It answers the frames that 001_dalvobex (domcom.Send_Command)
+' sends to its device type and serial number, and keeps its own state:
+' - standard frame (41 | type | SNr | cmd | LEN | data | sum | 0D, XOR scrambled with the key made
+'   from type and serial number): a lock (any other type) acknowledges each command with "z" and
+'   hands its answer on the data request "Z"; a reader (ACM 31-3F, OEM 08, 09, 15h) and "R"
+'   answer at once;
+' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
+'   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
+' Memory written with B is read back with C, keys written with F/G are read back with T, the clock
+' set with D is read with E, holidays (K) and time zones (L) are kept, R gives door state and
+' whether events wait, W/V read out the events (up to 8 a reply). A key presented to the device
+' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
+' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
+' A frame whose checksum or CRC does not match is not answered.
+Option Strict On
+
+Public Class Device
+
+    Public ReadOnly Typ As Byte
+    Public ReadOnly SNr As UInteger
+    Public ReadOnly IsPro As Boolean
+    Public ReadOnly IsReader As Boolean
+    Private ReadOnly ProKey As String
+    Private ReadOnly AES As New AES128
+    Private ReadOnly Eprom(65535) As Byte
+    Private ClockOffset As TimeSpan
+    Private Dates() As Byte = {0, 0, 0, 0, 0, 0, 0, 0}
+    Private ReadOnly Keys As New List(Of Byte())
+    Private Holidays() As Byte = {}
+    Private ReadOnly Zones As New Dictionary(Of Byte, Byte())
+    Private ReadOnly Events As New List(Of Byte())
+    Private Door As Byte = 0
+    Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
+
+    Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
+        Typ = t : SNr = s
+        IsPro = (t >= &H20 And t <= &H22) Or (t >= &H40 And t <= &H4F)
+        IsReader = t = 8 Or t = 9 Or t = 21 Or (t >= &H31 And t <= &H3F)
+        ProKey = ""
+        For i As Integer = 0 To 15
+            ProKey &= Chr(Convert.ToByte(Mid(key32 & New String("0"c, 32), 2 * i + 1, 2), 16))
+        Next
+        For i As Integer = 0 To Eprom.Length - 1
+            Eprom(i) = &HFF
+        Next
+    End Sub
+
+    ' Frame length from its first 8 bytes (LEN in byte 7), Nothing while the address is not this
+    ' device's PRO address (standard frames are scrambled from byte 1 on).
+    Public Function ProLength(ByVal b As IList(Of Byte)) As Integer
+        If Not IsPro OrElse b(1) <> Typ OrElse ReadSNr(b, 2) <> SNr Then Return 0
+        Return 9 + ((b(7) + 4 + 15) \ 16) * 16
+    End Function
+
+    ' A key presented at the device: logged as an event with the device's clock.
+    Public Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
+        SyncLock Me
+            Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
+            Dim n As Date = Now + ClockOffset
+            Events.Add(New Byte() {CByte(If(known, 1, 2)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
+                                   CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)})
+        End SyncLock
+    End Sub
+
+    ' f: the frame as received (index 0 = first byte). Returns the reply, or Nothing.
+    Public Function Answer(ByVal f() As Byte) As Byte()
+        SyncLock Me
+            If IsPro Then Return AnswerPro(f)
+            ' 1-based copy as the sender builds it: b(0) = length.
+            Dim b(f.Length) As Byte
+            b(0) = CByte(f.Length)
+            Array.Copy(f, 0, b, 1, f.Length)
+            Scramble(b)
+            If b(2) <> Typ OrElse ReadSNr(b, 3) <> SNr Then Return Nothing
+            Dim L As Integer = b(0)
+            If b(L) <> 13 OrElse b(L - 1) <> Sum(b, 2, L - 2) Then
+                Console.WriteLine("{0:X2}{1:X8}: checksum wrong, frame refused", Typ, SNr)
+                Return Nothing
+            End If
+            Dim cmd As Byte = b(7)
+            Dim data() As Byte = b.Skip(9).Take(b(8)).ToArray()
+            If cmd = Asc("Z"c) And Not IsReader Then
+                If Pending Is Nothing Then Return Reply(cmd, 2, {}, b(L - 1))
+                Dim p As Tuple(Of Byte, Byte, Byte()) = Pending
+                Pending = Nothing
+                Return Reply(p.Item1, p.Item2, p.Item3, b(L - 1))
+            End If
+            Dim status As Byte = 0
+            Dim r() As Byte = Execute(cmd, data, status)
+            If IsReader Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
+            Pending = Tuple.Create(cmd, status, r)
+            Dim a() As Byte = {12, &H61, Typ, 0, 0, 0, 0, Asc("z"c), 2, b(L - 1), 0, 0, 13}
+            WriteSNr(a, 3, SNr)
+            a(11) = Sum(a, 2, 10)
+            Scramble(a)
+            Return a.Skip(1).ToArray()
+        End SyncLock
+    End Function
+
+    ' Data reply: 61 | type | SNr | cmd+20h | LEN | echo of the request's checksum | status | data | sum | 0D.
+    Private Function Reply(ByVal cmd As Byte, ByVal status As Byte, ByVal data() As Byte, ByVal echo As Byte) As Byte()
+        Dim L As Integer = 12 + data.Length
+        Dim a(L) As Byte
+        a(0) = CByte(L) : a(1) = &H61 : a(2) = Typ
+        WriteSNr(a, 3, SNr)
+        a(7) = CByte((cmd + 32) And 255) : a(8) = CByte(L - 10) : a(9) = echo : a(10) = status
+        Array.Copy(data, 0, a, 11, data.Length)
+        a(L - 1) = Sum(a, 2, L - 2) : a(L) = 13
+        Scramble(a)
+        Return a.Skip(1).ToArray()
+    End Function
+
+    Private Function AnswerPro(ByVal f() As Byte) As Byte()
+        Dim L As Integer = f.Length
+        Dim cmd As Byte = f(6)
+        Dim k As String = If(cmd = Asc("N"c) Or cmd = Asc("O"c) Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HDA, AES.ProKey(False), ProKey)
+        Dim body() As Byte = f.Skip(8).Take(L - 9).ToArray()
+        AES.Decrypt4(body, k, 10)
+        If f(L - 1) <> 13 OrElse NetManager.Crc(body, 0, body.Length) <> 0 Then
+            Console.WriteLine("{0:X2}{1:X8}: CRC wrong, frame refused", Typ, SNr)
+            Return Nothing
+        End If
+        Dim status As Byte = 0
+        Dim r() As Byte = Execute(cmd, body.Skip(2).Take(f(7)).ToArray(), status)
+        ' 61 | type | SNr | status | LEN | AES(SEQ swapped | data | pad 2D | CRC) | 0D
+        Dim n As Integer = ((r.Length + 4 + 15) \ 16) * 16
+        Dim e(n - 1) As Byte
+        e(0) = body(1) : e(1) = body(0)
+        For i As Integer = 2 To n - 3
+            e(i) = If(i - 2 < r.Length, r(i - 2), CByte(&H2D))
+        Next
+        Dim c As Integer = NetManager.Crc(e, 0, n - 2)
+        e(n - 2) = CByte(c And 255) : e(n - 1) = CByte(c >> 8)
+        AES.Encrypt4(e, k, 10)
+        Dim h() As Byte = {&H61, Typ, 0, 0, 0, 0, status, CByte(r.Length)}
+        WriteSNr(h, 2, SNr)
+        Return h.Concat(e).Concat({CByte(13)}).ToArray()
+    End Function
+
+    ' The device's own work for one command; returns the data of its answer.
+    Private Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
+        Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
+        Dim n As Date = Now + ClockOffset
+        Select Case Chr(cmd)
+            Case "R"c
+                Dim s() As Byte = {Door, CByte(If(Events.Count > 0, &HA0, 0))}
+                If IsReader Then s = s.Concat({CByte(Keys.Count And 255), CByte(Keys.Count >> 8), CByte(Events.Count And 255), CByte(Events.Count >> 8)}).ToArray()
+                Return s
+            Case "B"c
+                ' len | address (2 bytes, 3 on readers) | data; PRO: address (3 bytes) | data.
+                Dim o As Integer = If(IsPro, 0, 1)
+                Dim a As Integer = (d(o) + d(o + 1) * 256 + If(wide, d(o + 2) * 65536, 0)) And &HFFFF
+                o += If(wide, 3, 2)
+                Array.Copy(d, o, Eprom, a, Math.Min(If(IsPro, d.Length, d(0)), Math.Min(d.Length - o, Eprom.Length - a)))
+                Return {}
+            Case "C"c
+                Dim a As Integer = (d(1) + d(2) * 256 + If(wide, d(3) * 65536, 0)) And &HFFFF
+                Return Eprom.Skip(a).Take(d(0)).ToArray()
+            Case "D"c
+                Try
+                    Dim t As New Date(d(2) * 100 + d(3), d(1), d(0), d(5), d(6), d(7))
+                    ClockOffset = t - Now
+                    If d.Length >= 16 Then Dates = d.Skip(8).Take(8).ToArray()
+                Catch ex As ArgumentException
+                    status = 2
+                End Try
+                Return {}
+            Case "E"c
+                Dim t() As Byte = {CByte(n.Day), CByte(n.Month), CByte(n.Year \ 100), CByte(n.Year Mod 100), CByte((CInt(n.DayOfWeek) + 6) Mod 7), CByte(n.Hour), CByte(n.Minute), CByte(n.Second)}
+                Return If(wide, t, t.Concat(Dates).ToArray())
+            Case "F"c, "G"c
+                ' Records of type, number (4 bytes) and what the family adds; G on readers and PRO
+                ' sends type and number only.
+                Dim full As Integer = If(IsPro, 19, If(IsReader, 21, 6))
+                Dim size As Integer = If(cmd = Asc("G"c) And full > 6, 5, full)
+                For i As Integer = 0 To d.Length - size Step size
+                    Dim k() As Byte = d.Skip(i).Take(size).Concat(Enumerable.Repeat(CByte(0), full - size)).ToArray()
+                    Keys.RemoveAll(Function(x) ReadSNr(x, 1) = ReadSNr(k, 1))
+                    Keys.Add(k)
+                Next
+                Return {}
+            Case "T"c
+                Dim blk As Integer = Math.Max(1, d(0) + If(wide, d(1) * 256, 0))
+                Return Keys.Skip((blk - 1) * 10).Take(10).SelectMany(Function(x) x).ToArray()
+            Case "K"c
+                Holidays = d
+                Return {}
+            Case "L"c
+                If d.Length > 0 Then Zones(d(0)) = d.Skip(1).ToArray()
+                Return {}
+            Case "W"c, "V"c
+                Dim ev As Byte()() = Events.Take(8).ToArray()
+                Events.RemoveRange(0, ev.Length)
+                Return ev.SelectMany(Function(x) x).ToArray()
+            Case Else
+                status = 2
+                Return {}
+        End Select
+    End Function
+
+    ' XOR scrambling of the standard frame (b(0) = length, frame from b(1)); its own inverse.
+    Private Sub Scramble(ByVal b() As Byte)
+        Dim k() As Byte = {CByte(Typ Xor &H48), CByte((SNr >> 24) Xor &H61UI), CByte(((SNr >> 16) And 255UI) Xor &H72UI), CByte(((SNr >> 8) And 255UI) Xor &H72UI), CByte((SNr And 255UI) Xor &H79UI), 0}
+        Dim idx As Integer = 2, st As Integer = 4
+        For i As Integer = 1 To b(0) - 3
+            b(idx) = b(idx) Xor k(st)
+            idx += If(idx = 6, 3, 1)
+            If st = 0 Then
+                k(5) = k(0)
+                For j As Integer = 0 To 4
+                    k(j) = CByte((k(j) And &H1F) * 8 + (k(j + 1) And &HE0) \ 32)
+                Next
+                st = 4
+            Else
+                st -= 1
+            End If
+        Next
+    End Sub
+
+    Private Shared Function Sum(ByVal b() As Byte, ByVal i1 As Integer, ByVal i2 As Integer) As Byte
+        Dim s As Integer = 0
+        For i As Integer = i1 To i2
+            s += b(i)
+        Next
+        Return CByte(s And 255)
+    End Function
+
+    Private Shared Function ReadSNr(ByVal b As IList(Of Byte), ByVal i As Integer) As UInteger
+        Return CUInt(b(i)) << 24 Or CUInt(b(i + 1)) << 16 Or CUInt(b(i + 2)) << 8 Or b(i + 3)
+    End Function
+
+    Private Shared Sub WriteSNr(ByVal b() As Byte, ByVal i As Integer, ByVal s As UInteger)
+        b(i) = CByte(s >> 24) : b(i + 1) = CByte((s >> 16) And 255UI) : b(i + 2) = CByte((s >> 8) And 255UI) : b(i + 3) = CByte(s And 255UI)
+    End Sub
+
+End Class
