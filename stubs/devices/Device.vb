@@ -12,7 +12,8 @@
 ' whether events wait, W/V read out the events (up to 8 a reply). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
-' A frame whose checksum or CRC does not match is not answered.
+' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
+' (32 hex digits, default all zero). Butler (0E, 16h), KDS (17h) and PTG (18h) frames are not served.
 Option Strict On
 
 Public Class Device
@@ -66,7 +67,7 @@ Public Class Device
     ' f: the frame as received (index 0 = first byte). Returns the reply, or Nothing.
     Public Function Answer(ByVal f() As Byte) As Byte()
         SyncLock Me
-            If IsPro Then Return AnswerPro(f)
+            If IsPro Then Return If(ProLength(f) = f.Length, AnswerPro(f), Nothing)
             ' 1-based copy as the sender builds it: b(0) = length.
             Dim b(f.Length) As Byte
             b(0) = CByte(f.Length)

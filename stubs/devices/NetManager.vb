@@ -8,6 +8,7 @@
 ' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
 ' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
+' Serial (COM) links are not served: Mono's SerialPort cannot open a pty (its modem-line ioctls fail).
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
