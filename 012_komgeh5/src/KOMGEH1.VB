@@ -614,6 +614,11 @@ Finish:
 		End If
 	End Function
 	
+	' The form with a where clause, as the linked DATABASE module calls it
+	Public Function Get_Count(ByVal xtable As String, ByVal xwhere As String, ByVal DefaultValue As Integer, ByRef Get_CountError As Boolean) As Integer
+		Get_Count = Get_Count(Trim(xtable & " " & xwhere), DefaultValue, Get_CountError)
+	End Function
+	
 	Public Function Get_Result(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, ByRef Get_ResultError As Boolean) As Integer
 		Dim xorder As String
 		Dim maxcol, maxrec As Integer

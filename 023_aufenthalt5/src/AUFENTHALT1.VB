@@ -32,6 +32,12 @@ Module AUFENTHALT1
     Private WindowCaption As String
     Private WindowHWnd As Integer
 
+    Public Function MsgBox1(ByVal msg As String, ByVal mbs As MsgBoxStyle, Optional ByVal xtitle As String = "") As MsgBoxResult
+        Application.DoEvents()
+        If xtitle = "" Then xtitle = AppTitle
+        MsgBox1 = MsgBox(msg, mbs, xtitle)
+    End Function
+
     Public Function StringC(ByVal c As Char, ByVal count As Integer) As String
         Return (New String(c, count))
     End Function
@@ -286,10 +292,10 @@ FileExistsError:
         Select Case mode
 
             Case TIMER_START
-                s1 = Timer * 100
+                s1 = DateAndTime.Timer * 100
                 s2 = msec \ 10
             Case TIMER_DONE
-                lt = Timer * 100
+                lt = DateAndTime.Timer * 100
                 If (s1 > lt) Or ((lt - s1) > s2) Then
                     s2 = 0
                     PauseTimer = True
@@ -307,10 +313,10 @@ FileExistsError:
         Select Case mode
 
             Case TIMER_START
-                s3 = Timer * 100
+                s3 = DateAndTime.Timer * 100
                 s4 = msec \ 10
             Case TIMER_DONE
-                lt = Timer * 100
+                lt = DateAndTime.Timer * 100
                 If (s3 > lt) Or ((lt - s3) > s4) Then
                     s4 = 0
                     xTimer1 = True
@@ -328,10 +334,10 @@ FileExistsError:
         Select Case mode
 
             Case TIMER_START
-                s5 = Timer * 100
+                s5 = DateAndTime.Timer * 100
                 s6 = msec \ 10
             Case TIMER_DONE
-                lt = Timer * 100
+                lt = DateAndTime.Timer * 100
                 If (s5 > lt) Or ((lt - s5) > s6) Then
                     s6 = 0
                     xTimer2 = True
@@ -878,6 +884,11 @@ Fetch1:
 
     End Function
 
+    ' The form with a where clause, as the linked DATABASE module calls it
+    Public Function Get_Count(ByVal xtable As String, ByVal xwhere As String, ByVal DefaultValue As Integer, ByRef Get_CountError As Boolean) As Integer
+        Get_Count = Get_Count(Trim(xtable & " " & xwhere), DefaultValue, Get_CountError)
+    End Function
+    
     Public Function Get_Result(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, ByRef Get_ResultError As Boolean) As Integer
         '-------------------------------------------------------------------------
         ' Diese Funktion ermittelt das Resultat eines bestimmten Feldes 
