@@ -782,7 +782,7 @@ NextIteration:
 			AppDir = My.Application.Info.DirectoryPath
 		End If
 		AppTitle = "KOMGEH"
-		ChDrive(AppDir)
+		If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir) ' a path with a drive letter
 		ChDir(AppDir)
 		AddBS(AppDir)
 		If Right(p, 2) = "\ " Then

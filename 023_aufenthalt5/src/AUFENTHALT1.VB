@@ -1102,7 +1102,7 @@ Fetch1:
         End If
 
         AppTitle = "AUFENTHALT"
-        ChDrive(AppDir)
+        If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir) ' a path with a drive letter
         ChDir(AppDir)
 
         AddBS(AppDir)
