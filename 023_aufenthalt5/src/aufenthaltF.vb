@@ -7,7 +7,8 @@ Imports Microsoft.Win32
 Friend Class aufenthaltF
 	Inherits System.Windows.Forms.Form
 	
-    Const NOTEPAD_EXE As String = "NOTEPAD.EXE"
+    ' Windows' Notepad; elsewhere the desktop's opener, which hands the text file to its editor
+    ReadOnly NOTEPAD_EXE As String = If(Environment.OSVersion.Platform = PlatformID.Unix, "xdg-open", "NOTEPAD.EXE")
     Dim DeviceList As String
     Dim StammList As String
     Dim RefreshTime As Integer

@@ -1,0 +1,83 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports komgeh5
+
+' Runs on the MariaDB of db/setup.sh. It begins behind MainInit's atom and licence checks: what
+' MainInit sets, then the program's own Start_els5db and ConnectAsQuadalin; the rows it needs are
+' its own (StammNr 77001-77099).
+Public Class KomGehTests
+
+    Shared Sub New()
+        AppDir = IO.Path.GetDirectoryName(GetType(komgehF).Assembly.Location) & "/"
+        ELS5_IniFile = AppDir & "els5.ini"
+        AppTitle = "KOMGEH"
+        Assert.True(LoadTextFile(AppDir & "els5-komgeh.lg", "UK", MAX_SZ))
+        AppTitle = lg(1)
+        DB_SERV = "els5db"
+        DB_START = DB_SERV & ":els5"
+        Assert.True(Start_els5db())
+        Assert.True(ConnectAsQuadalin())
+    End Sub
+
+    Private Shared Sub Exec(ByVal sql As String)
+        Dim done As Boolean
+        Assert.True(SQL_ExecSqlStatement(sql, IGNORE_NOTHING, done, True))
+    End Sub
+
+    ' A person present in area zone RaumzonenNr, arrived daysAgo days and hoursAgo hours ago
+    Private Shared Sub Arrive(ByVal nr As Integer, ByVal name As String, ByVal feld3 As String, ByVal zone As Integer, ByVal daysAgo As Integer, ByVal hoursAgo As Integer)
+        Exec("insert into quadalin.Stamms (StammNr, StammTyp, Name, Feld3) values (" & nr & ", '00', '" & name & "', '" & feld3 & "')")
+        Exec("insert into quadalin.Aufenthalt (StammNr, Datum, DeviceNr, RaumzonenNr, Name_Vorname) values (" & nr & ", " &
+             "now() - interval " & daysAgo & " day - interval " & hoursAgo & " hour, 1, " & zone & ", '" & name & "')")
+    End Sub
+
+    Private Shared Function Names(ByVal lv As ListView) As List(Of String)
+        Dim l As New List(Of String)
+        For Each it As ListViewItem In lv.Items
+            l.Add(it.SubItems(1).Text)
+        Next
+        Return l
+    End Function
+
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim t = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub PersonsShowInTheirAreaListInTheChosenOrderAndARefreshAddsANewArrival()
+        Exec("delete from quadalin.Aufenthalt where StammNr between 77001 and 77099")
+        Exec("delete from quadalin.Stamms where StammNr between 77001 and 77099")
+        Arrive(77001, "Zeta, Zora", "B", 1, 0, 0)
+        Arrive(77002, "Alpha, Anton", "A", 1, 1, 0)
+        Arrive(77003, "Mitte, Max", "C", 2, 0, 0)
+
+        Dim f As New komgehF
+        f.Show()
+        Pump(1500)
+        Dim inList = Names(f._lst_0), outList = Names(f._lst_1)
+        ' date descending: today's arrival first; yesterday's is marked blue
+        Assert.True(inList.IndexOf("Zeta, Zora") >= 0 AndAlso inList.IndexOf("Zeta, Zora") < inList.IndexOf("Alpha, Anton"))
+        Assert.Equal(Drawing.Color.Blue, f._lst_0.Items(inList.IndexOf("Alpha, Anton")).ForeColor)
+        Assert.NotEqual(Drawing.Color.Blue, f._lst_0.Items(inList.IndexOf("Zeta, Zora")).ForeColor)
+        Assert.Contains("Mitte, Max", outList)
+        Assert.DoesNotContain("Mitte, Max", inList)
+        Assert.DoesNotContain("Zeta, Zora", outList)
+
+        f._optSort_1.Checked = True
+        Pump(500)
+        inList = Names(f._lst_0)
+        Assert.True(inList.IndexOf("Alpha, Anton") < inList.IndexOf("Zeta, Zora"))
+
+        ' a new arrival in area 2 shows after the next tick of the refresh timer
+        Arrive(77004, "Neu, Nina", "D", 2, 0, 0)
+        GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.Timer1, {EventArgs.Empty})
+        Pump(500)
+        Assert.Contains("Neu, Nina", Names(f._lst_1))
+        f.Dispose()
+    End Sub
+
+End Class
