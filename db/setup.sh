@@ -31,6 +31,10 @@ CREATE OR REPLACE VIEW sys.sysuserperms AS
 GRANT SELECT ON sys.sysuserperms TO PUBLIC;
 CREATE USER IF NOT EXISTS '$FIRST_USER'@'%' IDENTIFIED BY '$FIRST_PWD';
 GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
+-- The login of ConnectAsQuadalin (034 DATABASE, linked into the tools): appadmin, with the
+-- password that its empty credential bytes give, the empty one.
+CREATE USER IF NOT EXISTS 'appadmin'@'%' IDENTIFIED BY '';
+GRANT ALL PRIVILEGES ON quadalin.* TO 'appadmin'@'%';
 SQL
 
 mariadb < schema.sql
