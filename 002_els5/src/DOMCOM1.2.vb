@@ -3,7 +3,6 @@ Option Explicit On
 
 Partial Module DOMCOM1
 
-    Public Property domcom5e As Global.domcom5e.domcom
 
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining Or System.Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Public Function PRO_SetSharedKey(ByVal DeviceTyp As String, ByVal DeviceSNr As String, ByVal DeviceDesc As String, ByRef KeyNotFound As Boolean, ByVal SendViaIP As Boolean, ByVal SetLastDevice As Boolean) As Boolean

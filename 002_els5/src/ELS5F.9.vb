@@ -4,7 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class els5F
     Inherits System.Windows.Forms.Form
 
-    Dim lv2_Ok, lv2_Maximized As Boolean
 
     Public WithEvents mFile_Import_DLLClient1 As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mFile_Import_DLLClient2 As System.Windows.Forms.ToolStripMenuItem

@@ -3,9 +3,6 @@ Option Explicit On
 
 Partial Module STAMM1
 
-    Public Const N_TTYP_BUTLER As Int32 = 10
-    Public Const N_TTYP_HITAG_S As Int32 = 12
-    Public Const N_TTYP_UNDEFINIERT As Int32 = 255
 
     '---------------------------------------------------------
     ' Stammsatz in TVLV anzeigen/aktualisieren    05.06.07 NEU 7.3.061 mit Farben

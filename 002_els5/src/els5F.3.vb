@@ -393,9 +393,7 @@ Partial Friend Class els5F
 #End Region
 
 #Region "Form-Variable"
-    Private atomXA$, atomXK$, atomTR$, atomAV$, atomEE$
-    Private NeedToActualizeTv1 As Boolean
-    Private ShowLogo As Boolean
+    Private atomXA$
 #End Region
 
 #Region "Events: Form, mFile and mHelp"

@@ -4,7 +4,6 @@ Option Explicit On
 Partial Friend Class els5F
     Inherits System.Windows.Forms.Form
 
-    Private lv1RightButton As Boolean
 
     Private Sub lv1X_Click()
         '----------------------------------------------------------------------------------------------------------------------------''

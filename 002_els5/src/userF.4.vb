@@ -4,7 +4,6 @@ Option Explicit On
 Partial Friend Class userF
     Inherits System.Windows.Forms.Form
 #Region "Vom Windows Form Designer generierter Code"
-    Private Property MousePointer As Integer
 #End Region
     Private Sub userF_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim TooL As ToolStrip
