@@ -1,0 +1,304 @@
+Option Strict Off
+Option Explicit On
+
+''' <summary>
+''' Globals of the main program and the helpers that read settings and the database for it,
+''' as the program's files call them (ELS_5.x or unqualified).
+''' </summary>
+Module ELS_5
+
+    Public bediener As String
+Public Function ReadXRowsXFields(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+    ByVal xorder As String, ByVal maxcol As Int32, _
+    ByVal maxrec As Int32, ByRef dest(,) As String, ByVal IgnoreRet As Int32, _
+    ByRef recfound As Int32, ByRef moredata As Boolean) As Boolean
+Dim cmd As String
+' This guard blocks overlapping reads, which DoEvents or message boxes could otherwise cause.
+' Every exit after it is set must clear it again.
+Static bsy As Boolean
+recfound = 0
+moredata = False
+If bsy Then MsgBox1("<Can't execute read(X)>" & vbCrLf + "<last reading from database still in progress>", vbExclamation) : Exit Function
+bsy = True
+If USE_MSSQL Or USE_FBSQL Then
+    xfield = Check_SQLSyntax(xfield)
+    xwhere = Check_SQLSyntax(xwhere)
+    If USE_FBSQL Then
+        xtable = Check_SQLSyntax(xtable)
+    End If
+End If
+
+cmd = "prepare S1 from select " & xfield
+If xtable <> "" Then cmd = cmd & " from " & xtable
+If xwhere <> "" Then cmd = cmd & " " & xwhere
+If CheckMandant Then
+    If mandant.MandantSel Then
+        ' If xwhere is not empty it must already contain its own WHERE keyword, and xorder its
+        ' ORDER BY. The client filter goes between the two.
+        If xwhere = "" Then cmd = cmd + " where " Else cmd = cmd + " and "
+        cmd = cmd + MandantSelectX(mandant.MandantNr, xtable)
+    End If
+    ' CheckMandant is one-shot. The caller sets it before a single read, and it is reset here
+    ' whether or not a filter was added.
+    CheckMandant = False
+End If
+If xorder <> "" Then cmd = cmd & " " & xorder
+
+Dim ret As Int32, ret2 As Int32, msg As String, tabelle As String, komt As Boolean
+
+If SendWsqlExec(cmd, ret, 1, komt, "") = False Then bsy = False : Exit Function
+If SendWsqlExec("DECLARE C1 CURSOR FOR S1", ret, 0, komt, "") = False Then bsy = False : Exit Function
+' With IgnoreRet -141, an OPEN that sets komt counts as success with zero rows.
+If IgnoreRet = -141 Then
+    If SendWsqlExec("OPEN C1", ret, IgnoreRet, komt, "") = False Then bsy = False : Exit Function
+    If komt = True Then ReadXRowsXFields = True : bsy = False : Exit Function
+Else
+    If SendWsqlExec("OPEN C1", ret, 0, komt, cmd) = False Then bsy = False : Exit Function
+End If
+
+Dim ff As Int32, colcnt As Int32, i As Int32, reccnt As Int32, d() As String
+
+' d and dest are used 1-based. dest must be dimensioned at least (maxrec, maxcol), and at most
+' maxrec rows are copied.
+ReDim d(maxcol)
+reccnt = 0
+Do
+    reccnt = reccnt + 1
+    If reccnt > maxrec Then reccnt = reccnt - 1 : Exit Do
+ 
+    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
+    If reccnt > maxrec Then reccnt = reccnt - 1 : moredata = True : Exit Do
+    For i = 1 To maxcol
+        dest(reccnt, i) = d(i)
+    Next i
+Loop
+
+' The cursor and statement are always released. Their return codes are not checked.
+SendWsqlExec("CLOSE C1", ret, 0, komt, "")
+SendWsqlExec("DROP STATEMENT S1", ret, 0, komt, "")
+recfound = reccnt
+ReadXRowsXFields = True
+bsy = False
+End Function
+Public Function Get_Field(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+        ByRef Get_FieldError As Boolean) As String
+Dim d(,) As String, xorder As String
+Get_FieldError = False
+If USE_FBSQL Then
+    ' Firebird needs a FROM clause, and rdb$database supplies a single row.
+    If xtable = "" Then xtable = "rdb$database"
+End If
+xorder = ""
+Dim reccnt As Int32 = 1, colcnt As Int32 = 1, recfound As Int32, moredata As Boolean
+ReDim d(reccnt, colcnt)
+If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, d, 100, recfound, moredata) = False Then
+    d = Nothing
+    Get_FieldError = True
+    Get_Field = ""
+Else
+    Get_Field = d(1, 1)
+    d = Nothing
+End If
+End Function
+    Public Function AddByComma(ByVal s1 As String, _
+            ByVal s2 As String) As String
+        If (s1 = "") Then
+            AddByComma = s2
+        Else
+            AddByComma = s1 & ", " & s2
+        End If
+    End Function
+    Public DO_DEBUGMODE As Boolean
+    Public PRO_TRSMODE_INTELLIGENT As Boolean
+Public Function Get_Count(ByVal xtable As String, ByVal xwhere As String, ByVal DefaultValue As Int32, _
+        ByRef Get_CountError As Boolean) As Int32
+Dim dx(,) As String, x As String, xorder As String, cval As Int32
+Get_CountError = False
+x = "count(*)"
+xorder = ""
+Dim reccnt As Int32, colcnt As Int32 = 1, recfound As Int32, moredata As Boolean
+reccnt = 1
+ReDim dx(reccnt, colcnt)
+If ReadXRowsXFields(xtable, x, xwhere, xorder, colcnt, reccnt, dx, 100, recfound, moredata) = False Then
+    dx = Nothing
+    Get_CountError = True
+    Get_Count = DefaultValue
+Else
+    cval = valI(dx(1, 1))
+    dx = Nothing
+    ' A count of 0, or a failed read, returns DefaultValue.
+    If cval = 0 Then Get_Count = DefaultValue Else Get_Count = cval
+End If
+End Function
+    Public AppTitle As String
+    Public UserIsDBA As Boolean
+    Public ShowMandant As Boolean
+    Public mandant As MandantType
+Public Function Get_Result(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+    ByRef Get_ResultError As Boolean) As Int32
+Dim dx(,) As String, xorder As String
+Dim reccnt As Int32, colcnt As Int32 = 1, recfound As Int32, moredata As Boolean
+Get_ResultError = False
+xorder = ""
+reccnt = 1
+ReDim dx(reccnt, colcnt)
+If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, dx, 100, recfound, moredata) = False Then
+    dx = Nothing
+    Get_ResultError = True
+Else
+    Get_Result = valI(dx(1, 1))
+    dx = Nothing
+End If
+End Function
+    Public XXX_PRO_DEVICES As Boolean
+    Public PRO_TRSMODE_INDIZIERT As Boolean
+    Public ANLAGEN_NR As Int32
+    Public XXX_ELS_DEVICES As Boolean
+    Public XXX_BUT_DEVICES As Boolean
+    Public XXX_OEM_DEVICES As Boolean
+    Public CheckMandant As Boolean
+    Public ELS5_IniFile As String
+    Public AppDir As String
+Public Function WriteIniString(ByRef Inifile As String, ByRef section As String, _
+    ByRef KeyString As String, ByRef WriteString As String) As Boolean
+Dim s1 As String, s2 As String, s3 As String
+s1 = section + vbNullChar
+s2 = KeyString + vbNullChar
+s3 = WriteString + vbNullChar
+
+Dim x2 As String
+x2 = Inifile + vbNullChar
+
+WriteIniString = WritePrivateProfileString(s1, s2, s3, x2)
+End Function
+Public Function SearchIniString(ByVal Inifile As String, ByVal section As String, ByVal SearchString As String, _
+    ByVal DefaultString As String) As String
+Dim ild As Int32, x1 As String, x2 As String
+Dim x As String, sect As String, key As String, dflt As String
+
+sect = section + vbNullChar
+key = SearchString + vbNullChar
+
+dflt = DefaultString + vbNullChar
+
+Dim Size As Int32
+Size = 256
+x1 = StringC(vbNullChar, Size)
+x2 = Inifile + vbNullChar
+' The buffer holds 256 characters, so longer values come back truncated. ild is the number of
+' characters copied.
+ild = GetPrivateProfileString(sect, key, dflt, x1, Size, x2)
+SearchIniString = Mid(x1, 1, ild)
+End Function
+    Public Function strSpaceS(ByVal s As String, ByVal stellen As Integer) As String
+        strSpaceS = Right(StringS(" ", stellen) & Trim(s), stellen)
+    End Function
+    Public TBL_LESER As String
+    Public MANDANTEN_VERSION As Boolean
+    Public XXX_ACM_DEVICES As Boolean
+    Public xLG_PG As Int32
+    Public Const ELS5_INFO As String = "ELS5 "
+Public Function Read_VarConfig(ByVal xfield As String, ByRef Get_FieldError As Boolean) As String
+Read_VarConfig = Get_Field("quadalin.ELS_VarConfig", xfield, "", Get_FieldError)
+End Function
+    Public XXX_V10_DEVICES As Boolean
+    Public USE_AREA_ZUO As Boolean
+    Public XXX_PTG_DEVICES As Boolean
+    Public leser As String
+    Public PC_NAME As String
+    Public TBL_STAMMSATZ As String
+Public Function xTimer1(ByVal msec As Int32, ByVal mode As Int32) As Boolean
+' Mode 1 arms the timer and mode 2 polls it. Start_els5db and Stop_els5db share this one instance.
+Static ax As Int32, ay As Int32
+Dim az As Int32
+Select Case mode
+    Case 1
+        ax = DateAndTime.Timer * 100
+        ay = msec \ 10
+    Case 2
+        az = DateAndTime.Timer * 100
+        If ax > az Or az - ax > ay Then
+            ay = 0
+            xTimer1 = True
+        End If
+End Select
+End Function
+    Public DEMO_VERSION As Boolean
+    Public OBJECT_PWD As Integer
+    Public karte As String
+    Public HAENDLER_VERSION As Boolean
+    Public MASTER_CARD As String
+    Public AUSSENSTELLEN As Boolean
+    Public AppDir0 As String
+    Public DB_SERV As String
+    Public PRO_VERSION As Boolean
+    Public ACM_VERSION As Boolean
+    Public MAX_PERSON As Integer
+    Public wtag(6) As String
+    Public xLG_DB As Integer
+    Public KOMGEH As Boolean
+    Public TBL_GRUPPENZUORDNUNG As String
+    Public BUT_VERSION As Boolean
+    Public EXTERN_KOMGEH As Boolean
+    Public OEM_VERSION As Boolean
+    Public gruppe
+    Public MAX_LESER As Integer
+	Public Function Add_BS(ByVal f As String) As String
+		If f = "" Then
+			Add_BS = ""
+		Else
+			If Right(f, 1) = "\" Then
+				Add_BS = f
+			Else
+				Add_BS = f & "\"
+			End If
+		End If
+	End Function
+    Public TBL_HANDHELD_CMD As String
+    Public OBJECT_ID6 As String
+    Public ButIdProgOk As Boolean
+    Public DB_START As String
+    Public MAX_MANDANT As Int32
+    Public ANLAGEN_NR_ALT As Int32
+    Public PassControlOk As Boolean
+    Public PRO_TRSCONFIG As Byte
+    Public IsRuntimeEngine As Boolean
+    Public TBL_AUFENTHALT As String
+    Public KUNDEN_NAME As String
+    Public MAX_USER As Integer
+    Public TBL_HANDHELD_STAMM As String
+    Public TBL_ZUTRITTSRECHT As String
+    Public VALID_CHECK As String
+    Public XXX_PRO_SELTAVAN As Boolean
+    Public OPTIONEN As Int32
+    Public XXX_PRO_DEISTER As Boolean
+    Public selectF_loaded As Boolean
+    Public ELS_VERSION As Boolean
+    Public ELS_ZA_KOMGEH As Boolean
+    Public TBL_EREIGNISINFO As String
+    Public IDE_ACTIVE As Boolean
+    Public SQLANY1X As Boolean
+    Public EventDeleteDone As Boolean
+    Public TBL_EREIGNIS As String
+    Public MASTERCARD_DELETE_1_OK As Boolean
+    Public MASTERCARD_INSERT_OK As Boolean
+    Public MASTERCARD_DELETE_ALL_OK As Boolean
+    Public TBL_ONLINE_CMD As String
+    Public AppHelpFile As String
+    Public KUNDEN_SERIENNR As String
+    Public SQLCLIENT As Boolean
+
+    Public CancelRequest As Boolean
+    Public DebugOn As Boolean
+    Public Do_DbStop As Boolean
+    Public Const MAX_SZ As Integer = 1894
+    Public LG(MAX_SZ) As String
+    Public MNDT_TO_CHK As Int32
+    Public ScrMousePtr As Integer
+    Public TBL_TEMPRECHT As String
+
+    Public WindowCaption As String
+    Public WindowHWnd As Int32
+    Public ansiX(255) As Byte
+
+End Module
