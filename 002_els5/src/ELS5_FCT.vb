@@ -1404,4 +1404,152 @@ End If
 EnumWindowsProc = 1
 End Function
 
+    Public Sub incrI(ByRef v As Integer, ByVal n As Integer)
+        v = v + n
+    End Sub
+
+    Public Sub decrI(ByRef v As Integer, ByVal n As Integer)
+        v = v - n
+    End Sub
+
+    Public Function valI(ByVal v As String, ByVal ShowError As Boolean) As Integer
+        valI = valI(v)
+    End Function
+
+    Public Sub DoEvents(ByVal n As Integer)
+        Dim i As Integer
+        For i = 1 To n
+            System.Windows.Forms.Application.DoEvents()
+        Next i
+    End Sub
+
+    Public Sub BeepX()
+        Beep()
+    End Sub
+
+    ''' <summary>
+    ''' A tooltip from a menu caption: without the access key marker.
+    ''' </summary>
+    Public Function TTText(ByVal s As String) As String
+        TTText = RemoveShortCut(s)
+    End Function
+
+    Public Function AddHdLR(ByVal s As String) As String
+        AddHdLR = "<" & s & ">"
+    End Function
+
+    Public Function CBoolToAbsI(ByVal b As Boolean) As Integer
+        CBoolToAbsI = IIf(b, 1, 0)
+    End Function
+
+    Public Function CBoolToAbsS(ByVal b As Boolean) As String
+        CBoolToAbsS = CStr(CBoolToAbsI(b))
+    End Function
+
+    Public Function CCheckBoxState(ByVal v As Integer) As CheckState
+        CCheckBoxState = CType(v, CheckState)
+    End Function
+
+    ''' <summary>
+    ''' 0 normal, 1 minimized, 2 maximized, as the settings store them.
+    ''' </summary>
+    Public Function CFormWindowState(ByVal v As Integer) As FormWindowState
+        CFormWindowState = CType(v, FormWindowState)
+    End Function
+
+    ''' <summary>
+    ''' List view modes as the settings store them (0 icons, 1 small icons, 2 list, 3 report).
+    ''' </summary>
+    Public Function CToVb8LvView(ByVal v As Integer) As View
+        Select Case v
+            Case 1 : CToVb8LvView = View.SmallIcon
+            Case 2 : CToVb8LvView = View.List
+            Case 3 : CToVb8LvView = View.Details
+            Case Else : CToVb8LvView = View.LargeIcon
+        End Select
+    End Function
+
+    Public Function CToVb6LvView(ByVal v As View) As Integer
+        Select Case v
+            Case View.SmallIcon : CToVb6LvView = 1
+            Case View.List : CToVb6LvView = 2
+            Case View.Details : CToVb6LvView = 3
+            Case Else : CToVb6LvView = 0
+        End Select
+    End Function
+
+    Public Sub NodeExpand(ByVal n As TreeNode)
+        If n IsNot Nothing Then n.Expand()
+    End Sub
+
+    Public Sub NodeUnExpand(ByVal n As TreeNode)
+        If n IsNot Nothing Then n.Collapse()
+    End Sub
+
+    ''' <summary>
+    ''' Selects and focuses a list item or tree node, or focuses a control.
+    ''' </summary>
+    Public Sub xSetFocused(ByVal x As Object, ByVal SetFocus As Boolean)
+        If x Is Nothing Then Exit Sub
+        If TypeOf x Is ListViewItem Then
+            Dim li As ListViewItem = CType(x, ListViewItem)
+            li.Selected = SetFocus
+            li.Focused = SetFocus
+            If SetFocus Then li.EnsureVisible()
+        ElseIf TypeOf x Is TreeNode Then
+            Dim n As TreeNode = CType(x, TreeNode)
+            If SetFocus AndAlso n.TreeView IsNot Nothing Then n.TreeView.SelectedNode = n : n.EnsureVisible()
+        ElseIf TypeOf x Is Control Then
+            If SetFocus Then xSetFocus(CType(x, Control))
+        End If
+    End Sub
+
+    Public Sub UnloadNewFindLvF(ByRef f As Form)
+        If f IsNot Nothing Then
+            f.Close()
+            f = Nothing
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Starts a program; a name without a folder is looked up in the program folder first.
+    ''' </summary>
+    Public Function StartProgramm(ByVal f As Form, ByVal prog As String, ByVal para As String, ByVal ShowNormal As Boolean) As Boolean
+        Dim p As String = prog
+        If InStr(p, "\") = 0 And InStr(p, "/") = 0 Then
+            If System.IO.File.Exists(AppDir & p) Then p = AppDir & p
+        End If
+        Try
+            Shell(AddChr34(p) & para, IIf(ShowNormal, AppWinStyle.NormalFocus, AppWinStyle.MinimizedNoFocus))
+            StartProgramm = True
+        Catch ex As Exception
+            MsgBox1(p & vbNewLine & ex.Message, MsgBoxStyle.Exclamation)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Deletes the files that match a path with wildcards; False when one could not be deleted.
+    ''' </summary>
+    Public Function KillX(ByVal f As String) As Boolean
+        Dim d As String = System.IO.Path.GetDirectoryName(f)
+        If d = "" Then d = "."
+        KillX = True
+        If Not System.IO.Directory.Exists(d) Then Exit Function
+        For Each x As String In System.IO.Directory.GetFiles(d, System.IO.Path.GetFileName(f))
+            Try
+                System.IO.File.Delete(x)
+            Catch
+                KillX = False
+            End Try
+        Next
+    End Function
+
+    Public Sub DisplayDebug(ByVal s As String, ByVal NewLine As Boolean)
+        If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
+    End Sub
+
+    Public Sub DisplayDebug2(ByVal s As String, ByVal c As System.Drawing.Color, ByVal NewLine As Boolean)
+        If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
+    End Sub
+
 End Module

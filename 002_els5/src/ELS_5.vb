@@ -32,7 +32,7 @@ cmd = "prepare S1 from select " & xfield
 If xtable <> "" Then cmd = cmd & " from " & xtable
 If xwhere <> "" Then cmd = cmd & " " & xwhere
 If CheckMandant Then
-    If mandant.MandantSel Then
+    If mandant.MandantSelected Then
         ' If xwhere is not empty it must already contain its own WHERE keyword, and xorder its
         ' ORDER BY. The client filter goes between the two.
         If xwhere = "" Then cmd = cmd + " where " Else cmd = cmd + " and "
@@ -300,5 +300,111 @@ End Function
     Public WindowCaption As String
     Public WindowHWnd As Int32
     Public ansiX(255) As Byte
+
+    '--- globals that only the main program uses ---
+    Public device As CONSTS.DeviceType
+    Public stamm As CONSTS.StammType
+    Public feiertag As CONSTS.FeiertagType
+    Public lic As CONSTS.LicenseType
+    Public xxuser As CONSTS.UserType
+    Public xFeld(4, 4) As String
+    Public StammTypMandant(4) As Integer
+    Public ReadOnly xBit() As Integer = {1, 2, 4, 8, 16, 32, 64, 128}
+    Public ReadOnly xLG_xx() As String = {"", "GR", "UK", "NL", "FR", "SP", "IT"}
+    Public ReadOnly wtagFull() As String = {"Montag", "Dienstag", "Mittwoch", "Donnerstag", "Freitag", "Samstag", "Sonntag"}
+    Public SelectedKey As String = ""
+    Public SelectedKeyMultiSel As String = ""
+    Public SelectResult As String = ""
+    Public ELSLINE_ONLINE2 As Boolean
+    Public ELSDB_ONLINE1 As Boolean
+    Public IsRemoteApplication As Boolean
+    Public ELS_NoVisible As Boolean
+    Public IsInsertFromExcel As Boolean
+    Public DO_SILENTMODE As Boolean
+    Public DO_EVENTX As Boolean
+    Public LoopActive As Boolean
+    Public Last_Edit As String = ""
+    Public Last_EditTitle As String = ""
+    Public kennwort As String = ""
+    Public TS_SESSION_ID As String = ""
+    Public UserIsQuadalin As Boolean
+    Public ExecutedAsAdmin As Boolean
+    Public LicenseUpdateRequired As Boolean
+    Public EngineSelection As Boolean
+    Public PermissionSelectCheck As Boolean
+    Public ExcelAvailable As Boolean
+    Public els5ClientCount As Integer
+    Public AppVersionMajor, AppVersionMinor, AppVersionBuild, AppVersionRevision As Integer
+    Public MaxListEntries As Integer = 1000
+    Public MaxListTrspndr As Integer = 1000
+    Public MaxListMonths As Integer = 12
+    Public BattDepassivParams4 As String = ""
+    Public stamm_index_max, stamm_index_count, stamm_index_max_delta, rechte_index_max_delta As Integer
+    Public stamm_da_index_max As Boolean
+    Public Const SekPkt As String = "sec."
+    Public Const ZERO As Integer = 0
+    Public Const ONE As Integer = 1
+    Public Const PROG_CARD As String = "PROG-CARD"
+    Public Const READ_CARD As String = "READ-CARD"
+    Public Const PTG_CUSTOM_DATA As String = "0000"
+    Public Const AliveOffset As Integer = 3
+    Public Const Rights_io As Integer = 2
+    Public Const Y10_SPERRZEITEN As Integer = 50
+    Public Const Y11_SPERRZEITEN As Integer = 51
+    Public Const Y12_SPERRZEITEN As Integer = 52
+    Public Const Y13_SPERRZEITEN As Integer = 53
+    Public Const Y14_SPERRZEITEN As Integer = 54
+    '--- licence options, set from the licence data at the start ---
+    Public V10_VERSION, DEFAULT_ELS_VERSION, BEREICHGRUPPEN, NEW_STANDARD_PROG, PentagonOnly As Boolean
+    Public XXX_TRANSPONDER, XXX_ACM_LESER, XXX_PDA_DEVICES, XXX_PG1_DEVICES, XXX_GRUPPEN, XXX_BUT_LESER, XXX_FEIERTAGE As Boolean
+    Public SQLANY1201_OEM, RFNM_eXtendedDevices, mLineStartVisible As Boolean
+    '--- table names for the journal ---
+    Public TBL_SPSCONFIG, TBL_SPSZUORDNUNG, TBL_FEIERTAG, TBL_FERIEN, TBL_FTAGKALENDER, TBL_SOMMERZEIT As String
+    Public TBL_ZEITZONE, TBL_GERAETEZUORDNUNG, TBL_BILDDATEN, TBL_BEDIENER, TBL_GRUPPE, TBL_LINE As String
+    '--- which form is open (set by the forms' Load and FormClosed) ---
+    Public els5F_loaded, loginF_loaded, stammF_loaded, deviceF_loaded, userF_loaded, gruppeF_loaded As Boolean
+    Public searchF_loaded, search1F_loaded, searchstammF_loaded, searchdeviceF_loaded, cardreadF_loaded, cardshowF_loaded As Boolean
+    Public zeitzoneF_loaded, journalF_loaded, blacklistF_loaded, udpListenerF_loaded, transpondernrF_loaded, geraetenrF_loaded As Boolean
+    Public feiertagF_loaded, ferienF_loaded, abteilungF_loaded, funktionF_loaded, handheldF_loaded, zeitauswF_loaded As Boolean
+    Public conf_ipmfF_loaded, debugvlistF_loaded, backupF_loaded As Boolean
+    Public directconnectF_active, modemconnectF_active As Boolean
+
+    ''' <summary>
+    ''' A menu or button caption without its access key marker.
+    ''' </summary>
+    Public Function RemoveShortCut(ByVal s As String) As String
+        RemoveShortCut = Replace(Replace(Replace(s, "&&", Chr(1)), "&", ""), Chr(1), "&")
+    End Function
+
+    ''' <summary>
+    ''' Selects the entry of a combo box that starts with s; with none, the entry DefaultIndex
+    ''' (-1 leaves the text as s).
+    ''' </summary>
+    Public Sub Select_cb(ByVal cb As ComboBox, ByVal s As String, ByVal DefaultIndex As Integer)
+        Dim i As Integer
+        For i = 0 To cb.Items.Count - 1
+            If StrEqual(Trim(CStr(cb.Items(i))), Trim(s)) Then cb.SelectedIndex = i : Exit Sub
+        Next i
+        If DefaultIndex >= 0 And DefaultIndex < cb.Items.Count Then
+            cb.SelectedIndex = DefaultIndex
+        Else
+            cb.Text = s
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Upper bound of an array, -1 for an array not dimensioned.
+    ''' </summary>
+    Public Function UBoundS(ByVal a As Array) As Integer
+        If a Is Nothing Then Return -1
+        Return a.GetUpperBound(0)
+    End Function
+
+    ''' <summary>
+    ''' Image index of a device in the tree and lists: the symbol of the tree's device branch.
+    ''' </summary>
+    Public Function IconIdx_Device(ByVal DeviceTyp As String, ByVal DeviceNr As Integer) As Integer
+        IconIdx_Device = 31
+    End Function
 
 End Module

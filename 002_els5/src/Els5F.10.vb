@@ -138,10 +138,10 @@ Partial Friend Class els5F
                                     GoTo DoEditModeUpdateMenues 'ELS 6.40+
                             End Select
 
-                            Call set_mEditXx_Visible(mEdit_x4, True)            'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
+                            mEditXx_Visible(mEdit_x4) = True            'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
 
-                            Call set_mEditX_Visible(mEdit_WriteData, True)     'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
-                            Call set_mEditX_Visible(mEdit_ReadEvents, True)    'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
+                            mEditX_Visible(mEdit_WriteData) = True     'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
+                            mEditX_Visible(mEdit_ReadEvents) = True    'active Lv2-Branch is not active any more, compare in mnuEdit_WriteData_Click()
 
                             If DEFAULT_ELS_VERSION Then
                                 lv1.UnSelectAll()
@@ -150,8 +150,8 @@ Partial Friend Class els5F
                             End If
 
                         ElseIf (InStr(1, SelNode.Name, "tvlv-geraet_MX", 1) = 1) Then
-                            Call set_mEditXx_Visible(mEdit_x1, True)            'active Lv2-Branch is not active any more, compare in mnuEdit_Connect_Click()
-                            Call set_mEditX_Visible(mEdit_Connect, True)       'active Lv2-Branch is not active any more, compare in mnuEdit_Connect_Click()
+                            mEditXx_Visible(mEdit_x1) = True            'active Lv2-Branch is not active any more, compare in mnuEdit_Connect_Click()
+                            mEditX_Visible(mEdit_Connect) = True       'active Lv2-Branch is not active any more, compare in mnuEdit_Connect_Click()
 
                             If DEFAULT_ELS_VERSION Then
                                 lv1.UnSelectAll()
@@ -209,10 +209,10 @@ DoEditModeUpdateMenues: 'ELS 6.40+
                 If (InStr(1, SelNode.Name, "tvlv-gruppe", 1) = 1) Then
                     ' A single group cannot take a new group. Toolbar item 8 is addressed by
                     ' position, so it depends on toolbar order.
-                    Call set_mEditX_Enabled(mEdit_EditMode_New, False)   'Gruppe hinzufuegen nur auf Gruppen, Zu Gruppe hinzufuegen nur auf Geraete
+                    mEditX_Enabled(mEdit_EditMode_New) = False   'Gruppe hinzufuegen nur auf Gruppen, Zu Gruppe hinzufuegen nur auf Geraete
                     tbToolBar.Items.Item(8).Enabled = False      'Gruppe hinzufuegen nur auf Gruppen, Zu Gruppe hinzufuegen nur auf Geraete
-                    Call set_mEditXx_Visible(mEdit_x5, True)           'active Lv2-Branch is not active any more, compare in mnuEdit_GroupMembers_Click()
-                    Call set_mEditX_Visible(mEdit_GroupMembers, True)  'active Lv2-Branch is not active any more, compare in mnuEdit_GroupMembers_Click()
+                    mEditXx_Visible(mEdit_x5) = True           'active Lv2-Branch is not active any more, compare in mnuEdit_GroupMembers_Click()
+                    mEditX_Visible(mEdit_GroupMembers) = True  'active Lv2-Branch is not active any more, compare in mnuEdit_GroupMembers_Click()
                     Call lv12_Unselect(False) 'active Lv2-Branch is not active any more, compare in mnuEdit_GroupMembers_Click()
                 End If
             End If
