@@ -13,11 +13,11 @@ Module DATABASE
             Rollback = True
         End If
     End Function
-    Public Function CheckSql(ByVal s1 As String) As String
+    Public Function CheckSql(ByVal s1 As String, Optional ByVal DoTrim As Boolean = True) As String
         ' kontrolliert auf sql-übergabeparameter
         Dim c As String
         Dim s As String, i As Integer
-        s = Trim(s1)
+        If DoTrim Then s = Trim(s1) Else s = s1
         For i = 1 To Len(s) ' Paramerter-Text auswerten
             c = Mid(s, i, 1)
             If c = "'" Then

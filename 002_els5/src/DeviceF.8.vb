@@ -208,7 +208,7 @@ Partial Friend Class deviceF
                                        .DeviceDesc, "Q", -1, 2, lc_blnGotAvailableDcf, RdString)
           If Not OK Then Exit Do
 
-          OemIdleModeRestarted = Strings.Left(RdString, 2) = "V1"
+          OemIdleModeRestarted = Microsoft.VisualBasic.Strings.Left(RdString, 2) = "V1"
 
           If OemIdleModeRestarted Then
             ' OemReadTrsMsgDone makes this warning appear only once.
@@ -1193,7 +1193,7 @@ Partial Friend Class deviceF
               txKlar = hex0(valI(TrsKNr, False), 8)
             End If
 
-            Select Case Strings.Left(txKlar, 1)
+            Select Case Microsoft.VisualBasic.Strings.Left(txKlar, 1)
               Case "1"
                 txKlar = "<Reserved-IS> " & LG(523)
               Case "2"

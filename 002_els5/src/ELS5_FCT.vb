@@ -25,7 +25,7 @@ If Left(s, 1) <> "'" Then x = "'" & s Else x = s
 If Right(s, 1) <> "'" Then x = x & "'"
 AddHk = x
 End Function
-Public Function MsgBox1(ByVal xText As String, ByVal xType As MsgBoxStyle, Optional ByVal xCaption As String = "") As MsgBoxResult
+Public Function MsgBox1(ByVal xText As String, Optional ByVal xType As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal xCaption As String = "") As MsgBoxResult
 ' Lets pending window messages run before the modal box opens.
 Application.DoEvents()
 If xCaption = "" Then
@@ -71,8 +71,12 @@ End Sub
 Public Function CPixelsX(ByVal TwipsX As Int32) As Int32
 CPixelsX = VB6.TwipsToPixelsX(TwipsX)
 End Function
-Public Sub xSetFocus(ByVal ctrl As Control)
+Public Sub xSetFocus(ByVal ctrl As Control, Optional ByVal SetToVisible As Boolean = False)
 On Error GoTo ex
+If SetToVisible Then
+    If ctrl.Visible = False Then ctrl.Visible = True
+    If ctrl.Enabled = False Then ctrl.Enabled = True
+End If
 ctrl.Focus()
 Exit Sub
 ex:
@@ -86,7 +90,7 @@ End Sub
             AddByComma1 = s1 & "," & s2
         End If
     End Function
-Public Function MsgBoxDbg(ByVal xText As String, ByVal xType As MsgBoxStyle, Optional ByVal xCaption As String = "") As MsgBoxResult
+Public Function MsgBoxDbg(ByVal xText As String, Optional ByVal xType As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal xCaption As String = "") As MsgBoxResult
 WriteDebugFile(xText)
 If xCaption = "" Then
     MsgBoxDbg = MsgBox1(xText, xType)
@@ -115,20 +119,22 @@ If v = "" Or v = "&H" Then Resume Next
 If DO_DEBUGMODE Then MsgBox(using1S("Overflow in function valB(#)", v), vbExclamation)
 Resume Next
 End Function
-    Public Function StringToHex2x(ByVal s As String) As String
-        Dim s2 As String
-        Dim x As String
+    Public Function StringToHex2x(ByVal s As String, Optional ByVal InsertDots As Boolean = False) As String
         Dim i As Integer
-        Dim j As Integer
-        s2 = ""
+        Dim x As String
+        Dim r As String
 
-        j = Len(s)
-        For i = 1 To j
-            x = hex0(Asc(Mid$(s, i, 1)), 2)
-            s2 = s2 & x
+        r = ""
+        For i = 1 To Len(s)
+            x = hex0(Asc(Mid(s, i, 1)), 2)
+            If InsertDots Then
+                If i > 1 Then
+                    r = r & "."
+                End If
+            End If
+            r = r & x
         Next i
-
-        StringToHex2x = s2
+        StringToHex2x = r
     End Function
 Public Function StringMaxChars(ByVal s As String, ByVal MaxChars As Int32) As String
 Dim l As Int32, s2 As String
@@ -155,7 +161,7 @@ End Function
 Public Function StrEqual(ByVal s1 As String, ByVal s2 As String) As Boolean
 StrEqual = LCase(Trim$(s1)) = LCase(Trim$(s2))
 End Function
-Public Function FileExists(ByVal filename As String, ByVal DisplayErrMsg As Boolean, ByRef IsLocked As Boolean) As Boolean
+Public Function FileExists(ByVal filename As String, ByVal DisplayErrMsg As Boolean, Optional ByRef IsLocked As Boolean = False) As Boolean
 Dim ff As Int32, msg As String, errMsg As String
 IsLocked = False
 If Trim(filename) = "" Then Exit Function
@@ -308,9 +314,9 @@ L1:     If v = "" Then Resume L0
         Resume L0
     End Function
     Public Function StringToInt(ByVal s As String, _
-        ByVal DefaultValue As Integer, _
-        ByVal MinValue As Integer, _
-        ByVal MaxValue As Integer) As Integer
+        Optional ByVal DefaultValue As Integer = 0, _
+        Optional ByVal MinValue As Integer = 0, _
+        Optional ByVal MaxValue As Integer = 0) As Integer
         Dim x As Integer
         On Error GoTo L1
         x = CInt(s)
@@ -477,7 +483,7 @@ End Function
 Public Function CPixelsY(ByVal TwipsY As Int32) As Int32
 CPixelsY = VB6.TwipsToPixelsY(TwipsY)
 End Function
-Public Sub CenterForm(ByVal fForm As Form, ByVal fMain As Form)
+Public Sub CenterForm(ByVal fForm As Form, Optional ByVal fMain As Form = Nothing)
 fForm.SetBounds(CPixelsX((CTwipsX(Screen.PrimaryScreen.Bounds.Width) - CTwipsX(fForm.Width)) \ 2), _
     CPixelsY((CTwipsY(Screen.PrimaryScreen.Bounds.Height) - CTwipsY(fForm.Height)) \ 2), _
     0, 0, BoundsSpecified.Location)
@@ -667,7 +673,8 @@ If Len(d) < 19 Then DateTimeDbToGrSS = d : Exit Function
 ' 31.12.2007 23:59  0123456789012345
 DateTimeDbToGrSS = Mid(d, 9, 2) & "." & Mid(d, 6, 2) & "." & Mid(d, 1, 4) & " " & Mid(d, 12, 8)
 End Function
-Public Function SelectFbServerName(ByVal FbDbName As String) As String
+Public Function SelectFbServerName(Optional ByVal FbDbName As String = Nothing) As String
+If FbDbName Is Nothing Then FbDbName = FB_DBNAME
 Dim p As Int32, pp As Int32, s1 As String
 If USE_FBSQL Then
     p = InStr(1, FbDbName, ":", 1)
@@ -1404,11 +1411,11 @@ End If
 EnumWindowsProc = 1
 End Function
 
-    Public Sub incrI(ByRef v As Integer, ByVal n As Integer)
+    Public Sub incrI(ByRef v As Integer, Optional ByVal n As Integer = 1)
         v = v + n
     End Sub
 
-    Public Sub decrI(ByRef v As Integer, ByVal n As Integer)
+    Public Sub decrI(ByRef v As Integer, Optional ByVal n As Integer = 1)
         v = v - n
     End Sub
 

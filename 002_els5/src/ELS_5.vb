@@ -11,7 +11,8 @@ Module ELS_5
 Public Function ReadXRowsXFields(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
     ByVal xorder As String, ByVal maxcol As Int32, _
     ByVal maxrec As Int32, ByRef dest(,) As String, ByVal IgnoreRet As Int32, _
-    ByRef recfound As Int32, ByRef moredata As Boolean) As Boolean
+    ByRef recfound As Int32, Optional ByRef moredata As Boolean = False, _
+    Optional ByVal StartRow As Int32 = 0, Optional ByVal SqlMaxRows As Int32 = 0) As Boolean
 Dim cmd As String
 ' This guard blocks overlapping reads, which DoEvents or message boxes could otherwise cause.
 ' Every exit after it is set must clear it again.
@@ -61,6 +62,11 @@ Dim ff As Int32, colcnt As Int32, i As Int32, reccnt As Int32, d() As String
 ' d and dest are used 1-based. dest must be dimensioned at least (maxrec, maxcol), and at most
 ' maxrec rows are copied.
 ReDim d(maxcol)
+' SqlMaxRows > 0 reads at most that many rows; the first StartRow rows are passed over.
+If SqlMaxRows > 0 And SqlMaxRows < maxrec Then maxrec = SqlMaxRows
+For i = 1 To StartRow
+    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then Exit For
+Next i
 reccnt = 0
 Do
     reccnt = reccnt + 1
@@ -81,7 +87,7 @@ ReadXRowsXFields = True
 bsy = False
 End Function
 Public Function Get_Field(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
-        ByRef Get_FieldError As Boolean) As String
+        Optional ByRef Get_FieldError As Boolean = False, Optional ByVal DisplayError As Boolean = False) As String
 Dim d(,) As String, xorder As String
 Get_FieldError = False
 If USE_FBSQL Then
@@ -110,8 +116,8 @@ End Function
     End Function
     Public DO_DEBUGMODE As Boolean
     Public PRO_TRSMODE_INTELLIGENT As Boolean
-Public Function Get_Count(ByVal xtable As String, ByVal xwhere As String, ByVal DefaultValue As Int32, _
-        ByRef Get_CountError As Boolean) As Int32
+Public Function Get_Count(ByVal xtable As String, Optional ByVal xwhere As String = "", Optional ByVal DefaultValue As Int32 = 0, _
+        Optional ByRef Get_CountError As Boolean = False) As Int32
 Dim dx(,) As String, x As String, xorder As String, cval As Int32
 Get_CountError = False
 x = "count(*)"

@@ -787,7 +787,7 @@ StatusExit:
 			DallevexTypSNr = dallevex.Typ.Value & dallevex.SerienNr.Value
 			' The reply holds type and serial (10), version (4), three bytes shown as dotted
 			' numbers, the label as 22 hex digits and a 4-char label number: 46 chars.
-			If Strings.Left(retinfo, 10) <> DallevexTypSNr Or Len(retinfo) <> 46 Then
+			If Microsoft.VisualBasic.Strings.Left(retinfo, 10) <> DallevexTypSNr Or Len(retinfo) <> 46 Then
 				BeepZ()
 				AddList(Format2(LG(751), retinfo), True)
 				AddList(StringS("-", 150))
@@ -881,7 +881,7 @@ DoneSendDallevex_VersionCmd:
 		Else
 			DallevexTypSNr = dallevex.Typ.Value & dallevex.SerienNr.Value
 			' The reply is type and serial plus one status byte: 12 chars.
-			If Strings.Left(retinfo, 10) <> DallevexTypSNr Or Len(retinfo) <> 12 Then
+			If Microsoft.VisualBasic.Strings.Left(retinfo, 10) <> DallevexTypSNr Or Len(retinfo) <> 12 Then
 				BeepZ()
 				AddList(Format2(LG(751), retinfo), True)
 				DallevexTypSNr = DallevexTypSNr & "XX"
@@ -1578,7 +1578,7 @@ DoneSendDallevex_VersionCmd:
 		Else
 			DallevexTypSNrVerDevice = dallevex.Typ.Value & dallevex.SerienNr.Value
 			' 28 chars: type and serial (10) plus 18 hex digits of parameters.
-			If Strings.Left(retinfo, 10) <> DallevexTypSNrVerDevice Or Len(retinfo) <> 28 Then
+			If Microsoft.VisualBasic.Strings.Left(retinfo, 10) <> DallevexTypSNrVerDevice Or Len(retinfo) <> 28 Then
 				BeepZ()
 				AddList(Format2(LG(751), retinfo), True)
 				AddList(StringS("-", 150))
@@ -1725,7 +1725,7 @@ DoneSendDallevex_VersionCmd:
 			End If
 		Else
 			DallevexTypSNrVerAES = dallevex.Typ.Value & dallevex.SerienNr.Value & "FF"
-			If Strings.Left(retinfo, 12) = DallevexTypSNrVerAES And Len(retinfo) = 44 Then
+			If Microsoft.VisualBasic.Strings.Left(retinfo, 12) = DallevexTypSNrVerAES And Len(retinfo) = 44 Then
 				msg = using2S(LG(1458), device.DeviceTyp2.Value, device.DeviceSNr.Value)
 				AddList(msg, Not DEVICE1.IsRS232IPConfig)
 				AddList(StringS("-", 150))
@@ -1741,7 +1741,7 @@ DoneSendDallevex_VersionCmd:
 						DefKey = True
 				End Select
 				DallevexTypSNrVerAES = dallevex.Typ.Value & dallevex.SerienNr.Value
-				If Strings.Left(retinfo, 10) <> DallevexTypSNrVerAES Or DefKey Or Len(retinfo) <> 44 Then
+				If Microsoft.VisualBasic.Strings.Left(retinfo, 10) <> DallevexTypSNrVerAES Or DefKey Or Len(retinfo) <> 44 Then
 					BeepZ()
 					AddList(Format2(LG(751), retinfo), True)
 					AddList(StringS("-", 150))

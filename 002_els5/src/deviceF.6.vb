@@ -337,7 +337,7 @@ Partial Friend Class deviceF
         ' The CRC covers the 142 code-block bytes. It is formatted low byte first as 4 hex
         ' characters, so it can be compared as text with the last 4 reply characters.
         crc = hex0LoHi(CRC16_DataOnTransponder(_ByteArray(0), _ByteArray.Length), 4)
-        ident = Strings.Right(s1, 4)
+        ident = Microsoft.VisualBasic.Strings.Right(s1, 4)
         ' The fields inside the code block are: plant number at 17 (8 characters), public key at
         ' 25 (64 characters) and private key at 89 (64 characters). The two keys sit back to back
         ' and end at character 152.

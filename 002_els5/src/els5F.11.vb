@@ -34,7 +34,7 @@ Partial Class els5F
         ' so its children load only on the first expand; once real children are added this test
         ' fails and they are not loaded again.
         If xN.GetNodeCount(False) = 1 _
-        And Strings.Right(xN.FirstNode.Name, Len("_x")) = "_x" Then
+        And Microsoft.VisualBasic.Strings.Right(xN.FirstNode.Name, Len("_x")) = "_x" Then
             iMp = MousePointer
             MousePointer = 11
             ' The placeholder is removed first so it does not remain beside the loaded children.

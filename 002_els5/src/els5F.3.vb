@@ -333,7 +333,7 @@ Partial Friend Class els5F
                             If iPP = 11 Then
                                 Dim ii As Integer
                                 For ii = 1 To 4
-                                    If StrEqual(Strings.Left(s, 10), "importCli" & ii) Then
+                                    If StrEqual(Microsoft.VisualBasic.Strings.Left(s, 10), "importCli" & ii) Then
                                         ok = False
                                         Exit For
                                     End If
@@ -342,7 +342,7 @@ Partial Friend Class els5F
                             If ok Then
                                 ' The default title is the part before the dot. It is replaced by
                                 ' ELS_Client#_Title when that key is set.
-                                t = Strings.Left(s, iPP - 1)
+                                t = Microsoft.VisualBasic.Strings.Left(s, iPP - 1)
                                 t = SearchIniString(ELS5_Inifile, "Settings", "ELS_Client" & i & "_Title", t)
 
                                 If StrEqual(s, "FenvoLioCli.ELS_Client") Then

@@ -62,10 +62,10 @@ Friend Class geraetenrF
         ' and the caller see the chosen subtype.
         If _DeviceTyp = "42" Then
             ' Each list entry is a two-character code followed by a dot; e.g. "4B." gives "4B".
-            tmpTyp = Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
+            tmpTyp = Microsoft.VisualBasic.Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
             els_5.device.DeviceTyp2.Value = tmpTyp
         Else
-            _DeviceTyp = Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
+            _DeviceTyp = Microsoft.VisualBasic.Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
             els_5.device.DeviceTyp2.Value = _DeviceTyp
         End If
         tmpSnr = Trim(Me.txtDeviceSNr.Text)

@@ -367,7 +367,7 @@ Error_Handler:
 									' line's own paragraph end.
 									If idx3 = 1 Then
 										txt1 = Replace(xx, xx1, xx2, 1, 1, CompareMethod.Text)
-										If StrEqual(Strings.Right(txt1, 4), RTrim(parRTF)) = True Then
+										If StrEqual(Microsoft.VisualBasic.Strings.Right(txt1, 4), RTrim(parRTF)) = True Then
 											txt1 = Mid(txt1, 1, Len(txt1) - 4)
 											xxMan = True
 										End If

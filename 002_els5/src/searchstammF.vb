@@ -123,8 +123,8 @@ Friend Class searchstammF
             Case Else
                 iFields = 6
                 aa = str0(VB6.GetItemData(cb1, iSearchIndex), 4)
-                a = "'" + Strings.Left(aa, 2) + "'"
-                sFeld = "Feld" + CStr(Val(Strings.Right(aa, 2)))
+                a = "'" + Microsoft.VisualBasic.Strings.Left(aa, 2) + "'"
+                sFeld = "Feld" + CStr(Val(Microsoft.VisualBasic.Strings.Right(aa, 2)))
                 sFeldnameShort = "StammNr,StammTyp,Name,Vorname,KartenNr," + sFeld ' Felder für Select
                 sort = "order by " + sFeld + ",Name,Vorname" ' Zusützlich sortieren nach Name Vorname
                 sFeldWhere = "where StammTyp in (" & a & ")"

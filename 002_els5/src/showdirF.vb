@@ -69,7 +69,7 @@ L1:     MsgBox1(d & vbCrLf & Err.Description, vbExclamation, "")
         ' a "\" if one is present. The result is at most 3 + 7 + 69 = 79 characters, for example
         ' "C:\...\...\deep\folder".
         If Len(x2) > 70 Then
-            temp = Strings.Right(x2, 69)
+            temp = Microsoft.VisualBasic.Strings.Right(x2, 69)
 
             For i = 1 To Len(temp)
                 If Mid(temp, i, 1) = "\" Then
@@ -175,7 +175,7 @@ L1:     MsgBoxDbg("showdirF.Get_Files()" & vbCrLf & Err.Description, vbExclamati
 
         Dim path As String
         ' Drive tags already end in "\" (for example "C:\"), so no second separator is added.
-        If Strings.Right(CStr(node.Tag), 1) = "\" Then
+        If Microsoft.VisualBasic.Strings.Right(CStr(node.Tag), 1) = "\" Then
             path = CStr(node.Tag) & p
         Else
             path = CStr(node.Tag) & "\" & p
@@ -294,7 +294,7 @@ L1:     MsgBoxDbg("showdirF.cmdNew_Click()" & vbCrLf & Err.Description, vbExclam
         ' "Work", and the first key is "KeyRoot_c".
         Dim s1() As String = Split(CStr(Me.Tag), "\", -1, CompareMethod.Text)
         If UBound(s1) <> -1 Then
-            Dim NodeName As String = key_root & "_" & LCase(Strings.Left(s1(0), 1))
+            Dim NodeName As String = key_root & "_" & LCase(Microsoft.VisualBasic.Strings.Left(s1(0), 1))
             If tv1.NodeExists(NodeName) Then
                 node = tv1.FindNode(NodeName)
                 ' Each Expand loads that node's children through tv1_BeforeExpand, so the next
@@ -369,13 +369,13 @@ L1:     MsgBoxDbg("showdirF.cmdNew_Click()" & vbCrLf & Err.Description, vbExclam
 
             ' Drive1 items begin with the drive letter and colon, so "c: ..." gives the root "C:\"
             ' for GetDriveType.
-            s2 = Strings.Left(s1, 2) + "\"
+            s2 = Microsoft.VisualBasic.Strings.Left(s1, 2) + "\"
             n = GetDriveType(s2)
             ' Only fixed and network drives are listed, not removable drives, CD-ROMs or RAM
             ' disks.
             If (n = DRIVE_FIXED) Or (n = DRIVE_REMOTE) Then
                 ' *** root node of drive
-                NodeLabel = key_root & "_" & LCase(Strings.Left(s1, 1))
+                NodeLabel = key_root & "_" & LCase(Microsoft.VisualBasic.Strings.Left(s1, 1))
                 root = tv1.FindNode(key_root).Nodes.Add(NodeLabel, s1, 2)
                 root.SelectedImageIndex = 2
                 root.Tag = s2

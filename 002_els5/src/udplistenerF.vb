@@ -143,7 +143,7 @@ Public Class udpListenerF
     Private Function TimerXXX() As String
         ' These are the last three digits of the milliseconds since midnight, used as the
         ' millisecond part of each log header.
-        TimerXXX = Strings.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
+        TimerXXX = Microsoft.VisualBasic.Strings.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
     End Function
 
     Private Sub AddToLv(ByVal Hostname As String, ByVal ipaddr As String, ByVal xport As String, ByVal status As String, ByVal DeviceTypSNr As String)

@@ -1580,7 +1580,7 @@ L1:
                             d = CStr(.lstFound.ItemData(Spm))
                             ' ItemData carries two trailing characters after the StammNr. Example:
                             ' "123401" gives 1234.
-                            halo1 = valI(Strings.Left(d, Len(d) - 2), False)
+                            halo1 = valI(Microsoft.VisualBasic.Strings.Left(d, Len(d) - 2), False)
                             Spm2 = Me.cbName.AddItem(Get_KartenName50(halo1), -1)
                             Me.cbName.ItemData(Spm2) = halo1
                             If (Spm Mod 20) = 0 Then Application.DoEvents()
@@ -1589,7 +1589,7 @@ L1:
                 Else
                     xl = .lstFound.ListIndex
                     d = CStr(.lstFound.ItemData(xl))
-                    halo1 = valI(Strings.Left(d, Len(d) - 2), False)
+                    halo1 = valI(Microsoft.VisualBasic.Strings.Left(d, Len(d) - 2), False)
                     Spm2 = Me.cbName.AddItem(Get_KartenName50(halo1), -1)
                     Me.cbName.ItemData(Spm2) = halo1
                 End If

@@ -105,7 +105,7 @@ Friend Class zeitzoneF
 			Dim Std As Double
 			Dim Min As Double
 
-			Std = Val(Strings.Left(xIntv(ZoIntv), 2))
+			Std = Val(Microsoft.VisualBasic.Strings.Left(xIntv(ZoIntv), 2))
 
 			If Std < 0 Or Std > hhMax Then
 
@@ -117,7 +117,7 @@ Friend Class zeitzoneF
 
 			End If
 
-			Min = Val(Strings.Right(xIntv(ZoIntv), 2))
+			Min = Val(Microsoft.VisualBasic.Strings.Right(xIntv(ZoIntv), 2))
 
 			If (Min = 0 Or Min = 15 Or Min = 30 Or Min = 45) Then
 				'OK
@@ -129,7 +129,7 @@ Friend Class zeitzoneF
 
 					If ZoIntv Mod 2 = 0 Then
 
-						If Val(Strings.Left(xIntv(ZoIntv), 2)) <> 23 Then
+						If Val(Microsoft.VisualBasic.Strings.Left(xIntv(ZoIntv), 2)) <> 23 Then
 
 							info = LG(1820)
 
