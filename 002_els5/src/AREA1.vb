@@ -11,7 +11,7 @@ Module AREA1
         Dim where As String
         Dim iVal As Integer
         what = "max(DX_S2)"
-        where = ELS5_FCT.using2S("where DeviceNr in (select DeviceNr from # where HandheldNr=#)", "quadalin.Device_Zuordnung", DeviceNr)
+        where = USINGX.using2S("where DeviceNr in (select DeviceNr from # where HandheldNr=#)", "quadalin.Device_Zuordnung", DeviceNr)
         where += " and Status=0 and DX_S2 is not null"
         iVal = ELS_5.Get_Result("quadalin.Devices", what, where, DbError)
         ' Nothing converts to False for a Boolean return.

@@ -30,13 +30,13 @@ Module AcmRFNM
         If DeviceTyp2 = "2D" Then
 
             lv2.Tag = "Key_RFNM"
-            els5F.lblTitle.Text = ELS5_FCT.Using1s(LG(545), "ELS ACM RF NetManager V7/V8") & " ..."
+            els5F.lblTitle.Text = USINGX.Using1s(LG(545), "ELS ACM RF NetManager V7/V8") & " ..."
             Last_Edit = UCase("ELS ACM RF NetManager V7/V8")
 
         Else
 
             lv2.Tag = "Key_RFNM_6D"
-            els5F.lblTitle.Text = ELS5_FCT.Using1s(LG(545), "ENiQ ACM RF NetManager") & " ..."
+            els5F.lblTitle.Text = USINGX.Using1s(LG(545), "ENiQ ACM RF NetManager") & " ..."
             Last_Edit = UCase("ENiQ ACM RF NetManager")
 
         End If

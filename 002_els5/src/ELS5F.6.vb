@@ -681,7 +681,7 @@ ErrorHandler:
     Private Sub els5F_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         '--- start unload event when 'close'-button or 'alt+F4 hit
-        If UnloadMode = UnloadModeEnum.ulInitializing Then
+        If UnloadMode = UnloadModeEnum.ulLoading Then
 
             StartUnloadTimer()
 

@@ -1551,12 +1551,10 @@ End Function
         Next
     End Function
 
-    Public Sub DisplayDebug(ByVal s As String, ByVal NewLine As Boolean)
-        If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
-    End Sub
 
     Public Sub DisplayDebug2(ByVal s As String, ByVal c As System.Drawing.Color, ByVal NewLine As Boolean)
         If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
     End Sub
+
 
 End Module

@@ -354,12 +354,12 @@ End Function
     Public Const READ_CARD As String = "READ-CARD"
     Public Const PTG_CUSTOM_DATA As String = "0000"
     Public Const AliveOffset As Integer = 3
-    Public Const Rights_io As Integer = 2
-    Public Const Y10_SPERRZEITEN As Integer = 50
-    Public Const Y11_SPERRZEITEN As Integer = 51
-    Public Const Y12_SPERRZEITEN As Integer = 52
-    Public Const Y13_SPERRZEITEN As Integer = 53
-    Public Const Y14_SPERRZEITEN As Integer = 54
+    Public Const Rights_io As Integer = USER1.ACCESS_UPDATE
+    Public Const Y10_SPERRZEITEN As Integer = USER1.ZGR_STAMMTYP_0
+    Public Const Y11_SPERRZEITEN As Integer = USER1.ZGR_STAMMTYP_1
+    Public Const Y12_SPERRZEITEN As Integer = USER1.ZGR_STAMMTYP_2
+    Public Const Y13_SPERRZEITEN As Integer = USER1.ZGR_STAMMTYP_3
+    Public Const Y14_SPERRZEITEN As Integer = USER1.ZGR_STAMMTYP_4
     '--- licence options, set from the licence data at the start ---
     Public V10_VERSION, DEFAULT_ELS_VERSION, BEREICHGRUPPEN, NEW_STANDARD_PROG, PentagonOnly As Boolean
     Public XXX_TRANSPONDER, XXX_ACM_LESER, XXX_PDA_DEVICES, XXX_PG1_DEVICES, XXX_GRUPPEN, XXX_BUT_LESER, XXX_FEIERTAGE As Boolean
@@ -412,5 +412,10 @@ End Function
     Public Function IconIdx_Device(ByVal DeviceTyp As String, ByVal DeviceNr As Integer) As Integer
         IconIdx_Device = 31
     End Function
+
+
+    Public Sub DisplayDebug(ByVal s As String, ByVal NewLine As Boolean)
+        If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
+    End Sub
 
 End Module

@@ -88,7 +88,7 @@ Partial Friend Class deviceF
             End If
             If strFound = strTMP1 Then
                 strTMP1 = LG(290) & ": " & strFound
-                MsgBox1(ELS5_FCT.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
+                MsgBox1(USINGX.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
                 xSetFocus(txtEdit(2), False)
                 MousePointer = MousePointerConstants.vbDefault
                 Exit Sub
@@ -105,7 +105,7 @@ Partial Friend Class deviceF
                     End If
                     If strFound = strTMP1 Then
                         strTMP1 = LG(290) & ": " & strFound
-                        MsgBox1(ELS5_FCT.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
+                        MsgBox1(USINGX.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
                         xSetFocus(txtEdit(2), False)
                         MousePointer = MousePointerConstants.vbDefault
                         Exit Sub
@@ -113,7 +113,7 @@ Partial Friend Class deviceF
                 ElseIf device.DeviceTyp.Value = "47" AndAlso DEVICE1.VirtualDeviceExists(device.DeviceTyp2.Value, strTMP1, intVirtualDevice, bolTaggedError) Then
                     strFound = strTMP1
                     strTMP1 = LG(290) & ": " & strFound
-                    MsgBox1(ELS5_FCT.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
+                    MsgBox1(USINGX.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
                     xSetFocus(txtEdit(2), False)
                     MousePointer = MousePointerConstants.vbDefault
                     Exit Sub
@@ -131,7 +131,7 @@ Partial Friend Class deviceF
             If strSql1 = strTMP1 Then
                 TabX.SelectedTab = _TabX_Prop
                 strTMP1 = LG(226) & ": " & strSql1
-                MsgBox1(ELS5_FCT.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
+                MsgBox1(USINGX.using1S(LG(178), strTMP1), MsgBoxStyle.Information, "")
                 xSetFocus(txtEdit(7), False)
                 MousePointer = MousePointerConstants.vbDefault
                 Exit Sub
@@ -316,7 +316,7 @@ Partial Friend Class deviceF
                                         TabX.SelectedTab = _TabX_IP
                                         xSetFocus(txtEdit(5), False)
                                         strText = LG(209) & ": " & strIpAddr
-                                        strText = ELS5_FCT.using1S(LG(1771), strText) & vbNewLine
+                                        strText = USINGX.using1S(LG(1771), strText) & vbNewLine
                                         strText = strText & LG(1772) & vbNewLine & vbNewLine
                                         strText = strText & LG(405) 'Speichern nicht möglich
                                         MsgBox1(strText, MsgBoxStyle.Exclamation, "")
@@ -334,7 +334,7 @@ Partial Friend Class deviceF
                             Else
                                 strText = LG(209) & ": " & txtEdit(5).Text
                             End If
-                            strText = ELS5_FCT.using1S(LG(178), strText) & Space(MTRA_IDX) & vbNewLine
+                            strText = USINGX.using1S(LG(178), strText) & Space(MTRA_IDX) & vbNewLine
                             strText = strText & "(" & DEVICE1.Get_LeserName50(intDoubleIpDevice) & ")" & vbNewLine & vbNewLine
                             strText = strText & LG(405) 'Speichern nicht möglich
                             MsgBox1(strText, MsgBoxStyle.Exclamation, "")
@@ -431,11 +431,11 @@ Partial Friend Class deviceF
                                 TabX.TabPages.Add(_TabX_Mndt)
                             End If
                             TabX.SelectedTab = _TabX_Mndt
-                            strTMP1 = ELS5_FCT.using1I(LG(179), intMandant) & vbNewLine
+                            strTMP1 = USINGX.using1I(LG(179), intMandant) & vbNewLine
                             If intGruppe = 1 Then
-                                strTMP1 = strTMP1 & ELS5_FCT.using1I(LG(180), nMandOther)
+                                strTMP1 = strTMP1 & USINGX.using1I(LG(180), nMandOther)
                             Else
-                                strTMP1 = strTMP1 & ELS5_FCT.using2I(LG(181), intGruppe, nMandOther)
+                                strTMP1 = strTMP1 & USINGX.using2I(LG(181), intGruppe, nMandOther)
                             End If
                             MsgBox1(strTMP1, MsgBoxStyle.Information, "")
                             xSetFocus(cbMandant, False)
@@ -492,14 +492,14 @@ Partial Friend Class deviceF
                 bolIsMaster = MODEM1.Is_Modem(zuoDeviceNr)
                 If flgZuoDev Then
                     If bolIsMaster Then
-                        strTMP1 = strTMP1 & ELS5_FCT.using1S(LG(815), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
+                        strTMP1 = strTMP1 & USINGX.using1S(LG(815), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
                     Else
-                        strTMP1 = strTMP1 & ELS5_FCT.using1S(LG(183), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
+                        strTMP1 = strTMP1 & USINGX.using1S(LG(183), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
                     End If
                 ElseIf bolIsMaster Then
-                    strTMP1 = strTMP1 & ELS5_FCT.using1S(LG(816), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
+                    strTMP1 = strTMP1 & USINGX.using1S(LG(816), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
                 Else
-                    strTMP1 = strTMP1 & ELS5_FCT.using1S(LG(184), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
+                    strTMP1 = strTMP1 & USINGX.using1S(LG(184), Trim(VB6.GetItemString(cbHandheld, intHhIdx)))
                 End If
                 MsgBox1(strTMP1, MsgBoxStyle.Information, "")
                 xSetFocus(txtEdit(5), False)
@@ -647,14 +647,14 @@ Partial Friend Class deviceF
                             strProduct = AddChr34("ELS Guardian (offline)")
                             Select Case _DeviceTyp
                                 Case "40", "4D", "4F"
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                    strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
                                     GoTo CloseDialog
                             End Select
-                            strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
+                            strText = USINGX.using1S(LG(1748), strProduct) & " "
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -667,23 +667,23 @@ Partial Friend Class deviceF
                             strProduct = AddChr34("ELS Guardian (online)")
                             Select Case _DeviceTyp
                                 Case "40", "4D", "4F"
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                    strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
                                     GoTo CloseDialog
                             End Select
                             If txtEdit(5).Text <> "" Then
-                                strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
-                                strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
+                                strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                 MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                 MousePointer = MousePointerConstants.vbDefault
                                 cmdEsc_Click(cmdEsc, New System.EventArgs())
                                 GoTo CloseDialog
                             End If
-                            strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
+                            strText = USINGX.using1S(LG(1748), strProduct) & " "
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -696,23 +696,23 @@ Partial Friend Class deviceF
                             strProduct = AddChr34("ELS AccessManager")
                             Select Case _DeviceTyp
                                 Case "40", "4D", "4F"
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                    strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
                                     GoTo CloseDialog
                             End Select
                             If txtEdit(5).Text <> "" Then
-                                strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
-                                strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
+                                strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                 MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                 MousePointer = MousePointerConstants.vbDefault
                                 cmdEsc_Click(cmdEsc, New System.EventArgs())
                                 GoTo CloseDialog
                             End If
-                            strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
+                            strText = USINGX.using1S(LG(1748), strProduct) & " "
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -726,23 +726,23 @@ Partial Friend Class deviceF
                                 strProduct = AddChr34("ELS Protector (online)")
                                 Select Case _DeviceTyp
                                     Case "40", "4D", "4F"
-                                        strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                        strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                        strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                        strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                         MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                         MousePointer = MousePointerConstants.vbDefault
                                         cmdEsc_Click(cmdEsc, New System.EventArgs())
                                         GoTo CloseDialog
                                 End Select
                                 If txtEdit(5).Text <> "" Then
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
-                                    strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                    strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
+                                    strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
                                     GoTo CloseDialog
                                 End If
-                                strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
+                                strText = USINGX.using1S(LG(1748), strProduct) & " "
                                 strText = strText & LG(1750) & vbNewLine & vbNewLine
                                 strText = strText & LG(1751)
                                 If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -756,8 +756,8 @@ Partial Friend Class deviceF
                             strProduct = AddChr34("ELS Pro")
                             Select Case _DeviceTyp
                                 Case "40", "4D", "4F"
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & vbNewLine
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                    strText = USINGX.using1S(LG(1748), strProduct) & vbNewLine
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
@@ -766,16 +766,16 @@ Partial Friend Class deviceF
                             Select Case _DeviceTyp
                                 Case "4B"
                                     If txtEdit(5).Text <> "" Then
-                                        strText = ELS5_FCT.using1S(LG(1748), strProduct) & vbNewLine
-                                        strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine
-                                        strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                        strText = USINGX.using1S(LG(1748), strProduct) & vbNewLine
+                                        strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine
+                                        strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                         MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                         MousePointer = MousePointerConstants.vbDefault
                                         cmdEsc_Click(cmdEsc, New System.EventArgs())
                                         GoTo CloseDialog
                                     End If
                             End Select
-                            strText = ELS5_FCT.using1S(LG(1748), strProduct) & vbNewLine
+                            strText = USINGX.using1S(LG(1748), strProduct) & vbNewLine
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -788,24 +788,24 @@ Partial Friend Class deviceF
                             strProduct = AddChr34("ELS Pro (48)")
                             Select Case _DeviceTyp
                                 Case "40", "4D", "4F"
-                                    strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                    strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3)))
+                                    strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                    strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3)))
                                     MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                     MousePointer = MousePointerConstants.vbDefault
                                     cmdEsc_Click(cmdEsc, New System.EventArgs())
                                     GoTo CloseDialog
                                 Case "47", "4B"
                                     If txtEdit(5).Text <> "" Then
-                                        strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
-                                        strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
-                                        strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                        strText = USINGX.using1S(LG(1748), strProduct) & " "
+                                        strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
+                                        strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                         MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                         MousePointer = MousePointerConstants.vbDefault
                                         cmdEsc_Click(cmdEsc, New System.EventArgs())
                                         GoTo CloseDialog
                                     End If
                             End Select
-                            strText = ELS5_FCT.using1S(LG(1748), strProduct) & " "
+                            strText = USINGX.using1S(LG(1748), strProduct) & " "
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             If MsgBox1(strText, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation Or MsgBoxStyle.DefaultButton2, "") = MsgBoxResult.No Then
@@ -833,7 +833,7 @@ Partial Friend Class deviceF
                                 strAcmTyp = "2F"
                         End Select
                         If strAcmName <> "" AndAlso strAcmTyp <> _DeviceTyp Then
-                            strText = ELS5_FCT.using1S(LG(1748), strAcmName) & " "
+                            strText = USINGX.using1S(LG(1748), strAcmName) & " "
                             strText = strText & LG(1750) & vbNewLine & vbNewLine
                             strText = strText & LG(1751)
                             Select Case MsgBox1(strText, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton3, "")
@@ -843,9 +843,9 @@ Partial Friend Class deviceF
                                     GoTo CloseDialog
                                 Case MsgBoxResult.Yes
                                     If txtEdit(5).Text <> "" Then
-                                        strText = ELS5_FCT.using1S(LG(1748), strAcmName) & " "
-                                        strText = strText & ELS5_FCT.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
-                                        strText = strText & "(" & ELS5_FCT.using1S(LG(185), txtEdit(5).Text) & ")"
+                                        strText = USINGX.using1S(LG(1748), strAcmName) & " "
+                                        strText = strText & USINGX.using1S(LG(1749), AddChr34(ar(3))) & vbNewLine & vbNewLine
+                                        strText = strText & "(" & USINGX.using1S(LG(185), txtEdit(5).Text) & ")"
                                         MsgBox1(strText, MsgBoxStyle.Exclamation, "")
                                         MousePointer = MousePointerConstants.vbDefault
                                         cmdEsc_Click(cmdEsc, New System.EventArgs())
@@ -865,7 +865,7 @@ Partial Friend Class deviceF
                             End If
                             If strFound = strAcmSerial Then
                                 strTMP1 = LG(290) & ": " & strFound
-                                MsgBox1(ELS5_FCT.using1S(LG(178), strTMP1), MsgBoxStyle.Exclamation, "")
+                                MsgBox1(USINGX.using1S(LG(178), strTMP1), MsgBoxStyle.Exclamation, "")
                                 xSetFocus(txtEdit(2), False)
                                 MousePointer = MousePointerConstants.vbDefault
                                 Exit Sub
@@ -874,24 +874,24 @@ Partial Friend Class deviceF
                 End Select
             End If
 
-            strTMP1 = ELS5_FCT.using1S("update # ", xtable)
+            strTMP1 = USINGX.using1S("update # ", xtable)
             strLeserNeu = ""
             strMsg = DEVICE1.LeserName50(device.DeviceNr, ar(5), ar(8), ar(2)) & " : "
             strTestExistsChanges = strMsg
             If flgDevDesc Then
                 strLeserNeu = strLeserNeu & "Beschreibung='" & txtEdit(1).Text & "',"
-                strMsg = AddByComma(strMsg, ELS5_FCT.using2S("# -> #", ar(8), txtEdit(1).Text))
+                strMsg = AddByComma(strMsg, USINGX.using2S("# -> #", ar(8), txtEdit(1).Text))
                 device.DeviceDesc = txtEdit(1).Text
             End If
             If flgDevSNR Then
                 If strNewDevTyp <> "" Then
-                    strLeserNeu = strLeserNeu & ELS5_FCT.using1S("DeviceTyp='#',", strNewDevTyp)
+                    strLeserNeu = strLeserNeu & USINGX.using1S("DeviceTyp='#',", strNewDevTyp)
                     strMsg = AddByComma(strMsg, LG(256)) & ": "
-                    strMsg = strMsg & ELS5_FCT.using2S("# -> #", ar(2), strNewDevTyp)
+                    strMsg = strMsg & USINGX.using2S("# -> #", ar(2), strNewDevTyp)
                 End If
                 strLeserNeu = strLeserNeu & "DeviceSerienNr='" & txtEdit(2).Text & "',"
                 strMsg = AddByComma(strMsg, LG(290)) & ": "
-                strMsg = strMsg & ELS5_FCT.using2S("# -> #", ar(4), txtEdit(2).Text)
+                strMsg = strMsg & USINGX.using2S("# -> #", ar(4), txtEdit(2).Text)
                 device.DeviceSNr.Value = txtEdit(2).Text
                 strLeserNeu = strLeserNeu & "DX_C1=null,"
                 If IsXxxMFDevice Then
@@ -909,13 +909,13 @@ Partial Friend Class deviceF
                 Else
                     strMsg = AddByComma(strMsg, "DX_C2") & ": "
                 End If
-                strMsg = strMsg & ELS5_FCT.using2S("# -> #", ar(DXC2_IDX), strDxC2)
+                strMsg = strMsg & USINGX.using2S("# -> #", ar(DXC2_IDX), strDxC2)
             End If
             If flgMod_typeNew Then
                 strLeserNeu = strLeserNeu & "DX_S1=" & CStr(intDevTyp2New) & ","
                 Select Case device.DeviceTyp.Value
                     Case "11"
-                        strMsg = AddByComma(strMsg, ELS5_FCT.using1S(LG(789), hex0(intDevTyp2New, 2)))
+                        strMsg = AddByComma(strMsg, USINGX.using1S(LG(789), hex0(intDevTyp2New, 2)))
                     Case "13"
                         If intDevTyp2New = 1 Then
                             strMsg = AddByComma(strMsg, LSE_Deister_Disabled)
@@ -930,7 +930,7 @@ Partial Friend Class deviceF
             End If
             If flgDcCm2 Then
                 strLeserNeu = strLeserNeu & "ZE_Buchung=" & CStr(intKomGehNr) & ","
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1S(LG(514), VB6.GetItemString(cbKomGeh, cbKomGeh.SelectedIndex)))
+                strMsg = AddByComma(strMsg, USINGX.using1S(LG(514), VB6.GetItemString(cbKomGeh, cbKomGeh.SelectedIndex)))
             End If
             If flgLeserName Then
                 strLeserNeu = strLeserNeu & "LeserNr=" & EncloseOrNull(txtEdit(7).Text) & ","
@@ -939,7 +939,7 @@ Partial Friend Class deviceF
                 Else
                     strSql1 = leser
                 End If
-                strMsg = AddByComma(strMsg, strSql1 & ": " & ELS5_FCT.using2S("# -> #", ar(5), txtEdit(7).Text))
+                strMsg = AddByComma(strMsg, strSql1 & ": " & USINGX.using2S("# -> #", ar(5), txtEdit(7).Text))
             End If
             If flgMasterKarte Then
                 Dim strDeviceMasterDocardId As String = CStr(lblMasterCard.Tag)
@@ -948,30 +948,30 @@ Partial Friend Class deviceF
             End If
             If bolTcpAddrChnged Then
                 strLeserNeu = strLeserNeu & "TCP_HostAdresse=" & EncloseOrNull(txtEdit(5).Text) & ","
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1S(LG(185), txtEdit(5).Text))
+                strMsg = AddByComma(strMsg, USINGX.using1S(LG(185), txtEdit(5).Text))
             End If
             If bolTcpPortChnged Then
                 Dim strPort As String = txtEdit(6).Text
                 strLeserNeu = strLeserNeu & "TCP_HostPort=" & PortSqlValue(strPort) & ","
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1S(LG(186), strPort))
+                strMsg = AddByComma(strMsg, USINGX.using1S(LG(186), strPort))
                 If IsTyp08Hheld AndAlso StrEqual(txtEdit(5).Text, "LocalHost") Then
                     WriteIniString(ELS5_Inifile, "PDA_Settings", "elsConnectPort", strPort)
                 End If
             End If
             If bolCheckSetRFOnlineCardIdx Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("DX_S5=#,", cbRFOnlineCards.ListIndex + 1)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1S("RF-Online-Card=#", cbRFOnlineCards.Text))
+                strLeserNeu = strLeserNeu & USINGX.using1I("DX_S5=#,", cbRFOnlineCards.ListIndex + 1)
+                strMsg = AddByComma(strMsg, USINGX.using1S("RF-Online-Card=#", cbRFOnlineCards.Text))
             End If
             If bolChangeLineNR Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("LineNr=#,", intLineNr)
+                strLeserNeu = strLeserNeu & USINGX.using1I("LineNr=#,", intLineNr)
             End If
             If flgAK Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("Status=#,", cbAK.SelectedIndex)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1I(LG(187), cbAK.SelectedIndex))
+                strLeserNeu = strLeserNeu & USINGX.using1I("Status=#,", cbAK.SelectedIndex)
+                strMsg = AddByComma(strMsg, USINGX.using1I(LG(187), cbAK.SelectedIndex))
             End If
             If flgAU Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1S("Max_Transponder=#,", CStr(txtEdit(3).Tag))
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1S(LG(188), CStr(txtEdit(3).Tag)))
+                strLeserNeu = strLeserNeu & USINGX.using1S("Max_Transponder=#,", CStr(txtEdit(3).Tag))
+                strMsg = AddByComma(strMsg, USINGX.using1S(LG(188), CStr(txtEdit(3).Tag)))
             End If
             If flgSPS_EreignL Then
                 strLeserNeu = strLeserNeu & "SP_EreigLogs='" & strEreigLogs & "',"
@@ -982,22 +982,22 @@ Partial Friend Class deviceF
                 strMsg = AddByComma(strMsg, LG(190))
             End If
             If flgMandant Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("MandantNr=#,", intMandant)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1I(LG(191), intMandant))
+                strLeserNeu = strLeserNeu & USINGX.using1I("MandantNr=#,", intMandant)
+                strMsg = AddByComma(strMsg, USINGX.using1I(LG(191), intMandant))
             End If
             If flgBuzzerAct Then
                 Dim intBuzzer As Integer = 0 'OFF
                 If CB_BuzzerOn.Checked Then intBuzzer = 1 'ON
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("BuzzerActive=#,", intBuzzer)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using1I(String.Format("{0}=#", Translation.Translate("Buzzer activate")), intBuzzer))
+                strLeserNeu = strLeserNeu & USINGX.using1I("BuzzerActive=#,", intBuzzer)
+                strMsg = AddByComma(strMsg, USINGX.using1I(String.Format("{0}=#", Translation.Translate("Buzzer activate")), intBuzzer))
             End If
             If flgFTagNr Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("FTagKalenderNr=#,", intFTidx)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using2S("#=#", CStr(lblEdit(SP_E_IDX).Tag), CStr(intFTidx)))
+                strLeserNeu = strLeserNeu & USINGX.using1I("FTagKalenderNr=#,", intFTidx)
+                strMsg = AddByComma(strMsg, USINGX.using2S("#=#", CStr(lblEdit(SP_E_IDX).Tag), CStr(intFTidx)))
             End If
             If flgDevIntSta Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("DX_S0=#,", intIPidx)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using2S("#=#", CStr(lblEdit(36).Tag), CStr(intIPidx)))
+                strLeserNeu = strLeserNeu & USINGX.using1I("DX_S0=#,", intIPidx)
+                strMsg = AddByComma(strMsg, USINGX.using2S("#=#", CStr(lblEdit(36).Tag), CStr(intIPidx)))
                 DOMCOM1.LastIP = ""
                 If ar(DXC3_IDX) <> "" Then
                     ' Gerät wird von einem Master (OEM, RF-Netmanager) entkoppelt
@@ -1013,17 +1013,17 @@ Partial Friend Class deviceF
                 End If
             End If
             If bolSetDxS3 Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("DX_I1=#,", intDxI1)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using2S("#=#", CStr(lblEdit(37).Tag), txtEdit(DXS3_IDX).Text))
+                strLeserNeu = strLeserNeu & USINGX.using1I("DX_I1=#,", intDxI1)
+                strMsg = AddByComma(strMsg, USINGX.using2S("#=#", CStr(lblEdit(37).Tag), txtEdit(DXS3_IDX).Text))
             End If
             If bolSetDxI2 Then
-                strLeserNeu = strLeserNeu & ELS5_FCT.using1I("DX_I2=#,", intDxI2)
-                strMsg = AddByComma(strMsg, ELS5_FCT.using2S("#=#", CStr(lblEdit(38).Tag), txtEdit(16).Text))
+                strLeserNeu = strLeserNeu & USINGX.using1I("DX_I2=#,", intDxI2)
+                strMsg = AddByComma(strMsg, USINGX.using2S("#=#", CStr(lblEdit(38).Tag), txtEdit(16).Text))
             End If
             strLeserNeu = strLeserNeu & "letzteaenderung_am=now(*),"
-            strLeserNeu = strLeserNeu & ELS5_FCT.using1S("letzteaenderung_von='#'", bediener)
+            strLeserNeu = strLeserNeu & USINGX.using1S("letzteaenderung_von='#'", bediener)
 
-            strSqlSet = ELS5_FCT.using2S("set # where devicenr=#", strLeserNeu, txtEdit(0).Text)
+            strSqlSet = USINGX.using2S("set # where devicenr=#", strLeserNeu, txtEdit(0).Text)
             strStatement = strTMP1 & strSqlSet
             If strMsg = strTestExistsChanges Then
                 intJournalMandant = -1
@@ -1079,9 +1079,9 @@ Partial Friend Class deviceF
                 End With
                 If strLv2Idx = "" Then
                     If IsAcmRFNM Then
-                        strLv2Idx = ELS5_FCT.using2S("RF#-#", device.DeviceTyp.Value, CStr(device.DeviceNr))
+                        strLv2Idx = USINGX.using2S("RF#-#", device.DeviceTyp.Value, CStr(device.DeviceNr))
                     Else
-                        strLv2Idx = ELS5_FCT.using2S("D-#-#", device.DeviceTyp.Value, CStr(device.DeviceNr))
+                        strLv2Idx = USINGX.using2S("D-#-#", device.DeviceTyp.Value, CStr(device.DeviceNr))
                     End If
                 End If
                 Select Case TVLV_FCT.tvlv_SplitX(els5F.tv1.SelectedNode.Name, 0)
@@ -1127,7 +1127,7 @@ Partial Friend Class deviceF
                             Case "4B"
                                 Select Case ar(2)
                                     Case "4D", "4F"
-                                        strStatement = ELS5_FCT.using2S("delete from # where (DeviceNr=#) and (DeviceTyp='43') and (LeserIdx=1)", _
+                                        strStatement = USINGX.using2S("delete from # where (DeviceNr=#) and (DeviceTyp='43') and (LeserIdx=1)", _
                                                                         "quadalin.Device_OtherData", CStr(device.DeviceNr))
                                         If Not SQL_ExecDeleteStatement("quadalin.Device_OtherData", "", "", strStatement, 100, _
                                                                        bolNoRecsel, "", -1, True) Then
@@ -1192,7 +1192,7 @@ Partial Friend Class deviceF
                 strTMP1 = strTMP1 & CStr(0)
             End If
 
-            strStatement = ELS5_FCT.using2S("insert into # values(#)", xtable & " " & strFields, strTMP1)
+            strStatement = USINGX.using2S("insert into # values(#)", xtable & " " & strFields, strTMP1)
             strMsg = DEVICE1.LeserName50(device.DeviceNr, txtEdit(7).Text, txtEdit(1).Text, device.DeviceTyp.Value)
 
             If Not SQL_ExecInsertStatement(TBL_LESER, device.DeviceTyp.Value, strMsg, strStatement, 0, _
@@ -1279,7 +1279,7 @@ Partial Friend Class deviceF
                     GoTo CloseDialog
                 End If
                 If ZuoDev.DeviceNr > 0 And zuoDeviceNr > 0 Then
-                    strMsg = ELS5_FCT.using2S("# -> #", DEVICE1.LeserName50(device.DeviceNr, ar(5), ar(8), ar(2)), DEVICE1.Get_LeserName50(zuoDeviceNr))
+                    strMsg = USINGX.using2S("# -> #", DEVICE1.LeserName50(device.DeviceNr, ar(5), ar(8), ar(2)), DEVICE1.Get_LeserName50(zuoDeviceNr))
                     Write_Journal("U", TBL_GERAETEZUORDNUNG, "", strMsg, bediener, intMandant, False)
                 End If
                 If Not Commit() Then
@@ -1365,7 +1365,7 @@ Partial Friend Class deviceF
                AndAlso InStr("'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E','2F'", _
                              AddHk(device.DeviceTyp.Value), CompareMethod.Text) > 0 Then
                 strText = Format2(LG(1521), LG(517) & " : " & AddHdLR(LG(1373)))
-                strText = strText & vbNewLine & ELS5_FCT.using1S(LG(1522), device.DeviceDesc)
+                strText = strText & vbNewLine & USINGX.using1S(LG(1522), device.DeviceDesc)
                 MsgBox1(strText, MsgBoxStyle.Information, "")
             End If
         End If

@@ -629,7 +629,7 @@ Partial Friend Class deviceF
                 GoTo update_unload_exit
             End If
             If xRowCount = 0 Then
-                ELS5_FCT.MsgBoxDbg(xview & "." & ELS5_FCT.using1S(ELS_5.LG(198), txtEdit(0).Text), MsgBoxStyle.Exclamation, "")
+                ELS5_FCT.MsgBoxDbg(xview & "." & USINGX.using1S(ELS_5.LG(198), txtEdit(0).Text), MsgBoxStyle.Exclamation, "")
                 GoTo update_unload_exit
             End If
             ' drBACKUP holds the loaded column values, 1-based. From the insert branch: 2 type, 3
@@ -703,19 +703,19 @@ Partial Friend Class deviceF
                 cmdOk.Enabled = False
                 cmdOk.Tag = "cancel"
                 If deviceX.IsArea Then
-                    lblAction.Text = ELS5_FCT.using2S(ELS_5.LG(997), ELS_5.LG(1040), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1040), drBACKUP(8))
                 ElseIf deviceX.IsModem Then
-                    lblAction.Text = ELS5_FCT.using2S(ELS_5.LG(997), ELS_5.LG(1072), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1072), drBACKUP(8))
                 Else
-                    lblAction.Text = ELS5_FCT.using1S(ELS_5.LG(199), drBACKUP(8))
+                    lblAction.Text = USINGX.using1S(ELS_5.LG(199), drBACKUP(8))
                 End If
             Else
                 If deviceX.IsArea Then
-                    lblAction.Text = ELS5_FCT.using2S(ELS_5.LG(998), ELS_5.LG(1040), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1040), drBACKUP(8))
                 ElseIf deviceX.IsModem Then
-                    lblAction.Text = ELS5_FCT.using2S(ELS_5.LG(998), ELS_5.LG(1072), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1072), drBACKUP(8))
                 Else
-                    lblAction.Text = ELS5_FCT.using1S(ELS_5.LG(200), drBACKUP(8))
+                    lblAction.Text = USINGX.using1S(ELS_5.LG(200), drBACKUP(8))
                 End If
             End If
 
@@ -1056,7 +1056,7 @@ Partial Friend Class deviceF
                         GrpID = ELS5_FCT.valI(drBACKUP(16), False)
                         lblGroupID.Visible = True
                         If GrpID > 0 Then
-                            lblGroupID.Text = "(" & ELS5_FCT.using1I(ELS_5.LG(1375), ELS5_FCT.valI(drBACKUP(16), False)) & ")"
+                            lblGroupID.Text = "(" & USINGX.using1I(ELS_5.LG(1375), ELS5_FCT.valI(drBACKUP(16), False)) & ")"
                         Else
                             lblGroupID.Text = ".........."
                         End If
@@ -1250,11 +1250,11 @@ Partial Friend Class deviceF
                 Case "15" 'OEM
                     If DOMCOM1.IRDongle2 > 0 And Not ELS_5.ELSLINE_ONLINE2 Then
                         _TabX_Other.Text = ELS_5.RemoveShortCut(ELS_5.LG(1182)) 'Einstellungen über IR-Dongle
-                        lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1186), _
+                        lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), _
                          DATABASE.AddChr34(DEVICE1.xDeviceTypen(DXD1_IDX))) 'Zugtrittsterminal o.ä. konfigurieren...
                         chkOnlineCardread(0).Visible = False
                         chkOnlineCardread(1).Visible = False
-                        cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), _
+                        cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), _
                          DEVICE1.xDeviceTypen(DXD1_IDX)) 'Zugangsterminal o.ä. konfigurieren ...
                         ' This leaves the Select with ixPrimaryKeysFound still True, so the IR
                         ' dongle variant of the Other tab is shown.
@@ -1291,11 +1291,11 @@ Partial Friend Class deviceF
                 Case "32", "34", "36", "3C", "3E", "3F" 'Zutr_Leser
                     If DOMCOM1.IRDongle2 > 0 And Not ELS_5.ELSLINE_ONLINE2 Then
                         _TabX_Other.Text = ELS_5.RemoveShortCut(ELS_5.LG(1182)) 'Einstellungen über IR-Dongle
-                        lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1186), _
+                        lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), _
                         DATABASE.AddChr34(DEVICE1.xDeviceTypen(52))) 'Zugtrittsleser o.ä. konfigurieren...
                         chkOnlineCardread(0).Visible = False
                         chkOnlineCardread(1).Visible = False
-                        cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(52)) 'Zugangsleser o.ä. konfigurieren ...
+                        cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(52)) 'Zugangsleser o.ä. konfigurieren ...
                     Else
                         ixPrimaryKeysFound = False
                     End If
@@ -1316,20 +1316,20 @@ Partial Friend Class deviceF
                         If drBACKUP(6) = "" Then ' No IPPort
                             _TabX_Other.Text = ELS_5.RemoveShortCut(ELS_5.LG(1182)) 'Einstellungen über IR-Dongle
                             If xRownbr = 69 Then
-                                lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(SP_E_IDX))) 'Zugtrittsleser / IO_BOX o.ä. konfigurieren...
+                                lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(SP_E_IDX))) 'Zugtrittsleser / IO_BOX o.ä. konfigurieren...
                             ElseIf IsVirtualDevice Then
-                                lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(66)))
+                                lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(66)))
                             Else
-                                lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(73))) 'Zugtrittsleser o.ä. konfigurieren...
+                                lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(73))) 'Zugtrittsleser o.ä. konfigurieren...
                             End If
                             chkOnlineCardread(0).Visible = False
                             chkOnlineCardread(1).Visible = False
                             If xRownbr = 69 Then
-                                cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(SP_E_IDX)) 'IO_BOX / Leser o.ä. konfigurieren ...
+                                cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(SP_E_IDX)) 'IO_BOX / Leser o.ä. konfigurieren ...
                             ElseIf IsVirtualDevice Then
-                                cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(66)) 'IO_BOX / Leser o.ä. konfigurieren ...
+                                cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(66)) 'IO_BOX / Leser o.ä. konfigurieren ...
                             Else
-                                cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(73))
+                                cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(73))
                             End If
                         Else
                             ixPrimaryKeysFound = False
@@ -1342,10 +1342,10 @@ Partial Friend Class deviceF
                     If Not ELS_5.ELSLINE_ONLINE2 Then
                         If drBACKUP(6) = "" Then ' No IPPort
                             _TabX_Other.Text = ELS_5.LG(1743) 'Unterstützte Leser
-                            lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1744), DATABASE.AddChr34(DEVICE1.xDeviceTypen(71))) 'Mit einem der folgenden Lesertypen kann er verwendet werden:
+                            lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1744), DATABASE.AddChr34(DEVICE1.xDeviceTypen(71))) 'Mit einem der folgenden Lesertypen kann er verwendet werden:
                             chkOnlineCardread(0).Visible = False
                             chkOnlineCardread(1).Visible = False
-                            cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(71))
+                            cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), DEVICE1.xDeviceTypen(71))
                         Else
                             ixPrimaryKeysFound = False
                         End If
@@ -1361,10 +1361,10 @@ Partial Friend Class deviceF
                         ' above, so any icon logic has to stay before this block.
                         xRownbr = ELS5_FCT.valHexStrI(_DeviceTyp2)
                         xText = DEVICE1.xDeviceTypen(xRownbr)
-                        lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1760), DATABASE.AddChr34(xText))
+                        lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1760), DATABASE.AddChr34(xText))
                         chkOnlineCardread(0).Visible = False
                         chkOnlineCardread(1).Visible = False
-                        cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), xText)
+                        cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), xText)
                     Else
                         ixPrimaryKeysFound = False
                     End If
@@ -1372,18 +1372,18 @@ Partial Friend Class deviceF
                 Case "24"
                     _TabX_Other.Text = ELS_5.LG(1745) 'Unterstützte Terminals:
                     xText = DEVICE1.xDeviceTypen(36)
-                    lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1746), DATABASE.AddChr34(xText))
+                    lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1746), DATABASE.AddChr34(xText))
                     chkOnlineCardread(0).Visible = False
                     chkOnlineCardread(1).Visible = False
-                    cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), xText)
+                    cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), xText)
 
                 Case "63"
                     _TabX_Other.Text = ELS_5.LG(1745) 'Unterstützte Terminals:
                     xText = DEVICE1.xDeviceTypen(99)
-                    lblOnlineCardread.Text = ELS5_FCT.using1S(ELS_5.LG(1746), DATABASE.AddChr34(xText))
+                    lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1746), DATABASE.AddChr34(xText))
                     chkOnlineCardread(0).Visible = False
                     chkOnlineCardread(1).Visible = False
-                    cmdConfigTTyp2.Text = ELS5_FCT.using1S(ELS_5.LG(1185), xText)
+                    cmdConfigTTyp2.Text = USINGX.using1S(ELS_5.LG(1185), xText)
 
                 Case Else
                     ixPrimaryKeysFound = False
@@ -1509,7 +1509,7 @@ Partial Friend Class deviceF
         txtEdit(1).Text = drBACKUP(8)
         If ELS_5.UserIsDBA Then
             ' DBA users see the type code and serial appended through the "(#.#)" mask.
-            txtEdit(2).Text = drBACKUP(3) & ELS5_FCT.using2S(" (#.#)", drBACKUP(2), drBACKUP(4))
+            txtEdit(2).Text = drBACKUP(3) & USINGX.using2S(" (#.#)", drBACKUP(2), drBACKUP(4))
         Else
             lblEdit(2).Text = ELS_5.LG(256) & " :"
             txtEdit(2).Text = drBACKUP(3)

@@ -500,7 +500,7 @@ Partial Friend Class deviceF
         Deactivating = False
 
         ' The unload timer is started only for ulNormal. In any other mode it is not started here.
-        If UnloadMode = UnloadModeEnum.ulNormal Then
+        If UnloadMode = UnloadModeEnum.ulUser Then
             StartUnloadTimer()
         End If
 

@@ -6,7 +6,7 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports CTRL = cyvilor.ctrl
 Imports CONSTS = elsCOMMON1.consts
 Imports DOMCOM1 = domcom5e.domcom1
-Imports FCT = elsCOMMON1.ELS5_FCT
+Imports FCT = els5.ELS5_FCT
 Imports COMMDLG = elsCOMMON1.CommDialog
 Imports RN = elsCOMMON1.RegNodes
 Imports MIFARE1 = domcom5e.MIFARE

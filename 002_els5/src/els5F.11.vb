@@ -177,7 +177,7 @@ Partial Class els5F
             Else
                 ' The placeholder is already gone, so an unknown node ends up with no children and
                 ' the check at the exit runs ClearExpand.
-                ELS5_FCT.MsgBoxDbg(ELS5_FCT.using2S("Unknown xNode.Key: ""#"" in ""#"".!", xN.Name, xN.Text), _
+                ELS5_FCT.MsgBoxDbg(USINGX.using2S("Unknown xNode.Key: ""#"" in ""#"".!", xN.Name, xN.Text), _
                     MsgBoxStyle.Exclamation, "")
             End If
 

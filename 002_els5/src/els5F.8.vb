@@ -244,7 +244,7 @@ Partial Friend Class els5F
                         DoEditModeNone()
                         ' An unrecognised tag shows a debug message and returns before
                         ' EnableEditDomcom.
-                        ELS5_FCT.MsgBoxDbg(ELS5_FCT.using1S("Unknown lv2.Tag: ""#"" in els5F.lv2_Click.!", CStr(lv2.Tag)), MsgBoxStyle.Exclamation, "")
+                        ELS5_FCT.MsgBoxDbg(USINGX.using1S("Unknown lv2.Tag: ""#"" in els5F.lv2_Click.!", CStr(lv2.Tag)), MsgBoxStyle.Exclamation, "")
                         Return
                 End Select
 

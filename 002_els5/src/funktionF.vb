@@ -50,7 +50,7 @@ Friend Class funktionF
 
 		FldName = "Feld2"
 		' Null and empty Feld2 values are excluded; the group by yields each value once.
-		WhereClause = ELS5_FCT.using1S("where StammTyp='#' and not (Feld2 is null or Feld2 = '')", ELS_5.stamm.StammTyp.Value)
+		WhereClause = USINGX.using1S("where StammTyp='#' and not (Feld2 is null or Feld2 = '')", ELS_5.stamm.StammTyp.Value)
 		OrderClause = "group by Feld2 order by Feld2"
 
 		'ReadXRowsXFields will alle relevanten Fehler selbst prüfen
@@ -114,7 +114,7 @@ Friend Class funktionF
         ' sets LastStammTyp, so the first Shown does not query twice.
         If ELS_5.stamm.StammTyp.Value <> LastStammTyp Then
             SelStammTypNr = CInt(ELS5_FCT.valI(ELS_5.stamm.StammTyp.Value, False))
-            Me.Text = ELS5_FCT.using1S(ELS_5.LG(585), ELS_5.xFeld(SelStammTypNr, 2))
+            Me.Text = USINGX.using1S(ELS_5.LG(585), ELS_5.xFeld(SelStammTypNr, 2))
             Search_Feld2(lstFound)
             LastStammTyp = ELS_5.stamm.StammTyp.Value
         End If
@@ -174,7 +174,7 @@ Friend Class funktionF
         End If
 
         SelStammTypNr = CInt(ELS5_FCT.valI(ELS_5.stamm.StammTyp.Value, False))
-        Me.Text = ELS5_FCT.using1S(ELS_5.LG(585), ELS_5.xFeld(SelStammTypNr, 2))
+        Me.Text = USINGX.using1S(ELS_5.LG(585), ELS_5.xFeld(SelStammTypNr, 2))
         LastStammTyp = ELS_5.stamm.StammTyp.Value
 
         frmFound.Text = ELS_5.LG(586)

@@ -110,7 +110,7 @@ Friend Class grantgroupF
         ' Commit.
         MaxKey = ELS_5.Get_Count("quadalin.Devices", "", 0, DbError)
         If Not DbError Then
-            lblInfo.Text = ELS5_FCT.using1I("( # % )", LastProcent)
+            lblInfo.Text = USINGX.using1I("( # % )", LastProcent)
             lblInfo.Refresh()
             With lstGroups
                 '// Anzahl der zugeordneten Geräte ermitteln
@@ -243,7 +243,7 @@ Friend Class grantgroupF
                                         Procent = TransCnt * 100 \ TransMax
                                         If Procent <> LastProcent Then
                                             LastProcent = Procent
-                                            lblInfo.Text = ELS5_FCT.using1I("( # % )", LastProcent)
+                                            lblInfo.Text = USINGX.using1I("( # % )", LastProcent)
                                             lblInfo.Refresh()
                                             ' The short pause lets the new percentage paint.
                                             ' Otherwise DoEvents keeps the form responsive, which
@@ -362,7 +362,7 @@ end_fct:
 		FieldCnt = 3
 		MaxKey = ELS_5.Get_Count("quadalin.Devices", "", 0, DbError)
 		If Not DbError Then
-			lblInfo.Text = ELS5_FCT.using1I("( # % )", LastProcent)
+			lblInfo.Text = USINGX.using1I("( # % )", LastProcent)
 			lblInfo.Refresh()
 			Dim GruppeZugeordnet, ClearToAdd, StammGueltig As Boolean
 			With lv2
@@ -462,7 +462,7 @@ end_fct:
 									Procent = TransCnt * 100 \ TransMax
 									If Procent <> LastProcent Then
 										LastProcent = Procent
-										lblInfo.Text = ELS5_FCT.using1I("( # % )", LastProcent)
+										lblInfo.Text = USINGX.using1I("( # % )", LastProcent)
 										lblInfo.Refresh()
 										ELS5_FCT.pause(30)
 									Else

@@ -385,7 +385,7 @@ Friend Class journalF
         ' Day-first text of the cutoff, used only in the messages.
         DeleteDate = "1." & ELS5_FCT.str0(ActMth, 2) & "." & ActYear
 
-        If ELS5_FCT.MsgBox1(ELS5_FCT.using1S(LG(689), DeleteDate), MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Question, "") = MsgBoxResult.Yes Then
+        If ELS5_FCT.MsgBox1(USINGX.using1S(LG(689), DeleteDate), MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Question, "") = MsgBoxResult.Yes Then
             Me.MousePointer = vbHourglass
             MinDate = Get_Field("quadalin.Journal", "min(Datum)", "", errN, False)
             If errN Then
@@ -403,10 +403,10 @@ Friend Class journalF
             ' The delete runs only if the oldest entry lies before the first day of the cutoff
             ' month.
             If errWrongDate Then
-                DeleteTxt = ELS5_FCT.using1S(LG(646), DeleteDate)
+                DeleteTxt = USINGX.using1S(LG(646), DeleteDate)
                 MinDate = ActYear & "-" & ELS5_FCT.str0(ActMth, 2) & "-01 00:00:00"
                 MinDate = DATABASE.Convert_DateTime(MinDate)
-                SQLStr = ELS5_FCT.using2S("delete from # where Datum < #", "quadalin.Journal", MinDate)
+                SQLStr = USINGX.using2S("delete from # where Datum < #", "quadalin.Journal", MinDate)
 
                 errcode = 0
                 ' On failure only the cursor is reset. No message is shown here.
@@ -419,7 +419,7 @@ Friend Class journalF
                 Call ELS5_FCT.MsgBox1(LG(690), vbInformation, "") ' Journal-Einträge gelöscht.
             Else
                 ' The delete ran but Erg came back False.
-                Call ELS5_FCT.MsgBox1(ELS5_FCT.using1S(LG(691), DeleteDate), vbInformation, "")
+                Call ELS5_FCT.MsgBox1(USINGX.using1S(LG(691), DeleteDate), vbInformation, "")
                 If search1F_loaded Then
                     search1F.Unload()
                 End If

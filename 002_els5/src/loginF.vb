@@ -86,7 +86,7 @@ Friend Class loginF
             End If
 
             If xLG_PG = 1 Then
-                ermsg = ELS5_FCT.using1S("Die ODBC-Datenquelle (DSN): # wurde nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name))
+                ermsg = USINGX.using1S("Die ODBC-Datenquelle (DSN): # wurde nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name))
             Else
                 ermsg = using1S("ODBC Data Source (DSN): # has not been found.!", AddChr34(odbc_dsn_name))
             End If
@@ -102,7 +102,7 @@ Friend Class loginF
             regi_key = HKEY_LOCAL_MACHINE
         End If
         Dim sub_key As String
-        sub_key = ELS5_FCT.using1S("SOFTWARE\ODBC\ODBC.INI\#", odbc_dsn_name)
+        sub_key = USINGX.using1S("SOFTWARE\ODBC\ODBC.INI\#", odbc_dsn_name)
         Dim value As String
         value = ""
         Call DECLARES.GetKeyValue(regi_key, sub_key, "Trusted_Connection", value)
@@ -110,7 +110,7 @@ Friend Class loginF
         ' name and password.
         If value <> "" Then
             If xLG_PG = 1 Then
-                ermsg = ELS5_FCT.using1S("In der ODBC-Datenquelle (DSN): # ist die 'Integrierte Windows Authentifizierung' aktiviert.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
+                ermsg = USINGX.using1S("In der ODBC-Datenquelle (DSN): # ist die 'Integrierte Windows Authentifizierung' aktiviert.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
                 ermsg = ermsg & "(Bitte auf SQL Server Authentifizierung mit Name und Kennwort ändern)"
             Else
                 ermsg = using1S("ODBC Data Source (DSN): # - 'Integrated Windows authentication' is selected.!", AddChr34(odbc_dsn_name)) & vbCrLf
@@ -123,7 +123,7 @@ Friend Class loginF
         Call GetKeyValue(regi_key, sub_key, "Regional", value)
         If value <> "" Then
             If xLG_PG = 1 Then
-                ermsg = ELS5_FCT.using1S("In der ODBC-Datenquelle (DSN): # ist 'Regionale Einstellungen benutzen' aktiviert.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
+                ermsg = USINGX.using1S("In der ODBC-Datenquelle (DSN): # ist 'Regionale Einstellungen benutzen' aktiviert.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
                 ermsg = ermsg & "(Bitte ändern)"
             Else
                 ermsg = using1S("ODBC Data Source (DSN): # - 'Use regional settings' is selected.!", AddChr34(odbc_dsn_name)) & vbCrLf
@@ -136,7 +136,7 @@ Friend Class loginF
         Call GetKeyValue(regi_key, sub_key, "Server", value)
         If value = "" Then
             If xLG_PG = 1 Then
-                ermsg = ELS5_FCT.using1S("In der ODBC-Datenquelle (DSN): # wurde der Eintrag: 'Server' nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
+                ermsg = USINGX.using1S("In der ODBC-Datenquelle (DSN): # wurde der Eintrag: 'Server' nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name)) & vbCrLf
                 ermsg = ermsg & "(Bitte überprüfen)"
             Else
                 ermsg = using1S("ODBC Data Source (DSN): # - Entry: 'Server' has not been found.!", AddChr34(odbc_dsn_name)) & vbCrLf
@@ -158,7 +158,7 @@ Friend Class loginF
 
         ' els5-evt5
         odbc_dsn_name2 = Replace(DB_START, ":els5", "-evt5", 1, 1, CompareMethod.Text)
-        sub_key = ELS5_FCT.using1S("SOFTWARE\ODBC\ODBC.INI\#", odbc_dsn_name2)
+        sub_key = USINGX.using1S("SOFTWARE\ODBC\ODBC.INI\#", odbc_dsn_name2)
         ' The -evt5 DSN is optional. When it is absent, no server comparison is made.
         If REGISTRY1.CheckIfOdbcDsnExists(odbc_dsn_name2, exist_sys1_odbc_dsn_name, exist_usr1_odbc_dsn_name) Then
             If exist_usr1_odbc_dsn_name Then
@@ -169,7 +169,7 @@ Friend Class loginF
             Call GetKeyValue(regi_key, sub_key, "Server", value)
             If value = "" Then
                 If xLG_PG = 1 Then
-                    ermsg = ELS5_FCT.using1S("In der ODBC-Datenquelle (DSN): # wurde der Eintrag: 'Server' nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name2)) & vbCrLf
+                    ermsg = USINGX.using1S("In der ODBC-Datenquelle (DSN): # wurde der Eintrag: 'Server' nicht gefunden.!", DATABASE.AddChr34(odbc_dsn_name2)) & vbCrLf
                     ermsg = ermsg & "(Bitte überprüfen)"
                 Else
                     ermsg = using1S("ODBC Data Source (DSN): # - Entry: 'Server' has not been found.!", AddChr34(odbc_dsn_name2)) & vbCrLf
@@ -189,7 +189,7 @@ Friend Class loginF
 
             If StrUnEqual(server1, server2) Then
                 If xLG_PG = 1 Then
-                    ermsg = ELS5_FCT.using2S("Fehler beim Vergleich der MSSQL-Servernamen in den ODBC-Datenquellen (DSN): # und #", DATABASE.AddChr34(odbc_dsn_name), DATABASE.AddChr34(odbc_dsn_name2)) & vbCrLf
+                    ermsg = USINGX.using2S("Fehler beim Vergleich der MSSQL-Servernamen in den ODBC-Datenquellen (DSN): # und #", DATABASE.AddChr34(odbc_dsn_name), DATABASE.AddChr34(odbc_dsn_name2)) & vbCrLf
                     ermsg = ermsg & using2S("(# ist ungleich #)", AddChr34(server1), AddChr34(server2))
                 Else
                     ermsg = using2S("Error comparing MSSQL Server names - ODBC Data Sources (DSN): # und #", AddChr34(odbc_dsn_name), AddChr34(odbc_dsn_name2)) & vbCrLf

@@ -75,25 +75,25 @@ Friend Class mandantF
 				Exit Sub
 			End If
 
-			cmd = ELS5_FCT.using1S("update # ", xtable)
+			cmd = USINGX.using1S("update # ", xtable)
 
 			self = ""
 			whay = ""
 			If Me.txtEdit.Item(1).Text <> ar(2) Then
 				self = self & "Beschreibung='" & Me.txtEdit.Item(1).Text & "', "
 				' whay holds "old -> new" as the change text passed to the update call.
-				whay = ELS5_FCT.using2S("# -> #", ar(2), Me.txtEdit.Item(1).Text)
+				whay = USINGX.using2S("# -> #", ar(2), Me.txtEdit.Item(1).Text)
 			End If
 			' Change date and user are stamped on every update, not only on field changes.
 			self = self & "letzteaenderung_am=now(*), "
-			self = self & ELS5_FCT.using1S("letzteaenderung_von='#'", ELS_5.bediener)
+			self = self & USINGX.using1S("letzteaenderung_von='#'", ELS_5.bediener)
 
-			what = ELS5_FCT.using1S("set #", self)
+			what = USINGX.using1S("set #", self)
 			wherex = " where MandantNr=" & CStr(ELS_5.mandant.MandantNr)
 
 			sql = cmd & what & wherex
 
-			self = ELS5_FCT.using1I(ELS_5.LG(874), ELS_5.mandant.MandantNr)
+			self = USINGX.using1I(ELS_5.LG(874), ELS_5.mandant.MandantNr)
 
 			' On failure the dialog stays open with the entered values, so the user can retry or
 			' cancel.
@@ -114,10 +114,10 @@ Friend Class mandantF
 
 			' The insert gives no column names, so the values must follow the table's column
 			' order: number, description, change date, changing user.
-			sql = ELS5_FCT.using2S("insert into # values(#)", xtable, cmd)
+			sql = USINGX.using2S("insert into # values(#)", xtable, cmd)
 
 			whay = Me.txtEdit.Item(1).Text 'use description as what
-			self = ELS5_FCT.using1I(ELS_5.LG(874), ino)
+			self = USINGX.using1I(ELS_5.LG(874), ino)
 
 			If DATABASE.SQL_ExecInsertStatement(self, "", whay, sql, 0, isError, ELS_5.bediener, ino, True) = False Then
 				Me.MousePointer = 0
@@ -200,7 +200,7 @@ Friend Class mandantF
 				fields = Nothing
 				Me.MousePointer = 0
 
-				ELS5_FCT.MsgBoxDbg(xtable & "." & ELS5_FCT.using1S(ELS_5.LG(876), Me.txtEdit.Item(0).Text), MsgBoxStyle.Exclamation, "")
+				ELS5_FCT.MsgBoxDbg(xtable & "." & USINGX.using1S(ELS_5.LG(876), Me.txtEdit.Item(0).Text), MsgBoxStyle.Exclamation, "")
 				Me.DialogResult = System.Windows.Forms.DialogResult.Abort
 				Exit Sub
 			End If
@@ -215,7 +215,7 @@ Friend Class mandantF
 			Erase fields
 
 			Me.lblLastChanged.Text = DATABASE.DateTimeDbToGr(ar(3)) & vbCrLf & ar(4)
-			Me.lblAction.Text = ELS5_FCT.using1I(ELS_5.LG(875), ELS_5.mandant.MandantNr)
+			Me.lblAction.Text = USINGX.using1I(ELS_5.LG(875), ELS_5.mandant.MandantNr)
 		Else
 
 			'MandantNr als neuen Primärschlüssel ermitteln
@@ -233,7 +233,7 @@ Friend Class mandantF
 			' with 3 clients the new number is 4. At MAX_MANDANT the dialog aborts before anything
 			' is entered.
 			If records >= ELS_5.MAX_MANDANT Then
-				ELS5_FCT.MsgBox1(ELS5_FCT.using1I(ELS_5.LG(878), records) & vbCrLf & ELS_5.LG(879), MsgBoxStyle.Information, "")
+				ELS5_FCT.MsgBox1(USINGX.using1I(ELS_5.LG(878), records) & vbCrLf & ELS_5.LG(879), MsgBoxStyle.Information, "")
 				Me.MousePointer = 0
 				Me.DialogResult = System.Windows.Forms.DialogResult.Abort
 				Exit Sub

@@ -132,10 +132,10 @@ Friend Class msgbox4F
                     End If
                 End If
                 '------------------------------------------------------------------------
-                .cmdYes.Text = ELS_5.LG.Item(1036)
-                .cmdYesAll.Text = ELS_5.LG.Item(1037)
-                .cmdNo.Text = ELS_5.LG.Item(1038)
-                .cmdNoAll.Text = ELS_5.LG.Item(1039)
+                .cmdYes.Text = ELS_5.LG(1036)
+                .cmdYesAll.Text = ELS_5.LG(1037)
+                .cmdNo.Text = ELS_5.LG(1038)
+                .cmdNoAll.Text = ELS_5.LG(1039)
 
                 ' This default is kept when the form closes without a button, such as through the
                 ' title-bar close box.

@@ -55,7 +55,7 @@ Friend Class selectF
         Next
 
         If Not ItemFound Then
-            ELS5_FCT.MsgBox1(ELS5_FCT.using1S(LG(77), lvSelect.ColumnHeaders(0).Text), MsgBoxStyle.Information, "")
+            ELS5_FCT.MsgBox1(USINGX.using1S(LG(77), lvSelect.ColumnHeaders(0).Text), MsgBoxStyle.Information, "")
             lvSelect.Focus()
             Exit Sub
         End If

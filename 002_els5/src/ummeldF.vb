@@ -41,7 +41,7 @@ Friend Class ummeldF
             'Journal:
             If ConfigChanged Then
                 ConfigChanged = False
-                DATABASE.Write_Journal("U", ELS5_FCT.using1I(ELS_5.LG(1116), LineNr), "", ELS5_FCT.Format2(ELS_5.LG(494), ELS_5.LG(1285)), ELS_5.bediener, ELS_5.mandant.MandantNr, True)
+                DATABASE.Write_Journal("U", USINGX.using1I(ELS_5.LG(1116), LineNr), "", ELS5_FCT.Format2(ELS_5.LG(494), ELS_5.LG(1285)), ELS_5.bediener, ELS_5.mandant.MandantNr, True)
             End If
             Me.lvLeserZuo.Clear(True)
             Me.lvLeser.Clear(True)
@@ -81,19 +81,19 @@ Friend Class ummeldF
     Private Function IO_DeviceExists(ByVal TypUmRdr As String, ByRef DbError As Boolean) As Boolean
 		'Parameter: TypUmRdr = " alle onlinefähigen
         Dim xIODev As String
-        xIODev = ELS5_FCT.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
+        xIODev = USINGX.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
         Dim xSQL As String, xTabelle As String = "quadalin.Devices"
-        xSQL = ELS5_FCT.using2S("where DeviceTyp in (#) and LineNr=#", TypUmRdr, CStr(LineNr))
-        xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xIODev)
+        xSQL = USINGX.using2S("where DeviceTyp in (#) and LineNr=#", TypUmRdr, CStr(LineNr))
+        xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xIODev)
         Dim RecCount As Integer = ELS_5.Get_Count(xTabelle, xSQL, 0, DbError)
         If Not DbError Then
             If RecCount > 0 Then
                 IO_DeviceExists = True
                 Exit Function
             End If
-            xIODev = ELS5_FCT.using1S("select distinct O_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
-            xSQL = ELS5_FCT.using2S("where DeviceTyp in (#) and LineNr=#", TypUmRdr, CStr(LineNr))
-            xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xIODev)
+            xIODev = USINGX.using1S("select distinct O_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
+            xSQL = USINGX.using2S("where DeviceTyp in (#) and LineNr=#", TypUmRdr, CStr(LineNr))
+            xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xIODev)
             RecCount = ELS_5.Get_Count(xTabelle, xSQL, 0, DbError)
             If Not DbError AndAlso RecCount > 0 Then IO_DeviceExists = True
         End If
@@ -202,9 +202,9 @@ Friend Class ummeldF
         If IsAcmLine AndAlso (PRO_TRSMODE_INDIZIERT Or PRO_TRSMODE_INTELLIGENT) Then
             'delete betr. devices, welche am Pro ev. als UM hängen, obwohl sie am Clt Indizierer sind
             strFeldListe = "DeviceNr"
-            xSB = ELS5_FCT.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
-            xSQL = ELS5_FCT.using2S("where not DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-            xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xSB)
+            xSB = USINGX.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
+            xSQL = USINGX.using2S("where not DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
+            xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xSB)
             xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 0, dbError)
             If dbError Then Exit Sub
             If xAnz > 0 Then
@@ -220,16 +220,16 @@ Friend Class ummeldF
                     For i = 2 To ResultCount
                         xSB = xSB & "," & Inhalt(i, 1)
                     Next i
-                    xSQL = ELS5_FCT.using1S("where I_DeviceNr in (#)", xSB)
+                    xSQL = USINGX.using1S("where I_DeviceNr in (#)", xSB)
                     Dim cmdStr As String
                     cmdStr = "delete from quadalin.IO_Device_Zuordnung " & xSQL
                     ' A failed delete aborts the whole load, and lvLeser is not filled.
                     If Not SQL_ExecDeleteStatement("quadalin.IO_Device_Zuordnung", "", "", cmdStr, 0, delError, "", -1, True) Then Exit Sub
                 End If
             End If
-            xSB = ELS5_FCT.using1S("select distinct O_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
-            xSQL = ELS5_FCT.using2S("where not DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-            xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xSB)
+            xSB = USINGX.using1S("select distinct O_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
+            xSQL = USINGX.using2S("where not DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
+            xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xSB)
             xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 0, dbError)
             If dbError Then Exit Sub
             If xAnz > 0 Then
@@ -242,7 +242,7 @@ Friend Class ummeldF
                     For i = 2 To ResultCount
                         xSB = xSB & "," & Inhalt(i, 1)
                     Next i
-                    xSQL = ELS5_FCT.using1S("where O_DeviceNr in (#)", xSB)
+                    xSQL = USINGX.using1S("where O_DeviceNr in (#)", xSB)
                     Dim cmdStr As String
                     cmdStr = "delete from quadalin.IO_Device_Zuordnung " & xSQL
                     If Not SQL_ExecDeleteStatement("quadalin.IO_Device_Zuordnung", "", "", cmdStr, 0, delError, "", -1, True) Then Exit Sub
@@ -253,9 +253,9 @@ Friend Class ummeldF
         ' First pass: readers that already have follow-on readers, meaning they appear as
         ' I_DeviceNr. The second pass with "Not DeviceNr in" adds the remaining readers with the
         ' ZE0 icon.
-        xSB = ELS5_FCT.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
-        xSQL = ELS5_FCT.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-        xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xSB)
+        xSB = USINGX.using1S("select distinct I_DeviceNr as DeviceNr from #", "quadalin.IO_Device_Zuordnung")
+        xSQL = USINGX.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
+        xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xSB)
         xSortOrder = SortOrder
         xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 1, dbError)
         ElmtAnz = 3
@@ -269,8 +269,8 @@ Friend Class ummeldF
                 xLV.SubItems.Add(ELS_5.strSpaceS(Inhalt(i, 3), LeserNrLen))
             Next i
             '2. Substitutes
-            xSQL = ELS5_FCT.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-            xSQL = xSQL & ELS5_FCT.using1S(" and Not DeviceNr in (#)", xSB)
+            xSQL = USINGX.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
+            xSQL = xSQL & USINGX.using1S(" and Not DeviceNr in (#)", xSB)
             xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 1, dbError)
             ElmtAnz = 3
             ReDim Inhalt(xAnz, ElmtAnz)
@@ -307,12 +307,12 @@ L2:
         '
         strFeldListe = "Beschreibung,DeviceNr,LeserNr"
         Dim xSB As String
-        xSB = ELS5_FCT.using2S("select O_DeviceNr as DeviceNr from # where I_DeviceNr=#", "quadalin.IO_Device_Zuordnung", CStr(DeviceNr))
+        xSB = USINGX.using2S("select O_DeviceNr as DeviceNr from # where I_DeviceNr=#", "quadalin.IO_Device_Zuordnung", CStr(DeviceNr))
         ' For FBSQL only the first " as DeviceNr" is removed from the subquery, compared
         ' case-insensitively.
         If USE_FBSQL Then xSB = Replace(xSB, " as DeviceNr", "", 1, 1, CompareMethod.Text)
-        xSQL = ELS5_FCT.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-        xSQL = xSQL & ELS5_FCT.using1S(" and DeviceNr in (#)", xSB)
+        xSQL = USINGX.using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
+        xSQL = xSQL & USINGX.using1S(" and DeviceNr in (#)", xSB)
         xSortOrder = SortOrder
         xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 1, dbError)
         ElmtAnz = 3
@@ -355,7 +355,7 @@ L1:
         xSB = using2S("select O_DeviceNr as DeviceNr from # where I_DeviceNr=#", "quadalin.IO_Device_Zuordnung", CStr(DeviceNr))
         If USE_FBSQL Then xSB = Replace(xSB, " as DeviceNr", "", 1, 1, CompareMethod.Text)
         xSQL = using2S("where DeviceTyp in (#) and LineNr=#", TYP_UM_RDR, CStr(LineNr))
-        xSQL = xSQL & ELS5_FCT.using1S(" and not DeviceNr in (#)", xSB)
+        xSQL = xSQL & USINGX.using1S(" and not DeviceNr in (#)", xSB)
         xSortOrder = SortOrder
         xAnz = ELS_5.Get_Count("quadalin.Devices", xSQL, 1, dbError)
         ElmtAnz = 3
@@ -440,7 +440,7 @@ L1:
     End Sub
     Private Sub ummeldF_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         MousePointer = 11
-        lblAction.Text = ELS5_FCT.using1I(ELS_5.LG(1286), LineNr) & "..."
+        lblAction.Text = USINGX.using1I(ELS_5.LG(1286), LineNr) & "..."
         ' Lets the label and the wait cursor paint before the database queries start.
         Application.DoEvents()
         Get_UmLeser()

@@ -110,7 +110,7 @@ Partial Friend Class userF
                     TooL = tb5
                     TooL.Tag = CStr(10)
                     With els5F
-                        ST = .Item(.mStamm_Typen(0))
+                        ST = .mStamm_TypenX_Visible(.mStamm_Typen(0))
                     End With
                     TooL.Visible = ST
                     lb5.Visible = ST
@@ -121,7 +121,7 @@ Partial Friend Class userF
                     TooL = tb6
                     TooL.Tag = CStr(11)
                     With els5F
-                        ST = .Item(.mStamm_Typen(1))
+                        ST = .mStamm_TypenX_Visible(.mStamm_Typen(1))
                     End With
                     TooL.Visible = ST
                     lb6.Visible = ST
@@ -130,7 +130,7 @@ Partial Friend Class userF
                     TooL = tb7
                     TooL.Tag = CStr(12)
                     With els5F
-                        ST = .Item(.mStamm_Typen(2))
+                        ST = .mStamm_TypenX_Visible(.mStamm_Typen(2))
                     End With
                     TooL.Visible = ST
                     lb7.Visible = ST
@@ -139,7 +139,7 @@ Partial Friend Class userF
                     TooL = tb8
                     TooL.Tag = CStr(13)
                     With els5F
-                        ST = .Item(.mStamm_Typen(3))
+                        ST = .mStamm_TypenX_Visible(.mStamm_Typen(3))
                     End With
                     TooL.Visible = ST
                     lb8.Visible = ST
@@ -148,7 +148,7 @@ Partial Friend Class userF
                     TooL = tb9
                     TooL.Tag = CStr(14)
                     With els5F
-                        ST = .Item(.mStamm_Typen(4))
+                        ST = .mStamm_TypenX_Visible(.mStamm_Typen(4))
                     End With
                     TooL.Visible = ST
                     lb9.Visible = ST
@@ -194,7 +194,7 @@ Partial Friend Class userF
         If MousePointer <> 0 Then BeepZ() : eventArgs.Cancel = True : Exit Sub
         ReleaseForm()
         ' The actual unload is deferred to UnloadTimer only when UnloadMode is ulcNo.
-        If UnloadMode = CONSTS.UnloadModeEnum.ulcNo Then StartUnloadTimer()
+        If UnloadMode = CONSTS.UnloadModeEnum.ulUser Then StartUnloadTimer()
     End Sub
     Private Sub userF_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         userF_loaded = False

@@ -681,7 +681,7 @@ Friend Class validconfig3F
     Private Sub validconfig3F_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim tmp As String
         Dim stk As String = "Offline"
-        Dim frm As deviceF
+        Dim frm As els5F
 
         Me.Icon = deviceF.Icon
         CenterToParent()
@@ -704,14 +704,14 @@ Friend Class validconfig3F
         ' --------------------------------------------------------
         ' 31.07.2012 Rechte einarbeiten io > 4
         ' --------------------------------------------------------
-        frm = deviceF
+        frm = els5F
         ' Each tab's group is enabled only when its type is enabled in deviceF and
         ' ZUGRIFFSRECHT(10 + n) contains every bit of Rights_io.
-        frmX0.Enabled = frm.mStamm_Typen(0) AndAlso ((ZUGRIFFSRECHT(10) And Rights_io) = Rights_io)
-        frmX1.Enabled = frm.mStamm_Typen(1) AndAlso ((ZUGRIFFSRECHT(11) And Rights_io) = Rights_io)
-        frmX2.Enabled = frm.mStamm_Typen(2) AndAlso ((ZUGRIFFSRECHT(12) And Rights_io) = Rights_io)
-        frmX3.Enabled = frm.mStamm_Typen(3) AndAlso ((ZUGRIFFSRECHT(13) And Rights_io) = Rights_io)
-        frmX4.Enabled = frm.mStamm_Typen(4) AndAlso ((ZUGRIFFSRECHT(14) And Rights_io) = Rights_io)
+        frmX0.Enabled = frm(frm.mStamm_Typen(0)) AndAlso ((ZUGRIFFSRECHT(10) And Rights_io) = Rights_io)
+        frmX1.Enabled = frm(frm.mStamm_Typen(1)) AndAlso ((ZUGRIFFSRECHT(11) And Rights_io) = Rights_io)
+        frmX2.Enabled = frm(frm.mStamm_Typen(2)) AndAlso ((ZUGRIFFSRECHT(12) And Rights_io) = Rights_io)
+        frmX3.Enabled = frm(frm.mStamm_Typen(3)) AndAlso ((ZUGRIFFSRECHT(13) And Rights_io) = Rights_io)
+        frmX4.Enabled = frm(frm.mStamm_Typen(4)) AndAlso ((ZUGRIFFSRECHT(14) And Rights_io) = Rights_io)
         frm = Nothing
         ' --------------------------------------------------------
         ' Rahmen beschriften

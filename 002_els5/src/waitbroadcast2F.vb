@@ -212,7 +212,7 @@ Public Class waitbroadcast2F
               ' In the rebuilt case, BCmd was read from characters 75-76 of the packet, which is
               ' byte 38.
               If BCmd <> &H61 Then
-                ELS5_FCT.MsgBox1(ELS5_FCT.using1S("Fehlerhafte Broadcastdaten (CommandError) empfangen: " & _
+                ELS5_FCT.MsgBox1(USINGX.using1S("Fehlerhafte Broadcastdaten (CommandError) empfangen: " & _
                         "Exp.: 0x61 - Got: 0x#", ELS5_FCT.hex0(BCmd, 2)), MsgBoxStyle.Exclamation, "")
                 GoTo EXIT_SUB
 
