@@ -731,6 +731,7 @@ End Sub
         Ok = SendWsqlExec(cmd, ret, IgnoreRet, IgnoreRetDone)
         IsFetchCommand = False
         If Ok Then
+            LastFetchError = ret
             If ret <> 0 Then
                 If ret = IGNORE_ROWNOTFOUND Then
                     RowNotFound = True
@@ -900,5 +901,154 @@ ex_HLI2ODBC:
 
     Public Const DB_DATENOW As String = "date(now(*))"
     Public Const DB_NOW As String = "now(*)"
+
+
+    '--- the main program's own connection handling ---
+    Public RemoteUserConnected As Boolean
+    Public RemoteConnectionName As String = ""
+    Public CommitPending As Boolean
+    Public EvtConnected As Boolean
+    Public LastFetchError As Integer
+    ''' <summary>
+    ''' A return code that OPEN of the next read may give without an error message (e.g. -143,
+    ''' column not found); IgnoreOpenCursorDone tells whether it came.
+    ''' </summary>
+    Public IgnoreRetOpenCursor As Integer
+    Public IgnoreOpenCursorDone As Boolean
+    Private Const EVT_CONNECTION As String = "EvtCon"
+
+    ''' <summary>
+    ''' The name under which this program's user connection is opened.
+    ''' </summary>
+    Public Function ConnectionName() As String
+        ConnectionName = "els5Con"
+    End Function
+
+    Public Function SetConnection(ByVal ConName As String) As Boolean
+        Dim ret As Integer, f As Boolean
+        SetConnection = SendWsqlExec("SET CONNECTION " & ConName, ret, IGNORE_NOTHING, f)
+    End Function
+
+    ''' <summary>
+    ''' The name of the database the user connection works on.
+    ''' </summary>
+    Public ReadOnly Property DB_NAME() As String
+        Get
+            Dim DbError As Boolean
+            DB_NAME = Get_DatabaseName(DbError)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Opens a second database (the event database) as quadalin and makes it the current
+    ''' connection; EvtDisconnectQuadalin returns to the user connection.
+    ''' </summary>
+    Public Function EvtConnectAsQuadalin(ByVal EvtDb As String) As Boolean
+        Dim pn As String = "", pw As String = ""
+        Dim cmd As String, ret As Integer, f As Boolean
+        Get_QuadalinLogin(pn, pw)
+        If USE_MSSQL Or USE_FBSQL Then
+            cmd = "START USING DATABASE " & EvtDb & " as " & EVT_CONNECTION & " user " & pn & " identified by " & pw
+        Else
+            cmd = "START USING DATABASE " & EvtDb & " as " & EVT_CONNECTION & " user " & Chr(34) & pn & Chr(34) & " identified by " & Chr(34) & pw & Chr(34)
+        End If
+        If SendWsqlExec(cmd, ret, IGNORE_INVALID_LOGIN, f) Then
+            If Not f Then
+                EvtConnected = True
+                EvtConnectAsQuadalin = SetConnection(EVT_CONNECTION)
+            End If
+        End If
+    End Function
+
+    Public Sub EvtDisconnectQuadalin()
+        Dim ret As Integer, f As Boolean
+        If EvtConnected Then SendWsqlExec("STOP USING DATABASE " & EVT_CONNECTION, ret, IGNORE_NOTHING, f)
+        EvtConnected = False
+        If UserConnected Then SetConnection(UserConnName)
+    End Sub
+
+    ''' <summary>
+    ''' Statements that must not run inside a transaction (MS SQL login procedures) run with
+    ''' autocommit on.
+    ''' </summary>
+    Public Function SwitchAutoCommit(ByVal AutoCommitOn As Boolean) As Boolean
+        Dim err As Boolean
+        If AutoCommitOn Then Commit()
+        SwitchAutoCommit = SQL_ExecSqlStatement("SET IMPLICIT_TRANSACTIONS " & IIf(AutoCommitOn, "OFF", "ON"), 0, err, False)
+    End Function
+
+    ''' <summary>
+    ''' Appends the next condition of a WHERE clause.
+    ''' </summary>
+    Public Sub WhereOrAnd(ByRef xwhere As String)
+        If Trim(xwhere) = "" Then xwhere = "where " Else xwhere = xwhere & " and "
+    End Sub
+
+    Public Function SQLWildCardInString(ByVal s As String) As Boolean
+        SQLWildCardInString = InStr(s, "*") > 0 Or InStr(s, "%") > 0 Or InStr(s, "?") > 0
+    End Function
+
+    ''' <summary>
+    ''' A search text as a LIKE pattern in quotes: * and ? as SQL wildcards, % appended.
+    ''' </summary>
+    Public Function SQLAppendWildCard(ByVal s As String) As String
+        s = Replace(Replace(s, "*", "%"), "?", "_")
+        If Right(s, 1) <> "%" Then s = s & "%"
+        SQLAppendWildCard = AddHk(s)
+    End Function
+
+    Public Function Get_FieldWithOrder(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+            ByVal xorder As String, ByVal DisplayError As Boolean, ByRef DbError As Boolean) As String
+        Dim d(1, 1) As String, recfound As Integer
+        DbError = False
+        If ReadXRowsXFields(xtable, xfield, xwhere, xorder, 1, 1, d, 100, recfound) Then
+            Get_FieldWithOrder = d(1, 1)
+        Else
+            DbError = True
+            Get_FieldWithOrder = ""
+        End If
+    End Function
+
+    ''' <summary>
+    ''' The first field of a sorted read, with the client check (CheckMandant) of the caller, the
+    ''' count of rows found and whether more rows exist.
+    ''' </summary>
+    Public Function Get_FieldWithOrderX(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+            ByVal xorder As String, ByVal MandantCheck As Boolean, ByVal MaxRows As Integer, _
+            ByRef Count As Integer, ByRef MoreData As Boolean) As String
+        Dim d(,) As String
+        If MaxRows < 1 Then MaxRows = 1
+        ReDim d(MaxRows, 1)
+        CheckMandant = MandantCheck
+        Get_FieldWithOrderX = ""
+        If ReadXRowsXFields(xtable, xfield, xwhere, xorder, 1, MaxRows, d, 100, Count, MoreData) Then
+            If Count > 0 Then Get_FieldWithOrderX = d(1, 1)
+        End If
+    End Function
+
+    Public Function Get_CountDistinctResult(ByVal xtable As String, ByVal xfields As String, ByVal xwhere As String, _
+            ByRef DbError As Boolean) As Integer
+        Get_CountDistinctResult = Get_Result(xtable, "count(distinct " & xfields & ")", xwhere, DbError)
+    End Function
+
+    Public Function Get_MinMaxDatum(ByVal xtable As String, ByVal xfield As String, ByRef MinDatum As String, ByRef MaxDatum As String) As Boolean
+        Dim d(1, 2) As String, recfound As Integer
+        If ReadXRowsXFields(xtable, "min(" & xfield & "), max(" & xfield & ")", "", "", 2, 1, d, 100, recfound) Then
+            MinDatum = d(1, 1)
+            MaxDatum = d(1, 2)
+            Get_MinMaxDatum = recfound > 0
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Counts the rows of a table, at most MaxCount.
+    ''' </summary>
+    Public Function Read_RowCount(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
+            ByVal MaxCount As Integer, ByRef RowCount As Integer) As Boolean
+        Dim DbError As Boolean
+        RowCount = Get_Result(xtable, "count(" & xfield & ")", xwhere, DbError)
+        If RowCount > MaxCount Then RowCount = MaxCount
+        Read_RowCount = Not DbError
+    End Function
 
 End Module

@@ -1127,7 +1127,7 @@ Partial Class deviceF
         Me._txtEdit_3.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtEdit_3.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_3, CType(3, Short))
-        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_3.Location = New System.Drawing.Point(192, 88)
         Me._txtEdit_3.MaxValue = 0
         Me._txtEdit_3.MinValue = 0
@@ -1222,7 +1222,7 @@ Partial Class deviceF
         Me._txtEdit_7.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_7.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_7, CType(7, Short))
-        Me._txtEdit_7.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_7.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_7.Location = New System.Drawing.Point(192, 16)
         Me._txtEdit_7.MaxLength = 20
         Me._txtEdit_7.MaxValue = 0
@@ -1278,7 +1278,7 @@ Partial Class deviceF
         Me._txtEdit_4.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_4.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_4, CType(4, Short))
-        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_4.Location = New System.Drawing.Point(192, 112)
         Me._txtEdit_4.MaxValue = 0
         Me._txtEdit_4.MinValue = 0
@@ -1301,7 +1301,7 @@ Partial Class deviceF
         Me.txtMasterCard.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtMasterCard.ErrorForeColor = System.Drawing.Color.Red
         Me.txtMasterCard.HexLength = 0
-        Me.txtMasterCard.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me.txtMasterCard.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtMasterCard.Location = New System.Drawing.Point(344, 40)
         Me.txtMasterCard.MaxLength = 20
         Me.txtMasterCard.MaxValue = 0
@@ -1585,7 +1585,7 @@ Partial Class deviceF
         Me.txtAPReset.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtAPReset.ErrorForeColor = System.Drawing.Color.Red
         Me.txtAPReset.HexLength = 0
-        Me.txtAPReset.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric
+        Me.txtAPReset.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtAPReset.Location = New System.Drawing.Point(56, 195)
         Me.txtAPReset.MaxLength = 5
         Me.txtAPReset.MaxValue = 0
@@ -1608,7 +1608,7 @@ Partial Class deviceF
         Me.txtAPDuration.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtAPDuration.ErrorForeColor = System.Drawing.Color.Red
         Me.txtAPDuration.HexLength = 0
-        Me.txtAPDuration.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric
+        Me.txtAPDuration.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtAPDuration.Location = New System.Drawing.Point(56, 175)
         Me.txtAPDuration.MaxLength = 5
         Me.txtAPDuration.MaxValue = 0
@@ -1661,7 +1661,7 @@ Partial Class deviceF
         Me.txtWaitTrsp2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtWaitTrsp2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtWaitTrsp2.HexLength = 0
-        Me.txtWaitTrsp2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me.txtWaitTrsp2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtWaitTrsp2.Location = New System.Drawing.Point(54, 129)
         Me.txtWaitTrsp2.MaxLength = 3
         Me.txtWaitTrsp2.MaxValue = 240
@@ -1726,7 +1726,7 @@ Partial Class deviceF
         Me.txtOfficeZE.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtOfficeZE.ErrorForeColor = System.Drawing.Color.Red
         Me.txtOfficeZE.HexLength = 0
-        Me.txtOfficeZE.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me.txtOfficeZE.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtOfficeZE.Location = New System.Drawing.Point(200, 34)
         Me.txtOfficeZE.MaxLength = 2
         Me.txtOfficeZE.MaxValue = 0
@@ -1800,7 +1800,7 @@ Partial Class deviceF
         Me._txtEdit_11.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_11.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_11, CType(11, Short))
-        Me._txtEdit_11.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_11.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_11.Location = New System.Drawing.Point(218, 204)
         Me._txtEdit_11.MaxLength = 3
         Me._txtEdit_11.MaxValue = 0
@@ -1823,7 +1823,7 @@ Partial Class deviceF
         Me._txtEdit_10.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_10.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_10, CType(10, Short))
-        Me._txtEdit_10.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_10.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_10.Location = New System.Drawing.Point(218, 184)
         Me._txtEdit_10.MaxLength = 3
         Me._txtEdit_10.MaxValue = 0
@@ -1846,7 +1846,7 @@ Partial Class deviceF
         Me._txtEdit_9.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_9.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_9, CType(9, Short))
-        Me._txtEdit_9.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_9.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_9.Location = New System.Drawing.Point(218, 164)
         Me._txtEdit_9.MaxLength = 3
         Me._txtEdit_9.MaxValue = 0
@@ -1869,7 +1869,7 @@ Partial Class deviceF
         Me._txtEdit_8.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_8.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_8, CType(8, Short))
-        Me._txtEdit_8.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_8.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_8.Location = New System.Drawing.Point(218, 144)
         Me._txtEdit_8.MaxLength = 3
         Me._txtEdit_8.MaxValue = 0
@@ -1953,7 +1953,7 @@ Partial Class deviceF
         Me._txtEdit_12.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_12.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_12, CType(12, Short))
-        Me._txtEdit_12.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_12.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_12.Location = New System.Drawing.Point(444, 144)
         Me._txtEdit_12.MaxLength = 2
         Me._txtEdit_12.MaxValue = 0
@@ -2072,7 +2072,7 @@ Partial Class deviceF
         Me._txtEdit_16.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_16.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_16, CType(16, Short))
-        Me._txtEdit_16.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_16.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_16.Location = New System.Drawing.Point(184, 112)
         Me._txtEdit_16.MaxLength = 15
         Me._txtEdit_16.MaxValue = 0
@@ -2096,7 +2096,7 @@ Partial Class deviceF
         Me._txtEdit_15.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_15.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_15, CType(15, Short))
-        Me._txtEdit_15.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_15.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_15.Location = New System.Drawing.Point(184, 90)
         Me._txtEdit_15.MaxLength = 15
         Me._txtEdit_15.MaxValue = 0
@@ -2120,7 +2120,7 @@ Partial Class deviceF
         Me._txtEdit_5.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_5.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_5, CType(5, Short))
-        Me._txtEdit_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_5.Location = New System.Drawing.Point(184, 46)
         Me._txtEdit_5.MaxLength = 64
         Me._txtEdit_5.MaxValue = 0
@@ -2143,7 +2143,7 @@ Partial Class deviceF
         Me._txtEdit_6.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_6.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_6, CType(6, Short))
-        Me._txtEdit_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_Numeric0
+        Me._txtEdit_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_6.Location = New System.Drawing.Point(184, 68)
         Me._txtEdit_6.MaxLength = 5
         Me._txtEdit_6.MaxValue = 0
@@ -2241,7 +2241,7 @@ Partial Class deviceF
         Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_0.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_0.Location = New System.Drawing.Point(168, 48)
         Me._txtEdit_0.MaxValue = 0
         Me._txtEdit_0.MinValue = 0
@@ -2264,7 +2264,7 @@ Partial Class deviceF
         Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_1.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_1.Location = New System.Drawing.Point(168, 72)
         Me._txtEdit_1.MaxLength = 60
         Me._txtEdit_1.MaxValue = 0
@@ -2287,7 +2287,7 @@ Partial Class deviceF
         Me._txtEdit_13.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_13.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_13, CType(13, Short))
-        Me._txtEdit_13.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_13.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_13.Location = New System.Drawing.Point(168, 120)
         Me._txtEdit_13.MaxLength = 60
         Me._txtEdit_13.MaxValue = 0
@@ -2311,7 +2311,7 @@ Partial Class deviceF
         Me._txtEdit_14.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_14.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_14, CType(14, Short))
-        Me._txtEdit_14.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_14.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_14.Location = New System.Drawing.Point(424, 124)
         Me._txtEdit_14.MaxLength = 60
         Me._txtEdit_14.MaxValue = 0
@@ -2337,7 +2337,7 @@ Partial Class deviceF
         Me._txtEdit_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_2.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_2, CType(2, Short))
-        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheck_None
+        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_2.Location = New System.Drawing.Point(168, 96)
         Me._txtEdit_2.MaxValue = 0
         Me._txtEdit_2.MinValue = 0

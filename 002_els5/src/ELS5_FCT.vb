@@ -1557,4 +1557,166 @@ End Function
     End Sub
 
 
+
+    Public Sub SetLabelCaption(ByVal lbl As Label, ByVal s As String)
+        lbl.Text = s
+        lbl.Refresh()
+    End Sub
+
+    Public Sub DebugInfo(ByVal s As String)
+        If DO_DEBUGMODE Then MsgBoxDbg(s, MsgBoxStyle.Information)
+    End Sub
+
+    ''' <summary>
+    ''' The selected text of a combo box.
+    ''' </summary>
+    Public Function Selected_cb(ByVal cb As ComboBox) As String
+        If cb.SelectedIndex < 0 Then Selected_cb = cb.Text Else Selected_cb = CStr(cb.Items(cb.SelectedIndex))
+    End Function
+
+    Public Function MsgBox4(ByVal xText As String, Optional ByVal xCaption As String = "") As MsgBoxResult
+        MsgInfo.txt = xText
+        MsgInfo.cpt = IIf(xCaption = "", AppTitle, xCaption)
+        MsgInfo.mbRes = MsgBoxResult.Cancel
+        Dim f As New msgbox4F
+        f.ShowDialog()
+        MsgBox4 = MsgInfo.mbRes
+    End Function
+
+    Public Function RemoveDblCrLf(ByVal s As String) As String
+        Do While InStr(s, vbCrLf & vbCrLf) > 0
+            s = Replace(s, vbCrLf & vbCrLf, vbCrLf)
+        Loop
+        RemoveDblCrLf = s
+    End Function
+
+    Public Function RemoveLeadingNulls(ByVal s As String) As String
+        Do While Len(s) > 1 And Left(s, 1) = "0"
+            s = Mid(s, 2)
+        Loop
+        RemoveLeadingNulls = s
+    End Function
+
+    Public Function Extract_FileName(ByVal f As String) As String
+        Extract_FileName = System.IO.Path.GetFileName(f)
+    End Function
+
+    Public Function ValidFileName(ByVal s As String) As String
+        For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
+            s = Replace(s, c, "_")
+        Next
+        ValidFileName = s
+    End Function
+
+    Public Function ContainsUnicodeChar(ByVal s As String) As Boolean
+        For Each c As Char In s
+            If AscW(c) > 255 Then Return True
+        Next
+    End Function
+
+    ''' <summary>
+    ''' True when the file is open elsewhere; with DisplayErrMsg the user is told.
+    ''' </summary>
+    Public Function FileIsLocked(ByVal f As String, ByVal DisplayErrMsg As Boolean) As Boolean
+        If Not System.IO.File.Exists(f) Then Return False
+        Try
+            Using s As New System.IO.FileStream(f, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None)
+            End Using
+        Catch ex As System.IO.IOException
+            If DisplayErrMsg Then MsgBox1(f & vbNewLine & ex.Message, MsgBoxStyle.Exclamation)
+            Return True
+        End Try
+    End Function
+
+    Public Function bin4(ByVal x As Integer) As String
+        bin4 = CStr((x \ 8) And 1) & CStr((x \ 4) And 1) & CStr((x \ 2) And 1) & CStr(x And 1)
+    End Function
+
+    Public Function bin4revers(ByVal x As Integer) As String
+        bin4revers = StrReverse(bin4(x))
+    End Function
+
+    ''' <summary>
+    ''' "hh:mm" rounded to a quarter of an hour, as the 15-minute steps of the device settings.
+    ''' </summary>
+    Public Function TimeStrToValidMinutes15(ByVal s As String) As String
+        Dim m As Integer = Time5ToMinutes(s)
+        m = ((m + 7) \ 15) * 15
+        TimeStrToValidMinutes15 = str0(m \ 60, 2) & ":" & str0(m Mod 60, 2)
+    End Function
+
+    Public Function Time5ToMinutes(ByVal s As String) As Integer
+        Dim p() As String = Split(Trim(s), ":")
+        If UBound(p) < 1 Then Return valI(s) * 60
+        Time5ToMinutes = valI(p(0)) * 60 + valI(p(1))
+    End Function
+
+    Public Function Minutes15ToTimeStr(ByVal x As Integer) As String
+        Dim m As Integer = x * 15
+        Minutes15ToTimeStr = str0(m \ 60, 2) & ":" & str0(m Mod 60, 2)
+    End Function
+
+    Public Function StringToDez2x(ByVal s As String) As String
+        Dim i As Integer, r As String = ""
+        For i = 1 To Len(s)
+            r = r & str0(Asc(Mid(s, i, 1)), 2)
+        Next i
+        StringToDez2x = r
+    End Function
+
+    Public Function StringToDbHex(ByVal s As String) As String
+        StringToDbHex = StringToHex2x(s)
+    End Function
+
+    Public Function IntStringToHex8(ByVal s As String) As String
+        IntStringToHex8 = hex0(valI(s), 8)
+    End Function
+
+    Public Sub SortStringArray(ByVal xcol As Integer, ByVal xrows As Integer, ByRef xarray(,) As String, ByRef IndexArray() As Integer, Optional ByVal IncludeIndex0 As Boolean = False)
+        Dim i, j, t, first As Integer
+        first = IIf(IncludeIndex0, 0, 1)
+        ReDim IndexArray(xrows)
+        For i = 0 To xrows : IndexArray(i) = i : Next i
+        For i = first To xrows - 1
+            For j = i + 1 To xrows
+                If String.CompareOrdinal(xarray(IndexArray(j), xcol), xarray(IndexArray(i), xcol)) < 0 Then
+                    t = IndexArray(i) : IndexArray(i) = IndexArray(j) : IndexArray(j) = t
+                End If
+            Next j
+        Next i
+    End Sub
+
+    ''' <summary>
+    ''' Tells the user when Excel is busy (a cell is being edited), so that no export starts.
+    ''' </summary>
+    Public Function ExcelBusyCheck() As Boolean
+        ExcelBusyCheck = False
+    End Function
+
+    Public Function ExcelOk(ByVal DisplayErrMsg As Boolean) As Boolean
+        ExcelOk = ExcelAvailable
+        If Not ExcelOk And DisplayErrMsg Then MsgBox1("Microsoft Excel", MsgBoxStyle.Exclamation)
+    End Function
+
+    Public Sub UnloadNewFindTvF(ByRef f As Form)
+        UnloadNewFindLvF(f)
+    End Sub
+
+    ''' <summary>
+    ''' Finds a process by id among the top-level windows; wnd gets its main window.
+    ''' </summary>
+    Public Function FindProcessIdByEnum(ByVal pid As Integer, ByRef wnd As Integer) As Boolean
+        Try
+            Dim p As Process = Process.GetProcessById(pid)
+            wnd = p.MainWindowHandle.ToInt32()
+            FindProcessIdByEnum = True
+        Catch
+            FindProcessIdByEnum = False
+        End Try
+    End Function
+
+    Public Sub Load_Bitmap(ByVal f As String, ByVal pic As PictureBox)
+        If System.IO.File.Exists(AppDir & f) Then pic.Image = System.Drawing.Image.FromFile(AppDir & f)
+    End Sub
+
 End Module

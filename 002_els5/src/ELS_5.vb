@@ -54,7 +54,13 @@ If IgnoreRet = -141 Then
     If SendWsqlExec("OPEN C1", ret, IgnoreRet, komt, "") = False Then bsy = False : Exit Function
     If komt = True Then ReadXRowsXFields = True : bsy = False : Exit Function
 Else
-    If SendWsqlExec("OPEN C1", ret, 0, komt, cmd) = False Then bsy = False : Exit Function
+    If IgnoreRetOpenCursor <> 0 Then
+        IgnoreOpenCursorDone = False
+        If SendWsqlExec("OPEN C1", ret, IgnoreRetOpenCursor, IgnoreOpenCursorDone, cmd) = False Then bsy = False : Exit Function
+        If IgnoreOpenCursorDone Then ReadXRowsXFields = True : bsy = False : Exit Function
+    ElseIf SendWsqlExec("OPEN C1", ret, 0, komt, cmd) = False Then
+        bsy = False : Exit Function
+    End If
 End If
 
 Dim ff As Int32, colcnt As Int32, i As Int32, reccnt As Int32, d() As String

@@ -254,7 +254,7 @@ Imports cyvilor
         Me._txtSNr_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_2.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_2, CType(2, Short))
-        Me._txtSNr_2.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtSNr_2.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtSNr_2.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_2.MaxLength = 0
         Me._txtSNr_2.MaxValue = 0
@@ -278,7 +278,7 @@ Imports cyvilor
         Me._txtTyp_2.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_2.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_2, CType(2, Short))
-        Me._txtTyp_2.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtTyp_2.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtTyp_2.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_2.MaxLength = 0
         Me._txtTyp_2.MaxValue = 0
@@ -303,7 +303,7 @@ Imports cyvilor
         Me._txtDesc_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtDesc_2.HexLength = 0
         Me.txtDesc.SetIndex(Me._txtDesc_2, CType(2, Short))
-        Me._txtDesc_2.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtDesc_2.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtDesc_2.Location = New System.Drawing.Point(180, 36)
         Me._txtDesc_2.MaxLength = 60
         Me._txtDesc_2.MaxValue = 0
@@ -326,7 +326,7 @@ Imports cyvilor
         Me._txtKBez_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtKBez_2.HexLength = 0
         Me.txtKBez.SetIndex(Me._txtKBez_2, CType(2, Short))
-        Me._txtKBez_2.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtKBez_2.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtKBez_2.Location = New System.Drawing.Point(180, 84)
         Me._txtKBez_2.MaxLength = 20
         Me._txtKBez_2.MaxValue = 0
@@ -493,7 +493,7 @@ Imports cyvilor
         Me._txtSNr_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_1.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_1, CType(1, Short))
-        Me._txtSNr_1.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtSNr_1.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtSNr_1.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_1.MaxLength = 0
         Me._txtSNr_1.MaxValue = 0
@@ -517,7 +517,7 @@ Imports cyvilor
         Me._txtTyp_1.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_1.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_1, CType(1, Short))
-        Me._txtTyp_1.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtTyp_1.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtTyp_1.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_1.MaxLength = 0
         Me._txtTyp_1.MaxValue = 0
@@ -542,7 +542,7 @@ Imports cyvilor
         Me._txtDesc_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtDesc_1.HexLength = 0
         Me.txtDesc.SetIndex(Me._txtDesc_1, CType(1, Short))
-        Me._txtDesc_1.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtDesc_1.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtDesc_1.Location = New System.Drawing.Point(180, 36)
         Me._txtDesc_1.MaxLength = 60
         Me._txtDesc_1.MaxValue = 0
@@ -565,7 +565,7 @@ Imports cyvilor
         Me._txtKBez_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtKBez_1.HexLength = 0
         Me.txtKBez.SetIndex(Me._txtKBez_1, CType(1, Short))
-        Me._txtKBez_1.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtKBez_1.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtKBez_1.Location = New System.Drawing.Point(180, 84)
         Me._txtKBez_1.MaxLength = 20
         Me._txtKBez_1.MaxValue = 0
@@ -775,7 +775,7 @@ Imports cyvilor
         Me._txtSNr_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_0.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_0, CType(0, Short))
-        Me._txtSNr_0.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtSNr_0.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtSNr_0.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_0.MaxLength = 0
         Me._txtSNr_0.MaxValue = 0
@@ -799,7 +799,7 @@ Imports cyvilor
         Me._txtTyp_0.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_0.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_0, CType(0, Short))
-        Me._txtTyp_0.KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+        Me._txtTyp_0.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         Me._txtTyp_0.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_0.MaxLength = 0
         Me._txtTyp_0.MaxValue = 0
@@ -824,7 +824,7 @@ Imports cyvilor
         Me._txtDesc_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtDesc_0.HexLength = 0
         Me.txtDesc.SetIndex(Me._txtDesc_0, CType(0, Short))
-        Me._txtDesc_0.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtDesc_0.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtDesc_0.Location = New System.Drawing.Point(180, 36)
         Me._txtDesc_0.MaxLength = 60
         Me._txtDesc_0.MaxValue = 0
@@ -847,7 +847,7 @@ Imports cyvilor
         Me._txtKBez_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtKBez_0.HexLength = 0
         Me.txtKBez.SetIndex(Me._txtKBez_0, CType(0, Short))
-        Me._txtKBez_0.KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+        Me._txtKBez_0.KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
         Me._txtKBez_0.Location = New System.Drawing.Point(180, 84)
         Me._txtKBez_0.MaxLength = 20
         Me._txtKBez_0.MaxValue = 0

@@ -873,16 +873,16 @@ Friend Class conf_leF
             ' With EXTERN_KOMGEH the short label becomes three alphanumeric characters, overriding
             ' the designer's 20-character free text.
             If EXTERN_KOMGEH Then
-                CType(txtKBez(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.check_AlphaNum
+                CType(txtKBez(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.kcAlpha
                 txtKBez(I).MaxLength = 3
             Else
-                CType(txtKBez(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.check_NoCheck
+                CType(txtKBez(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.kcNone
                 txtKBez(I).MaxLength = 20
             End If
 
             txtSNr(I).MaxLength = 8
             CType(txtSNr(I), cyvilor.ctrl_txt).HexLength = 8
-            CType(txtSNr(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.check_HexNr
+            CType(txtSNr(I), cyvilor.ctrl_txt).KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
             Dim KomGeh_Vis As Boolean = (KOMGEH Or DeviceKomGeh)
 
             lblKomGeh(I).Visible = KomGeh_Vis

@@ -193,7 +193,7 @@ Partial Class conf_lemfF
         Me._txtSNr_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_2.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_2, CType(2, Short))
-        Me._txtSNr_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtSNr_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtSNr_2.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_2.MaxLength = 0
         Me._txtSNr_2.MaxValue = 0
@@ -217,7 +217,7 @@ Partial Class conf_lemfF
         Me._txtTyp_2.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_2.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_2, CType(2, Short))
-        Me._txtTyp_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtTyp_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtTyp_2.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_2.MaxLength = 0
         Me._txtTyp_2.MaxValue = 0
@@ -432,7 +432,7 @@ Partial Class conf_lemfF
         Me._txtSNr_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_1.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_1, CType(1, Short))
-        Me._txtSNr_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtSNr_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtSNr_1.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_1.MaxLength = 0
         Me._txtSNr_1.MaxValue = 0
@@ -456,7 +456,7 @@ Partial Class conf_lemfF
         Me._txtTyp_1.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_1.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_1, CType(1, Short))
-        Me._txtTyp_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtTyp_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtTyp_1.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_1.MaxLength = 0
         Me._txtTyp_1.MaxValue = 0
@@ -714,7 +714,7 @@ Partial Class conf_lemfF
         Me._txtSNr_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtSNr_0.HexLength = 8
         Me.txtSNr.SetIndex(Me._txtSNr_0, CType(0, Short))
-        Me._txtSNr_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtSNr_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtSNr_0.Location = New System.Drawing.Point(206, 60)
         Me._txtSNr_0.MaxLength = 0
         Me._txtSNr_0.MaxValue = 0
@@ -738,7 +738,7 @@ Partial Class conf_lemfF
         Me._txtTyp_0.ForeColor = System.Drawing.SystemColors.WindowText
         Me._txtTyp_0.HexLength = 2
         Me.txtTyp.SetIndex(Me._txtTyp_0, CType(0, Short))
-        Me._txtTyp_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+        Me._txtTyp_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtTyp_0.Location = New System.Drawing.Point(180, 60)
         Me._txtTyp_0.MaxLength = 0
         Me._txtTyp_0.MaxValue = 0

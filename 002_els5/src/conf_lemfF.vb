@@ -677,7 +677,7 @@ Show_End:
             lblKomGeh(LeserIdx).Text = LG(227) & " :"
             ' With EXTERN_KOMGEH the short name is a number of up to three digits.
             If EXTERN_KOMGEH Then
-                CType(txtKBez(LeserIdx), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNum
+                CType(txtKBez(LeserIdx), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
                 txtKBez(LeserIdx).MaxLength = 3
             Else
                 CType(txtKBez(LeserIdx), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
@@ -685,7 +685,7 @@ Show_End:
             End If
             txtSNr(LeserIdx).MaxLength = 8
             CType(txtSNr(LeserIdx), cyvilor.ctrl_txt).HexLength = 8
-            CType(txtSNr(LeserIdx), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcASCII
+            CType(txtSNr(LeserIdx), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
             MitKomGeh = (KOMGEH Or DeviceKomGeh)
             lblKomGeh(LeserIdx).Visible = MitKomGeh
             cbKomGeh(LeserIdx).Visible = MitKomGeh

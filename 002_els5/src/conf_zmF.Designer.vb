@@ -101,7 +101,7 @@ Partial Class conf_zmF
 		Me._txt_0.ForeColor = System.Drawing.SystemColors.WindowText
 		Me._txt_0.HexLength = 0
 		Me.txt.SetIndex(Me._txt_0, CType(0, Short))
-		Me._txt_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.No_CheckAll
+		Me._txt_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txt_0.Location = New System.Drawing.Point(132, 40)
 		Me._txt_0.MaxLength = 60
 		Me._txt_0.MaxValue = 0

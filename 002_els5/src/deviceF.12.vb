@@ -872,11 +872,11 @@ Partial Friend Class deviceF
         ' With external picking devices, the reader number accepts up to 3 digits only. A stored
         ' non-numeric value is shown empty.
         If ELS_5.EXTERN_KOMGEH And Not (deviceX.IsZuoDevice Or IsButlerReader Or IsAcmReader Or IsAcmMFReader) Then
-            CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.nkNumber
+            CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
             txtEdit(7).MaxLength = 3
             If IsNumeric(drBACKUP(5)) Then txtEdit(7).Text = drBACKUP(5) Else txtEdit(7).Text = ""
         Else
-            CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.nkNone
+            CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
             txtEdit(7).MaxLength = DXI4_IDX
             txtEdit(7).Text = drBACKUP(5)
         End If
@@ -1790,7 +1790,7 @@ Partial Friend Class deviceF
                     txtEdit(2).MaxLength = 8
                     CType(txtEdit(2), cyvilor.ctrl_txt).HexLength = 8
                     txtEdit(2).Text = drBACKUP(4)
-                    CType(txtEdit(2), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.nkHex
+                    CType(txtEdit(2), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
                 End If
             End If
         End If

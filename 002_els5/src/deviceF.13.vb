@@ -480,7 +480,7 @@ Partial Friend Class deviceF
             txtEdit(2).TabStop = False
             txtEdit(2).MaxLength = 0
             txtEdit(2).HexLength = 0
-            txtEdit(2).KeyCheck = ctrl_txt.KeyCheckEnum.Hex
+            txtEdit(2).KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         End If
         ar = Nothing
         OemReadTrsMsgDone = False

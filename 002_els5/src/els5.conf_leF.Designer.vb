@@ -127,7 +127,7 @@
 		Me.txtSNr.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtSNr.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtSNr.HexLength = 8
-		Me.txtSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckHex
+		Me.txtSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
 		Me.txtSNr.Location = New System.Drawing.Point(206, 60)
 		Me.txtSNr.MaxLength = 8
 		Me.txtSNr.MaxValue = 0
@@ -146,7 +146,7 @@
 		Me.txtTyp.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtTyp.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtTyp.HexLength = 2
-		Me.txtTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckHex
+		Me.txtTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
 		Me.txtTyp.Location = New System.Drawing.Point(180, 60)
 		Me.txtTyp.MaxLength = 2
 		Me.txtTyp.MaxValue = 0
@@ -165,7 +165,7 @@
 		Me.txtDesc.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtDesc.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtDesc.HexLength = 0
-		Me.txtDesc.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckAll
+		Me.txtDesc.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me.txtDesc.Location = New System.Drawing.Point(180, 36)
 		Me.txtDesc.MaxLength = 60
 		Me.txtDesc.MaxValue = 0
@@ -184,7 +184,7 @@
 		Me.txtKBez.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtKBez.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtKBez.HexLength = 0
-		Me.txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckAll
+		Me.txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me.txtKBez.Location = New System.Drawing.Point(180, 84)
 		Me.txtKBez.MaxLength = 20
 		Me.txtKBez.MaxValue = 0

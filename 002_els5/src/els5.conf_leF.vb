@@ -429,11 +429,11 @@ Friend Class conf_le2F
         ' up to 20 characters of any kind, the same limit as the designer default.
         If EXTERN_KOMGEH Then
             'UPGRADE_WARNING: Untergeordneten Typ von hwnd berücksichtigen, um ein Standardmember auflösen zu können. Klicken Sie hier für weitere Informationen: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="C1BBD98D-99C3-47CE-9303-A2ABF3BB6ADB"'
-            txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckNum
+            txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
             txtKBez.MaxLength = 3
         Else
             'UPGRADE_WARNING: Untergeordneten Typ von hwnd berücksichtigen, um ein Standardmember auflösen zu können. Klicken Sie hier für weitere Informationen: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="C1BBD98D-99C3-47CE-9303-A2ABF3BB6ADB"'
-            txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.vbKeyCheckAll
+            txtKBez.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
             txtKBez.MaxLength = 20
         End If
 

@@ -128,7 +128,7 @@ Partial Class ferienF
         Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_1.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcString
+        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_1.Location = New System.Drawing.Point(168, 70)
         Me._txtEdit_1.MaxLength = 10
         Me._txtEdit_1.MaxValue = 0
@@ -151,7 +151,7 @@ Partial Class ferienF
         Me._txtEdit_3.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_3.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_3, CType(3, Short))
-        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcAny
+        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_3.Location = New System.Drawing.Point(168, 118)
         Me._txtEdit_3.MaxLength = 60
         Me._txtEdit_3.MaxValue = 0
@@ -175,7 +175,7 @@ Partial Class ferienF
         Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_0.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcAny
+        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_0.Location = New System.Drawing.Point(168, 46)
         Me._txtEdit_0.MaxValue = 0
         Me._txtEdit_0.MinValue = 0
@@ -210,7 +210,7 @@ Partial Class ferienF
         Me._txtEdit_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_2.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_2, CType(2, Short))
-        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcString
+        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_2.Location = New System.Drawing.Point(168, 94)
         Me._txtEdit_2.MaxLength = 10
         Me._txtEdit_2.MaxValue = 0

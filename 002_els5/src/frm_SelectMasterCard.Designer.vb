@@ -86,7 +86,7 @@ Partial Class frm_SelectMasterCard
         Me.txtMasterCard.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtMasterCard.ErrorForeColor = System.Drawing.Color.Red
         Me.txtMasterCard.HexLength = 0
-        Me.txtMasterCard.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.txtKeyCheckNone
+        Me.txtMasterCard.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtMasterCard.Location = New System.Drawing.Point(110, 89)
         Me.txtMasterCard.MaxLength = 20
         Me.txtMasterCard.MaxValue = 0

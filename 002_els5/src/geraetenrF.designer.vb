@@ -129,7 +129,7 @@ Partial Class geraetenrF
         Me.txtDeviceSNr.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDeviceSNr.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtDeviceSNr.HexLength = 0
-        Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheckHexNr
+        Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
         Me.txtDeviceSNr.Location = New System.Drawing.Point(246, 77)
         Me.txtDeviceSNr.MaxLength = 8
         Me.txtDeviceSNr.MaxValue = 0

@@ -543,11 +543,11 @@ Friend Class geraetenrF
         If _DeviceTyp = "18" Then
             Me.txtDeviceSNr.MaxLength = 3
             Me.txtDeviceSNr.HexLength = 0
-            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheckNr
+            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Else
             Me.txtDeviceSNr.MaxLength = 8
             Me.txtDeviceSNr.HexLength = 8
-            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheckHexNr
+            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
         End If
         '
         Select Case _DeviceTyp

@@ -100,7 +100,7 @@ Partial Class gruppeF
         Me._txtEdit_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_2.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_2, CType(2, Short))
-        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KCE_LETTERNUMBER
+        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcAlpha
         Me._txtEdit_2.Location = New System.Drawing.Point(304, 96)
         Me._txtEdit_2.MaxLength = 20
         Me._txtEdit_2.MaxValue = 0
@@ -228,7 +228,7 @@ Partial Class gruppeF
         Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_0.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KCE_LETTERNUMBER
+        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcAlpha
         Me._txtEdit_0.Location = New System.Drawing.Point(304, 48)
         Me._txtEdit_0.MaxValue = 0
         Me._txtEdit_0.MinValue = 0
@@ -251,7 +251,7 @@ Partial Class gruppeF
         Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_1.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KCE_LETTERNUMBER
+        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcAlpha
         Me._txtEdit_1.Location = New System.Drawing.Point(304, 72)
         Me._txtEdit_1.MaxLength = 60
         Me._txtEdit_1.MaxValue = 0

@@ -70,7 +70,7 @@ Partial Class ipdataF
         Me.txtIPAddr.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtIPAddr.ErrorForeColor = System.Drawing.Color.Red
         Me.txtIPAddr.HexLength = 0
-        Me.txtIPAddr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kc_All_Keys
+        Me.txtIPAddr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtIPAddr.Location = New System.Drawing.Point(152, 20)
         Me.txtIPAddr.MaxLength = 64
         Me.txtIPAddr.MaxValue = 0
@@ -92,7 +92,7 @@ Partial Class ipdataF
         Me.txtIPMask.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtIPMask.ErrorForeColor = System.Drawing.Color.Red
         Me.txtIPMask.HexLength = 0
-        Me.txtIPMask.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kc_All_Keys
+        Me.txtIPMask.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtIPMask.Location = New System.Drawing.Point(152, 42)
         Me.txtIPMask.MaxLength = 15
         Me.txtIPMask.MaxValue = 0
@@ -114,7 +114,7 @@ Partial Class ipdataF
         Me.txtGateway.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtGateway.ErrorForeColor = System.Drawing.Color.Red
         Me.txtGateway.HexLength = 0
-        Me.txtGateway.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kc_All_Keys
+        Me.txtGateway.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtGateway.Location = New System.Drawing.Point(152, 64)
         Me.txtGateway.MaxLength = 15
         Me.txtGateway.MaxValue = 0

@@ -105,7 +105,7 @@
 		Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtEdit_1.HexLength = 0
 		Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-		Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.DEFAULT
+		Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtEdit_1.Location = New System.Drawing.Point(168, 70)
 		Me._txtEdit_1.MaxLength = 60
 		Me._txtEdit_1.MaxValue = 0
@@ -127,7 +127,7 @@
 		Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtEdit_0.HexLength = 0
 		Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-		Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.DEFAULT
+		Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtEdit_0.Location = New System.Drawing.Point(168, 46)
 		Me._txtEdit_0.MaxValue = 0
 		Me._txtEdit_0.MinValue = 0

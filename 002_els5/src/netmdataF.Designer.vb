@@ -88,7 +88,7 @@ Partial Class netmdataF
         Me.txtSolnoRioTyp.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtSolnoRioTyp.ErrorForeColor = System.Drawing.Color.Red
         Me.txtSolnoRioTyp.HexLength = 2
-        Me.txtSolnoRioTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.NumericOnly
+        Me.txtSolnoRioTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtSolnoRioTyp.Location = New System.Drawing.Point(150, 60)
         Me.txtSolnoRioTyp.MaxLength = 2
         Me.txtSolnoRioTyp.MaxValue = 0
@@ -113,7 +113,7 @@ Partial Class netmdataF
         Me.txtNetMSNr.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtNetMSNr.ErrorForeColor = System.Drawing.Color.Red
         Me.txtNetMSNr.HexLength = 8
-        Me.txtNetMSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.NumericOnly
+        Me.txtNetMSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtNetMSNr.Location = New System.Drawing.Point(178, 60)
         Me.txtNetMSNr.MaxLength = 8
         Me.txtNetMSNr.MaxValue = 0

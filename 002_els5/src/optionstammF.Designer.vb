@@ -173,7 +173,7 @@ Partial Class optionstammF
         Me.txtTimeVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtTimeVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtTimeVon.HexLength = 0
-        Me.txtTimeVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckNone
+        Me.txtTimeVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtTimeVon.Location = New System.Drawing.Point(104, 293)
         Me.txtTimeVon.MaxValue = 0
         Me.txtTimeVon.MinValue = 0
@@ -194,7 +194,7 @@ Partial Class optionstammF
         Me.txtDateVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDateVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDateVon.HexLength = 0
-        Me.txtDateVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckNone
+        Me.txtDateVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtDateVon.Location = New System.Drawing.Point(38, 293)
         Me.txtDateVon.MaxValue = 0
         Me.txtDateVon.MinValue = 0
@@ -215,7 +215,7 @@ Partial Class optionstammF
         Me.txtTimeBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtTimeBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtTimeBis.HexLength = 0
-        Me.txtTimeBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckNone
+        Me.txtTimeBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtTimeBis.Location = New System.Drawing.Point(226, 293)
         Me.txtTimeBis.MaxValue = 0
         Me.txtTimeBis.MinValue = 0
@@ -236,7 +236,7 @@ Partial Class optionstammF
         Me.txtDateBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDateBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDateBis.HexLength = 0
-        Me.txtDateBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckNone
+        Me.txtDateBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtDateBis.Location = New System.Drawing.Point(160, 293)
         Me.txtDateBis.MaxValue = 0
         Me.txtDateBis.MinValue = 0
@@ -391,7 +391,7 @@ Partial Class optionstammF
         Me.txtEdit.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtEdit.ErrorForeColor = System.Drawing.Color.Red
         Me.txtEdit.HexLength = 0
-        Me.txtEdit.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckNone
+        Me.txtEdit.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtEdit.Location = New System.Drawing.Point(38, 283)
         Me.txtEdit.MaxValue = 0
         Me.txtEdit.MinValue = 0

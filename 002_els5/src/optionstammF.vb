@@ -862,22 +862,22 @@ ExitFunction:
             '
             txtDateVon.Top = txtEdit.Top
             txtDateVon.MaxLength = 10
-            txtDateVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckDate
+            txtDateVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
             txtDateVon.Text = ""
             '
             txtTimeVon.Top = txtEdit.Top
             txtTimeVon.MaxLength = 5
-            txtTimeVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckTime
+            txtTimeVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
             txtTimeVon.Text = ""
             '
             lblTR3.Top = txtEdit.Top
             txtDateBis.Top = txtEdit.Top
             txtDateBis.MaxLength = 10
-            txtDateBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckDate
+            txtDateBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
             txtDateBis.Text = DateDbToGr(DateToDB())
             txtTimeBis.Top = txtEdit.Top
             txtTimeBis.MaxLength = 5
-            txtTimeBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TextCheckTime
+            txtTimeBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
             txtTimeBis.Text = GetSetting(AppTitle, "Settings", GU_BIS_ZEIT, "23:50")
             '
             llMaxGU.Text = LG(1801)

@@ -114,7 +114,7 @@
 		Me.txtZeitBis.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtZeitBis.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtZeitBis.HexLength = 0
-		Me.txtZeitBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyTimeSek
+		Me.txtZeitBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
 		Me.txtZeitBis.Location = New System.Drawing.Point(338, 50)
 		Me.txtZeitBis.MaxLength = 5
 		Me.txtZeitBis.MaxValue = 0
@@ -136,7 +136,7 @@
 		Me.txtDatumBis.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtDatumBis.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtDatumBis.HexLength = 0
-		Me.txtDatumBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyDate
+		Me.txtDatumBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
 		Me.txtDatumBis.Location = New System.Drawing.Point(272, 50)
 		Me.txtDatumBis.MaxLength = 10
 		Me.txtDatumBis.MaxValue = 0
@@ -158,7 +158,7 @@
 		Me.txtZeitVon.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtZeitVon.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtZeitVon.HexLength = 0
-		Me.txtZeitVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyTimeSek
+		Me.txtZeitVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
 		Me.txtZeitVon.Location = New System.Drawing.Point(206, 50)
 		Me.txtZeitVon.MaxLength = 5
 		Me.txtZeitVon.MaxValue = 0
@@ -180,7 +180,7 @@
 		Me.txtDatumVon.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtDatumVon.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtDatumVon.HexLength = 0
-		Me.txtDatumVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyDate
+		Me.txtDatumVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
 		Me.txtDatumVon.Location = New System.Drawing.Point(140, 50)
 		Me.txtDatumVon.MaxLength = 10
 		Me.txtDatumVon.MaxValue = 0

@@ -328,7 +328,7 @@ Partial Class searchF
         Me.txtZeitBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtZeitBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtZeitBis.HexLength = 0
-        Me.txtZeitBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TimeHM_Key
+        Me.txtZeitBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtZeitBis.Location = New System.Drawing.Point(350, 46)
         Me.txtZeitBis.MaxLength = 5
         Me.txtZeitBis.MaxValue = 0
@@ -350,7 +350,7 @@ Partial Class searchF
         Me.txtDatumBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDatumBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDatumBis.HexLength = 0
-        Me.txtDatumBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Date_Key
+        Me.txtDatumBis.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
         Me.txtDatumBis.Location = New System.Drawing.Point(284, 46)
         Me.txtDatumBis.MaxLength = 10
         Me.txtDatumBis.MaxValue = 0
@@ -372,7 +372,7 @@ Partial Class searchF
         Me.txtZeitVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtZeitVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtZeitVon.HexLength = 0
-        Me.txtZeitVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.TimeHM_Key
+        Me.txtZeitVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtZeitVon.Location = New System.Drawing.Point(218, 46)
         Me.txtZeitVon.MaxLength = 5
         Me.txtZeitVon.MaxValue = 0
@@ -394,7 +394,7 @@ Partial Class searchF
         Me.txtDatumVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDatumVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDatumVon.HexLength = 0
-        Me.txtDatumVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Date_Key
+        Me.txtDatumVon.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
         Me.txtDatumVon.Location = New System.Drawing.Point(152, 46)
         Me.txtDatumVon.MaxLength = 10
         Me.txtDatumVon.MaxValue = 0

@@ -209,7 +209,7 @@ Partial Class searchdeviceF
         Me.txtSearch.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtSearch.ErrorForeColor = System.Drawing.Color.Red
         Me.txtSearch.HexLength = 0
-        Me.txtSearch.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.NoCheck
+        Me.txtSearch.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtSearch.Location = New System.Drawing.Point(318, 36)
         Me.txtSearch.MaxValue = 0
         Me.txtSearch.MinValue = 0

@@ -197,7 +197,7 @@ Partial Friend Class stammF
         ' is not numeric is shown as empty rather than rejected.
         If EXTERN_KOMGEH Then
             txtEdit(6).MaxLength = 6
-            CType(txtEdit(6), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.NumericInput
+            CType(txtEdit(6), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
             If IsNumeric(ar(7)) Then
                 txtEdit(6).Text = ar(7)
             Else
@@ -205,7 +205,7 @@ Partial Friend Class stammF
             End If
         Else
             txtEdit(6).MaxLength = 20
-            CType(txtEdit(6), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.StringInput
+            CType(txtEdit(6), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
             txtEdit(6).Text = ar(7)
         End If
 

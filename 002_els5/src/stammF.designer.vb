@@ -175,7 +175,7 @@ Partial Friend Class stammF
         Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_1.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_1.Location = New System.Drawing.Point(216, 70)
         Me._txtEdit_1.MaxLength = 40
         Me._txtEdit_1.MaxValue = 0
@@ -198,7 +198,7 @@ Partial Friend Class stammF
         Me._txtEdit_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_2.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_2, CType(2, Short))
-        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_2.Location = New System.Drawing.Point(350, 70)
         Me._txtEdit_2.MaxLength = 40
         Me._txtEdit_2.MaxValue = 0
@@ -221,7 +221,7 @@ Partial Friend Class stammF
         Me._txtEdit_3.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_3.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_3, CType(3, Short))
-        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_3.Location = New System.Drawing.Point(216, 92)
         Me._txtEdit_3.MaxLength = 40
         Me._txtEdit_3.MaxValue = 0
@@ -244,7 +244,7 @@ Partial Friend Class stammF
         Me._txtEdit_5.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_5.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_5, CType(5, Short))
-        Me._txtEdit_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_5.Location = New System.Drawing.Point(216, 136)
         Me._txtEdit_5.MaxValue = 0
         Me._txtEdit_5.MinValue = 0
@@ -280,7 +280,7 @@ Partial Friend Class stammF
         Me._txtEdit_4.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_4.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_4, CType(4, Short))
-        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_4.Location = New System.Drawing.Point(216, 114)
         Me._txtEdit_4.MaxValue = 0
         Me._txtEdit_4.MinValue = 0
@@ -412,7 +412,7 @@ Partial Friend Class stammF
         Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_0.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_0.Location = New System.Drawing.Point(216, 46)
         Me._txtEdit_0.MaxValue = 0
         Me._txtEdit_0.MinValue = 0
@@ -530,7 +530,7 @@ Partial Friend Class stammF
         Me._txtEdit_11.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_11.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_11, CType(11, Short))
-        Me._txtEdit_11.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ZAHLSigned
+        Me._txtEdit_11.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcArray
         Me._txtEdit_11.Location = New System.Drawing.Point(372, 122)
         Me._txtEdit_11.MaxLength = 5
         Me._txtEdit_11.MaxValue = 0
@@ -568,7 +568,7 @@ Partial Friend Class stammF
         Me._txtEdit_10.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_10.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_10, CType(10, Short))
-        Me._txtEdit_10.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ZAHLUnsigned
+        Me._txtEdit_10.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_10.Location = New System.Drawing.Point(306, 122)
         Me._txtEdit_10.MaxLength = 10
         Me._txtEdit_10.MaxValue = 0
@@ -591,7 +591,7 @@ Partial Friend Class stammF
         Me._txtEdit_9.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_9.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_9, CType(9, Short))
-        Me._txtEdit_9.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ZAHLSigned
+        Me._txtEdit_9.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcArray
         Me._txtEdit_9.Location = New System.Drawing.Point(240, 122)
         Me._txtEdit_9.MaxLength = 5
         Me._txtEdit_9.MaxValue = 0
@@ -614,7 +614,7 @@ Partial Friend Class stammF
         Me._txtEdit_8.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_8.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_8, CType(8, Short))
-        Me._txtEdit_8.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ZAHLUnsigned
+        Me._txtEdit_8.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me._txtEdit_8.Location = New System.Drawing.Point(174, 122)
         Me._txtEdit_8.MaxLength = 10
         Me._txtEdit_8.MaxValue = 0
@@ -798,7 +798,7 @@ Partial Friend Class stammF
         Me._txtEdit_7.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_7.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_7, CType(7, Short))
-        Me._txtEdit_7.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_7.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_7.Location = New System.Drawing.Point(174, 34)
         Me._txtEdit_7.MaxValue = 0
         Me._txtEdit_7.MinValue = 0
@@ -834,7 +834,7 @@ Partial Friend Class stammF
         Me._txtEdit_6.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_6.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_6, CType(6, Short))
-        Me._txtEdit_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.None
+        Me._txtEdit_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_6.Location = New System.Drawing.Point(174, 12)
         Me._txtEdit_6.MaxLength = 20
         Me._txtEdit_6.MaxValue = 0

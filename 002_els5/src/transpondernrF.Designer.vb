@@ -80,7 +80,7 @@ Partial Class transpondernrF
         Me.txtTrspSNr.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtTrspSNr.ErrorForeColor = System.Drawing.Color.Red
         Me.txtTrspSNr.HexLength = 0
-        Me.txtTrspSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.no_check
+        Me.txtTrspSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtTrspSNr.Location = New System.Drawing.Point(232, 69)
         Me.txtTrspSNr.MaxLength = 8
         Me.txtTrspSNr.MaxValue = 0
@@ -102,7 +102,7 @@ Partial Class transpondernrF
         Me.txtTrspTyp.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtTrspTyp.ErrorForeColor = System.Drawing.Color.Red
         Me.txtTrspTyp.HexLength = 0
-        Me.txtTrspTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.no_check
+        Me.txtTrspTyp.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtTrspTyp.Location = New System.Drawing.Point(200, 69)
         Me.txtTrspTyp.MaxValue = 0
         Me.txtTrspTyp.MinValue = 0

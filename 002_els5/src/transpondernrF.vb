@@ -139,20 +139,20 @@ Friend Class transpondernrF
         If TransponderTyp = "0A" Then
             txtTrspSNr.MaxLength = 4
             txtTrspSNr.HexLength = 4
-            txtTrspSNr.KeyCheck = KC_Hex
+            txtTrspSNr.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         ElseIf PtgDeisterTrsp Then
             txtTrspSNr.MaxLength = 5
             txtTrspSNr.HexLength = 0
-            txtTrspSNr.KeyCheck = KC_dec
+            txtTrspSNr.KeyCheck = ctrl_txt.KeyCheckEnum.kcInteger
         ElseIf MifareTrsp Then
             txtTrspSNr.MaxLength = 14
             txtTrspSNr.HexLength = 0
-            txtTrspSNr.KeyCheck = KC_dec_hyphen
+            txtTrspSNr.KeyCheck = ctrl_txt.KeyCheckEnum.kcArray
             txtTrspSNr.Width = 120
         Else
             txtTrspSNr.MaxLength = 8
             txtTrspSNr.HexLength = 8
-            txtTrspSNr.KeyCheck = KC_Hex
+            txtTrspSNr.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         End If
 
         If PtgDeisterTrsp Then

@@ -111,7 +111,7 @@ Partial Friend Class upgradeF
 		Me._txtUpg_0.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtUpg_0.HexLength = 0
 		Me.txtUpg.SetIndex(Me._txtUpg_0, CType(0, Short))
-		Me._txtUpg_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KC_ALL
+		Me._txtUpg_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtUpg_0.Location = New System.Drawing.Point(140, 76)
 		Me._txtUpg_0.MaxLength = 30
 		Me._txtUpg_0.MaxValue = 0
@@ -135,7 +135,7 @@ Partial Friend Class upgradeF
 		Me._txtUpg_1.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtUpg_1.HexLength = 0
 		Me.txtUpg.SetIndex(Me._txtUpg_1, CType(1, Short))
-		Me._txtUpg_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KC_ALL
+		Me._txtUpg_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtUpg_1.Location = New System.Drawing.Point(140, 96)
 		Me._txtUpg_1.MaxLength = 60
 		Me._txtUpg_1.MaxValue = 0

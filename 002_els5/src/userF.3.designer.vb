@@ -173,7 +173,7 @@ Partial Friend Class userF
         Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_1.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ISALL
+        Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_1.Location = New System.Drawing.Point(228, 69)
         Me._txtEdit_1.MaxLength = 64
         Me._txtEdit_1.MaxValue = 0
@@ -197,7 +197,7 @@ Partial Friend Class userF
         Me._txtEdit_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_2.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_2, CType(2, Short))
-        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ISALL
+        Me._txtEdit_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_2.Location = New System.Drawing.Point(228, 91)
         Me._txtEdit_2.MaxLength = 256
         Me._txtEdit_2.MaxValue = 0
@@ -221,7 +221,7 @@ Partial Friend Class userF
         Me._txtEdit_3.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me._txtEdit_3.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_3, CType(3, Short))
-        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ISALL
+        Me._txtEdit_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_3.Location = New System.Drawing.Point(228, 113)
         Me._txtEdit_3.MaxValue = 0
         Me._txtEdit_3.MinValue = 0
@@ -247,7 +247,7 @@ Partial Friend Class userF
         Me._txtEdit_4.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me._txtEdit_4.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_4, CType(4, Short))
-        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ISALL
+        Me._txtEdit_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_4.Location = New System.Drawing.Point(228, 135)
         Me._txtEdit_4.MaxValue = 0
         Me._txtEdit_4.MinValue = 0
@@ -285,7 +285,7 @@ Partial Friend Class userF
         Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtEdit_0.HexLength = 0
         Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.ISALL
+        Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtEdit_0.Location = New System.Drawing.Point(228, 47)
         Me._txtEdit_0.MaxValue = 0
         Me._txtEdit_0.MinValue = 0

@@ -235,7 +235,7 @@ Partial Class validconfig2F
         Me.txtDays0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays0.HexLength = 0
-        Me.txtDays0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtDays0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays0.Location = New System.Drawing.Point(188, 110)
         Me.txtDays0.MaxLength = 3
         Me.txtDays0.MaxValue = 0
@@ -292,7 +292,7 @@ Partial Class validconfig2F
         Me.txtHours0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours0.HexLength = 0
-        Me.txtHours0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtHours0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours0.Location = New System.Drawing.Point(188, 86)
         Me.txtHours0.MaxLength = 3
         Me.txtHours0.MaxValue = 0
@@ -325,7 +325,7 @@ Partial Class validconfig2F
         Me.txtHhmm0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm0.HexLength = 0
-        Me.txtHhmm0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm0.Location = New System.Drawing.Point(188, 64)
         Me.txtHhmm0.MaxLength = 5
         Me.txtHhmm0.MaxValue = 0
@@ -424,7 +424,7 @@ Partial Class validconfig2F
         Me.txtDays1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays1.HexLength = 0
-        Me.txtDays1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtDays1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays1.Location = New System.Drawing.Point(190, 110)
         Me.txtDays1.MaxLength = 3
         Me.txtDays1.MaxValue = 0
@@ -481,7 +481,7 @@ Partial Class validconfig2F
         Me.txtHours1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours1.HexLength = 0
-        Me.txtHours1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtHours1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours1.Location = New System.Drawing.Point(190, 86)
         Me.txtHours1.MaxLength = 3
         Me.txtHours1.MaxValue = 0
@@ -514,7 +514,7 @@ Partial Class validconfig2F
         Me.txtHhmm1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm1.HexLength = 0
-        Me.txtHhmm1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm1.Location = New System.Drawing.Point(190, 64)
         Me.txtHhmm1.MaxLength = 5
         Me.txtHhmm1.MaxValue = 0
@@ -612,7 +612,7 @@ Partial Class validconfig2F
         Me.txtDays2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays2.HexLength = 0
-        Me.txtDays2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtDays2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays2.Location = New System.Drawing.Point(192, 110)
         Me.txtDays2.MaxLength = 3
         Me.txtDays2.MaxValue = 0
@@ -669,7 +669,7 @@ Partial Class validconfig2F
         Me.txtHours2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours2.HexLength = 0
-        Me.txtHours2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtHours2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours2.Location = New System.Drawing.Point(192, 86)
         Me.txtHours2.MaxLength = 3
         Me.txtHours2.MaxValue = 0
@@ -702,7 +702,7 @@ Partial Class validconfig2F
         Me.txtHhmm2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm2.HexLength = 0
-        Me.txtHhmm2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm2.Location = New System.Drawing.Point(192, 64)
         Me.txtHhmm2.MaxLength = 5
         Me.txtHhmm2.MaxValue = 0
@@ -800,7 +800,7 @@ Partial Class validconfig2F
         Me.txtDays3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays3.HexLength = 0
-        Me.txtDays3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtDays3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays3.Location = New System.Drawing.Point(194, 110)
         Me.txtDays3.MaxLength = 3
         Me.txtDays3.MaxValue = 0
@@ -857,7 +857,7 @@ Partial Class validconfig2F
         Me.txtHours3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours3.HexLength = 0
-        Me.txtHours3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtHours3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours3.Location = New System.Drawing.Point(194, 86)
         Me.txtHours3.MaxLength = 3
         Me.txtHours3.MaxValue = 0
@@ -890,7 +890,7 @@ Partial Class validconfig2F
         Me.txtHhmm3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm3.HexLength = 0
-        Me.txtHhmm3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm3.Location = New System.Drawing.Point(194, 64)
         Me.txtHhmm3.MaxLength = 5
         Me.txtHhmm3.MaxValue = 0
@@ -988,7 +988,7 @@ Partial Class validconfig2F
         Me.txtDays4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays4.HexLength = 0
-        Me.txtDays4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtDays4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays4.Location = New System.Drawing.Point(196, 110)
         Me.txtDays4.MaxLength = 3
         Me.txtDays4.MaxValue = 0
@@ -1045,7 +1045,7 @@ Partial Class validconfig2F
         Me.txtHours4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours4.HexLength = 0
-        Me.txtHours4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.n0
+        Me.txtHours4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours4.Location = New System.Drawing.Point(196, 86)
         Me.txtHours4.MaxLength = 3
         Me.txtHours4.MaxValue = 0
@@ -1078,7 +1078,7 @@ Partial Class validconfig2F
         Me.txtHhmm4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm4.HexLength = 0
-        Me.txtHhmm4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm4.Location = New System.Drawing.Point(196, 64)
         Me.txtHhmm4.MaxLength = 5
         Me.txtHhmm4.MaxValue = 0

@@ -243,7 +243,7 @@ Partial Class validconfig3F
         Me.txtDays0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays0.HexLength = CType(0, Long)
-        Me.txtDays0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtDays0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays0.Location = New System.Drawing.Point(188, 110)
         Me.txtDays0.MaxLength = 3
         Me.txtDays0.MaxValue = 0.0R
@@ -300,7 +300,7 @@ Partial Class validconfig3F
         Me.txtHours0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours0.HexLength = CType(0, Long)
-        Me.txtHours0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHours0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours0.Location = New System.Drawing.Point(188, 86)
         Me.txtHours0.MaxLength = 3
         Me.txtHours0.MaxValue = 0.0R
@@ -333,7 +333,7 @@ Partial Class validconfig3F
         Me.txtHhmm0.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm0.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm0.HexLength = CType(0, Long)
-        Me.txtHhmm0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm0.Location = New System.Drawing.Point(188, 64)
         Me.txtHhmm0.MaxLength = 5
         Me.txtHhmm0.MaxValue = 0.0R
@@ -432,7 +432,7 @@ Partial Class validconfig3F
         Me.txtDays1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays1.HexLength = CType(0, Long)
-        Me.txtDays1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtDays1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays1.Location = New System.Drawing.Point(190, 110)
         Me.txtDays1.MaxLength = 3
         Me.txtDays1.MaxValue = 0.0R
@@ -489,7 +489,7 @@ Partial Class validconfig3F
         Me.txtHours1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours1.HexLength = CType(0, Long)
-        Me.txtHours1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHours1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours1.Location = New System.Drawing.Point(190, 86)
         Me.txtHours1.MaxLength = 3
         Me.txtHours1.MaxValue = 0.0R
@@ -522,7 +522,7 @@ Partial Class validconfig3F
         Me.txtHhmm1.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm1.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm1.HexLength = CType(0, Long)
-        Me.txtHhmm1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm1.Location = New System.Drawing.Point(190, 64)
         Me.txtHhmm1.MaxLength = 5
         Me.txtHhmm1.MaxValue = 0.0R
@@ -620,7 +620,7 @@ Partial Class validconfig3F
         Me.txtDays2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays2.HexLength = CType(0, Long)
-        Me.txtDays2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtDays2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays2.Location = New System.Drawing.Point(192, 110)
         Me.txtDays2.MaxLength = 3
         Me.txtDays2.MaxValue = 0.0R
@@ -677,7 +677,7 @@ Partial Class validconfig3F
         Me.txtHours2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours2.HexLength = CType(0, Long)
-        Me.txtHours2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHours2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours2.Location = New System.Drawing.Point(192, 86)
         Me.txtHours2.MaxLength = 3
         Me.txtHours2.MaxValue = 0.0R
@@ -710,7 +710,7 @@ Partial Class validconfig3F
         Me.txtHhmm2.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm2.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm2.HexLength = CType(0, Long)
-        Me.txtHhmm2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm2.Location = New System.Drawing.Point(192, 64)
         Me.txtHhmm2.MaxLength = 5
         Me.txtHhmm2.MaxValue = 0.0R
@@ -808,7 +808,7 @@ Partial Class validconfig3F
         Me.txtDays3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays3.HexLength = CType(0, Long)
-        Me.txtDays3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtDays3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays3.Location = New System.Drawing.Point(194, 110)
         Me.txtDays3.MaxLength = 3
         Me.txtDays3.MaxValue = 0.0R
@@ -865,7 +865,7 @@ Partial Class validconfig3F
         Me.txtHours3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours3.HexLength = CType(0, Long)
-        Me.txtHours3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHours3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours3.Location = New System.Drawing.Point(194, 86)
         Me.txtHours3.MaxLength = 3
         Me.txtHours3.MaxValue = 0.0R
@@ -898,7 +898,7 @@ Partial Class validconfig3F
         Me.txtHhmm3.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm3.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm3.HexLength = CType(0, Long)
-        Me.txtHhmm3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm3.Location = New System.Drawing.Point(194, 64)
         Me.txtHhmm3.MaxLength = 5
         Me.txtHhmm3.MaxValue = 0.0R
@@ -996,7 +996,7 @@ Partial Class validconfig3F
         Me.txtDays4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDays4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDays4.HexLength = CType(0, Long)
-        Me.txtDays4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtDays4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtDays4.Location = New System.Drawing.Point(196, 110)
         Me.txtDays4.MaxLength = 3
         Me.txtDays4.MaxValue = 0.0R
@@ -1053,7 +1053,7 @@ Partial Class validconfig3F
         Me.txtHours4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours4.HexLength = CType(0, Long)
-        Me.txtHours4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHours4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours4.Location = New System.Drawing.Point(196, 86)
         Me.txtHours4.MaxLength = 3
         Me.txtHours4.MaxValue = 0.0R
@@ -1086,7 +1086,7 @@ Partial Class validconfig3F
         Me.txtHhmm4.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm4.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm4.HexLength = CType(0, Long)
-        Me.txtHhmm4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmm4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm4.Location = New System.Drawing.Point(196, 64)
         Me.txtHhmm4.MaxLength = 5
         Me.txtHhmm4.MaxValue = 0.0R
@@ -1151,7 +1151,7 @@ Partial Class validconfig3F
         Me.txtHoursX.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHoursX.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHoursX.HexLength = CType(0, Long)
-        Me.txtHoursX.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.Integer_0_9
+        Me.txtHoursX.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHoursX.Location = New System.Drawing.Point(188, 92)
         Me.txtHoursX.MaxLength = 3
         Me.txtHoursX.MaxValue = 0.0R
@@ -1184,7 +1184,7 @@ Partial Class validconfig3F
         Me.txtHhmmX.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmmX.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmmX.HexLength = CType(0, Long)
-        Me.txtHhmmX.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.HHMM
+        Me.txtHhmmX.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmmX.Location = New System.Drawing.Point(188, 70)
         Me.txtHhmmX.MaxLength = 5
         Me.txtHhmmX.MaxValue = 0.0R

@@ -96,7 +96,7 @@ Partial Class validconfigF
         Me.txtHours.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHours.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHours.HexLength = 0
-        Me.txtHours.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.CheckIntegerPositiveRange
+        Me.txtHours.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Me.txtHours.Location = New System.Drawing.Point(192, 86)
         Me.txtHours.MaxLength = 2
         Me.txtHours.MaxValue = 0
@@ -139,7 +139,7 @@ Partial Class validconfigF
         Me.txtHhmm.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtHhmm.ErrorForeColor = System.Drawing.Color.Red
         Me.txtHhmm.HexLength = 0
-        Me.txtHhmm.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.CheckTime
+        Me.txtHhmm.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcTime
         Me.txtHhmm.Location = New System.Drawing.Point(192, 64)
         Me.txtHhmm.MaxLength = 5
         Me.txtHhmm.MaxValue = 0
