@@ -1104,4 +1104,33 @@ ulUnload = 3
 ulLoading = 4
 End Enum
 
+
+'--- VB6 runtime names that the compatibility library does not hold ---
+Enum MousePointerConstants
+vbDefault = 0
+vbArrow = 1
+vbHourglass = 11
+vbArrowHourglass = 13
+vbAppStarting = 13
+End Enum
+Public Const vbDefault As Integer = MousePointerConstants.vbDefault
+Public Const vbHourglass As Integer = MousePointerConstants.vbHourglass
+Public Const vbArrowHourglass As Integer = MousePointerConstants.vbArrowHourglass
+Public Const vbAppStarting As Integer = MousePointerConstants.vbAppStarting
+Enum FormWindowStateConstants
+vbNormal = 0
+vbMinimized = 1
+vbMaximized = 2
+End Enum
+''' <summary>
+''' Numbers of the language file entries that are named in the code (LG(LangID.i9) = LG(9)).
+''' </summary>
+Enum LangID
+i9 = 9
+i10 = 10
+i290 = 290
+i1559 = 1559
+i1560 = 1560
+End Enum
+
 End Module

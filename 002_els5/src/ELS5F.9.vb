@@ -185,6 +185,31 @@ ErrExit:
         End Set
     End Property
 
+    ''' <summary>
+    ''' Enables the edit commands New, Edit, Cut, Copy, Paste and Delete for the branch shown:
+    ''' none, only New, or all of them.
+    ''' </summary>
+    Private Sub DoEditModeNone()
+        SetEditModeItems(False, False)
+    End Sub
+
+    Private Sub DoEditModeNew()
+        SetEditModeItems(True, False)
+    End Sub
+
+    Private Sub DoEditModeAll()
+        SetEditModeItems(True, True)
+    End Sub
+
+    Private Sub SetEditModeItems(ByVal NewOk As Boolean, ByVal EditOk As Boolean)
+        mEditX_Enabled(mEdit_EditMode_New) = NewOk
+        mEditX_Enabled(mEdit_EditMode_Edit) = EditOk
+        mEditX_Enabled(mEdit_EditMode_Cut) = EditOk
+        mEditX_Enabled(mEdit_EditMode_Copy) = EditOk
+        mEditX_Enabled(mEdit_EditMode_Paste) = EditOk
+        mEditX_Enabled(mEdit_EditMode_Delete) = EditOk
+    End Sub
+
     Private Sub cmEdit_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles cmEdit.ItemClicked
         ' Each context menu item's Tag must hold its command number as text, matching the numbers
         ' set by the main menu handlers below.

@@ -1719,4 +1719,30 @@ End Function
         If System.IO.File.Exists(AppDir & f) Then pic.Image = System.Drawing.Image.FromFile(AppDir & f)
     End Sub
 
+
+    Private RefreshSelectedKeys As New System.Collections.Generic.List(Of String)
+
+    ''' <summary>
+    ''' Keeps the selection of lv2 over a refresh: 1 before the list is filled (remembers the
+    ''' selected keys and stops drawing), 2 for each item added (selects it again when it was
+    ''' selected), 3 after the list is filled (draws and shows the first selected item).
+    ''' </summary>
+    Public Sub Handle_Refresh_lv2(ByVal Phase As Integer, ByVal lv As ListView, ByVal itm As ListViewItem, ByVal IsRefresh As Boolean)
+        Select Case Phase
+            Case 1
+                RefreshSelectedKeys.Clear()
+                If IsRefresh Then
+                    For Each li As ListViewItem In lv.SelectedItems
+                        RefreshSelectedKeys.Add(li.Name)
+                    Next
+                End If
+                lv.BeginUpdate()
+            Case 2
+                If IsRefresh AndAlso itm IsNot Nothing AndAlso RefreshSelectedKeys.Contains(itm.Name) Then itm.Selected = True
+            Case 3
+                lv.EndUpdate()
+                If lv.SelectedItems.Count > 0 Then lv.SelectedItems(0).EnsureVisible()
+        End Select
+    End Sub
+
 End Module

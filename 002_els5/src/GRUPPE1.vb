@@ -2296,6 +2296,14 @@ ExitOk:
 
     End Sub
 
+    ' Edit commands of the main window as Handle_Gruppen receives them.
+    Private Enum IMODE
+        INSERT = 0
+        UPD = 1
+        DEL = 5
+        LVZ = 12
+        HH = 13
+    End Enum
     ' Handle_Gruppen
     '
     Public Sub Handle_Gruppen(ByVal tv1 As cyvilor.ctrl_tv, _

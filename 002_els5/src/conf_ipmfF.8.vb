@@ -25,7 +25,7 @@ Partial Friend Class conf_ipmfF
         '
         CPUidAndSharedKey_Changed = False
         ConfigViaPSRV = False
-        MousePointer = MousePointerConst.vbHourglass
+        MousePointer = MousePointerConstants.vbHourglass
         cmdEsc.Enabled = False
         cmdConfig.Enabled = False
         cmdChangeIP.Enabled = False
@@ -222,7 +222,7 @@ L_End:
         SearchListErrItem()
         cmdConfig.Enabled = True
         cmdEsc.Enabled = True
-        MousePointer = MousePointerConst.vbDefault
+        MousePointer = MousePointerConstants.vbDefault
     End Sub
 
     Private Sub cmdEsc_Click(sender As Object, e As EventArgs) Handles cmdEsc.Click
@@ -391,7 +391,7 @@ L_exit:
 
     Private Sub conf_ipmfF_FormClosing(ByVal Sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         '   ==================
-        If UnloadMode = UnloadModeEnum.ulUser AndAlso MousePointer <> MousePointerConst.vbDefault Then
+        If UnloadMode = UnloadModeEnum.ulUser AndAlso MousePointer <> MousePointerConstants.vbDefault Then
             ' 05.10.2018: __Cancel__
             e.Cancel = True
             GoTo L_exit

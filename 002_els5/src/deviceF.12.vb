@@ -2,6 +2,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Friend Class deviceF
     Inherits System.Windows.Forms.Form
+    Private drBACKUP() As String
 
 #Region "Form_Shown"
     ''' <summary>

@@ -9,13 +9,13 @@ Friend Class transpondernrF
     Inherits System.Windows.Forms.Form
 
     Dim TransponderTyp As String
-    Dim UnloadMode As CONSTS.UnloadModeEnum = ulUser
+    Dim UnloadMode As CONSTS.UnloadModeEnum = CONSTS.UnloadModeEnum.ulUser
     Dim PtgDeisterTrsp As Boolean
     Dim MifareTrsp As Boolean
 
     Public Sub Unload()
         Me.Tag = ""
-        UnloadMode = ulUnload
+        UnloadMode = CONSTS.UnloadModeEnum.ulUnload
         Close()
     End Sub
 
@@ -28,7 +28,7 @@ Friend Class transpondernrF
     Private Sub cmdEsc_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdEsc.Click
         Me.Tag = "cancel"
         Call transpondernrF_Clear_Fields()
-        UnloadMode = ulCancel
+        UnloadMode = CONSTS.UnloadModeEnum.ulCancel
         DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
     Private Sub cmdOk_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
@@ -88,7 +88,7 @@ Friend Class transpondernrF
         End If
 
         Call transpondernrF_Clear_Fields()
-        UnloadMode = ulOk
+        UnloadMode = CONSTS.UnloadModeEnum.ulOk
         DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
@@ -169,14 +169,14 @@ Friend Class transpondernrF
         End If
 
         Call xSetFocus((txtTrspSNr), False)
-        UnloadMode = ulUser
+        UnloadMode = CONSTS.UnloadModeEnum.ulUser
     End Sub
 
     Private Sub transpondernrF_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The flag is cleared in Disposed, so this setup runs once per form instance.
         If Not transpondernrF_loaded Then
             transpondernrF_loaded = True
-            UnloadMode = ulLoading
+            UnloadMode = CONSTS.UnloadModeEnum.ulLoading
             Me.CenterToParent()
             Me.Text = LG(158)
             Frame1.BackColor = System.Drawing.ColorTranslator.FromOle(&H8000000F)
