@@ -29,7 +29,7 @@ Module DATABASE
     Public Function SQL_ExecUpdateStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim jTable As String, E As Integer, C As Integer, p As Integer
         Dim s1 As String, s2 As String, s3 As String
         Dim ret As Integer, er As Boolean
@@ -104,7 +104,7 @@ Module DATABASE
     Public Function SQL_ExecDeleteStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim ret As Integer, er As Boolean
         Dim Ok As Boolean
         If USE_MSSQL Or USE_FBSQL Then xsql = Check_SQLSyntax(xsql)
@@ -166,7 +166,7 @@ Module DATABASE
     Public Function SQL_ExecInsertStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim jTable As String
         Dim ret As Integer
         Dim Ok As Boolean
@@ -225,7 +225,7 @@ End Function
     Return Mid$(d, 1, 16)
   End Function
     Public Function SQL_ExecSqlStatement(ByVal xsql As String, _
-    ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, ByVal DoCommit As Boolean) As Boolean
+    ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim ret As Integer
         Dim Ok As Boolean
         IsActionCommand = True
@@ -314,7 +314,7 @@ End Function
             Remove0 = RTrim(cstring)
         End If
     End Function
-    Public Function Write_Journal(ByVal SqlWhat1 As String, ByVal jTable As String, ByVal jTypeCheck As String, ByVal journal As String, ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Public Function Write_Journal(ByVal SqlWhat1 As String, ByVal jTable As String, ByVal jTypeCheck As String, ByVal journal As String, Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim s As String, t As String
         Dim xtable As String
         Dim cmd As String

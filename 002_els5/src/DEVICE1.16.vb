@@ -379,7 +379,7 @@ Partial Module DEVICE1
             Get_AdditionalReader = True
         End If
     End Function
-    Public Function Get_DeviceOtherData(ByVal DeviceNr As Integer, ByVal LeserIdx As Integer, ByVal xfield As String, ByRef xdata As String, ByVal DefaultValue As String) As Boolean
+    Public Function Get_DeviceOtherData(ByVal DeviceNr As Integer, ByVal LeserIdx As Integer, ByVal xfield As String, ByRef xdata As String, Optional ByVal DefaultValue As String = "") As Boolean
         Dim hBez, whe As String
         hBez = "quadalin.Device_OtherData"
         whe = WhereDeviceNr(DeviceNr) & " and LeserIdx=" & CStr((LeserIdx))

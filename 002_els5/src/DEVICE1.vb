@@ -62,7 +62,7 @@ Partial Module DEVICE1
     ''' <param name="DeviceList">Comma separated liste of DeviceNr</param>
     ''' <param name="DoCommit">Tab 3 Journal: 0=No commit, 1=Commit the transaction</param>
     ''' <returns></returns>
-    Function Write_ProgFlag(ByVal StammNr As Integer, ByVal DeviceList As String, ByVal DoCommit As Boolean) As Boolean
+    Function Write_ProgFlag(ByVal StammNr As Integer, ByVal DeviceList As String, Optional ByVal DoCommit As Boolean = True) As Boolean
 
         Dim xfields As String = using1S("update # set DX_S2=1 ", "quadalin.Devices")
         Dim DbError As Boolean
@@ -279,7 +279,7 @@ Partial Module DEVICE1
     ''' <returns>True if success else False</returns>
     Function Update_DeviceAenderung(ByVal DeviceTyp As String, ByVal DeviceNr As String,
                                ByVal journal As String, ByVal uid As String,
-                               ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+                               Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
 
         Const xtable As String = "quadalin.Devices"
         Dim xset As String

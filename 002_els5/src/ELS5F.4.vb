@@ -351,7 +351,8 @@ Partial Friend Class els5F
         End If
     End Sub
 
-    Public Sub lv2_ClearTitle(ByVal CheckEditMode As Boolean)
+    Private lvTagBefore, lvTitleBefore As String
+    Public Sub lv2_ClearTitle(Optional ByVal CheckEditMode As Boolean = True)
         ' The previous tag and title are saved before the reset so they remain available
         ' afterwards.
         lvTagBefore = CStr(CType(lv2, System.Windows.Forms.Control).Tag)

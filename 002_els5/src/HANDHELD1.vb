@@ -185,7 +185,7 @@ Module HANDHELD1
         ' CInt(True) is -1 in VB, so Abs stores 1 for deleted and 0 for not deleted.
         sets = "DX_S2=" & Math.Abs(CInt(SetDeleted))
         sqls = s & using2S("set # where devicenr=#", sets, DeviceNr)
-        If SQL_ExecUpdateStatement(TBL_LESER, , , sqls, , AntZeilen, , , DoCommit) Then
+        If SQL_ExecUpdateStatement(TBL_LESER, "", "", sqls, 0, AntZeilen, , , DoCommit) Then
             SetHhDeletedFlag = True
         End If
     End Function

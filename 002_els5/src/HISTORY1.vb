@@ -336,7 +336,7 @@ Module HISTORY1
     ''' </summary>
     Public Function Write_DeviceHistory(ByVal dTypSNr As String, ByVal LeserNr As String,
                                  ByVal DeviceDesc As String, ByVal DeviceNr As Integer, ByVal ZE_Buchung As Integer,
-                                 ByVal uid As String, ByVal DeviceMndt As Integer, ByVal DoCommit As Boolean) As Boolean
+                                 ByVal uid As String, ByVal DeviceMndt As Integer, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim xData, xStr As String
         Dim DataDone As Boolean
 

@@ -587,7 +587,7 @@ Module LINE1
         If PSrvPort < 1024 Or PSrvPort > 32000 Then PSrvPort = 9600 + LineNr
         Get_LineIPData = True
     End Function
-    Friend Function Check_LineNr(ByRef xdev As CONSTS.DeviceType, ByVal xvalue As Integer) As Boolean
+    Friend Function Check_LineNr(ByRef xdev As CONSTS.DeviceType, Optional ByVal xvalue As Integer = -1) As Boolean
         Dim LineOk As Boolean
         If xvalue = -1 Then
             LineOk = (xdev.LineNr <> 0)

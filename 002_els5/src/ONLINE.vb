@@ -584,8 +584,8 @@ ErrExit:
     Public Function Send_OnlineCmd(ByVal kommando As String, _
                                    ByVal DeviceNr As Integer, _
                                    ByVal StammNr As Integer, _
-                                   ByVal parameter As String, _
-                                   ByVal DoCommit As Boolean, _
+                                   Optional ByVal parameter As String = "", _
+                                   Optional ByVal DoCommit As Boolean = True, _
                                    Optional ByVal LineNrBefore As Integer = 0, _
                                    Optional ByVal BlacklistDone As Boolean = False) As Boolean
         'Rückgabe true, wenn Befehl abgesetzt werden konnte

@@ -467,7 +467,7 @@ lbl_close:
             cbVonBisInfo = ""
         End If
     End Sub
-    Public Sub Edit_Stamm(ByVal StammNr As Integer, ByVal StammTyp As String, ByVal CallerIsProgDevice As Boolean)
+    Public Sub Edit_Stamm(ByVal StammNr As Integer, ByVal StammTyp As String, Optional ByVal CallerIsProgDevice As Boolean = False)
         stamm.StammNr = StammNr
         stamm.StammTyp.Value = StammTyp
         stamm.StammTypDesc = "?"
@@ -484,7 +484,7 @@ lbl_close:
     End Sub
 
     Public Function Read_BinData(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
-           ByRef dest As String, ByVal DataLen As Integer, ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean) As Boolean
+           ByRef dest As String, ByVal DataLen As Integer, Optional ByVal IgnoreRet As Integer = 0, Optional ByRef IgnoreRetDone As Boolean = False) As Boolean
         Dim sqlCmd As String, n As Integer
 
         '1: prepare statement and cursor

@@ -595,7 +595,7 @@ LabEnd:
 
     Public Function Update_StammAenderung(ByVal StammNr As Integer,
                                           ByVal uid As String,
-                                          ByVal DoCommit As Boolean) As Boolean
+                                          Optional ByVal DoCommit As Boolean = True) As Boolean
 
         Dim SQLSet As String
         Dim SQLCmd As String

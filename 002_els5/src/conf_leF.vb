@@ -192,13 +192,13 @@ Friend Class conf_leF
                 ' loop, so earlier slots stay programmed and "X" is not sent.
                 dalvobex.Set_EpromAddr(6, -1)
                 dalvobex.Set_EpromHexBuf(Reader_tel)
-                If Not Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "U8", -1, 2, , RC) Then
+                If Not Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "U8", -1, 2, False, RC) Then
                     Exit Function
                 End If
             Next I
 
             ' zustzliche Kommunikationsger replarameter neu einlesen:
-            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "X", -1, 2, , RC) Then
+            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "X", -1, 2, False, RC) Then
                 MsgBox1(LG(790), MsgBoxStyle.Information, "")
                 Prog_AdditionalReaders = True
             End If
@@ -666,8 +666,8 @@ Friend Class conf_leF
         With device
             ' Order matters: "Q", then "X", then a 2000 ms wait before "S8X" reads the reader
             ' list.
-            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "Q", -1, 2, , Reader_rc) Then
-                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "X", -1, 2, , Reader_rc) Then
+            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "Q", -1, 2, False, Reader_rc) Then
+                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "X", -1, 2, False, Reader_rc) Then
                     'X:Zustzliche Kommunikationsger replarameter neu einlesen
 
                     ' Delay time(ms) setzen fr updating zustzlicher Leser
@@ -675,7 +675,7 @@ Friend Class conf_leF
 
 
                     'Anzahl und Vorhandensein der Reader einlesen (SollReader)
-                    If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "S8X", -1, 2, , Reader_txt1) Then
+                    If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "S8X", -1, 2, False, Reader_txt1) Then
 
 
                         'Anzahl vorhandener Reader feststellen und plausibilisieren
@@ -697,7 +697,7 @@ Friend Class conf_leF
                         For I = 1 To AnzReader
 
                             ''Texte der Leser abholen
-                            If Not Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "V8", I, 2, , Reader_tel) Then
+                            If Not Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, "V8", I, 2, False, Reader_tel) Then
                                 SendOk = False
                                 Exit For
                             End If
