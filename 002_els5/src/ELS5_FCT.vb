@@ -746,144 +746,51 @@ PrintLine(f, xText)
 PrintLine(f, StringS("-", 48))
 FileClose(f)
 End Sub
-Public Function MainInit() As Boolean
-Dim s As String, x As String, F As Boolean, lgz As String, i As Int32, msg As String, ms As String
-Dim nc As Int32, ns As Int16, nx As String, na As Int32, hWnd As Int32
-Dim LGCODE As New VB6.FixedLengthString(2)
-' The command line is upper-cased, so DIR and USER values arrive in upper case.
-x = UCase(Command())
-If x = "TESTDEBUG_V5" Then
-    DO_DEBUGMODE = True
-    nx = "RPHWD59255" & vbNullChar
-    GlobalAddAtom(nx)
-    x = "DIR=D:\VB-NET2\els5\;USER=DOM;MNDT=1"
-    ChDir(My.Application.Info.DirectoryPath)
-    ChDir("..\..\..")
-    AppDir = CurDir()
-Else
-    AppDir = My.Application.Info.DirectoryPath
-End If
-AppTitle = "TempRechte"
-ChDrive(AppDir)
-ChDir(AppDir)
+''' <summary>
+''' Start of the main program (and of ClientFunctions50.ELS_MainInit): program folder, els5.ini,
+''' language file els5.lg, the texts the program names and the database engine. The login
+''' follows in loginF.
+''' </summary>
+Public Function MainInit(ByVal CommandPara As String) As Boolean
+Dim LGCODE As String, lgz As String, F As Boolean
+AppDir = My.Application.Info.DirectoryPath
 AddBS(AppDir)
-ELS5_IniFile = AppDir + "els5.ini"
-bediener = "quadalin"
-MNDT_TO_CHK = 0
-' als Parameter:
-' DIR=D:\VBASIC\els5\     ..... path for els5.ini
-' USER=DOM                ..... user name
-' MNDT=nn                 ..... mandant number
-Dim par() As String
-par = Split(x, ";", , CompareMethod.Text)
-For i = 0 To UBound(par)
-    If InStr(1, par(i), "DIR=", CompareMethod.Text) = 1 Then
-        ' The DIR value must end with a backslash, because the INI name is appended directly.
-        ELS5_IniFile = Mid(par(i), 5) + "els5.ini"
-    End If
-    If InStr(1, par(i), "USER=", CompareMethod.Text) = 1 Then
-        bediener = Mid(par(i), 6)
-    End If
-    If InStr(1, par(i), "MNDT=", CompareMethod.Text) = 1 Then
-        MNDT_TO_CHK = valI(Mid(par(i), 6))
-    End If
-Next i
-
+AppDir0 = AppDir
+ChDir(AppDir)
+AppTitle = "ELS5"
+ELS5_Inifile = AppDir & "els5.ini"
+PC_NAME = Environment.MachineName
+With My.Application.Info.Version
+    AppVersionMajor = .Major : AppVersionMinor = .Minor : AppVersionBuild = .Build : AppVersionRevision = .Revision
+End With
+TS_SESSION_ID = CStr(Process.GetCurrentProcess().SessionId)
+DO_DEBUGMODE = InStr(" " & UCase(CommandPara) & " ", " /DEBUG ") > 0
+device.Initialize()
+stamm.Initialize()
 ' A missing or unknown language falls back to GR, text page 1.
-LGCODE.Value = SearchIniString(ELS5_IniFile, "Settings", "Language", "@@")
-Select Case LGCODE.Value
-    Case "UK"
-        xLG_PG = 2
-    Case "NL"
-        xLG_PG = 3
-    Case "FR"
-        xLG_PG = 4
-    Case "SP"
-        xLG_PG = 5
-    Case "IT"
-        xLG_PG = 6
-    Case Else
-        LGCODE.Value = "GR"
-        xLG_PG = 1
-End Select
-
-lgz = AppDir + "els5-temprechte.lg"
+LGCODE = UCase(SearchIniString(ELS5_Inifile, "Settings", "Language", "@@"))
+xLG_PG = Array.IndexOf(xLG_xx, LGCODE)
+If xLG_PG < 1 Then LGCODE = "GR" : xLG_PG = 1
+lgz = AppDir & "els5.lg"
 If FileExists(lgz, False, F) = False Then
-    Select Case LGCODE.Value
-        Case "GR"
-            msg = using1S("Textfile: # nicht gefunden !", lgz)
-            MsgBox(msg, vbCritical + vbApplicationModal, AppTitle)
-        Case Else
-            msg = using1S("Language file: # not found !", lgz)
-            MsgBox(msg, vbCritical + vbApplicationModal, AppTitle)
-    End Select
-    MainInit = False
+    MsgBox(using1S(IIf(LGCODE = "GR", "Textfile: # nicht gefunden !", "Language file: # not found !"), lgz), vbCritical + vbApplicationModal, AppTitle)
     Exit Function
 End If
-' Texts load before the INI check because FileExists builds its error messages from lg().
-If LoadTextFile(lgz, LGCODE.Value, MAX_SZ) = False Then
-    MainInit = False
-    Exit Function
-End If
-If FileExists(ELS5_IniFile, True, F) = False Then
-    MainInit = False
-    Exit Function
-End If
-' Single-instance check. A running copy is restored (9) or shown (5) and brought to the front, and
-' this start is abandoned.
-If FindWindowByEnum("ELS5 " + lg(14) + " - ", hWnd, False) Then
-    If IsIconic(hWnd) Then
-        na = ShowWindow(hWnd, 9)
-    Else
-        na = ShowWindow(hWnd, 5)
-    End If
-    If na Then Call SetForegroundWindow(hWnd)
-    MainInit = False
-    Exit Function
-End If
-AppTitle = "ELS5 " + lg(14)
-
-nx = "RPHWD59255" & vbNullChar
-ns = GlobalFindAtom(nx)
-' A start without this global atom is refused. Deleting it afterwards means each atom allows only
-' one start. Debug mode adds the atom itself.
-If ns = 0 Then
-    MsgBox(using1S(lg(83), AppTitle), vbCritical + vbApplicationModal, AppTitle)
-    MainInit = False
-    Exit Function
-End If
-
-ns = GlobalDeleteAtom(ns)
-
-TBL_LESER = lg(84)
-TBL_ZUTRITTSRECHT = lg(85)
-TBL_TEMPRECHT = lg(86)
-TBL_ONLINE_CMD = lg(87)
-TBL_GRUPPENZUORDNUNG = lg(111)
-PrinterDeviceName = Print_LV.Get_Printer_DeviceName()
-If Start_els5db() = False Then
-    MainInit = False
-    Exit Function
-End If
-If USE_FBSQL Then
-    If StrEqual(bediener, "quadalin") Then bediener = "DOMELSDBA"
-End If
-If ConnectAsQuadalin() Then
-    If Check_Online2() Then
-        MainInit = True
-        Exit Function
-    End If
-    DisconnectQuadalin()
-End If
-' Any failure after the database was started stops it again. Stop_els5db does this only if this
-' program owns the engine.
-Stop_els5db()
-MainInit = False
+If LoadTextFile(lgz, LGCODE, MAX_SZ) = False Then Exit Function
+If FileExists(ELS5_Inifile, True, F) = False Then Exit Function
+TBL_LESER = "Devices" : TBL_STAMMSATZ = "Stamms" : TBL_ZUTRITTSRECHT = "Zutrittsrechte"
+TBL_GRUPPENZUORDNUNG = "Gruppenzuordnung" : TBL_GRUPPE = "Gruppen" : TBL_ZEITZONE = "Zeitzonen"
+TBL_FEIERTAG = "Feiertage" : TBL_FERIEN = "Ferien" : TBL_FTAGKALENDER = "FTagKalender" : TBL_SOMMERZEIT = "Sommerzeit"
+TBL_BEDIENER = "Bediener" : TBL_BILDDATEN = "Bilddaten" : TBL_LINE = "Lines" : TBL_ONLINE_CMD = "OnlineCmd"
+TBL_SPSCONFIG = "SpsConfig" : TBL_SPSZUORDNUNG = "SpsZuordnung" : TBL_GERAETEZUORDNUNG = "Geraetezuordnung"
+TBL_HANDHELD_CMD = "HandheldCmd" : TBL_HANDHELD_STAMM = "HandheldStamm" : TBL_AUFENTHALT = "Aufenthalt"
+TBL_EREIGNIS = "Ereignis" : TBL_EREIGNISINFO = "EreignisInfo"
+MainInit = Start_els5db()
 End Function
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32
 If a < b Then MinI = a Else MinI = b
 End Function
-Public Function Start_els5db() As Boolean
+Public Function Start_els5db(Optional ByVal DbServiceStatus As Integer = 0, Optional ByVal Restart As Boolean = False) As Boolean
 Dim exe As String, args As String, ncreate As Int32, ncheck As Int32
 Dim winList() As String, wbin32 As String, wsrv As String, wsrvService As String
 Dim xdbclient As Boolean, xdbeng50 As Boolean, xdbsrv50 As Boolean, xrtdsk50 As Boolean, x As Boolean, s As String, ss As String, nver As Int32
@@ -1089,7 +996,7 @@ ex1:
 MsgBox1(exe & vbCrLf & vbCrLf + lg(82) + ": " & Err.Number & vbCrLf & Err.Description, vbExclamation)
 Resume dberror
 End Function
-    Public Function Check_ObjectPWD() As Boolean
+    Public Function Check_ObjectPWD(Optional ByVal DisplayMsg As Boolean = True) As Boolean
         Dim line As String
         Dim DbError As Boolean
         If (Not (PRO_TRSMODE_INDIZIERT Or PRO_TRSMODE_INTELLIGENT)) Then
@@ -1098,7 +1005,7 @@ End Function
         line = Read_VarConfig("I4", DbError)
         If Not DbError Then
             If (line = "") Then
-                MsgBox1("Error: PRO_OBJECT_PWD not set.!", MsgBoxStyle.Critical)
+                If DisplayMsg Then MsgBox1("Error: PRO_OBJECT_PWD not set.!", MsgBoxStyle.Critical)
                 Return False
 
             End If
@@ -1201,63 +1108,6 @@ End Sub
         Next i
 
     End Sub
-Public Function Check_Online2() As Boolean
-Dim xtable As String, xfield As String, xwhere As String, xorder As String
-Dim s1 As String, ss As String, s2(,) As String, slen As Int32, moredata As Boolean
-Dim mandanten As Int32, varErr As Boolean
-Dim xname() As String, xtyp() As Int32, xlen() As Int32, i As Int32
-Dim dev() As String, devid() As Int32, ndevices As Int64, ktyp As Int32, st As Int64, nst As Int64
-Dim bdev As Int32, msg As String, lm As Int32
-Dim reccnt As Int32, colcnt As Int32, recfound As Int32
-xtable = "quadalin.VELS_Config"
-xfield = "Optionen,Kunden_SerienNr,Max_Mandanten"
-xwhere = ""
-xorder = ""
-reccnt = 1
-colcnt = 3
-ReDim s2(reccnt, colcnt)
-If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, s2, 0, recfound, moredata) = False Then
-    s2 = Nothing
-ElseIf recfound = 0 Then
-    xtable = "ELS_Config"
-    MsgBox1(using1S(lg(88), xtable), MsgBoxStyle.Critical)
-    s2 = Nothing
-Else
-    OPTIONEN = valI(s2(1, 1))
-    ' Bit 2 of the options must be set, or the program does not start.
-    If (OPTIONEN And 2) = 0 Then
-        msg = lg(89)
-        ss = using1S(lg(90), AppTitle)
-        s2 = Nothing
-        MsgBox1(msg + vbCrLf + ss, vbExclamation)
-        Exit Function
-    End If
-    PRO_TRSMODE_INTELLIGENT = (OPTIONEN And &H2000) = &H2000
-
-    BUT_VERSION = (OPTIONEN And &H200) = &H200
-    HAENDLER_VERSION = (OPTIONEN And &H80) = &H80
-    USE_AREA_ZUO = (OPTIONEN And &H20) = &H20
-    
-    lm = InStr(1, s2(1, 2), "-", CompareMethod.Text)
-    ' A dash at position 13, for example, means the first 8 characters are read as hex.
-    If lm > 7 Then
-        ANLAGEN_NR = valHexStrI(Mid(s2(1, 2), 1, lm - 5))
-    End If
-    msg = Read_VarConfig("I3", varErr)
-    If msg <> "" Then
-        ANLAGEN_NR_ALT = ANLAGEN_NR
-        ' The stored number is written as 8 hex digits, then read back as decimal. For example,
-        ' 4660 becomes "00001234", which gives 1234. If the hex form contains A to F, the result
-        ' is 0.
-        ANLAGEN_NR = valI(hex0(valI(msg), 8))
-        ' The old number is kept only if it differs from the new one.
-        If ANLAGEN_NR = ANLAGEN_NR_ALT Then ANLAGEN_NR_ALT = 0
-    End If
-    MAX_MANDANT = valI(s2(1, 3))
-    s2 = Nothing
-    Check_Online2 = True
-End If
-End Function
 Public Sub Check_SqlAny1xWin32Dir(ByVal nr As Int32)
 Dim j As Int32, nj As Int32, i1 As Int32, i2 As Int32, fx As String, s As String, x As Boolean
 SybaseWin32Dir = ""

@@ -253,7 +253,7 @@ End Function
     Public BUT_VERSION As Boolean
     Public EXTERN_KOMGEH As Boolean
     Public OEM_VERSION As Boolean
-    Public gruppe
+    Public gruppe As String
     Public MAX_LESER As Integer
 	Public Function Add_BS(ByVal f As String) As String
 		If f = "" Then

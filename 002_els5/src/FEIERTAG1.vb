@@ -79,7 +79,7 @@ Module FEIERTAG1
         Dim monatende(12) As Integer
 
         monatende(1) = 31
-        monatende(2) = monatende(1) + 28 + Math.Abs(IsSchaltjahr(jahr))
+        monatende(2) = monatende(1) + 28 + Math.Abs(CInt(IsSchaltjahr(jahr)))
         monatende(3) = monatende(2) + 31
         monatende(4) = monatende(3) + 30
         monatende(5) = monatende(4) + 31
@@ -175,7 +175,7 @@ Module FEIERTAG1
 
         ' r counts days from the end of February (32 means 1 April). Adding 59, plus one in a leap
         ' year, turns it into a day of the year: 2024 gives 59 + 1 + 31 = 91.
-        f = 59 + Math.Abs(IsSchaltjahr(CShort(jahr))) + r  ' Ostersonntag als Tag im Jahr
+        f = 59 + Math.Abs(CInt(IsSchaltjahr(CShort(jahr)))) + r  ' Ostersonntag als Tag im Jahr
 
         ' Offsets from Easter Sunday: Good Friday -2, Easter Monday +1, Ascension +39, Whit Monday
         ' +50, Corpus Christi +60. For 2024 these give 29.03, 01.04, 09.05, 20.05 and 30.05.

@@ -326,7 +326,7 @@ CheckAndUpdateTrspMode_Ende:
                 ' Subitem 1 carries the type number as two digits, and it is parsed back below.
                 For nStammTypCount = 0 To 4
                     With els5F
-                        If .mStamm_Typen(nStammTypCount) Then
+                        If .mStamm_TypenX_Visible(.mStamm_Typen(nStammTypCount)) Then
                             If .mStamm_Typen(nStammTypCount).Enabled Then
                                 key = using1I("styp-#", nStammTypCount)
                                 Text = RemoveShortCut(My.Forms.els5F.mStamm_Typen(nStammTypCount).Text)

@@ -354,10 +354,10 @@ EndFunc1:
 
         Select Case mode
             Case 1
-                bcTime = CInt(Timer * 100)
+                bcTime = CInt(Microsoft.VisualBasic.DateAndTime.Timer * 100)
                 bcTdeltaSec = msec \ 10
             Case 2
-                bcTnowSec = CInt(Timer * 100)
+                bcTnowSec = CInt(Microsoft.VisualBasic.DateAndTime.Timer * 100)
                 If bcTime > bcTnowSec Or (bcTnowSec - bcTime) >= bcTdeltaSec Then
                     bcTdeltaSec = 0
                     bcTimer = True

@@ -329,9 +329,9 @@ lblCancel:
         ' fields and are what cmdOk_Click compares against.
         DateTimeVon.Value = Mid(xMinDt, 1, 11) & "00:00:00"
         DateTimeBis.Value = Mid(xMaxDt, 1, 11) & "23:59:59"
-        txtDatumVon.Text = Left(DateTimeDbToGr(DateTimeVon.Value), 10)
+        txtDatumVon.Text = Microsoft.VisualBasic.Left(DateTimeDbToGr(DateTimeVon.Value), 10)
         txtZeitVon.Text = "00:00"
-        txtDatumBis.Text = Left(DateTimeDbToGr(DateTimeBis.Value), 10)
+        txtDatumBis.Text = Microsoft.VisualBasic.Left(DateTimeDbToGr(DateTimeBis.Value), 10)
         txtZeitBis.Text = "23:59"
 
         MinLfdNr = Get_Result(xTable, "min(LfdNr)", "", DbError)

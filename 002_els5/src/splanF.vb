@@ -465,7 +465,7 @@ ErrorHandler:
                             ' Each pair of hex digits in karte becomes one character, read at
                             ' positions 1, 3, 5, 7 and 9. For example, a pair "0A" gives Chr(10).
                             ' The card needs at least 10 hex digits, or the conversion fails.
-                            Mid$(stammdaten1(z1).tTypSNr, card_len, 1) = Chr$(CType("&H" + Mid$(karte, pos, 2), Byte))
+                            Mid$(stammdaten1(z1).tTypSNr, card_len, 1) = Chr(CType("&H" + Mid$(karte, pos, 2), Byte))
 
                             pos = pos + 2
                         Next card_len
@@ -513,7 +513,7 @@ Weiter:
                             If stammdaten1(z2).StammNr > 0 Then
                                 ' The time zone number is packed into a single character, so it
                                 ' has to fit in a Byte.
-                                stammdaten1(z2).zeNr = Chr$(CByte(.GetDeviceRechte(z2, z)))
+                                stammdaten1(z2).zeNr = Chr(CByte(.GetDeviceRechte(z2, z)))
                             End If
                         Next z2
                         For z2 = 1 To anz_stamm

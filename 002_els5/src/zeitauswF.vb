@@ -938,7 +938,7 @@ L1:
                     Manz = True
                     Exit Do
                 End If
-                If Not DATABASE.FetchSqlDb(xmax, xZE, 3, 100, xFetch, 0) Then
+                If Not DATABASE.FetchSqlDb(256, xmax, xZE, 3, 100, xFetch) Then
                     ' After this, i is the number of rows fetched; 0 means there was no booking
                     ' that day.
                     i -= 1 'Fetch war erfolglos
