@@ -4481,14 +4481,14 @@ write_history_error:
         For i = 1 To zeincount
             item = lv1.ListItems.Add(DateTimeDbToGr(xdata(i, 1)))
             xi = item.Index
-            lv1.set_xSubItems(xi, 1, xdata(i, 2))
-            lv1.set_xSubItems(xi, 2, NameVorname(xdata(i, 3), xdata(i, 4)))
-            lv1.set_xSubItems(xi, 3, xdata(i, 5))
-            lv1.set_xSubItems(xi, 4, xdata(i, 6))
+            lv1.xSubItems(xi, 1) = xdata(i, 2)
+            lv1.xSubItems(xi, 2) = NameVorname(xdata(i, 3), xdata(i, 4))
+            lv1.xSubItems(xi, 3) = xdata(i, 5)
+            lv1.xSubItems(xi, 4) = xdata(i, 6)
             msstelle = 4
             If KOMGEH Then
                 msstelle = msstelle + 1
-                lv1.set_xSubItems(xi, msstelle, xdata(i, 7))
+                lv1.xSubItems(xi, msstelle) = xdata(i, 7)
             End If
             ' If xFeld fails, the error is ignored and the raw StammTyp number is shown.
             On Error Resume Next
@@ -4496,11 +4496,10 @@ write_history_error:
             On Error GoTo 0
 
             msstelle = msstelle + 1
-            lv1.set_xSubItems(xi, msstelle, xdata(i, 8))
-
+            lv1.xSubItems(xi, msstelle) = xdata(i, 8)
             If MANDANTEN_VERSION Then
                 msstelle = msstelle + 1
-                lv1.set_xSubItems(xi, msstelle, xdata(i, 9))
+                lv1.xSubItems(xi, msstelle) = xdata(i, 9)
             End If
         Next i
 
@@ -4557,19 +4556,18 @@ write_history_error:
         For i = 1 To zeincount
             item = lv1.ListItems.Add(DateTimeDbToGr(xdata(i, 1)))
             xi = item.Index
-            lv1.set_xSubItems(xi, 1, xdata(i, 2))
-            lv1.set_xSubItems(xi, 2, xdata(i, 3))
-            lv1.set_xSubItems(xi, 3, xdata(i, 4))
-            lv1.set_xSubItems(xi, 4, xdata(i, 5))
-
+            lv1.xSubItems(xi, 1) = xdata(i, 2)
+            lv1.xSubItems(xi, 2) = xdata(i, 3)
+            lv1.xSubItems(xi, 3) = xdata(i, 4)
+            lv1.xSubItems(xi, 4) = xdata(i, 5)
             msstelle = 4
             If KOMGEH Then
                 msstelle = msstelle + 1
-                lv1.set_xSubItems(xi, msstelle, xdata(i, 6))
+                lv1.xSubItems(xi, msstelle) = xdata(i, 6)
             End If
             If MANDANTEN_VERSION Then
                 msstelle = msstelle + 1
-                lv1.set_xSubItems(xi, msstelle, xdata(i, 7))
+                lv1.xSubItems(xi, msstelle) = xdata(i, 7)
             End If
         Next i
 

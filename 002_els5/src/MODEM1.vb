@@ -185,13 +185,12 @@ go_exit:
             'X1 in DevRec(i, i_DTBeschr) checken
             DevRec(i, i_DTBeschr) = Check_XL(DZ.DeviceTyp, DevRec(i, i_DTBeschr), DevRec(i, i_MaxTrans))
 
-            lvX.set_xSubItems(j_li, 1, Format2(DevRec(i, i_DTBeschr), SplitField(DevRec(i, i_DX_C2), DZ.DeviceTyp)))
-            lvX.set_xSubItems(j_li, 2, DevRec(i, i_DevNr))
-
+            lvX.xSubItems(j_li, 1) = Format2(DevRec(i, i_DTBeschr), SplitField(DevRec(i, i_DX_C2), DZ.DeviceTyp))
+            lvX.xSubItems(j_li, 2) = DevRec(i, i_DevNr)
             ' Only DBA users get the type and serial number in column 3, which moves every later
             ' column one place to the right.
             If UserIsDBA = True Then
-                lvX.set_xSubItems(j_li, 3, DZ.DeviceTyp & "." & DevRec(i, i_SN))
+                lvX.xSubItems(j_li, 3) = DZ.DeviceTyp & "." & DevRec(i, i_SN)
                 j = 3
             Else
                 j = 2
@@ -199,22 +198,20 @@ go_exit:
 
             incrI(j)
 
-            lvX.set_xSubItems(j_li, j, strSpaceS(DevRec(i, i_LN), DEVICE1.LeserNrLen))
-
+            lvX.xSubItems(j_li, j) = strSpaceS(DevRec(i, i_LN), DEVICE1.LeserNrLen)
             Dim ro As String = Get_OnlineVersion(DZ.DeviceNr, noerr)
             If noerr = True Then GoTo go_exit
 
             incrI(j)
-            lvX.set_xSubItems(j_li, j, ro)
-
+            lvX.xSubItems(j_li, j) = ro
             ro = Get_OnlineStat(DZ.DeviceNr, noerr)
             If noerr = True Then GoTo go_exit
 
             incrI(j)
             ' Both status columns start as placeholders and are filled only when the online status
             ' is exactly 4 characters long.
-            lvX.set_xSubItems(j_li, j, "..........")
-            lvX.set_xSubItems(j_li, j + 1, "..........")
+            lvX.xSubItems(j_li, j) = ".........."
+            lvX.xSubItems(j_li, j + 1) = ".........."
             If Len(ro) = 4 Then
                 DEVICE1.Set_DevStat(DZ.DeviceTyp, DZ.DeviceNr, ro, ActLine, j)
             End If

@@ -382,7 +382,7 @@ labelErr:
                                 ' At this point the list holds only the stored rows, so the row
                                 ' index equals the position in the flag strings.
                                 If Mid(ar(10), Rows + 1, 1) = "1" Then
-                                    lvFTag.xSubItems(Rows, Verschiebung) = Mid(lvFTag.xSubItems(Rows, 1), 1, 6) & CStr(Fields)
+                                    lvFTag.xSubItems(Rows, Verschiebung) = Mid(lvFTag.Items(Rows).SubItems(1).Text, 1, 6) & CStr(Fields)
                                 Else
                                     lvFTag.xSubItems(Rows, Verschiebung) = Space(10)
                                     lvFTag.ListItems.Item(Rows).Tag = "0"
@@ -401,7 +401,7 @@ labelErr:
             kar = ""
             For Rows = 0 To lvFTag.Count - 1
                 For Verschiebung = 1 To 3
-                    If DateCheck(lvFTag.xSubItems(Rows, Verschiebung), SelectX) Then
+                    If DateCheck(lvFTag.Items(Rows).SubItems(Verschiebung).Text, SelectX) Then
                         If kar = "" Then
                             kar = "'" & Date10ToDb(SelectX) & "'"
                         Else
@@ -445,16 +445,16 @@ labelErr:
                         lvFTag.xSubItems(Rows, 2) = Space(10)
                         lvFTag.xSubItems(Rows, 3) = Space(10)
                     ElseIf Jahr = CStr(Fields + 1) Then
-                        If Trim(lvFTag.xSubItems(Rows, 1)) = "" Then
+                        If Trim(lvFTag.Items(Rows).SubItems(1).Text) = "" Then
                             lvFTag.xSubItems(Rows, 1) = Space(10)
                         End If
                         lvFTag.xSubItems(Rows, 2) = DateDbToGr(Data(BasisDatum, 2))
                         lvFTag.xSubItems(Rows, 3) = Space(10)
                     ElseIf Jahr = CStr(Fields + 2) Then
-                        If Trim(lvFTag.xSubItems(Rows, 1)) = "" Then
+                        If Trim(lvFTag.Items(Rows).SubItems(1).Text) = "" Then
                             lvFTag.xSubItems(Rows, 1) = Space(10)
                         End If
-                        If Trim(lvFTag.xSubItems(Rows, 2)) = "" Then
+                        If Trim(lvFTag.Items(Rows).SubItems(2).Text) = "" Then
                             lvFTag.xSubItems(Rows, 2) = Space(10)
                         End If
                         lvFTag.xSubItems(Rows, 3) = DateDbToGr(Data(BasisDatum, 2))
@@ -562,25 +562,25 @@ labelErr:
 				Val1 = ActiveList.Index
 				If Val2 = minJahr Then
 					him = desc & CStr(Val2) : lvFTag.xSubItems(Val1, 1) = him
-					If Trim(lvFTag.xSubItems(Val1, 2)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(2).Text) = "" Then
 						lvFTag.xSubItems(Val1, 2) = Space(10)
 					End If
-					If Trim(lvFTag.xSubItems(Val1, 3)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(3).Text) = "" Then
 						lvFTag.xSubItems(Val1, 3) = Space(10)
 					End If
 				ElseIf Val2 = minJahr + 1 Then
-					If Trim(lvFTag.xSubItems(Val1, 1)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(1).Text) = "" Then
 						lvFTag.xSubItems(Val1, 1) = Space(10)
 					End If
 					him = desc & CStr(Val2) : lvFTag.xSubItems(Val1, 2) = him
-					If Trim(lvFTag.xSubItems(Val1, 3)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(3).Text) = "" Then
 						lvFTag.xSubItems(Val1, 3) = Space(10)
 					End If
 				ElseIf Val2 = minJahr + 2 Then
-					If Trim(lvFTag.xSubItems(Val1, 1)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(1).Text) = "" Then
 						lvFTag.xSubItems(Val1, 1) = Space(10)
 					End If
-					If Trim(lvFTag.xSubItems(Val1, 2)) = "" Then
+					If Trim(lvFTag.Items(Val1).SubItems(2).Text) = "" Then
 						lvFTag.xSubItems(Val1, 2) = Space(10)
 					End If
 					him = desc & CStr(Val2) : lvFTag.xSubItems(Val1, 3) = him

@@ -236,17 +236,17 @@ Friend Class handheldF
 
         Select Case xOption
             Case "ZE"
-                If lv1.xSubItems(iitem, 4 + mndtpos) = "x" Then Exit Sub
+                If lv1.Items(iitem).SubItems(4 + mndtpos).Text = "x" Then Exit Sub
                 lv1.xSubItems(iitem, 4 + mndtpos) = "x"
             Case "FE"
-                If lv1.xSubItems(iitem, 5 + mndtpos) = "x" Then Exit Sub
+                If lv1.Items(iitem).SubItems(5 + mndtpos).Text = "x" Then Exit Sub
                 lv1.xSubItems(iitem, 5 + mndtpos) = "x"
             Case "SZ" 'macht nur sense bein einzelnen DeviceNr
                 Exit Sub
             Case "ZU"
                 ' An existing mark ends the call, so the journal entry is written only the first
                 ' time a device is marked in a run.
-                If lv1.xSubItems(iitem, 3 + mndtpos) = "x" Then Exit Sub
+                If lv1.Items(iitem).SubItems(3 + mndtpos).Text = "x" Then Exit Sub
                 lv1.xSubItems(iitem, 3 + mndtpos) = "x"
                 ' With Tag "done" the list is shown without writing journal entries.
                 If CStr(Me.Tag) = "done" Then Exit Sub
