@@ -618,3 +618,23 @@ ex:
 
     '############################################
 End Module
+
+''' <summary>
+''' Edit commands of the main window as the RF NetManager branch receives them.
+''' </summary>
+Module Enums
+    Enum AcmMode
+        AddNewAcmDevice = 0
+        ChangeAcmDeviceData = 1
+        DeleteAcmDevice = 5
+        RefreshList = 6
+        Connect = 7
+    End Enum
+End Module
+
+''' <summary>
+''' Access entries of the program parts; the RF NetManager is a device.
+''' </summary>
+Enum MODULS
+    RFNetManager = USER1.ZGR_GERAETE
+End Enum

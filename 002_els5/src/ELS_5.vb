@@ -246,7 +246,7 @@ End Function
     Public PRO_VERSION As Boolean
     Public ACM_VERSION As Boolean
     Public MAX_PERSON As Integer
-    Public wtag(6) As String
+    Public wtag() As String = {"Mo", "Di", "Mi", "Do", "Fr", "Sa", "So"}
     Public xLG_DB As Integer
     Public KOMGEH As Boolean
     Public TBL_GRUPPENZUORDNUNG As String
@@ -423,5 +423,27 @@ End Function
     Public Sub DisplayDebug(ByVal s As String, ByVal NewLine As Boolean)
         If debugvlistF_loaded Then My.Forms.debugvlistF.AddDebug(s)
     End Sub
+
+
+    Public AutoDbMasterCard As Integer
+    Public USE_WAKEUPCARD As Boolean
+    ''' <summary>
+    ''' Country code of the Excel installation (31 NL, 33 FR, 49 DE), which decides the
+    ''' separators of the exported figures.
+    ''' </summary>
+    Public ExcelCountryCode As Integer = 49
+
+    ''' <summary>
+    ''' The PC's weekday, date and time in the form the device times are shown in
+    ''' (MIFARE1.Get_CurrentDateTimeS_1970).
+    ''' </summary>
+    Public ReadOnly Property Get_Wt_DateTime() As String
+        Get
+            Dim dt As DateTime = Now
+            Get_Wt_DateTime = wTag(Weekday(dt, FirstDayOfWeek.Monday) - 1) & " " &
+                str0(dt.Day, 2) & "." & str0(dt.Month, 2) & "." & str0(dt.Year, 4) & " " &
+                str0(dt.Hour, 2) & ":" & str0(dt.Minute, 2) & ":" & str0(dt.Second, 2)
+        End Get
+    End Property
 
 End Module

@@ -646,7 +646,7 @@ Module MASTERCARD1
 
         aes = New AES128
 
-        ProKey = aes.get_ProKey()
+        ProKey = aes.ProKey(False)
 
         ' Generierung standardmäßig Private-Key aus tSNr8
         Set_SM_PrivateKey_X("F2", tSNr8)

@@ -2341,4 +2341,12 @@ out0:
         xFields = Nothing
         Get_Usergroup_cb = True
     End Function
+
+    ''' <summary>
+    ''' True when the user holds every right of Rights_io for the access entry zgr.
+    ''' </summary>
+    Public Function user_right(ByVal zgr As Integer) As Boolean
+        user_right = (ZUGRIFFSRECHT(zgr) And Rights_io) = Rights_io
+    End Function
+
 End Module

@@ -30,12 +30,12 @@ Friend Class abteilungF
         lstFound.Clear()
         Me.Refresh()
         LastStammTyp = ELS_5.stamm.StammTyp.Value
-        Me.Text = ELS5_FCT.using1S(ELS_5.LG(585), ELS_5.xFeld(CInt(ELS5_FCT.valI(LastStammTyp, False)), 3))
+        Me.Text = USINGX.using1S(ELS_5.LG(585), ELS_5.xFeld(CInt(ELS5_FCT.valI(LastStammTyp, False)), 3))
 
         Count = ELS_5.Get_Count("quadalin.VStamms", "", ELS_5.MAX_PERSON, NoAktiv)
         If NoAktiv Then Exit Sub
         ReDim result(Count, 1)
-        WhereClause = ELS5_FCT.using1S("where StammTyp='#' and not (Feld3 is null or Feld3 = '')", LastStammTyp)
+        WhereClause = USINGX.using1S("where StammTyp='#' and not (Feld3 is null or Feld3 = '')", LastStammTyp)
         ELS_5.CheckMandant = True
         If Not ELS_5.ReadXRowsXFields("quadalin.VStamms", "Feld3", WhereClause, "group by Feld3 order by Feld3", 1, Count, result, 100, CntRows, Done, 0, 0) Then Exit Sub
         For i = 1 To CntRows

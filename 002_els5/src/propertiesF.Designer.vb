@@ -83,7 +83,7 @@ Partial Class propertiesF
         Me._txtFeld_6.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_6.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_6, CType(6, Short))
-        Me._txtFeld_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_6.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_6.Location = New System.Drawing.Point(348, 14)
         Me._txtFeld_6.MaxLength = 40
         Me._txtFeld_6.MaxValue = 0
@@ -147,7 +147,7 @@ Partial Class propertiesF
         Me._txtFeld_5.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_5.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_5, CType(5, Short))
-        Me._txtFeld_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_5.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_5.Location = New System.Drawing.Point(348, 14)
         Me._txtFeld_5.MaxLength = 40
         Me._txtFeld_5.MaxValue = 0
@@ -315,7 +315,7 @@ Partial Class propertiesF
         Me._txtFeld_4.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_4.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_4, CType(4, Short))
-        Me._txtFeld_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_4.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_4.Location = New System.Drawing.Point(348, 144)
         Me._txtFeld_4.MaxLength = 40
         Me._txtFeld_4.MaxValue = 0
@@ -352,7 +352,7 @@ Partial Class propertiesF
         Me._txtFeld_3.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_3.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_3, CType(3, Short))
-        Me._txtFeld_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_3.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_3.Location = New System.Drawing.Point(308, 80)
         Me._txtFeld_3.MaxLength = 40
         Me._txtFeld_3.MaxValue = 0
@@ -375,7 +375,7 @@ Partial Class propertiesF
         Me._txtFeld_2.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_2.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_2, CType(2, Short))
-        Me._txtFeld_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_2.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_2.Location = New System.Drawing.Point(308, 60)
         Me._txtFeld_2.MaxLength = 40
         Me._txtFeld_2.MaxValue = 0
@@ -398,7 +398,7 @@ Partial Class propertiesF
         Me._txtFeld_1.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_1.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_1, CType(1, Short))
-        Me._txtFeld_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_1.Location = New System.Drawing.Point(308, 40)
         Me._txtFeld_1.MaxLength = 40
         Me._txtFeld_1.MaxValue = 0
@@ -421,7 +421,7 @@ Partial Class propertiesF
         Me._txtFeld_0.ErrorForeColor = System.Drawing.Color.Red
         Me._txtFeld_0.HexLength = 0
         Me.txtFeld.SetIndex(Me._txtFeld_0, CType(0, Short))
-        Me._txtFeld_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[Default]
+        Me._txtFeld_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
         Me._txtFeld_0.Location = New System.Drawing.Point(308, 16)
         Me._txtFeld_0.MaxLength = 40
         Me._txtFeld_0.MaxValue = 0

@@ -585,11 +585,11 @@ RET_ERR:
             tabSTyp4.Text = xFeld(4, 4)
             ' A tab is editable only when its mStamm_Typen entry and the user right are both set.
             ' Disabled tabs are still saved with the values they show.
-            frmX0.Enabled = .mStamm_Typen(0) And USER1.user_right(Y10_SPERRZEITEN)
-            frmX1.Enabled = .mStamm_Typen(1) And USER1.user_right(Y11_SPERRZEITEN)
-            frmX2.Enabled = .mStamm_Typen(2) And USER1.user_right(Y12_SPERRZEITEN)
-            frmX3.Enabled = .mStamm_Typen(3) And USER1.user_right(Y13_SPERRZEITEN)
-            frmX4.Enabled = .mStamm_Typen(4) And USER1.user_right(Y14_SPERRZEITEN)
+            frmX0.Enabled = .mStamm_TypenX_Visible(.mStamm_Typen(0)) And USER1.user_right(Y10_SPERRZEITEN)
+            frmX1.Enabled = .mStamm_TypenX_Visible(.mStamm_Typen(1)) And USER1.user_right(Y11_SPERRZEITEN)
+            frmX2.Enabled = .mStamm_TypenX_Visible(.mStamm_Typen(2)) And USER1.user_right(Y12_SPERRZEITEN)
+            frmX3.Enabled = .mStamm_TypenX_Visible(.mStamm_Typen(3)) And USER1.user_right(Y13_SPERRZEITEN)
+            frmX4.Enabled = .mStamm_TypenX_Visible(.mStamm_Typen(4)) And USER1.user_right(Y14_SPERRZEITEN)
         End With
         frmX0.Text = TTText(LG(1511))
         optHhmm0.Text = LG(1516): optHours0.Text = using1I(LG(1517), MaxValidHours): optDays0.Text = using1I(LG(1527), MaxValidDays)

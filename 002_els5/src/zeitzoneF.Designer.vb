@@ -108,7 +108,7 @@ Partial Friend Class zeitzoneF
 		Me._intv_0.ErrorForeColor = System.Drawing.Color.Red
 		Me._intv_0.HexLength = 0
 		Me.intv.SetIndex(Me._intv_0, CType(0, Short))
-		Me._intv_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[False]
+		Me._intv_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._intv_0.Location = New System.Drawing.Point(128, 133)
 		Me._intv_0.MaxLength = 4
 		Me._intv_0.MaxValue = 0
@@ -216,7 +216,7 @@ Partial Friend Class zeitzoneF
 		Me._txtEdit_1.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtEdit_1.HexLength = 0
 		Me.txtEdit.SetIndex(Me._txtEdit_1, CType(1, Short))
-		Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[False]
+		Me._txtEdit_1.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtEdit_1.Location = New System.Drawing.Point(168, 70)
 		Me._txtEdit_1.MaxLength = 60
 		Me._txtEdit_1.MaxValue = 0
@@ -240,7 +240,7 @@ Partial Friend Class zeitzoneF
 		Me._txtEdit_0.ErrorForeColor = System.Drawing.Color.Red
 		Me._txtEdit_0.HexLength = 0
 		Me.txtEdit.SetIndex(Me._txtEdit_0, CType(0, Short))
-		Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.[False]
+		Me._txtEdit_0.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
 		Me._txtEdit_0.Location = New System.Drawing.Point(168, 46)
 		Me._txtEdit_0.MaxValue = 0
 		Me._txtEdit_0.MinValue = 0
