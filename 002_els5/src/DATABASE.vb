@@ -908,6 +908,8 @@ ex_HLI2ODBC:
     Public RemoteConnectionName As String = ""
     Public CommitPending As Boolean
     Public EvtConnected As Boolean
+    ' The event database runs on Firebird.
+    Public XUSE_FBSQL As Boolean
     Public LastFetchError As Integer
     ''' <summary>
     ''' A return code that OPEN of the next read may give without an error message (e.g. -143,

@@ -1361,7 +1361,7 @@ End Function
         End If
     End Sub
 
-    Public Sub UnloadNewFindLvF(ByRef f As Form)
+    Public Sub UnloadNewFindLvF(Of T As Form)(ByRef f As T)
         If f IsNot Nothing Then
             f.Close()
             f = Nothing
@@ -1548,7 +1548,7 @@ End Function
         If Not ExcelOk And DisplayErrMsg Then MsgBox1("Microsoft Excel", MsgBoxStyle.Exclamation)
     End Function
 
-    Public Sub UnloadNewFindTvF(ByRef f As Form)
+    Public Sub UnloadNewFindTvF(Of T As Form)(ByRef f As T)
         UnloadNewFindLvF(f)
     End Sub
 

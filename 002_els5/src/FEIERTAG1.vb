@@ -195,7 +195,7 @@ Module FEIERTAG1
         m2 = m1
         m2Year = Year(m2)
         m2Month = Month(m2)
-        m2Day = Day(m2)
+        m2Day = Microsoft.VisualBasic.DateAndTime.Day(m2)
 
         Bettag = str0(m2Day, 2) & "." & str0(m2Month, 2) & "." & str0(m2Year, 4)
 

@@ -52,7 +52,7 @@ Public Function Get_MandantNr_cb(ByVal cbMandant As ctrl_cb) As Integer
             If .SelectedIndex = -1 Then
                 Get_MandantNr_cb = 0
             Else
-                Get_MandantNr_cb = GetItemData(cbMandant, .SelectedIndex)
+                Get_MandantNr_cb = VB6.GetItemData(cbMandant, .SelectedIndex)
             End If
         Else
             ' When tenants are hidden, the logged-in tenant is used whatever the box holds.
@@ -85,7 +85,7 @@ Public Function Get_Mandanten_cb(ByVal xMandantNr As Integer, ByVal MinMandant A
     For i = 1 To count
         xMandant = valI(DataA(i, 1), False)
         idx = cb.Items.Add(using2S("# (#)", strSpaceS(DataA(i, 1), 4), DataA(i, 2)))
-        SetItemData(cb, idx, xMandant)
+        VB6.SetItemData(cb, idx, xMandant)
         ' Preselects the entry for xMandantNr; if it is absent the box stays unselected.
         If xMandant = xMandantNr Then
             cb.SelectedIndex = idx
@@ -187,9 +187,9 @@ Public Function Select_Mandant(ByVal ShowMandant0 As Boolean, ByRef MandantNr As
                 ' Parsing relies on the list text built above: chars 1-6 are the key "M-" plus
                 ' four digits, chars 3-6 the number, char 7 onward the description, so str0 must
                 ' give exactly four characters.
-                ix = valI(Mid(GetItemString(selectF.lstSort, i - 1), 3, 4), False)
-                s = Mid(GetItemString(selectF.lstSort, i - 1), 1, 6)
-                s1 = Mid(GetItemString(selectF.lstSort, i - 1), 7)
+                ix = valI(Mid(VB6.GetItemString(selectF.lstSort, i - 1), 3, 4), False)
+                s = Mid(VB6.GetItemString(selectF.lstSort, i - 1), 1, 6)
+                s1 = Mid(VB6.GetItemString(selectF.lstSort, i - 1), 7)
                 .ListItems.Add(s, s1, 8).Selected = (ix = MandantNr)
             Next i
         End With
