@@ -62,10 +62,10 @@ Friend Class geraetenrF
         ' and the caller see the chosen subtype.
         If _DeviceTyp = "42" Then
             ' Each list entry is a two-character code followed by a dot; e.g. "4B." gives "4B".
-            tmpTyp = Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
+            tmpTyp = Microsoft.VisualBasic.Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
             els_5.device.DeviceTyp2.Value = tmpTyp
         Else
-            _DeviceTyp = Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
+            _DeviceTyp = Microsoft.VisualBasic.Strings.Left(VB6.GetItemString(Me.cbDeviceTyp, Me.cbDeviceTyp.SelectedIndex), 2)
             els_5.device.DeviceTyp2.Value = _DeviceTyp
         End If
         tmpSnr = Trim(Me.txtDeviceSNr.Text)
@@ -543,11 +543,11 @@ Friend Class geraetenrF
         If _DeviceTyp = "18" Then
             Me.txtDeviceSNr.MaxLength = 3
             Me.txtDeviceSNr.HexLength = 0
-            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheckNr
+            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
         Else
             Me.txtDeviceSNr.MaxLength = 8
             Me.txtDeviceSNr.HexLength = 8
-            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.KeyCheckHexNr
+            Me.txtDeviceSNr.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
         End If
         '
         Select Case _DeviceTyp
