@@ -209,7 +209,7 @@ Partial Friend Class lineF
                 If CtrlDown Then
                     Shell("capt5psrv.exe " & FileName, AppWinStyle.NormalFocus, True, 2000)
                 Else
-                    Shell("capt5line.exe " & FileName, AppWinStyle.NormalFocus, True, 2000)
+                    Shell("capt5psrv.exe " & FileName, AppWinStyle.NormalFocus, True, 2000)
                 End If
             End If
         End If

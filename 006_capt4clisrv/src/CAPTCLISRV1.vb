@@ -37,7 +37,7 @@ Module CAPTCLISRV1
 
     Path = My.Application.Info.DirectoryPath
     ' Relative file names are then resolved against the program folder.
-    ChDrive(Path)
+    If Mid(Path, 2, 1) = ":" Then ChDrive(Path)
     ChDir(Path)
     If Command() = "" Then
       MsgBox("Fehler im Aufruf von capt4clisrv.exe." & Chr(13) & "Als Parameter wird <dateiname.rtf> erwartet.", MsgBoxStyle.Critical)

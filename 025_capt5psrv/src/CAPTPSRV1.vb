@@ -34,7 +34,7 @@ Module CAPTPSRV1
         'Pfad einstellen
         Dim tmp As String
         tmp = My.Application.Info.DirectoryPath
-        ChDrive(tmp)
+        If Mid(tmp, 2, 1) = ":" Then ChDrive(tmp)
         ChDir(tmp)
 
         'Argument von Programmaufruf?
