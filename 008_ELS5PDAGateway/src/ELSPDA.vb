@@ -212,7 +212,7 @@ ErrorHandler:
         End If
 
         ' Relative paths resolve in the program folder from here.
-        ChDrive(selfpath)
+        If Mid(selfpath, 2, 1) = ":" Then ChDrive(selfpath)
         ChDir(selfpath)
 
         If Right$(selfpath, 1) <> "\" Then selfpath = selfpath & "\"
