@@ -38,6 +38,10 @@ Public Class winsock
     ''' VB declares arrays by upper bound, so 2047 gives a 2048-byte buffer, matching MAX_RECVLEN.
     ''' </summary>
     Private recvBuffer(MAX_RECVLEN0) As Byte
+    ''' <summary>
+    ''' The ANSI code page, one byte a character as on Windows (Encoding.Default is UTF-8 under Mono).
+    ''' </summary>
+    Private Shared ReadOnly AnsiEncoding As Encoding = Encoding.GetEncoding(Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
 
     Private listThread, recvThread As Thread
     Private wsock, listSock As Socket
@@ -486,7 +490,7 @@ Bind_Failed:
         ' The loop indexes buf by character position, so it assumes one byte per character. Each
         ' byte is forced to the character's Asc code, so the text goes out as raw single bytes in
         ' the ANSI code page.
-        buf = Encoding.Default.GetBytes(xdata)
+        buf = AnsiEncoding.GetBytes(xdata)
         imax = CInt(xdata.Length)
         For i = 1 To imax
             c = Asc(Mid(xdata, i, 1))
@@ -693,7 +697,7 @@ Bind_Failed:
 
         ' This mirrors the byte patch in SendData. Each received byte replaces the character at
         ' the same position, so xdata keeps one character per byte.
-        xdata = Encoding.Default.GetString(recvBuffer, 0, cbRecv)
+        xdata = AnsiEncoding.GetString(recvBuffer, 0, cbRecv)
         imax = cbRecv
         For i = 1 To imax
             c = recvBuffer(i - 1)
