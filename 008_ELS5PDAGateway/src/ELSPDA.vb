@@ -242,7 +242,7 @@ ErrorHandler:
         End Select
 
         'language file
-        lgfile = LCase(selfpath & "els5-pdaGate.lg")
+        lgfile = selfpath & "els5-pdaGate.lg"
         If Not FileExists(lgfile, False) Then
             ' From here the language setting picks the text instead.
             If StrEqual(Language, "GR") Then
