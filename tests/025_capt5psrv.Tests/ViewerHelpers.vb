@@ -1,8 +1,39 @@
 Imports System.IO
 Imports System.Windows.Forms
+Imports Xunit
 
 ' Shared by the tests of the two RTF viewers (025_capt5psrv, 006_capt4clisrv).
 Public Module ViewerHelpers
+
+    ' The start, the first activation showing the file from the command line, and a second start
+    ' handing the next file to the running viewer.
+    Public Sub AssertViewerShowsFiles(mainInit As Func(Of Boolean), setLogFile As Action(Of String), form As Form, text As RichTextBox,
+                                      app As ApplicationServices.WindowsFormsApplicationBase, title As String)
+        Assert.True(mainInit())
+        Assert.Equal(Path.GetDirectoryName(form.GetType().Assembly.Location), Environment.CurrentDirectory)
+        Dim first As String = RtfFile("Linie 1 empfangen")
+        setLogFile(first)
+        form.Show()
+        Activate(form)
+        Assert.Equal("Linie 1 empfangen", text.Text.Trim())
+        Assert.Contains(title, form.Text)
+
+        Dim second As String = RtfFile("Linie 2 empfangen")
+        StartNextInstance(app, second)
+        Assert.Equal("Linie 2 empfangen", text.Text.Trim())
+        form.Close()
+        File.Delete(first)
+        File.Delete(second)
+    End Sub
+
+    ' A file that does not exist: the load reports it by a message naming the file and fails.
+    Public Sub AssertMissingFileReported(setLogFile As Action(Of String), load As Func(Of Boolean))
+        Dim missing As String = Path.Combine(Path.GetTempPath(), "fehlt.$$$")
+        setLogFile(missing)
+        Dim message As String = Nothing
+        Assert.False(AnswerMessage(load, message))
+        Assert.StartsWith("Fehler: " & missing & Chr(13), message)
+    End Sub
 
     Public Function RtfFile(text As String) As String
         Dim f As String = Path.GetTempFileName()

@@ -1,35 +1,16 @@
-Imports System.IO
-Imports System.Windows.Forms
 Imports Xunit
 
 Public Class ViewerTests
 
     <Fact>
     Public Sub Viewer_StartsAndShowsTheRtfFile_ThenTakesTheNextInstancesFile()
-        Assert.True(CAPTPSRV1.MainInit())
-        Assert.Equal(Path.GetDirectoryName(GetType(CAPTPSRV1).Assembly.Location), Environment.CurrentDirectory)
-        Dim first As String = RtfFile("Linie 1 empfangen")
-        CAPTPSRV1.CaptPSrv_LogFile = first
-        Dim form = Global.capt5psrv.My.MyProject.Forms.captpsrvF
-        form.Show()
-        Activate(form)
-        Assert.Equal("Linie 1 empfangen", form.rtText1.Text.Trim())
-        Assert.Contains("(Review: ELS5 PSRV)", form.Text)
-
-        Dim second As String = RtfFile("Linie 2 empfangen")
-        StartNextInstance(New Global.capt5psrv.My.MyApplication(), second)
-        Assert.Equal("Linie 2 empfangen", form.rtText1.Text.Trim())
-        form.Close()
-        File.Delete(first)
-        File.Delete(second)
+        AssertViewerShowsFiles(AddressOf CAPTPSRV1.MainInit, Sub(f) CAPTPSRV1.CaptPSrv_LogFile = f, Global.capt5psrv.My.MyProject.Forms.captpsrvF,
+                               Global.capt5psrv.My.MyProject.Forms.captpsrvF.rtText1, New Global.capt5psrv.My.MyApplication(), "(Review: ELS5 PSRV)")
     End Sub
 
     <Fact>
     Public Sub Viewer_ReportsAFileThatDoesNotExist()
-        CAPTPSRV1.CaptPSrv_LogFile = Path.Combine(Path.GetTempPath(), "fehlt-els5psrv.$$$")
-        Dim message As String = Nothing
-        Assert.False(AnswerMessage(AddressOf CAPTPSRV1.Load_KBildRTF, message))
-        Assert.StartsWith("Fehler: " & CAPTPSRV1.CaptPSrv_LogFile & Chr(13), message)
+        AssertMissingFileReported(Sub(f) CAPTPSRV1.CaptPSrv_LogFile = f, AddressOf CAPTPSRV1.Load_KBildRTF)
     End Sub
 
 End Class
