@@ -50,12 +50,24 @@ Module CONSTS
 	Public Const DB_SERV1 As String = "dest"
 	Public Const xCON As String = "Con"
 	
-	Public Declare Function wsqlexec Lib "wsqlcalt.dll" (ByVal cmd As String) As Integer
+	' wsqlcalt.dll (the Watcom HLI) is hli2odbc4.HLIFCT4 in ODBC mode.
+	Private wsqlcalt As hli2odbc4.HLIFCT4
+	Public Function wsqlexec(ByVal cmd As String) As Integer
+		If wsqlcalt Is Nothing Then
+			wsqlcalt = New hli2odbc4.HLIFCT4
+			wsqlcalt.Set_ODBC_Mode(True, False, False)
+		End If
+		Return wsqlcalt.wsqlexec(cmd)
+	End Function
 	''' <summary>
 	''' ind is passed ByRef, so the call can write it back.
 	''' </summary>
-	Public Declare Function wsqlgetfield Lib "wsqlcalt.dll" (ByVal cur As String, ByVal i As Integer, ByRef ind As Short, ByVal buf As String, ByVal l As Integer) As Integer
-	Public Declare Function wsqllasterror Lib "wsqlcalt.dll" (ByVal buf As String, ByVal i As Integer) As Integer
+	Public Function wsqlgetfield(ByVal cur As String, ByVal i As Integer, ByRef ind As Short, ByRef buf As String, ByVal l As Integer) As Integer
+		Return wsqlcalt.wsqlgetfield(cur, i, ind, buf, l)
+	End Function
+	Public Function wsqllasterror(ByRef buf As String, ByVal i As Integer) As Integer
+		Return wsqlcalt.wsqllasterror(buf, i)
+	End Function
 	
 	Public Const NOTEPAD_EXE As String = "NOTEPAD.EXE"
 	

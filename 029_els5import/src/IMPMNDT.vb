@@ -203,7 +203,7 @@ Module IMPMNDT
                 .Columns.Clear()
                 .Items.Clear()
 				' The column fills the list width: 285 twips plus the width less 630 twips.
-				.Columns.Add(lg(71), VB6.TwipsToPixelsX(285 + (VB6.PixelsToTwipsX(.Width) - 630)), System.Windows.Forms.HorizontalAlignment.Left)
+				.Columns.Add(lg(71), CInt(VB6.TwipsToPixelsX(285 + (VB6.PixelsToTwipsX(.Width) - 630))), System.Windows.Forms.HorizontalAlignment.Left)
 				.MultiSelect = False
 				
 				For i = 1 To reccount

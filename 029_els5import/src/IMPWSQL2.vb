@@ -32,9 +32,9 @@ Module IMPWSQL2
     ' DLL-Aufrufe
     Private Const SQL_SUCCESS_WITH_INFO As Short = 1 '1 = (+1) etwas warnung (needs) CHECK_INFOSUCCESS
     Private Const CHECK_INFOSUCCESS As Integer = 100101, IGNORE_VALUETRUNCATED As Integer = 101, COMMUNICATION_LINK_FAILURE As Integer = -85, DBENGINE_NOT_RUNNING As Integer = -100, NOT_CONNECTED_TO_DATABASE As Integer = -101, INVALID_LOGIN As Integer = -103, NO_PERMISSION As Integer = -121
-    Private Declare Function SQLDataSources Lib "odbc32.dll" (ByVal henv As Integer, ByVal fDirection As Short, ByVal szDSN As String, ByVal cbDSNMax As Short, ByRef pcbDSN As Short, ByVal szDescription As String, ByVal cbDescriptionMax As Short, ByRef pcbDescription As Short) As Short
-    Private Declare Function SQLAllocEnv Lib "odbc32.dll" (ByRef env As Integer) As Short
-    Private Declare Function SQLFreeEnv Lib "odbc32.dll" (ByVal henv As Integer) As Short
+    Private Declare Function SQLDataSources Lib "odbc32.dll" (ByVal henv As IntPtr, ByVal fDirection As Short, ByVal szDSN As String, ByVal cbDSNMax As Short, ByRef pcbDSN As Short, ByVal szDescription As String, ByVal cbDescriptionMax As Short, ByRef pcbDescription As Short) As Short
+    Private Declare Function SQLAllocEnv Lib "odbc32.dll" (ByRef env As IntPtr) As Short
+    Private Declare Function SQLFreeEnv Lib "odbc32.dll" (ByVal henv As IntPtr) As Short
 
 
     Function IsVersion5DB(ByVal f As String) As Boolean
@@ -201,7 +201,7 @@ ErrHandler:
         Dim strDriverList As New VB6.FixedLengthString(1024)
         Dim strDriverDescription As New VB6.FixedLengthString(1024)
         Dim intDrvLenRet As Short, intDscrLenRet As Short
-        Dim nEnvironment As Integer
+        Dim nEnvironment As IntPtr
         Dim nStatus As Integer
         Dim nDrvIndex As Integer
         Dim strTemp As String

@@ -265,7 +265,7 @@ WriteEreignisJournalError:
   Private Function hex0(ByVal x As Integer, ByVal stellen As Integer) As String
     Dim s As String
     s = StringS("0", stellen)
-    hex0 = Strings.Right(s & Hex(x), stellen)
+    hex0 = Microsoft.VisualBasic.Strings.Right(s & Hex(x), stellen)
   End Function
 
   'main sends
