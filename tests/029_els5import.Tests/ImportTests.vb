@@ -1,0 +1,127 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+
+' The copy job of importF (cmdOk_Click) between two MariaDB servers of this machine, started by
+' 029_els5import/mariadb2.sh: source DSN els5import17-els5 (port 3307), destination IMPORT-els5
+' (port 3308). Message boxes are answered Yes/OK and their texts kept.
+Public Class ImportTests
+
+    Private Const SrcPort As Integer = 3307, DstPort As Integer = 3308
+    Private Shared ReadOnly Root As String = FindRoot()
+    Private ReadOnly Messages As New List(Of String)
+
+    Private Shared Function FindRoot() As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(d, "db", "schema.sql"))
+            d = Path.GetDirectoryName(d.TrimEnd("/"c))
+        Loop
+        Return d
+    End Function
+
+    Private Shared Function Run(file As String, args As String, Optional input As String = "", Optional home As String = "") As String
+        Dim p As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        If home <> "" Then p.EnvironmentVariables("MYSQL_HOME") = home
+        Using pr = Process.Start(p)
+            pr.StandardInput.Write(input)
+            pr.StandardInput.Close()
+            Dim out = pr.StandardOutput.ReadToEnd()
+            Dim err = pr.StandardError.ReadToEnd()
+            pr.WaitForExit()
+            Assert.True(pr.ExitCode = 0, args & ": " & err)
+            Return out.Trim()
+        End Using
+    End Function
+
+    Private Shared Function Sql(port As Integer, text As String) As String
+        Return Run("mariadb", "-N quadalin", text, "/var/lib/els5-" & port)
+    End Function
+
+    ' Both servers with a new ELS database; the destination holds its customer row.
+    Private Shared Sub NewDatabases()
+        For Each s In {New With {.Dsn = "els5import17-els5", .Port = SrcPort}, New With {.Dsn = "IMPORT-els5", .Port = DstPort}}
+            Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & s.Dsn & " " & s.Port)
+            Sql(s.Port, "drop database quadalin; drop database domtronic;")
+            Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & s.Dsn & " " & s.Port)
+        Next
+        Sql(DstPort, "insert into ELS_Config (Kunden_SerienNr, Kunden_Name, Max_Mandanten, Optionen) values ('0506-0-2', 'Ziel', 1, 0);")
+        Sql(DstPort, "update ELS_VarConfig set I8 = 50506;")
+    End Sub
+
+    Private Shared Sub SourceData()
+        Sql(SrcPort, "update ELS_VarConfig set I8 = 50506;" &
+            "insert into ELS_Config (Kunden_SerienNr, Kunden_Name, Max_Mandanten, Optionen) values ('0506-0-1', 'Quelle', 1, 0);" &
+            "insert into Mandanten (MandantNr, Beschreibung) values (1, 'Haupt');" &
+            "insert into Stamms (StammNr, KartenNr, Name, Vorname, MandantNr) values (1, '00A1', 'Meier', 'Anna', 1), (2, '00A2', 'Huber', 'Max', 1), (3, '00A3', 'Roth', 'Eva', 1);" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, MandantNr) values (1, '11', '00000001', 'T1', 'Tür 1', 0, 1), (2, '11', '00000002', 'T2', 'Tür 2', 0, 1);" &
+            "insert into Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (1, 1, 1), (1, 2, 1), (2, 1, 1), (3, 2, 2);")
+    End Sub
+
+    ' Answers every message box of the job with Yes (OK) and keeps its text.
+    Private Sub AnswerMessages(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name.Contains("MessageBox") Then
+                Messages.Add(String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
+                f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+            End If
+        Next
+    End Sub
+
+    ' What importF does from its start to cmdOk in ODBC mode: MainInit, the DSN list, the
+    ' entered source and destination, then the copy.
+    Private Sub RunImport()
+        Environment.SetEnvironmentVariable("SQLANY17", "/opt/sqlanywhere17")
+        Dim sourceFile = Path.Combine(Path.GetTempPath(), "els.db")
+        File.WriteAllText(sourceFile, "")
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, AddressOf AnswerMessages
+            timer.Start()
+            Array.Clear(els5import.IMPORT1.lg, 0, els5import.IMPORT1.lg.Length) ' a program starts once
+            Assert.True(els5import.IMPORT1.MainInit())
+            Assert.True(els5import.IMPORT1.DO_ODBC2)
+            Using f As New els5import.importF
+                els5import.IMPWSQL2.GetDSNsAndDrivers(f.lstSort, f.cbDSN)
+                f.cbDSN.SelectedIndex = f.cbDSN.Items.IndexOf("IMPORT-els5")
+                f.txtElsDb(0).Text = sourceFile
+                f.txtName(0).Text = "ADMIN" : f.txtCode(0).Text = "els5admin"
+                f.txtName(1).Text = "ADMIN" : f.txtCode(1).Text = "els5admin"
+                f.GetType().GetMethod("cmdOk_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cmdOk, EventArgs.Empty})
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopiesPersonsDevicesAndRightsIntoAnEmptyDatabase()
+        NewDatabases()
+        SourceData()
+        RunImport()
+        For Each t In {"Stamms", "Devices", "Device_Rechte", "Mandanten"}
+            Assert.Equal(Sql(SrcPort, "select count(*) from " & t), Sql(DstPort, "select count(*) from " & t))
+        Next
+        Assert.Equal("Huber", Sql(DstPort, "select Name from Stamms where StammNr = 2"))
+        Assert.Equal("1", Sql(DstPort, "select count(*) from Ereignisse where DeviceDesc = '<import>'"))
+        Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(42)))
+    End Sub
+
+    <Fact>
+    Public Sub RefusesADestinationThatHoldsDevices()
+        NewDatabases()
+        SourceData()
+        Sql(DstPort, "insert into Devices (DeviceNr, DeviceTyp, Beschreibung, MandantNr) values (7, '11', 'alt', 1);")
+        RunImport()
+        Assert.Equal("0", Sql(DstPort, "select count(*) from Stamms"))
+        Assert.Contains(Messages, Function(m) m.Contains("IMPORT-els5"))
+    End Sub
+
+    <Fact>
+    Public Sub DestinationWithoutCustomerDataNeedsALicence()
+        NewDatabases()
+        SourceData()
+        Sql(DstPort, "update ELS_Config set Kunden_SerienNr = '0-0-0';")
+        RunImport()
+        Assert.Equal("0", Sql(DstPort, "select count(*) from Stamms"))
+        Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(106)))
+    End Sub
+
+End Class
