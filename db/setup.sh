@@ -39,3 +39,7 @@ DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
 if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
   printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=quadalin\nCHARSET=latin1\n' "$DSN" "$DRIVER" >> /etc/odbc.ini
 fi
+# 042_PELSAZO's DSNs: the ELS database (ELS_SQLservername srv in pelsazo.ini) and the ITT database.
+for x in srv-els4:quadalin itt4db-itt4:domtronic; do
+  grep -q "^\[${x%:*}\]" /etc/odbc.ini || printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=%s\nCHARSET=latin1\n' "${x%:*}" "$DRIVER" "${x#*:}" >> /etc/odbc.ini
+done

@@ -45,7 +45,7 @@ Module REGISTRY1
         rc = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_ALL_ACCESS, hKey) ' Open Reg Key
         If (rc = ERROR_SUCCESS) Then
 
-            tmpVal = New String(Chr$(0), 1024)             ' Allocate Variable Space
+            tmpVal = New String(Chr(0), 1024)             ' Allocate Variable Space
             KeyValSize = 1024                            ' Mark Variable Size
 
             rc = RegQueryValueEx(hKey, SubKeyRef, 0, KeyValType, tmpVal, KeyValSize)    ' Get/Create Key Value

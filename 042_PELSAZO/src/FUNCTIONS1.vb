@@ -6,7 +6,7 @@ Module FUNCTIONS1
         On Error Resume Next
         Dim R1 As Integer
         Dim tmp As Integer
-        R1 = SystemParametersInfoSS(SPI_GETSCREENSAVERRUNNING, 0&, tmp, 0&)
+        R1 = SystemParametersInfoSS(SPI_SCREENSAVERRUNNING, 0&, tmp, 0&)
         SSRunning = (tmp <> 0)
     End Function
 

@@ -171,7 +171,7 @@ ErrHandler:
         ErrMsg = ""
 
         If els4db1 IsNot Nothing Then
-            els4db1.els4_DisconnectDomtronic(ErrMsg)
+            els4db1.els4_DisconnectQuadalin(ErrMsg)
             els4db1.itt4_DisconnectDOMITTDBA(ErrMsg)
             els4db1 = Nothing
         End If

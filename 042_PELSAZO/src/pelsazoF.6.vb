@@ -253,8 +253,8 @@ Partial Public Class pelsazoF
             ' The value is cut to 19 characters. Later code takes characters 1-10 as the date for
             ' CDate and characters 12-16 as hours:minutes, so the stored value must have that
             ' layout.
-            ValidFromT1 = Strings.Left(IpStr(1, 6), 19)
-            ValidToT2 = Strings.Left(IpStr(1, 7), 19)
+            ValidFromT1 = Microsoft.VisualBasic.Left(IpStr(1, 6), 19)
+            ValidToT2 = Microsoft.VisualBasic.Left(IpStr(1, 7), 19)
             Zone = valI(IpStr(1, 8))
             ' True when ITT_ST_T1 holds any value, False when it is empty.
             ITT_StammEofOrBOF = If(IpStr(1, 9) = "", False, True)

@@ -9,7 +9,6 @@ Imports PELSAZO.PELSAZOF4
 Partial Public Class pelsazoF
     Inherits System.Windows.Forms.Form
 
-    Private Property comTimer As System.Windows.Forms.Timer
 
     Protected Sub ComStatusThread()
         On Error GoTo ErrorFound
