@@ -43,3 +43,6 @@ fi
 for x in srv-els4:quadalin itt4db-itt4:domtronic; do
   grep -q "^\[${x%:*}\]" /etc/odbc.ini || printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=%s\nCHARSET=latin1\n' "${x%:*}" "$DRIVER" "${x#*:}" >> /etc/odbc.ini
 done
+# Its logins (042's login functions name them; their passwords are not known, so none is set here).
+mariadb -e "CREATE USER IF NOT EXISTS 'quadalin'@'%'; CREATE USER IF NOT EXISTS 'DOMITTDBA'@'%';
+  GRANT ALL ON quadalin.* TO 'quadalin'@'%', 'DOMITTDBA'@'%'; GRANT ALL ON domtronic.* TO 'quadalin'@'%', 'DOMITTDBA'@'%';"

@@ -1287,7 +1287,7 @@ Public Function MainInit() As Boolean
     AppDir0 = My.Application.Info.DirectoryPath
 
     ' Relative file paths resolve against the program folder after this.
-    ChDrive(AppDir0)
+    If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
     ChDir(AppDir0)
 
     AppDir = AppDir0
@@ -1335,7 +1335,7 @@ Public Function MainInit() As Boolean
 
     End Select
 
-    s = LCase(AppDir & "pelsazo.lg")
+    s = AppDir & "pelsazo.lg"
 
     ' The lg() texts are not loaded yet, so the message is chosen by the language code.
     If Not FileExists(s, False) Then ' kein FEHLER

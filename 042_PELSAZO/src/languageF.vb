@@ -42,7 +42,7 @@ Friend Class languageF
                 Call WriteIniString(ITT_Inifile, "Settings", "Language", myLg)
                 Call WriteIniString(ITT_Inifile2, "Settings", "Language", myLg)
 
-                sFile = LCase(AppDir & "pelsazo.lg")
+                sFile = AppDir & "pelsazo.lg"
                 Call LoadTextFile(sFile, myLg, 96)
                 Exit For
             End If
