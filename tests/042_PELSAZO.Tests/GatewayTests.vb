@@ -1,0 +1,125 @@
+Imports System.Data.Odbc
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.Text
+Imports Xunit
+
+' Starts the gateway as its users do (PELSAZO.exe beside its pelsazo.ini, with a key, the device
+' ports on a pty pair and the databases of db/setup.sh) and talks to it on 127.0.0.1.
+Public Class GatewayTests
+    Implements IDisposable
+
+    Private Const KeyHex As String = "00112233445566778899AABBCCDDEEFF"
+    Private ReadOnly Ports As New List(Of Process)
+    Private ReadOnly Gateway As Process
+    Private ReadOnly Dir As String = Path.GetDirectoryName(GetType(PELSAZO.pelsazoF).Assembly.Location)
+
+    Public Sub New()
+        PELSAZO1.AES = New AES128
+        File.WriteAllText(Path.Combine(Dir, "pelsazo.ini"),
+            "[Settings]" & vbLf & "Language=GR" & vbLf & "ELS_SQLservername=srv" & vbLf & "DeviceComA=7" & vbLf & "DeviceComB=8" & vbLf &
+            "PELSAZO_Key=" & PELSAZO1.AES.Encrypt4_32(KeyHex, PELSAZO1.AES.ELS2Key) & vbLf &
+            "[srv]" & vbLf & "SQLstart=$(ODBC)$(CLIENT)" & vbLf & "[itt4db]" & vbLf & "SQLstart=$(ODBC)$(CLIENT)" & vbLf)
+        For Each n As Integer In {6, 7}
+            Ports.Add(Process.Start("socat", "pty,link=/dev/ttyS" & n & ",raw,echo=0 pty,link=/tmp/pelsazo-ttyS" & n & ",raw,echo=0"))
+        Next
+        Threading.Thread.Sleep(500)
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "PELSAZO.exe") & """") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Gateway = Process.Start(psi)
+        ' the key as MainInit makes it, for this process's Encode_1_15
+        PELSAZO1.AESKey32 = KeyHex
+        PELSAZO1.AESKey16 = ""
+        For i As Integer = 1 To 31 Step 2
+            PELSAZO1.AESKey16 &= Chr(CInt("&H" & Mid(KeyHex, i, 2)))
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Gateway.HasExited Then Gateway.Kill()
+        For Each p As Process In Ports
+            If Not p.HasExited Then p.Kill()
+        Next
+    End Sub
+
+    Private Shared Function Bytes(ByVal s As String) As Byte()
+        Return s.Select(Function(c) CByte(AscW(c) And 255)).ToArray()
+    End Function
+
+    ' UDP 19021 frame: STX, length, one AES block (AES(False)) of header &H10+n and n bytes, CRC16, ETX.
+    Private Shared Function Udp1Frame(ByVal data As String) As Byte()
+        Dim b(15) As Byte
+        b(0) = CByte(&H10 + Len(data))
+        Bytes(data).CopyTo(b, 1)
+        PELSAZO1.AES.Encrypt4(b, PELSAZO1.AES(False), 10)
+        Dim crc As Short = 0
+        For Each x As Byte In b
+            crc = CONSTS1.M16C_crc16(x, crc)
+        Next
+        Dim f As New List(Of Byte) From {2, 18}
+        f.AddRange(b)
+        f.Add(CByte(crc And 255)) : f.Add(CByte((crc >> 8) And 255)) : f.Add(3)
+        Return f.ToArray()
+    End Function
+
+    Private Shared Function Ask(ByVal udp As UdpClient, ByVal port As Integer, ByVal frame() As Byte, ByVal ms As Integer) As Byte()
+        udp.Client.ReceiveTimeout = ms
+        udp.Send(frame, frame.Length, "127.0.0.1", port)
+        Dim from As New IPEndPoint(IPAddress.Any, 0)
+        Try
+            Return udp.Receive(from)
+        Catch ex As SocketException
+            Return Nothing
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub Udp19021_VersionFrameIsAnsweredAndOneWithAWrongCrcDropped()
+        Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim good() As Byte = Udp1Frame("V")
+            Dim answer() As Byte = Nothing
+            For i As Integer = 1 To 60
+                answer = Ask(udp, 19021, good, 500)
+                If answer IsNot Nothing Then Exit For
+            Next
+            Assert.NotNull(answer)
+            Assert.Equal(2, answer(0))
+            Assert.Equal(3, answer(answer.Length - 1))
+            Dim bad() As Byte = CType(good.Clone(), Byte())
+            bad(bad.Length - 2) = CByte(bad(bad.Length - 2) Xor 1)
+            Assert.Null(Ask(udp, 19021, bad, 1500))
+        End Using
+    End Sub
+
+    ' UDP 10002, ITT command "K": the holidays are stored in the ITT database.
+    <Fact>
+    Public Sub Udp10002_HolidayFrameIsStoredInTheIttDatabase()
+        Dim plain(14) As Byte
+        plain(0) = 14 : plain(1) = 1 : plain(2) = &H3F
+        For i As Integer = 3 To 6 : plain(i) = &HFF : Next
+        plain(7) = Asc("K") : plain(8) = 4
+        plain(9) = 24 : plain(10) = 12 : plain(11) = 30 : plain(12) = 5
+        Dim wire(14) As Byte
+        Dim f As Object = FormatterServices.GetUninitializedObject(GetType(PELSAZO.pelsazoF))
+        GetType(PELSAZO.pelsazoF).GetMethod("Crypto", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {CByte(&H3F), -1, plain, wire})
+        Dim s As New StringBuilder
+        For i As Integer = 1 To 14 : s.Append(Chr(wire(i))) : Next
+        Dim frame() As Byte = Bytes(PELSAZO1.Encode_1_15(s.ToString()))
+        Dim found As Object = Nothing
+        Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0)), db As New OdbcConnection("UID=DOMITTDBA;PWD=;DSN=itt4db-itt4")
+            db.Open()
+            Call New OdbcCommand("delete from domtronic.Feiertage", db).ExecuteNonQuery()
+            For i As Integer = 1 To 60
+                Ask(udp, 10002, frame, 500)
+                found = New OdbcCommand("select FTagKalenderNr from domtronic.Feiertage where FeiertagsNr=1 and Datum='2030-12-24'", db).ExecuteScalar()
+                If found IsNot Nothing Then Exit For
+            Next
+        End Using
+        Assert.Equal(5, CInt(found))
+    End Sub
+
+End Class
