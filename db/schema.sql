@@ -870,8 +870,11 @@ CREATE OR REPLACE VIEW quadalin.vstamms_gueltigx AS
          s.Gueltig_bis AS StammGueltigBis, x.Gueltig_von AS GueltigXVon, x.Gueltig_bis AS GueltigXBis
   FROM quadalin.stamms s JOIN quadalin.stamm_gueltigx x ON x.StammNr = s.StammNr;
 
+-- Column order as evt5-export (032) reads select *: EreignisInfo follows EreignisInfoNr.
 CREATE OR REPLACE VIEW quadalin.vereignisse AS
-  SELECT e.*, i.EreignisInfo
+  SELECT e.LfdNr, e.SystemDatum, e.EreignisDatum, e.EreignisNr, e.EreignisLogNr, e.DeviceNr, e.DeviceTyp,
+         e.DeviceSerienNr, e.LeserNr, e.DeviceDesc, e.StammNr, e.TransponderTyp, e.TransponderSNr, e.KartenNr,
+         e.EreignisInfoNr, i.EreignisInfo, e.ZE_Buchung, e.MandantNr, e.UniqueCheck
   FROM quadalin.ereignisse e LEFT JOIN quadalin.ereignis_infos i ON i.EreignisInfoNr = e.EreignisInfoNr;
 
 CREATE OR REPLACE VIEW quadalin.vereignis_info_devices AS

@@ -24,6 +24,7 @@ mariadb <<SQL
 CREATE DATABASE IF NOT EXISTS quadalin;
 CREATE DATABASE IF NOT EXISTS domtronic;
 CREATE DATABASE IF NOT EXISTS sys;
+CREATE DATABASE IF NOT EXISTS evt5 CHARACTER SET utf8mb4;
 -- SQL Anywhere's user list as the callers read it: DBA is a login that may grant on.
 CREATE OR REPLACE VIEW sys.sysuserperms AS
   SELECT User AS user_name, IF(Grant_priv = 'Y', 'Y', 'N') AS dbaauth, 'N' AS user_group
@@ -35,16 +36,19 @@ GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
 -- password that its empty credential bytes give, the empty one.
 CREATE USER IF NOT EXISTS 'appadmin'@'%' IDENTIFIED BY '';
 GRANT ALL PRIVILEGES ON quadalin.* TO 'appadmin'@'%';
+GRANT ALL PRIVILEGES ON evt5.* TO 'appadmin'@'%';
 SQL
 
 mariadb < schema.sql
+mariadb evt5 < evt5.sql   # the event archive of evt5-export, from its template evt5.db0
 
 DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
 if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
   printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=quadalin\nCHARSET=latin1\n' "$DSN" "$DRIVER" >> /etc/odbc.ini
 fi
-# 042_PELSAZO's DSNs: the ELS database (ELS_SQLservername srv in pelsazo.ini) and the ITT database.
-for x in srv-els4:quadalin itt4db-itt4:domtronic; do
+# 042_PELSAZO's DSNs: the ELS database (ELS_SQLservername srv in pelsazo.ini) and the ITT database;
+# evt5-export's archive (<SQLservername>:evt5).
+for x in srv-els4:quadalin itt4db-itt4:domtronic ELSSRV-evt5:evt5; do
   grep -q "^\[${x%:*}\]" /etc/odbc.ini || printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=%s\nCHARSET=latin1\n' "${x%:*}" "$DRIVER" "${x#*:}" >> /etc/odbc.ini
 done
 # Its logins (042's login functions name them; their passwords are not known, so none is set here).

@@ -28,9 +28,19 @@ Public Class sqlany4
 
     Private LogFileLock As Object = New Object
 
-    Public Declare Function wsqlexec Lib "wsqlcalt.dll" Alias "wsqlexec" (ByVal cmd As String) As Integer
-    Public Declare Function wsqlgetfield Lib "wsqlcalt.dll" Alias "wsqlgetfield" (ByVal cur As String, ByVal Index As Integer, ByRef ind As Short, ByVal buf As String, ByVal BufLen As Integer) As Integer
-    Public Declare Function wsqllasterror Lib "wsqlcalt.dll" Alias "wsqllasterror" (ByVal buf As String, ByVal BufLen As Integer) As Integer
+    ' wsqlcalt.dll's calls go to DATABASE's HLIFCT4 (ODBC mode). The archive "evt5db:<file>" is
+    ' there the database evt5 of the server (DSN <server>-evt5), and its owner quadalin that
+    ' database itself.
+    Public Function wsqlexec(ByVal cmd As String) As Integer
+        If InStr(1, cmd, "START USING DATABASE ", CompareMethod.Text) = 1 Then cmd = "START USING DATABASE " & DB_SERV & ":evt5" & Mid(cmd, InStr(1, cmd, " as ", CompareMethod.Text))
+        Return DATABASE.HLI.wsqlexec(DATABASE.Remove_QuadaLin(cmd))
+    End Function
+    Public Function wsqlgetfield(ByVal cur As String, ByVal Index As Integer, ByRef ind As Short, ByRef buf As String, ByVal BufLen As Integer) As Integer
+        Return DATABASE.HLI.wsqlgetfield(cur, Index, ind, buf, BufLen)
+    End Function
+    Public Function wsqllasterror(ByRef buf As String, ByVal BufLen As Integer) As Integer
+        Return DATABASE.HLI.wsqllasterror(buf, BufLen)
+    End Function
 
     Private sqlerror As String
     Private MaxAnlagenNr As Integer
