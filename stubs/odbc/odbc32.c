@@ -211,8 +211,19 @@ static char *rewrite(const char *sql)
                 close = close_paren(a + 1, &comma);
                 #define IS(name) (n == strlen(name) && !strncasecmp(w, name, n))
                 if (IS("now") && *skip_ws(a + 1) == '*' && *skip_ws(skip_ws(a + 1) + 1) == ')') {
+                    const char *o;
                     puts_(&b, "now()");
                     p = skip_ws(skip_ws(a + 1) + 1) + 1;
+                    o = skip_ws(p);                 /* now(*) - n: n days, not n seconds */
+                    if ((*o == '-' || *o == '+') && isdigit((unsigned char)*skip_ws(o + 1))) {
+                        char *end;
+                        long d = strtol(skip_ws(o + 1), &end, 10);
+                        if (!isalnum((unsigned char)*end) && *end != '.') {
+                            snprintf(num, sizeof num, " %c interval %ld day", *o, d);
+                            puts_(&b, num);
+                            p = end;
+                        }
+                    }
                     continue;
                 }
                 if (IS("list")) { puts_(&b, "group_concat"); continue; }

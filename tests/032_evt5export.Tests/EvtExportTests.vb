@@ -1,0 +1,70 @@
+Imports System.Data.Odbc
+Imports System.Windows.Forms
+Imports Xunit
+Imports evt5export
+
+' Runs on the MariaDB of db/setup.sh (ELS database and archive evt5). It begins behind MainInit's
+' atom and licence checks: what MainInit sets, then the program's own Start_els5db and
+' ConnectAsQuadalin; its events are its own (LfdNr 9700001-9700099).
+Public Class EvtExportTests
+
+    Private Shared Function Sql(ByVal dsn As String, ByVal cmd As String) As Object
+        Using c As New OdbcConnection("DSN=" & dsn & ";UID=appadmin;PWD=")
+            c.Open()
+            Return New OdbcCommand(cmd, c).ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Sub AddEvent(ByVal nr As Integer, ByVal daysAgo As Integer)
+        Sql("ELSSRV-els5", "insert into quadalin.Ereignisse (LfdNr, SystemDatum, EreignisDatum, EreignisNr, EreignisLogNr, DeviceNr, DeviceTyp, " &
+            "DeviceSerienNr, LeserNr, DeviceDesc, StammNr, TransponderTyp, TransponderSNr, KartenNr, EreignisInfoNr, ZE_Buchung, MandantNr) values (" &
+            nr & ", now() - interval " & daysAgo & " day, now() - interval " & daysAgo & " day, 297, 0, 0, '', '', '', 'Tuer', 0, '', '', '1234', 0, 0, 0)")
+    End Sub
+
+    <Fact>
+    Public Sub AutoModeMovesTheOldEventsIntoTheArchiveAndEnds()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "evt5test") & "/"
+        IO.Directory.CreateDirectory(dir)
+        AppDir = IO.Path.GetDirectoryName(GetType(evtexportF).Assembly.Location) & "/"
+        IO.File.Copy(AppDir & "evt5.db0", dir & "evt5.db", True)
+        ELS5_IniFile = AppDir & "els5.ini"
+        AppTitle = "EVTEXPORT"
+        Assert.True(LoadTextFile(AppDir & "evt5-export.lg", "UK", MAX_SZ))
+        xLG_PG = 2
+        AppTitle = "ELS5 " & lg(1)
+        bediener = "ADMIN"
+        DO_AUTOMODE = True
+        Assert.True(Start_els5db())
+        Assert.True(ConnectAsQuadalin())
+
+        Sql("ELSSRV-els5", "delete from quadalin.Ereignisse where LfdNr between 9700001 and 9700099")
+        Sql("ELSSRV-els5", "delete from quadalin.Users where UserNr = 97001")
+        Sql("ELSSRV-els5", "insert into quadalin.Users (UserNr, user_name, Beschreibung, MandantNr) values (97001, 'ADMIN', 'evt5 test', 0)")
+        Sql("ELSSRV-els5", "replace into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_2, EreignisLogNr, LetzteAenderung_am) values (297, 'Door open', 0, now())")
+        Sql("ELSSRV-els5", "update quadalin.ELS_VarConfig set C5 = '" & dir & "', S2 = 1, I5 = null, C4 = null")
+        For Each t In {"ereignisse", "ereignis_info_devices", "ereignis_infos", "devices", "mandanten", "evt_config"}
+            Sql("ELSSRV-evt5", "delete from " & t)
+        Next
+        For i = 1 To 10
+            AddEvent(9700000 + i, 100)
+        Next
+        AddEvent(9700011, 10)
+        AddEvent(9700012, 0)
+
+        Dim f As New evtexportF
+        f.Show()
+        Dim t0 = Now
+        Do While Not f.IsDisposed AndAlso Now < t0.AddSeconds(60)
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(f.IsDisposed)
+
+        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr between 9700001 and 9700010 and KartenNr = '1234'")))
+        Assert.Equal(0, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr between 9700001 and 9700010")))
+        Assert.Equal(2, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr in (9700011, 9700012)")))
+        Assert.Equal(0, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr > 9700010")))
+        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select EreigCnt from evt_config")))
+    End Sub
+
+End Class
