@@ -15,10 +15,10 @@ Public Class EvtExportTests
         End Using
     End Function
 
-    Private Shared Sub AddEvent(ByVal nr As Integer, ByVal daysAgo As Integer)
+    Private Shared Sub AddEvent(ByVal nr As Integer, ByVal daysAgo As Integer, Optional ByVal logNr As Integer = 0)
         Sql("ELSSRV-els5", "insert into quadalin.Ereignisse (LfdNr, SystemDatum, EreignisDatum, EreignisNr, EreignisLogNr, DeviceNr, DeviceTyp, " &
             "DeviceSerienNr, LeserNr, DeviceDesc, StammNr, TransponderTyp, TransponderSNr, KartenNr, EreignisInfoNr, ZE_Buchung, MandantNr) values (" &
-            nr & ", now() - interval " & daysAgo & " day, now() - interval " & daysAgo & " day, 297, 0, 0, '', '', '', 'Tuer', 0, '', '', '1234', 0, 0, 0)")
+            nr & ", now() - interval " & daysAgo & " day, now() - interval " & daysAgo & " day, 297, " & logNr & ", 0, '', '', '', 'Tuer', 0, '', '', '1234', 0, 0, 0)")
     End Sub
 
     <Fact>
@@ -48,8 +48,9 @@ Public Class EvtExportTests
         For i = 1 To 10
             AddEvent(9700000 + i, 100)
         Next
-        AddEvent(9700011, 10)
-        AddEvent(9700012, 0)
+        AddEvent(9700011, 100, 3)   ' event group 4, off by default: leaves the source, not archived
+        AddEvent(9700012, 10)
+        AddEvent(9700013, 0)
 
         Dim f As New evtexportF
         f.Show()
@@ -61,8 +62,8 @@ Public Class EvtExportTests
         Assert.True(f.IsDisposed)
 
         Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr between 9700001 and 9700010 and KartenNr = '1234'")))
-        Assert.Equal(0, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr between 9700001 and 9700010")))
-        Assert.Equal(2, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr in (9700011, 9700012)")))
+        Assert.Equal(0, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr between 9700001 and 9700011")))
+        Assert.Equal(2, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr in (9700012, 9700013)")))
         Assert.Equal(0, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr > 9700010")))
         Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select EreigCnt from evt_config")))
     End Sub
