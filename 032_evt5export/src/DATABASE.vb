@@ -16,7 +16,6 @@ Module DATABASE
     Public FB_DBNAME As String
 
     Private Const ELS_CON As String = "Els4ExportCon"
-    Private Const IGNORE_ROWNOTFOUND As Integer = 100
     Private Const IGNORE_INVALID_LOGIN As Integer = -103
     Private QuadalinConnected As Boolean
 
@@ -59,7 +58,7 @@ Module DATABASE
 
     ''' <summary>
     ''' An error code equal to IgnoreRet sets IgnoreRetDone and counts as success. Other errors are
-    ''' shown (logged in auto mode) with the command, apart from 100 (no row).
+    ''' shown (logged in auto mode) with the command.
     ''' </summary>
     Public Function SendWsqlExec(ByVal cmd As String, ByRef ret As Integer, ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, Optional ByVal xsql As String = "") As Boolean
         Dim msg As New VB6.FixedLengthString(1026)
@@ -73,9 +72,7 @@ Module DATABASE
             Return True
         End If
         ret = HLI.wsqllasterror(msg.Value, Len(msg.Value) - 2)
-        If ret <> IGNORE_ROWNOTFOUND Then
-            MsgBoxDbg(Format2(cmd, xsql) & vbNewLine & vbNewLine & using2S("SQL Error # : #", CStr(ret), Remove0(msg.Value)), MsgBoxStyle.Exclamation, AppTitle & " (SQL-EXEC)")
-        End If
+        MsgBoxDbg(Format2(cmd, xsql) & vbNewLine & vbNewLine & using2S("SQL Error # : #", CStr(ret), Remove0(msg.Value)), MsgBoxStyle.Exclamation, AppTitle & " (SQL-EXEC)")
     End Function
 
     ''' <summary>

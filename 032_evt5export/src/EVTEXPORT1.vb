@@ -1626,7 +1626,7 @@ err_:
         End If
         AppTitle = "EVTEXPORT"
 
-        ChDrive(AppDir)
+        If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir)
         ChDir(AppDir)
         ' From here on AppDir ends with a backslash, and file names are appended to it directly.
         AddBS(AppDir)
