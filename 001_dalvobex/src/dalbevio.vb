@@ -591,7 +591,7 @@ Partial Public Class domcom
     Public Sub Set_SPS_ConfigNr(ByVal New_SPS_ConfigNr As Byte)
         SPS_ConfigNr = New_SPS_ConfigNr
     End Sub
-    Public Sub Set_EpromAddr(ByVal dLen As Byte, ByVal dAdr As Integer)
+    Public Sub Set_EpromAddr(ByVal dLen As Byte, Optional ByVal dAdr As Integer = -1)
         Eprom_dLen = dLen
         Eprom_dAdr = dAdr
     End Sub

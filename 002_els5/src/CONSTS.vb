@@ -797,6 +797,7 @@ Public IsProgramer As Boolean
 Public IsModem As Boolean
 Public IsArea As Boolean
 <VBFixedString(2)> Public DeviceTyp As FixedLengthString
+Public DevKey As String
 
 Public Sub Initialize()
  DeviceTyp = New FixedLengthString(2, " ")
@@ -1117,6 +1118,15 @@ Public Const vbDefault As Integer = MousePointerConstants.vbDefault
 Public Const vbHourglass As Integer = MousePointerConstants.vbHourglass
 Public Const vbArrowHourglass As Integer = MousePointerConstants.vbArrowHourglass
 Public Const vbAppStarting As Integer = MousePointerConstants.vbAppStarting
+''' <summary>Help topics named in the code; 0 opens the table of contents, as the other RF and IP forms do.</summary>
+Enum HelpContextID
+ELS5_Konfiguration_RF_Kommunikation_ = 0
+End Enum
+''' <summary>Whether a device output is switched on.</summary>
+Enum OutputEnableEnum
+oeDisabled = 0
+oeEnabled = 1
+End Enum
 Enum FormWindowStateConstants
 vbNormal = 0
 vbMinimized = 1

@@ -593,6 +593,32 @@ End Function
         End If
         SelectMinutesToNow = Get_Result(xtable, s, "", DbError)
     End Function
+    Public Function SelectSecondsToNow(ByVal d As String, Optional ByRef DbError As Boolean = False) As Integer
+        Dim xtable As String = ""
+        Dim s As String
+        If USE_MSSQL = True Then
+            s = USINGX.using1S("datediff(second, convert(datetime,'#',120), current_timestamp)", d)
+        ElseIf USE_FBSQL Then
+            xtable = "rdb$database"
+            s = USINGX.using1S("-cast(((cast('#' as timestamp) - current_timestamp) * 1440 * 60) as integer)", d)
+        Else
+            s = USINGX.using1S("seconds('#',now(*))", d)
+        End If
+        SelectSecondsToNow = Get_Result(xtable, s, "", DbError)
+    End Function
+    Public Function SelectDaysToDay(ByVal d1 As String, ByVal d2 As String, ByRef DbError As Boolean) As Integer
+        Dim xtable As String = ""
+        Dim s As String
+        If USE_MSSQL = True Then
+            s = USINGX.using2S("datediff(day, convert(datetime,'#',120), convert(datetime,'#',120))", d1, d2)
+        ElseIf USE_FBSQL Then
+            xtable = "rdb$database"
+            s = USINGX.using2S("-cast((cast('#' as timestamp) - cast('#' as timestamp)) as integer)", d1, d2)
+        Else
+            s = USINGX.using2S("days('#','#')", d1, d2)
+        End If
+        SelectDaysToDay = Get_Result(xtable, s, "", DbError)
+    End Function
     Public UserConnName As String
     Public Sub Check_ASANYservice(ByRef DbServiceStatus As Integer)
         Dim sv As Integer

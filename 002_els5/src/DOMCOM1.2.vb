@@ -500,7 +500,7 @@ EXITP:
 
         LoadTxt = "xsock5"
         OcxName = "skwsock5.dll"
-        xsock5 = New Global.skwsock5.xsock
+        xsock5 = New Global.sylevio.xsock
 
         LoadTxt = "dalvobex"
         OcxName = "dalvobex.dll"

@@ -281,7 +281,7 @@ L_End:
         IPDevice = New IPDeviceType
         IPDevice.Initialize()
         IPF = New IP_FCT
-        wsock = New winsock
+        wsock = New skwsock5.winsock
         LocOrSrvName = ""
         ' With fewer than two network cards the second host IP is dropped and the socket's own
         ' local IP is used.

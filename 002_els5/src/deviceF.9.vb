@@ -44,7 +44,7 @@ Partial Friend Class deviceF
         ' device call.
         FCT.DoEvents(False)
         If IsXxxMFDevice Then
-            DOMCOM1.Set_DataAddr(0, -1)
+            DOMCOM1.domcom5e.Set_DataAddr(0, -1)
             'Send_DomCom: getDateTime for elsBasic
             bOK = DOMCOM1.Send_DomCom(ar(6), ar(7), _DeviceTyp, _DeviceSNr, ar(8), "D4*", -2, 2, False, sError)
             If bOK Then

@@ -41,7 +41,7 @@ Partial Friend Class els5F
             If IsRuntimeEngine Then
                 ' The connection flag is cleared before the database disconnect. This applies only
                 ' to the runtime engine.
-                IsQuadalinCon = False
+                QuadalinConnected = False
                 Call DATABASE.DisconnectQuadalin()
             End If
             DATABASE.DisconnectUser()

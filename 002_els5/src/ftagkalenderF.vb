@@ -1020,7 +1020,7 @@ labelErr:
 
             ' Column 4 is the hidden sort key removed again by LoadFeiertage.
             For [cdate] = 0 To 16
-                .xSubItems([cdate], 4) = CStr(Date10ToInteger(.xSubItems([cdate], 1)))
+                .xSubItems([cdate], 4) = CStr(Date10ToInteger(.Items([cdate]).SubItems(1).Text))
                 .Items.Item([cdate]).Tag = "1"
             Next [cdate]
         End With

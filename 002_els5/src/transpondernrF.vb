@@ -51,7 +51,7 @@ Friend Class transpondernrF
 
             trsp_code = valI(wert_str, False)
 
-            If trsp_code < 1 Or trsp_code > Max_Ptg_CardNr Then
+            If trsp_code < 1 Or trsp_code > dalvobex.Max_Ptg_CardNr Then
                 trsp_code = -1
             Else
                 wert_str = PTG_CUSTOM_DATA & hex0(trsp_code, 4)
