@@ -2809,4 +2809,15 @@ X1:
 
     End Sub
 
+    ''' <summary>
+    ''' Card number (KartenNr) from a transponder data block given as hex text: its last four bytes
+    ''' hold the number in BCD, e.g. "00012345" gives "12345". A block that holds no BCD number
+    ''' (an unwritten card reads "FFFFFFFF") gives "".
+    ''' </summary>
+    Public Function Build_DOM_LfdNr(ByVal HexData As String) As String
+        Dim s As String = Right(HexData, 8)
+        If Not s Like "########" Then Return ""
+        Return CStr(CLng(s))
+    End Function
+
 End Module

@@ -1595,4 +1595,10 @@ End Function
         End Select
     End Sub
 
+    ''' <summary>Selects the whole text of a box, so that the next key replaces it.</summary>
+    Public Sub SetSelTxt(ByVal tb As System.Windows.Forms.TextBox)
+        tb.SelectionStart = 0
+        tb.SelectionLength = Len(tb.Text)
+    End Sub
+
 End Module

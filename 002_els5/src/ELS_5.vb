@@ -446,4 +446,15 @@ End Function
         End Get
     End Property
 
+    ''' <summary>Image index of a device in the zone-extension and map lists: the device symbol.</summary>
+    Public Function IconIdx_Device_ZE0(ByVal DeviceTyp As String, ByVal DeviceNr As Integer) As Integer
+        Return IconIdx_Device(DeviceTyp, DeviceNr)
+    End Function
+    Public Function Select_MapIcon(ByVal DeviceTyp As String, ByVal DeviceNr As Integer) As Integer
+        Return IconIdx_Device(DeviceTyp, DeviceNr)
+    End Function
+
+    ''' <summary>Whether the number of transponders per device is checked (Check_MaxTransponder).</summary>
+    Public CheckTransponder As Boolean = True
+
 End Module

@@ -735,4 +735,21 @@ ExitFct:
 
 #End Region '/ SPS
 
+    ''' <summary>Description of an add-on input of a device; without one, the input label and its number (e.g. "Eingang X3").</summary>
+    Public Function Get_AddInputDesc(ByVal DeviceNr As Integer, ByVal AddOnInput As Integer, ByRef DbError As Boolean) As String
+        Dim Ret As String = Get_Field("quadalin.IO_Device_InputDesc", "Beschreibung", "where DeviceNr=" & DeviceNr & " and Eingang=" & AddOnInput, DbError)
+        If DbError Then Return ""
+        If Ret = "" Then Ret = LG(178) & " X" & AddOnInput
+        Return Ret
+    End Function
+
+    ''' <summary>Description of an add-on output of a device; status 0 is marked with " -> 0".</summary>
+    Public Function Get_AddOutputDesc(ByVal DeviceNr As Integer, ByVal AddOnOutput As Integer, ByVal status As Integer, ByRef DbError As Boolean) As String
+        Dim Ret As String = Get_Field("quadalin.IO_Device_OutputDesc", "Beschreibung", "where DeviceNr=" & DeviceNr & " and Ausgang=" & AddOnOutput, DbError)
+        If DbError Then Return ""
+        If Ret = "" Then Ret = LG(179) & " X" & AddOnOutput
+        If status = 0 Then Ret = Ret & " -> 0"
+        Return Ret
+    End Function
+
 End Module

@@ -479,8 +479,8 @@ Partial Friend Class deviceF
             txtEdit(2).ReadOnly = True
             txtEdit(2).TabStop = False
             txtEdit(2).MaxLength = 0
-            txtEdit(2).HexLength = 0
-            txtEdit(2).KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
+            _txtEdit_2.HexLength = 0
+            _txtEdit_2.KeyCheck = ctrl_txt.KeyCheckEnum.kcHex
         End If
         ar = Nothing
         OemReadTrsMsgDone = False
