@@ -2820,4 +2820,12 @@ X1:
         Return CStr(CLng(s))
     End Function
 
+    ''' <summary>
+    ''' Number of the mandant's add-on modules (device type 15 with outputs, DX_I4 not 0), the devices
+    ''' whose control bytes a record can be given.
+    ''' </summary>
+    Public Function Get_AddModuleCnt(ByVal MandantNr As Integer, ByRef DbError As Boolean) As Integer
+        Return Get_Count("quadalin.Devices", Using1I("where DeviceTyp='15' and not (DX_I4 = 0) and MandantNr=#", MandantNr), 0, DbError)
+    End Function
+
 End Module
