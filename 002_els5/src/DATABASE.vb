@@ -744,6 +744,12 @@ End Sub
     pw = BA2S(v)
   End Sub
     Public HLI As hli2odbc4.HLIFCT4
+    ''' <summary>An item of the ODBC driver's SQLGetInfo for the open connection (16: the database name or file), "" on an error.</summary>
+    Public Function Get_ODBC_SqlInfo(ByVal fInfoType As Short) As String
+        Dim InfoData As String = ""
+        If HLI.odbc32_SQLGetInfo(fInfoType, InfoData) <> 0 Then Return ""
+        Return InfoData
+    End Function
     Public Function FetchSqlDb(ByVal maxdatalen As Integer, ByVal anz As Integer, ByRef record() As String, ByVal c As Integer, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean) As Boolean
         Dim j As Integer, dType As Short, cmd As String, ret As Integer

@@ -317,7 +317,7 @@ Public Class HLIFCT4
         End If
 
     End Function
-    Public Function odbc32_SQLGetInfo(ByVal fInfoType As Short, ByVal InfoData As String) As Integer
+    Public Function odbc32_SQLGetInfo(ByVal fInfoType As Short, ByRef InfoData As String) As Integer
         If Not USE_ODBC Then
             odbc32_SQLGetInfo = wsqllasterror("", 0, -400)
             Exit Function

@@ -1055,7 +1055,7 @@ Friend Class ODBCFCT4
         End Select
     End Function
 
-    Public Function GetSqlInfo(ByVal fInfoType As Short, ByVal InfoData As String) As Integer
+    Public Function GetSqlInfo(ByVal fInfoType As Short, ByRef InfoData As String) As Integer
         Dim rc1 As Short
         Dim SqlRes As Short
         Dim SqlBuf100 As New VB6.FixedLengthString(1024 + 1)
