@@ -64,6 +64,7 @@ Public Module NetManager
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
         Console.WriteLine("NetManager {0:X2}{1:X8}, {2} devices on 127.0.0.1:{3}", Typ, SNr, devs.Count, port)
+        RadioLink.Start(port, devs)
         Dim th As New Thread(Sub()
                                  Do
                                      Dim c As TcpClient = l.AcceptTcpClient()

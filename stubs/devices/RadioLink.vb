@@ -1,0 +1,53 @@
+' Radio side of the device stand-in: the PRO locks of the line as the RF stick stand-in
+' (stubs/stkcom) reaches them, by UDP on 127.0.0.1 with the same port number as the TCP port of
+' NetManager.vb. A radio command (count | 10 | PhyCtrl | seq | 20 | 19 | L | 01 | 11 | wake |
+' sync word hi lo | cmd | LEN | AES blocks) goes to the PRO lock whose serial number ends in the
+' sync word (as 002's STKCOM_4 derives it); the lock's answer (61 | type | SNr | status | LEN |
+' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
+' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
+Option Strict On
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+
+Public Module RadioLink
+
+    Public Sub Start(ByVal port As Integer, ByVal devs As List(Of Device))
+        Dim u As New UdpClient(New IPEndPoint(IPAddress.Loopback, port))
+        Dim th As New Thread(Sub()
+                                 Do
+                                     Dim from As New IPEndPoint(IPAddress.Any, 0)
+                                     Dim a() As Byte = Answer(u.Receive(from), devs)
+                                     If a IsNot Nothing Then
+                                         u.Send({2, &H10, 1}, 3, from)
+                                         u.Send(a, a.Length, from)
+                                     End If
+                                 Loop
+                             End Sub)
+        th.IsBackground = True
+        th.Start()
+    End Sub
+
+    Private Function SyncWord(ByVal snr As UInteger) As Integer
+        Select Case snr And &HFFFFUI
+            Case 0UI : Return &H7FFF
+            Case &H5555UI : Return &HD554
+            Case &HAAAAUI : Return &H2AA9
+        End Select
+        Return CInt(snr And &HFFFFUI)
+    End Function
+
+    Private Function Answer(ByVal p() As Byte, ByVal devs As List(Of Device)) As Byte()
+        If p.Length < 16 OrElse p(0) <> p.Length - 1 OrElse p(1) <> &H10 OrElse (p(2) And 3) <> 0 OrElse p(4) <> &H20 OrElse p(5) <> &H19 Then Return Nothing
+        Dim sync As Integer = p(10) * 256 + p(11)
+        Dim d As Device = devs.FirstOrDefault(Function(x) x.IsPro AndAlso SyncWord(x.SNr) = sync)
+        If d Is Nothing Then Return Nothing
+        Dim f() As Byte = {&H41, d.Typ, CByte(d.SNr >> 24), CByte((d.SNr >> 16) And 255UI), CByte((d.SNr >> 8) And 255UI), CByte(d.SNr And 255UI)}
+        Dim r() As Byte = d.Answer(f.Concat(p.Skip(12)).Concat({CByte(13)}).ToArray())
+        If r Is Nothing Then Return Nothing
+        Dim n As Integer = r.Length - 9
+        Dim h() As Byte = {CByte(13 + n), &H20, 0, p(3), &H10, 6, CByte(2 + n), 1, &H11, 0, p(10), p(11), r(6), r(7)}
+        Return h.Concat(r.Skip(8).Take(n)).ToArray()
+    End Function
+
+End Module
