@@ -673,8 +673,8 @@ DoSendCmd:
 				If RFSTICK1.stkcom2 Is Nothing Then
 					RFSTICK1.stkcom2 = New STKCom2.STKCom2Dll()
 					domcom5e.RF_Object = RFSTICK1.stkcom2
-					RFSTICK1.DestSyncWord = &HD391
-					RFSTICK1.DestRFChannel = -1
+					STKCOM_4.DestSyncWord = &HD391
+					STKCOM_4.DestRFChannel = -1
 				End If
 				If RFSTICK1.stkcom2.PortName = "" Then
 					If Not RFSTICK1.stkcom2.FindPortNameAndOpen(portName) Then
