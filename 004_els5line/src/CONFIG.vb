@@ -3,6 +3,20 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
 Module CONFIG
     Public Const MAX_TEXTLEN As Integer = 60000 '-> Anzahl ClearOnlineCmd (in DomHli)
     Public Const CLR_TEXTLEN As Integer = 6000 '-> clear textbuffer
+    Public Const Color_Char As Integer = 9
+    Public Const Color_Command As Integer = 5
+    Public Const Color_Status As Integer = 2
+    Public Const BOLD_NO As Boolean = False
+    Public Enum MsgTyp
+        Ausgang = 2
+        ShortStatus = 5
+        Hinweis = 9
+        Alarm = 12
+        Warnung = 13
+    End Enum
+    Public Structure CHAR_
+        Public c As Char
+    End Structure
     '-> RegEintragungen
     Public Const FIREBIRD_SERVER As String = "Firebird Server"
     Public Const DOMELSDBA As String = "DOMELSDBA"

@@ -39,7 +39,7 @@ Partial Module DEVICE1
         ' Only row 1 is used. Columns 1..16 follow the XFields order, e.g. 14 = DX_C1, 15 = DX_S0,
         ' 16 = DX_C3.
         ReDim XValues(wXSize, wXFields)
-        wRes = ReadXRowsXFields(TABLE_Name, XFields, wXWhere, wXEnd, wXFields, wXSize, XValues, 100, , RowCnt, NoData, 0)
+        wRes = ReadXRowsXFields(TABLE_Name, XFields, wXWhere, wXEnd, wXFields, wXSize, XValues, 100, False, RowCnt, NoData, 0)
         If Not wRes Then
             XValues = Nothing
             Refresh_Device = False
@@ -179,7 +179,7 @@ Partial Module DEVICE1
                 End Select
 
                 If ProgChanged Then
-                    ACM_RFNM_SharedKeyIndex = xdev.Index
+                    domcom5e.ACM_RFNM_SharedKeyIndex = xdev.Index
                     If (xdev.IsUdp56Device) AndAlso Not (oldIsUdp56Device) Then
                         incrI(Udp56DeviceCnt, 1)
                     End If
@@ -192,9 +192,9 @@ Partial Module DEVICE1
                         xdev.DallevexTyp.Value = Mid(XValues(1, 16), 1, 2)
                         xdev.DallevexSNr.Value = Mid(XValues(1, 16), 3, 8)
                         udxBuf = Mid(XValues(1, 16), 3, 8)  'Serial
-                        ACM_RFNM_SNrBuf8 = udxBuf
+                        domcom5e.ACM_RFNM_SNrBuf8 = udxBuf
                         AESKeyBin = Mid(XValues(1, 16), 11, 64)  'KeyBin
-                        ACM_RFNM_SharedKeyBuf64 = AESKeyBin
+                        domcom5e.ACM_RFNM_SharedKeyBuf64 = AESKeyBin
                         ' The key string is taken from DX_C1 starting at position 25. If DX_C1 is
                         ' shorter, Mid returns fewer characters or an empty string.
                         AESKeyStr = Mid(XValues(1, 14), 25, 64)  'KeyStr
@@ -226,7 +226,7 @@ Partial Module DEVICE1
                         Call CheckDallevexPara(xdev.Index, pCnt)
                     End If
                 Else        'dallevex
-                    THK_AESIndex = xdev.Index
+                    domcom.THK_AESIndex = xdev.Index
                     If xdev.IsUdp2Device Or xdev.IsUdp3Device Then
                         ' The 46-character DX_C3 splits into 2 type + 8 serial + 4 skipped + 32
                         ' key characters (2 + 8 + 4 + 32 = 46).
@@ -234,7 +234,7 @@ Partial Module DEVICE1
                             xdev.DallevexTyp.Value = Mid(XValues(1, 16), 1, 2)
                             xdev.DallevexSNr.Value = Mid(XValues(1, 16), 3, 8)
                             hBuf32 = Mid(XValues(1, 16), 15, 32)
-                            THK_SetAESKeyBuf32(hBuf32, True)
+                            domcom.THK_SetAESKeyBuf32(hBuf32, True)
                             THREADS1_SetAESKeyBuf32(xdev.Index, hBuf32, True)
                         Else
                             ' A 14-character DX_C3 holds the same layout without the key, so the
@@ -246,7 +246,7 @@ Partial Module DEVICE1
                                 xdev.DallevexTyp.Value = StringS("F", 2)
                                 xdev.DallevexSNr.Value = StringS("F", 8)
                             End If
-                            THK_SetAESKeyBuf32(StringS("0", 32), False)
+                            domcom.THK_SetAESKeyBuf32(StringS("0", 32), False)
                             THREADS1_SetAESKeyBuf32(xdev.Index, StringS("0", 32), False)
                         End If
                         WriteEls5PSrvFile(xdev.Index, hBuf32, "", "")
@@ -261,7 +261,7 @@ Partial Module DEVICE1
                         hBuf32 = ""
                         xdev.DallevexTyp.Value = StringS(" ", 2)
                         xdev.DallevexSNr.Value = StringS(" ", 8)
-                        THK_SetAESKeyBuf32(StringS("0", 32), False)
+                        domcom.THK_SetAESKeyBuf32(StringS("0", 32), False)
                         THREADS1_SetAESKeyBuf32(xdev.Index, StringS("0", 32), False)
                         WriteEls5PSrvFile(xdev.Index, hBuf32, "", "")
                         WriteEls5PSrvFile(xdev.Index, "CLS", "", "")

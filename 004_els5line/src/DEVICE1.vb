@@ -5,6 +5,14 @@ Partial Module DEVICE1
     Public Const ONLINE_DISABLED As Integer = 0
     Public Const ONLINE_TRY_AGAIN As Integer = 1
     Public Const MAX_ONLINE_CHECK As Integer = 4
+    Public Const ONLINE_STAT As Integer = ONLINE_OK
+    Public Const ONLINE_BUSY As Integer = ONLINE_WAITING
+    Public Const ONLINE_XOR As Integer = ONLINE_PROGDEV
+    Public Const OFFLINE_ERROR As Integer = -2
+    Public Const NOBUS As Integer = 0
+    Public Const EPROM_HEX_OFFSET_0 As Byte = 0
+    Public Const EPROM_HEX_OFFSET_6 As Byte = 6
+    Public Const EPROM_HEX_OFFSET_16 As Byte = 16
 
     Public sDevice() As String
     Public xDevice() As DeviceType

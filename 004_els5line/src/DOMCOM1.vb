@@ -1,6 +1,7 @@
 Module DOMCOM1
 
     Public Const MAX_TIMEOUT1 As Integer = 400
+    Public Const DOMCOM_QUIET As Boolean = True
     Public Const MAX_TIMEOUT2 As Integer = 600
     Public Const MAX_WAITDATA As Integer = 1000
     Private Const MAX_TIMEOUT2a_RETRY As Integer = 5

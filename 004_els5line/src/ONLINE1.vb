@@ -592,7 +592,7 @@ L1:     MsgBoxDbg(using2S(lg(164), modulnamex, dllname) & _
         ' The names are set before each creation, so the message names the part that failed.
         modulnamex = "xsock"
         dllname = "skwsock5.dll"
-        xsock5 = New Global.skwsock5.xsock()
+        xsock5 = New skwsock5.xsock()
         Create_DomCom5e = True
 
         Exit Function

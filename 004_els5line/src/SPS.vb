@@ -1,6 +1,8 @@
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Module SPS
+    Public Const onlSTAT_SENDING As Integer = ONLINE_PROGDEV
+    Public Const onlSTAT_GETDATA As Integer = ONLINE_OK
     ''' <summary>
     ''' Width of one description slot in the OEM description columns read by Get_SPS_IO_Desc.
     ''' </summary>

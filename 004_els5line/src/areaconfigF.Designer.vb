@@ -140,7 +140,7 @@ Partial Class areaconfigF
 		Me.txtCount.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtCount.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtCount.HexLength = 0
-		Me.txtCount.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.NONE
+		Me.txtCount.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
 		Me.txtCount.Location = New System.Drawing.Point(108, 18)
 		Me.txtCount.MaxValue = 0
 		Me.txtCount.MinValue = 0
@@ -237,7 +237,7 @@ Partial Class areaconfigF
 		Me.txtTime.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtTime.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtTime.HexLength = 0
-		Me.txtTime.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.CLOCK
+		Me.txtTime.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcTime
 		Me.txtTime.Location = New System.Drawing.Point(108, 56)
 		Me.txtTime.MaxValue = 0
 		Me.txtTime.MinValue = 0
@@ -545,7 +545,7 @@ Partial Class areaconfigF
 		Me.txtXXDesc.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtXXDesc.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtXXDesc.HexLength = 0
-		Me.txtXXDesc.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.NONE
+		Me.txtXXDesc.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
 		Me.txtXXDesc.Location = New System.Drawing.Point(174, 30)
 		Me.txtXXDesc.MaxValue = 0
 		Me.txtXXDesc.MinValue = 0
@@ -579,7 +579,7 @@ Partial Class areaconfigF
 		Me.txtDesc.EditBackColor = System.Drawing.SystemColors.Window
 		Me.txtDesc.ErrorForeColor = System.Drawing.Color.Red
 		Me.txtDesc.HexLength = 0
-		Me.txtDesc.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.NONE
+		Me.txtDesc.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
 		Me.txtDesc.Location = New System.Drawing.Point(166, 98)
 		Me.txtDesc.MaxValue = 0
 		Me.txtDesc.MinValue = 0
