@@ -1267,7 +1267,7 @@ L1:
         End If
 
         ' ChDrive is needed because ChDir does not change the current drive.
-        ChDrive(AppDir0)
+        If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0)
         ChDir(AppDir0)
         AppDir = AppDir0
 
