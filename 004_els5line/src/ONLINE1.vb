@@ -1188,7 +1188,7 @@ L1:
         End If
 
         For i = le To 1 Step -1
-            If (Mid$(dd, i, 1) = "\") Then
+            If (Mid$(dd, i, 1) = "\") Or (Mid$(dd, i, 1) = IO.Path.DirectorySeparatorChar) Then
                 ExtractFileName = Mid$(dd, i + 1)
                 Exit Function
             End If
@@ -1342,7 +1342,7 @@ L1:
                 xLG_PG = 1
         End Select
 
-        lgelsx = LCase$(AppDir & "els5line.lg")
+        lgelsx = AppDir & "els5line.lg"
         If (Not FileExists(lgelsx, False)) Then
             If (StrEqual(s5, "GR")) Then
                 s3 = using1S("Textfile: # nicht gefunden !", lgelsx)
