@@ -5,7 +5,7 @@
 # and the ODBC DSN ELSSRV-els5 that els5.ini names. Run as root; quick once all is there.
 set -e
 cd "$(dirname "$0")"
-DSN=ELSSRV-els5
+DSNS="ELSSRV-els5 els5db-els5"   # els5db-els5: the default server name of 005_belbeza
 FIRST_USER=ADMIN          # els5 upper-cases the name typed at its login
 FIRST_PWD=els5admin
 
@@ -40,6 +40,7 @@ SQL
 mariadb < schema.sql
 
 DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
-if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
+for DSN in $DSNS; do
+  grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null ||
   printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=quadalin\nCHARSET=latin1\n' "$DSN" "$DRIVER" >> /etc/odbc.ini
-fi
+done

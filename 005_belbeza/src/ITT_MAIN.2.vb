@@ -101,6 +101,15 @@ Partial Module ITT_MAIN
     ''' </summary>
     Declare Function CoInitialize Lib "ole32.dll" (ByVal pvReserved As Integer) As Integer
     Declare Function CoUninitialize Lib "ole32.dll" () As Integer
+    Public Declare Function GetComputerName Lib "kernel32" Alias "GetComputerNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
+    Public Declare Function DIALOGS_packPacket4 Lib "vbntsvc5.dll" (ByRef pRespBuf_0 As Byte, ByVal iRespBufSize As Integer, ByRef dstRoutingInfo_0 As Byte, ByVal utc_time As Long, ByVal cnt As Integer, ByVal subcnt As Integer, ByVal packet_timeout As Byte, ByVal packet_type As Byte, ByRef pPacket_data_0 As Byte, ByVal packet_data_len As Integer, ByRef pTypSnr_0 As Byte) As Integer
+    Public Declare Function DIALOGS_unpackPacket4 Lib "vbntsvc5.dll" (ByRef pDataBuf_0 As Byte, ByVal iDataBufSize As Integer, ByRef pReqBuf_0 As Byte, ByVal iReqLen As Integer, ByRef srcRoutingInfo_0 As Byte, ByVal utc_time As Long, ByRef packet_timeout As Integer, ByRef pTypSnr_0 As Byte, ByRef pNonce_0 As Byte) As Integer
+    ''' <summary>The registry value as text; False and KeyVal empty when the key or value is not there.</summary>
+    Public Function GetKeyValue(ByVal KeyRoot As Integer, ByVal KeyName As String, ByVal SubKeyRef As String, ByRef KeyVal As String) As Boolean
+        Dim k As RegistryKey = RegistryKey.OpenBaseKey(CType(KeyRoot, RegistryHive), RegistryView.Default).OpenSubKey(KeyName)
+        KeyVal = If(k Is Nothing, "", CStr(k.GetValue(SubKeyRef, "")))
+        Return KeyVal <> ""
+    End Function
 
     '================================================================
     '#3  VaultSize

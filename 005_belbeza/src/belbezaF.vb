@@ -36,6 +36,8 @@ Public Class belbezaF
     Private ListenerStartOk As Boolean
 
     Private SetNotifyIcon As Boolean
+    Public SQLConnectionELSTA As System.Data.SqlClient.SqlConnection
+    Public SQLCommandELSTA As System.Data.SqlClient.SqlCommand
 
 #Region "Form-EventProcedures"
 
@@ -2417,7 +2419,7 @@ label1:
         ' TimeString begins with the 24-hour hour. tm marks the current hour. At the first tick of
         ' a new hour all marks are cleared, the date is logged in debug or IDE mode, and Wochentag
         ' is reset.
-        Std = CInt(Strings.Left(zeitStr, 2))
+        Std = CInt(Microsoft.VisualBasic.Left(zeitStr, 2))
         If Not tm(Std) Then
 
             Array.Clear(tm, 0, tm.Length)

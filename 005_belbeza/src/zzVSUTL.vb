@@ -27,6 +27,8 @@ Imports System.Security
 
 Module zzVSUTL
 
+    Public SQL_ELSTA_ConStr As String
+
     ''' <summary>
     ''' Returns FBit. sObj and sSrc are used only in the error report, and after an error the result
     ''' is False.
