@@ -354,7 +354,7 @@ Err_StartProgram:
         Else
             AppDir0 = My.Application.Info.DirectoryPath
         End If
-        ChDrive(AppDir0)
+        If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0)
         ChDir(AppDir0)
         AppDir = AppDir0
         AddBS(AppDir)
@@ -419,7 +419,7 @@ Err_StartProgram:
                 lg_lang = "GR"
                 xLG_PG = 1
         End Select
-        lg_file = LCase(AppDir & "belbeza.lg")
+        lg_file = AppDir & "belbeza.lg"
         If Not FileExists(lg_file, False) Then
             ' The language texts are not loaded yet, so this message is built from a fixed text in
             ' the chosen language.

@@ -94,7 +94,7 @@ Public Class belbezaF
             ' Invoke blocks the calling thread until the UI thread has written the text.
             If rtb2.InvokeRequired Then
                 Dim d As New AddRtbCallback2(AddressOf AddToRtb2) 'Selbstreferenz!
-                Me.Invoke(d, New Object() {txt, SelCol, WriteRtbAnyway})
+                rtb2.Invoke(d, New Object() {txt, SelCol, WriteRtbAnyway})
                 Exit Sub
             End If
 
