@@ -499,8 +499,9 @@ EXPORT short CRC16_DataOnTransponder(const uint8_t *data, int len)
 /* ---------------------------------------------------------------- DIALOGS packets
  * 0-4 destination type+serial (the peer of routing info 0-4), 5-9 source type+serial (the 5 bytes
  * the caller names itself by), 10 packet type, 11 timeout, 12 data length, 13.. data (command,
- * length, payload), then the nonce: time 8 bytes, counter 4, subcounter 4 (packet 4 only), all low
- * byte first, and the CRC-16 over all of it, low byte first. */
+ * length, payload; packet 4 pads it with zeros to whole 16-byte blocks, so an 0xDF dialog of 34 bytes
+ * makes the 87 bytes that 030 and 005 expect), then the nonce: time 8 bytes, counter 4, subcounter 4
+ * (packet 4: and 8 zero bytes), all low byte first, and the CRC-16 over all of it, low byte first. */
 
 static void put_le(uint8_t *p, uint64_t v, int n)
 {
@@ -510,17 +511,19 @@ static void put_le(uint8_t *p, uint64_t v, int n)
 static int pack(uint8_t *out, int size, const uint8_t *route, int64_t time, int cnt, int sub, int timeout,
                 int type, const uint8_t *data, int len, const uint8_t *self, int nonce)
 {
-    int total = 13 + len + nonce + 2;
+    int area = nonce == 24 ? (len + 15) / 16 * 16 : len;
+    int total = 13 + area + nonce + 2;
     if (len < 0 || len > 255 || total > size) return -1;
+    memset(out, 0, total);
     memcpy(out, route, 5);
     memcpy(out + 5, self, 5);
     out[10] = type;
     out[11] = timeout;
     out[12] = len;
     memcpy(out + 13, data, len);
-    put_le(out + 13 + len, (uint64_t)time, 8);
-    put_le(out + 21 + len, (uint32_t)cnt, 4);
-    if (nonce == 16) put_le(out + 25 + len, (uint32_t)sub, 4);
+    put_le(out + 13 + area, (uint64_t)time, 8);
+    put_le(out + 21 + area, (uint32_t)cnt, 4);
+    if (nonce == 24) put_le(out + 25 + area, (uint32_t)sub, 4);
     short c = CRC16_DataOnTransponder(out, total - 2);
     put_le(out + total - 2, (uint16_t)c, 2);
     return total;
@@ -530,26 +533,26 @@ static int pack(uint8_t *out, int size, const uint8_t *route, int64_t time, int 
 static int unpack(uint8_t *out, int size, const uint8_t *pkt, int plen, int nonce, int *timeout, uint8_t *nonce_out)
 {
     if (plen < 15 + nonce || (uint16_t)CRC16_DataOnTransponder(pkt, plen) != 0) return -1;
-    int len = pkt[12];
-    if (13 + len + nonce + 2 != plen) return -1;
+    int len = pkt[12], area = nonce == 24 ? (len + 15) / 16 * 16 : len;
+    if (13 + area + nonce + 2 != plen) return -1;
     if (len > size) return -2;
     memcpy(out, pkt + 13, len);
     if (timeout) *timeout = pkt[11];
-    if (nonce_out) memcpy(nonce_out, pkt + 13 + len, nonce);
+    if (nonce_out) memcpy(nonce_out, pkt + 13 + area, 16 < nonce ? 16 : nonce);
     return len;
 }
 
 EXPORT int DIALOGS_packPacket4(uint8_t *buf, int size, const uint8_t *route, int64_t time, int cnt, int sub,
                                int timeout, int type, const uint8_t *data, int len, const uint8_t *self)
 {
-    return pack(buf, size, route, time, cnt, sub, timeout & 0xFF, type & 0xFF, data, len, self, 16);
+    return pack(buf, size, route, time, cnt, sub, timeout & 0xFF, type & 0xFF, data, len, self, 24);
 }
 
 EXPORT int DIALOGS_unpackPacket4(uint8_t *out, int size, const uint8_t *pkt, int plen, const uint8_t *route,
                                  int64_t now, int *timeout, const uint8_t *self, uint8_t *nonce)
 {
     (void)route; (void)now; (void)self;
-    return unpack(out, size, pkt, plen, 16, timeout, nonce);
+    return unpack(out, size, pkt, plen, 24, timeout, nonce);
 }
 
 EXPORT int DIALOGS_packPacket3(uint8_t *buf, int size, const uint8_t *route, int64_t time, int cnt, int timeout,
