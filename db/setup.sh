@@ -5,7 +5,7 @@
 # and the ODBC DSN ELSSRV-els5 that els5.ini names. Run as root; quick once all is there.
 set -e
 cd "$(dirname "$0")"
-DSN=ELSSRV-els5
+DSNS="ELSSRV-els5:quadalin els5db-els5:quadalin"
 FIRST_USER=ADMIN          # els5 upper-cases the name typed at its login
 FIRST_PWD=els5admin
 
@@ -40,12 +40,10 @@ SQL
 mariadb < schema.sql
 
 DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')
-if ! grep -q "^\[$DSN\]" /etc/odbc.ini 2>/dev/null; then
-  printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=quadalin\nCHARSET=latin1\n' "$DSN" "$DRIVER" >> /etc/odbc.ini
-fi
-# 042_PELSAZO's DSNs: the ELS database (ELS_SQLservername srv in pelsazo.ini) and the ITT database.
-for x in srv-els4:quadalin itt4db-itt4:domtronic; do
-  grep -q "^\[${x%:*}\]" /etc/odbc.ini || printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=%s\nCHARSET=latin1\n' "${x%:*}" "$DRIVER" "${x#*:}" >> /etc/odbc.ini
+# The DSNs and their databases: els5.ini's ELSSRV, 005_belbeza's default server els5db, and
+# 042_PELSAZO's ELS (srv in pelsazo.ini) and ITT databases.
+for x in $DSNS srv-els4:quadalin itt4db-itt4:domtronic; do
+  grep -q "^\[${x%:*}\]" /etc/odbc.ini 2>/dev/null || printf '\n[%s]\nDriver=%s\nSERVER=localhost\nDATABASE=%s\nCHARSET=latin1\n' "${x%:*}" "$DRIVER" "${x#*:}" >> /etc/odbc.ini
 done
 # Its logins (042's login functions name them; their passwords are not known, so none is set here).
 mariadb -e "CREATE USER IF NOT EXISTS 'quadalin'@'%'; CREATE USER IF NOT EXISTS 'DOMITTDBA'@'%';
