@@ -5,6 +5,7 @@
 ' sync word (as 002's STKCOM_4 derives it); the lock's answer (61 | type | SNr | status | LEN |
 ' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
 ' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
+' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard.
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -12,12 +13,16 @@ Imports System.Threading
 
 Public Module RadioLink
 
+    Private Air As UdpClient, Stick As IPEndPoint
+
     Public Sub Start(ByVal port As Integer, ByVal devs As List(Of Device))
         Dim u As New UdpClient(New IPEndPoint(IPAddress.Loopback, port))
+        Air = u
         Dim th As New Thread(Sub()
                                  Do
                                      Dim from As New IPEndPoint(IPAddress.Any, 0)
                                      Dim a() As Byte = Answer(u.Receive(from), devs)
+                                     Stick = from
                                      If a IsNot Nothing Then
                                          u.Send({2, &H10, 1}, 3, from)
                                          u.Send(a, a.Length, from)
@@ -26,6 +31,12 @@ Public Module RadioLink
                              End Sub)
         th.IsBackground = True
         th.Start()
+    End Sub
+
+    ' Frame: count | 80 | 00 | 00 | 00 | sync word (low byte first) | 00 | packet.
+    Public Sub Broadcast(ByVal pkt() As Byte, ByVal sync As Integer)
+        Dim f() As Byte = New Byte() {CByte(pkt.Length + 7), &H80, 0, 0, 0, CByte(sync And 255), CByte(sync >> 8), 0}.Concat(pkt).ToArray()
+        Air.Send(f, f.Length, Stick)
     End Sub
 
     Private Function SyncWord(ByVal snr As UInteger) As Integer
