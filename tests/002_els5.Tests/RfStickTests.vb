@@ -27,11 +27,12 @@ Public Class RfStickTests
         Assert.True(RFSTICK1.stkcom2.OpenPortNameAndInit("COM1", regs, {&H19, &H23, &H33, &H27, &H8F, &H3C, &H52, &H8C}, res, &HFFFF))
         RFSTICK1.stkcom2.SendRawPacket({&H10, 4}, 2, res, False)
         Threading.Thread.Sleep(300)
-        devices.RadioLink.Broadcast(DevicePacket("26", "00031234"), &HFFFF)
-        devices.RadioLink.Broadcast(DevicePacket("58", "00021234"), &HFFFF)
-
         Dim dataErr, upgErr, syncErr As Boolean, sync As Integer, cmd As Byte
-        Dim b() As Byte = RFSTICK1.Wait_BroadcastPacket2(3000, New String("0"c, 24), "50.58.5C", dataErr, upgErr, syncErr, sync, cmd)
+        devices.RadioLink.Broadcast(DevicePacket("26", "00031234"), &HFFFF)
+        Dim b() As Byte = RFSTICK1.Wait_BroadcastPacket2(800, New String("0"c, 24), "50.58.5C", dataErr, upgErr, syncErr, sync, cmd)
+        Assert.Single(b)
+        devices.RadioLink.Broadcast(DevicePacket("58", "00021234"), &HFFFF)
+        b = RFSTICK1.Wait_BroadcastPacket2(3000, New String("0"c, 24), "50.58.5C", dataErr, upgErr, syncErr, sync, cmd)
         RFSTICK1.stkcom2.CleanUp()
 
         Assert.False(dataErr)
