@@ -15,6 +15,8 @@ Friend Class searchstammF
         Me.Close()
     End Sub
 #End Region
+    ' The person types are the rows of xFeld (one menu item of els5F.mStamm_Typen each).
+    Private ReadOnly MaxTypes As Integer = UBound(xFeld, 1) + 1, MaxKartentypen As Integer = UBound(xFeld, 1)
     Private AddToWhere As String = ""
     Private AddToWhereInfo As String = ""
     Private FormMousePtr As Integer

@@ -259,4 +259,79 @@ Partial Friend Class stammF
         End If
     End Sub
 
+    ''' <summary>VB6 "Load stammF": makes the default instance ready for the forms that read its controls.</summary>
+    Public Sub LoadForm()
+        stammF_loaded = True
+        If Not IsHandleCreated Then CreateControl()
+    End Sub
+
+    Private Sub TabStamm_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabStamm.SelectedIndexChanged
+        ' The rights page takes the focus on its list.
+        If TabStamm.SelectedTab Is _TabStamm_TabPage2 AndAlso lvRechte.Enabled Then xSetFocus(lvRechte, False)
+    End Sub
+
+    Private Sub lvRechte_KeyDownX(ByVal KeyCode As Integer, ByVal Shift As Integer) Handles lvRechte.KeyDownX
+        If KeyCode = 45 AndAlso cmdZzoneZuo.Enabled Then cmdZzoneZuo_Click(cmdZzoneZuo, New System.EventArgs()) 'Insert
+    End Sub
+
+    ' Insert moves the selection of list 0 to list 1, Del takes it back, as in gruppeF.
+    Private Sub _lvGroup_0_KeyDownX(ByVal KeyCode As Integer, ByVal Shift As Integer) Handles _lvGroup_0.KeyDownX
+        Select Case KeyCode
+            Case 45 : If cmdGrpZuo(0).Enabled Then cmdGrpZuo_Click(cmdGrpZuo(0), New System.EventArgs())
+            Case 46 : If cmdGrpZuo(1).Enabled Then cmdGrpZuo_Click(cmdGrpZuo(1), New System.EventArgs())
+        End Select
+    End Sub
+    Private Sub _lvGroup_1_KeyDownX(ByVal KeyCode As Integer, ByVal Shift As Integer) Handles _lvGroup_1.KeyDownX
+        _lvGroup_0_KeyDownX(KeyCode, Shift)
+    End Sub
+
+    ''' <summary>
+    ''' Saves the person: a new one through Insert_Stamm_Dummy, then every field of the form that
+    ''' differs from ar (the row shown) through Update_StammFeldX; one commit at the end.
+    ''' </summary>
+    Private Sub cmdOkX_Click()
+        Dim guVon As String = "", guBis As String = ""
+        Dim kbzr, tSNr, x As String
+        Dim i As Integer
+        Dim xfield() As String = {"Name", "Vorname", "Feld1", "Feld2", "Feld3", "KartenNr", "Gueltig_von", "Gueltig_bis", "gesperrt", "Bemerkung"}
+        Dim xidx() As Integer = {8, 9, 10, 11, 12, 7, 22, 23, 21, 36}
+        For i = 1 To 6
+            txtEdit(i).Text = CheckSql(Trim(txtEdit(i).Text), True)
+        Next i
+        If txtEdit(1).Text = "" Then BeepZ() : TabStamm.SelectedTab = _TabStamm_TabPage0 : xSetFocus(txtEdit(1), False) : Exit Sub
+        If Not GueltigCheck(guVon, guBis, True) Then Exit Sub
+        Me.MousePointer = 11
+        If CStr(Me.Tag) = "insert" Then
+            kbzr = txtEdit(6).Text : tSNr = AddHk(ar(5))
+            If Not Insert_Stamm_Dummy(valI(ar(26), False), ar(2), AddHk(ar(4)), tSNr, txtEdit(1).Text, txtEdit(2).Text, txtEdit(3).Text, txtEdit(4).Text, txtEdit(5).Text, kbzr, bediener, StammMandant, StammNr, False) Then GoTo Err_
+            stamm.StammNr = StammNr
+            For i = 8 To 12 : ar(i) = txtEdit(i - 7).Text : Next i
+            ar(7) = kbzr : ar(21) = "0" : ar(36) = ""
+        End If
+        For i = 0 To UBound(xfield)
+            Select Case i
+                Case 0 To 5 : x = txtEdit(i + 1).Text
+                Case 6 : x = guVon
+                Case 7 : x = guBis
+                Case 8 : x = CStr(Math.Abs(CInt(chkGesperrt.CheckState = System.Windows.Forms.CheckState.Checked)))
+                Case Else : x = CheckSql(txtBemerk.Text, True)
+            End Select
+            ' Dates are compared as shown, so the database's own date form counts as unchanged.
+            If (i = 6 Or i = 7) AndAlso DateTimeDbToGr(x) <> DateTimeDbToGr(ar(xidx(i))) OrElse Not (i = 6 Or i = 7) AndAlso x <> ar(xidx(i)) Then
+                If Not Update_StammFeldX(StammNr, xfield(i), IIf(x = "", "null", x), using2S("# -> #", ar(xidx(i)), x), bediener, False) Then GoTo Err_
+                ar(xidx(i)) = x
+            End If
+        Next i
+        If Not Update_StammAenderung(StammNr, bediener, False) Then GoTo Err_
+        If Not Commit() Then GoTo Err_
+        Me.MousePointer = 0
+        Me.Tag = "ok"
+        UnloadMode = CONSTS.UnloadModeEnum.ulOk
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        Exit Sub
+Err_:
+        Rollback()
+        Me.MousePointer = 0
+    End Sub
+
 End Class

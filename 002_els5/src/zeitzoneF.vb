@@ -869,6 +869,36 @@ Friend Class zeitzoneF
 
 	End Sub
 
+	Private Sub zeitzoneF_Shown(ByVal Sender As System.Object, ByVal e As System.EventArgs)
+		' Reads the zone into ar (1 number, 2 name, 3 ZeitenString, 4 ZeitenString2, 5 changed at,
+		' 6 changed by) and spreads ZeitenString over the 42 intv boxes, the reverse of CheckIntervals.
+		Dim fields(,) As String
+		Dim records, j As Integer
+		ReDim ar(MAX_TABLE_FIELDS)
+		txtEdit(0).Text = CStr(ZeitzonenNr)
+		If CStr(Tag) = "update" Then
+			ReDim fields(1, 6)
+			If Not ReadXRowsXFields(xtable, "ZeitzonenNr,Beschreibung,ZeitenString,ZeitenString2,letzteaenderung_am,letzteaenderung_von", "where ZeitzonenNr=" & ZeitzonenNr, "", 6, 1, fields, 100, records) OrElse records = 0 Then
+				DialogResult = System.Windows.Forms.DialogResult.Abort
+				Exit Sub
+			End If
+			For j = 1 To 6
+				ar(j) = fields(1, j)
+			Next j
+			lblLastChanged.Text = DATABASE.DateTimeDbToGr(ar(5)) & vbNewLine & ar(6)
+			For j = 1 To 42
+				intv(j).Text = Mid(ar(3), (j * 4) - 3, 4)
+			Next j
+			' A window stored as 0000-0000 was left empty.
+			For j = 1 To 41 Step 2
+				If intv(j).Text = N4 And intv(j + 1).Text = N4 Then intv(j).Text = "" : intv(j + 1).Text = ""
+			Next j
+		End If
+		txtEdit(1).Text = ar(2)
+		xSetFocus(txtEdit(1), False)
+		UnloadMode = UnloadModeEnum.ulUser
+	End Sub
+
 	Private Sub zeitzoneF_FormClosing(ByVal Sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
 		' *** LABELS ***
