@@ -306,6 +306,56 @@ Delete_SPS_Config_Exit:
 	End Function
 	
 	
+	''' <summary>
+	''' Shows on deviceF the times of SPS configuration SelConfigNr for an MFS (12), OEM (15) or ACM
+	''' device in txtEdit(8..12), in the units Check_SPS_Config_deviceF takes back: the device's own
+	''' values while SelConfigNr is its stored SPS_ConfigNr, else those of the configuration. For ACM
+	''' the 66-character value goes to lblSPS(1).Tag and the zones' remote flags to lblSPS(2).Tag.
+	''' </summary>
+	Public Function Get_SPS_Config_deviceF(ByVal DeviceTyp2 As String, ByVal SelConfigNr As Integer, ByVal SPS_ConfigNr As Integer, ByVal DeviceNr As Integer) As Boolean
+		Dim d(,) As String
+		Dim n, j As Integer
+		Dim zz(4) As String
+		Dim OwnRow As Boolean = (SelConfigNr = SPS_ConfigNr)
+		ReDim d(1, 5)
+		Select Case DeviceTyp2
+			Case "12", "15"
+				' Z1..Z4 are stored in tenths.
+				If OwnRow Then
+					If Not ReadXRowsXFields(IIf(DeviceTyp2 = "12", "quadalin.MFS_SPS_Zuordnung", "quadalin.OEM_SPS_Zuordnung"), "Z1,Z2,Z3,Z4,ZeitzonenNr", "where DeviceNr=" & DeviceNr, "", 5, 1, d, 100, n) Then Exit Function
+					For j = 0 To 4
+						If n > 0 Then zz(j) = CStr(IIf(j < 4, valI(d(1, j + 1), False) \ 10, valI(d(1, j + 1), False)))
+					Next
+				End If
+			Case "32", "34", "36", "3C", "3E", "3F"
+				If Not ReadXRowsXFields("quadalin.SPS_Config_ACM", "Z66,Z1_Edit,Z2_Edit,Z3_Edit,Z4_Edit", "where SPS_ConfigNr_ACM=" & SelConfigNr, "", 5, 1, d, 100, n) Then Exit Function
+				deviceF.lblSPS(1).Tag = d(1, 1)
+				deviceF.lblSPS(2).Tag = Left(d(1, 2), 1) & Left(d(1, 3), 1) & Left(d(1, 4), 1) & Left(d(1, 5), 1)
+				If OwnRow Then
+					Dim z66 As String = Get_Field("quadalin.ACM_SPS_Zuordnung", "Z66", "where DeviceNr=" & DeviceNr)
+					If z66 <> "" Then deviceF.lblSPS(1).Tag = z66
+				End If
+				' Widths and places as Insert_SPS_Config_Zuo writes them; a zone without remote
+				' programming is stored in tenths.
+				Dim x As String = CStr(deviceF.lblSPS(1).Tag)
+				Dim pos() As Integer = {1, 3, 7, 11, SPS_ZZ_OFS_ACM}
+				For j = 0 To 4
+					If Len(x) >= pos(j) + 1 Then
+						n = valHexStrI(Mid(x, pos(j), IIf(j = 0, 2, 4)))
+						If j < 4 AndAlso Mid(CStr(deviceF.lblSPS(2).Tag), j + 1, 1) <> "1" Then n = n \ 10
+						zz(j) = CStr(n)
+					End If
+				Next
+			Case Else
+				Exit Function
+		End Select
+		For j = 0 To 4
+			deviceF.txtEdit(8 + j).Text = zz(j)
+			deviceF.txtEdit(8 + j).Tag = zz(j)
+		Next
+		Get_SPS_Config_deviceF = True
+	End Function
+
 	Public Function Check_PTG_IO_Config_deviceF(ByRef DXC1 As String, ByRef IO_changed As Boolean) As Boolean
 		
 		Dim LI1 As String
