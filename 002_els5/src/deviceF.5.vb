@@ -415,4 +415,17 @@ LoopEndi:
 		MousePointer = 0
     End Sub
 
+    ' The system number (ANLAGEN_NR unless one is given) as 8 digits, as the master cards carry it.
+    Private Function Build_AnlagenNrHex(ByVal AnlagenNr As Integer, ByRef buf As String) As Boolean
+        If AnlagenNr = 0 Then AnlagenNr = ANLAGEN_NR
+        buf = str0(AnlagenNr, 8)
+        Return AnlagenNr <> 0
+    End Function
+
+    ' Names the master card that the configuration gives the device.
+    Private Function MasterCardInfo() As String
+        Dim hr As String = MASTERCARD1.GetDefaultMasterCardHRNumber()
+        Return Format2(MASTERCARD1.GetMasterCardDescriptionForHRNumber(hr), hr)
+    End Function
+
 End Class

@@ -129,4 +129,10 @@ Friend Class languageF
 			optLgDB.Item(Index).Checked = True
 		End If
 	End Sub
+
+	' The tables read in the database language xLG_DB are read again after it changes.
+	Private Sub Update_LGTables()
+		HISTORY1.Read_EventDesc()
+	End Sub
+
 End Class

@@ -434,4 +434,21 @@ lblupg:
 				End Select
 		End Select
 	End Sub
+
+	' The customer serial is "Kundennr-Resp" with a numeric response part; anything else is refused.
+	Private Function Split_KSNr(ByVal KSNr As String, ByRef Resp668 As Integer, ByRef Kundennr As String) As Boolean
+		Dim p As Integer = InStr(KSNr, "-")
+		Kundennr = KSNr
+		If p < 2 Then Return False
+		Kundennr = Microsoft.VisualBasic.Strings.Left(KSNr, p - 1)
+		If Not IsNumeric(Mid(KSNr, p + 1)) Then Return False
+		Resp668 = CInt(Val(Mid(KSNr, p + 1)))
+		Return True
+	End Function
+
+	' The upgrade goes on only with the licence file that Check_KundenSerienNr accepts.
+	Private Function DoSoftwareUpgrade() As Boolean
+		Return Check_KundenSerienNr()
+	End Function
+
 End Class
