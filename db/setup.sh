@@ -35,6 +35,8 @@ GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
 -- password that its empty credential bytes give, the empty one.
 CREATE USER IF NOT EXISTS 'appadmin'@'%' IDENTIFIED BY '';
 GRANT ALL PRIVILEGES ON quadalin.* TO 'appadmin'@'%';
+-- The login of 004_els5line's ConnectAsELSline: elsline, with its empty credential bytes' password.
+CREATE USER IF NOT EXISTS 'elsline'@'%' IDENTIFIED BY ''; GRANT ALL PRIVILEGES ON quadalin.* TO 'elsline'@'%';
 SQL
 
 mariadb < schema.sql

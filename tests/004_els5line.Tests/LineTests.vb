@@ -1,45 +1,69 @@
 Imports Xunit
 Imports els5line
 
-' Runs on the MariaDB of db/setup.sh. It begins behind the line's elsline login (its password is
-' hidden in the code) and the licence row: what MainInit sets, then the program's own Start_els5db
-' and ConnectAsUser with the first admin of db/setup.sh; the rows it needs are its own (LfdNr 904xx).
+' Runs on the MariaDB of db/setup.sh and the device stand-in (stubs/devices). It begins behind the
+' licence row (Get_ELS_Config): what MainInit sets, then the program's own Start_els5db and
+' ConnectAsELSline, what a plain ELS licence sets, and the rest of onlineF's start for line 9,
+' whose two locks (DeviceNr 90401, 90402) are the stand-in's; the rows it needs are its own.
 Public Class LineTests
+
+    Private Shared ReadOnly Port As Integer
 
     Shared Sub New()
         AppDir = IO.Path.GetDirectoryName(GetType(onlineF).Assembly.Location) & "/"
         AppDir0 = AppDir
         ELS5_Inifile = AppDir & "els5.ini"
         LINE_Inifile = AppDir & "els5line.ini"
-        AppTitle = "ELS5 LINE1"
-        xLineNr = 1
+        AppTitle = "ELS5 LINE9"
+        xLineNr = 9
         Assert.True(LoadTextFile(AppDir & "els5line.lg", "UK", MAX_SZ))
         TBL_KOMMANDO = lg(21)
         DB_SERV = "els5db"
         DB_START = DB_SERV & ":els5"
         Assert.True(Start_els5db())
-        Dim done As Boolean
-        Assert.True(ConnectAsUser("admin", "els5admin", 0, done))
+        Assert.True(ConnectAsELSline(DB_CONNECTION))
+        ELS_VERSION = True : XXX_ELS_DEVICES = True : MAX_LESER = 50
+        Port = devices.NetManager.Start({"0", "11:00904001", "11:00904002"})
+        Exec("delete from quadalin.Devices where DeviceNr between 90401 and 90499")
+        Exec("delete from quadalin.Ereignisse where DeviceNr between 90401 and 90499")
+        Exec("delete from quadalin.Lines where LineNr=9")
+        Exec("insert into quadalin.Lines (LineNr, Beschreibung) values (9, 'Line 9')")
+        For i As Integer = 1 To 2
+            Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status) values (" &
+                 (90400 + i) & ", '11', '0090400" & i & "', 'L" & i & "', '127.0.0.1', " & Port & ", 'Lock " & i & "', 9, 1)")
+        Next
+        Dim err As Boolean
+        Assert.True(Get_DB_I8_VERSION(err) AndAlso Create_DalvoBex() AndAlso Create_DomCom5e())
+        Read_Lines(True, err)
+        Assert.False(err)
+        Assert.True(Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() AndAlso Read_Devices(0, ""))
+        Assert.Equal(2, ActiveDevices)
     End Sub
 
-    Private Shared Function Count(ByVal where As String) As Integer
+    Private Shared Sub Exec(ByVal sql As String)
+        Dim done As Boolean
+        Assert.True(SQL_ExecUpdateStatement("", "", sql, 100, done, "", -1, True))
+    End Sub
+
+    Private Shared Function Count(ByVal tbl As String, ByVal where As String) As Integer
         Dim err As Boolean
-        Count = Get_Count("quadalin.OnlineCmd", where, 0, err)
+        Count = Get_Count(tbl, where, 0, err)
         Assert.False(err)
+    End Function
+
+    Private Shared Function Log() As String
+        Do While Global.els5line.My.MyProject.Forms.onlineF.DoTextList() : Loop
+        Return Global.els5line.My.MyProject.Forms.onlineF.txt1.Text
     End Function
 
     <Fact>
     Public Sub AnUnknownCommandIsReportedAndItsRowsDeleted()
-        Dim done As Boolean
-        Assert.True(SQL_ExecUpdateStatement("", "", "delete from quadalin.OnlineCmd where LfdNr between 90401 and 90499", 100, done, "", -1, True))
-        Assert.True(SQL_ExecUpdateStatement("", "", "insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Datum) values (90401, 1, 'QQ', 0, 0, 1, now())", 100, done, "", -1, True))
-        Assert.Equal(1, Count("where LfdNr=90401"))
+        Exec("delete from quadalin.OnlineCmd where LfdNr between 90401 and 90499")
+        Exec("insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Datum) values (90401, 9, 'QQ', 0, 0, 1, now())")
+        Assert.Equal(1, Count("quadalin.OnlineCmd", "where LfdNr=90401"))
         Execute_OnlineCmd("90401", "", "QQ", 0, 0, "")
-        Assert.Equal(0, Count("where LfdNr=90401"))
-        Dim logged As Boolean
-        Do While Global.els5line.My.MyProject.Forms.onlineF.DoTextList() : Loop
-        logged = Global.els5line.My.MyProject.Forms.onlineF.txt1.Text.Contains("QQ")
-        Assert.True(logged)
+        Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr=90401"))
+        Assert.Contains("QQ", Log())
     End Sub
 
 End Class
