@@ -32,6 +32,9 @@ Public Class onlineF
         Controls.Add(txt1)
         Controls.Add(stb2)
         Name = "onlineF"
+        ' The line's sockets that SOCKET1 uses from the start: TCP slot 0 (the overflow slot) and UDP.
+        xsock4_TCP(0) = New sylevio.xsock
+        xsock4_UDP = New sylevio.xsock With {.xProtocol = sylevio.xsock.ProtocolEnum.sckUDPProtocol}
     End Sub
 
     ''' <summary>

@@ -170,10 +170,10 @@ static char *rewrite(const char *sql)
             return b.s;
         }
     }
-    /* select first n ... -> select ... limit n */
-    if (word_at(sql, p, "select") && word_at(sql, q = skip_ws(p + 6), "first")) {
+    /* select first n ... / select top n ... -> select ... limit n */
+    if (word_at(sql, p, "select") && (word_at(sql, q = skip_ws(p + 6), "first") || word_at(sql, q, "top"))) {
         char *end;
-        q = skip_ws(q + 5);
+        q = skip_ws(q + (tolower((unsigned char)*q) == 't' ? 3 : 5));
         limit = strtol(q, &end, 10);
         if (end == q) limit = 1; else q = end;
         put(&b, sql, p + 6 - sql);
