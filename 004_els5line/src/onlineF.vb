@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Main window of the line: the log (txt1), the status bar (stb2: 0 message, 2 busy mark and
 ''' 3..6 persons per area, 8 busy and timeout counts, 9 re-registration) and Timer1, which runs one
-''' step of ONLINE1.DoMainLoop per tick and raises the second, 5-second, minute, hour and day flags.
+''' step of ONLINE1.DoMainLoop per tick, raises the second, 5-second, minute, hour and day flags and
+''' keeps today's date for HISTORY's event date check.
 ''' </summary>
 Public Class onlineF
     Inherits System.Windows.Forms.Form
@@ -126,6 +127,7 @@ Public Class onlineF
         Timer1.Enabled = False
         If t.Second <> LastTick.Second Then
             Counter1 = True
+            xActualDate = CInt(Format(t, "yyyyMMdd"))
             If t.Second Mod 5 = 0 Then
                 If DisableNextCounter5 Then DisableNextCounter5 = False Else Counter5 = True
             End If

@@ -29,8 +29,8 @@ Public Class LineTests
         Exec("delete from quadalin.Lines where LineNr=9")
         Exec("insert into quadalin.Lines (LineNr, Beschreibung) values (9, 'Line 9')")
         For i As Integer = 1 To 2
-            Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status) values (" &
-                 (90400 + i) & ", '11', '0090400" & i & "', 'L" & i & "', '127.0.0.1', " & Port & ", 'Lock " & i & "', 9, 1)")
+            Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, SP_EreigLogs, SP_Ereignis) values (" &
+                 (90400 + i) & ", '11', '0090400" & i & "', 'L" & i & "', '127.0.0.1', " & Port & ", 'Lock " & i & "', 9, 1, repeat('1', 16), repeat('1', 255))")
         Next
         Dim err As Boolean
         Assert.True(Get_DB_I8_VERSION(err) AndAlso Create_DalvoBex() AndAlso Create_DomCom5e())
@@ -64,6 +64,21 @@ Public Class LineTests
         Execute_OnlineCmd("90401", "", "QQ", 0, 0, "")
         Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr=90401"))
         Assert.Contains("QQ", Log())
+    End Sub
+
+    ' One pass of DoMainLoop over the line (with the date that onlineF's timer keeps): the status
+    ' poll of each device flags the events waiting, and the event read stores them.
+    <Fact>
+    Public Sub APollingPassStoresTheEventsOfBothDevices()
+        devices.NetManager.Find(&H11, &H904001).Present(1, &H904101)
+        devices.NetManager.Find(&H11, &H904002).Present(1, &H904102)
+        xActualDate = CInt(Format(Now, "yyyyMMdd"))
+        For i As Integer = 1 To ActiveDevices
+            Send_Status_Command(xDevice(i))
+        Next
+        Read_Events_All()
+        Assert.Equal(1, Count("quadalin.Ereignisse", "where DeviceNr=90401"))
+        Assert.Equal(1, Count("quadalin.Ereignisse", "where DeviceNr=90402"))
     End Sub
 
 End Class
