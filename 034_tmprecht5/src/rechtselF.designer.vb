@@ -124,7 +124,7 @@ Partial Class rechtselF
         Me.txtZeitBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtZeitBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtZeitBis.HexLength = 0
-        Me.txtZeitBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.None
+        Me.txtZeitBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtZeitBis.Location = New System.Drawing.Point(388, 20)
         Me.txtZeitBis.MaxValue = 0
         Me.txtZeitBis.MinValue = 0
@@ -145,7 +145,7 @@ Partial Class rechtselF
         Me.txtDatumBis.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDatumBis.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDatumBis.HexLength = 0
-        Me.txtDatumBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.None
+        Me.txtDatumBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtDatumBis.Location = New System.Drawing.Point(322, 20)
         Me.txtDatumBis.MaxValue = 0
         Me.txtDatumBis.MinValue = 0
@@ -166,7 +166,7 @@ Partial Class rechtselF
         Me.txtZeitVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtZeitVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtZeitVon.HexLength = 0
-        Me.txtZeitVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.None
+        Me.txtZeitVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtZeitVon.Location = New System.Drawing.Point(256, 20)
         Me.txtZeitVon.MaxValue = 0
         Me.txtZeitVon.MinValue = 0
@@ -187,7 +187,7 @@ Partial Class rechtselF
         Me.txtDatumVon.EditBackColor = System.Drawing.SystemColors.Window
         Me.txtDatumVon.ErrorForeColor = System.Drawing.Color.Red
         Me.txtDatumVon.HexLength = 0
-        Me.txtDatumVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.None
+        Me.txtDatumVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcNone
         Me.txtDatumVon.Location = New System.Drawing.Point(190, 20)
         Me.txtDatumVon.MaxValue = 0
         Me.txtDatumVon.MinValue = 0

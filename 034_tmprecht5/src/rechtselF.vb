@@ -694,7 +694,7 @@ Friend Class rechtselF
                 IntelligentDone = False
 
                 ' Compatibility table: each device type accepts only the transponder types listed
-                ' under it. For 22, 4B and 4F, types 02 and 03 pass only when XXX_PRO_DEISTER is
+                ' under it. For 22, 4B and 4F, types 02 and 03 pass only when XXX_PRO_SELTAVAN is
                 ' set. A device or transponder type missing from the table leaves
                 ' EinschraenkungDone False, which rejects the pair.
                 Select Case DeviceTypStr
@@ -719,7 +719,7 @@ Friend Class rechtselF
                     Case "22"
                         Select Case TransponderTypStr
                             Case "00", "01", "0C", "2A", "2B" : EinschraenkungDone = True
-                            Case "02", "03" : EinschraenkungDone = XXX_PRO_DEISTER
+                            Case "02", "03" : EinschraenkungDone = XXX_PRO_SELTAVAN
                         End Select
 
                     Case "26", "2E", "2F"
@@ -760,7 +760,7 @@ Friend Class rechtselF
                     Case "4B", "4F"
                         Select Case TransponderTypStr
                             Case "00", "01", "0C", "2A", "2B" : EinschraenkungDone = True
-                            Case "02", "03" : EinschraenkungDone = XXX_PRO_DEISTER
+                            Case "02", "03" : EinschraenkungDone = XXX_PRO_SELTAVAN
                         End Select
 
                     Case "50", "53", "58", "5C", "62", "6E", "71"
@@ -957,10 +957,10 @@ Friend Class rechtselF
         txtZeitVon.Text = ""
         txtDatumBis.Text = ""
         txtZeitBis.Text = ""
-        txtDatumVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.Datum
-        txtZeitVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.Zeit
-        txtDatumBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.Datum
-        txtZeitBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.Zeit
+        txtDatumVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcDate
+        txtZeitVon.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcTime
+        txtDatumBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcDate
+        txtZeitBis.KeyCheck = galrarel.ctrl_txt.KeyCheckEnum.kcTime
 
         ' ---
         ' --- ctrl_lv Konfigurierungen ...
