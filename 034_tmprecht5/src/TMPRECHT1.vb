@@ -1022,9 +1022,9 @@ Public Function MainInit() As Boolean
 Dim s As String, x As String, F As Boolean, lgz As String, i As Int32, msg As String, ms As String
 Dim nc As Int32, ns As Int16, nx As String, na As Int32, hWnd As Int32
 Dim LGCODE As New FixedLengthString(2)
-' The command line is upper-cased, so DIR and USER values arrive in upper case.
-x = UCase(Command())
-If x = "TESTDEBUG_V5" Then
+' The DIR and USER values keep their case: a folder name is case-sensitive off Windows.
+x = Command()
+If UCase(x) = "TESTDEBUG_V5" Then
     DO_DEBUGMODE = True
     nx = "RPHWD59255" & vbNullChar
     GlobalAddAtom(nx)
@@ -1036,7 +1036,7 @@ Else
     AppDir = My.Application.Info.DirectoryPath
 End If
 AppTitle = "TempRechte"
-ChDrive(AppDir)
+If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir) ' a path with a drive letter
 ChDir(AppDir)
 AddBS(AppDir)
 ELS5_IniFile = AppDir + "els5.ini"
