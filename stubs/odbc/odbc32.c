@@ -218,6 +218,7 @@ static char *rewrite(const char *sql)
                 if (IS("list")) { puts_(&b, "group_concat"); continue; }
                 if (IS("string")) { puts_(&b, "concat_ws(''"); p = a + 1; if (*skip_ws(p) != ')') puts_(&b, ","); continue; }
                 if (IS("user_name") && *skip_ws(a + 1) == ')') { puts_(&b, "substring_index(user(),'@',1)"); p = skip_ws(a + 1) + 1; continue; }
+                if (IS("db_name") && *skip_ws(a + 1) == ')') { puts_(&b, "database()"); p = skip_ws(a + 1) + 1; continue; }
                 if (IS("unistr") && *skip_ws(a + 1) == '\'') {      /* UNISTR('\uXXXX..') */
                     const char *s = skip_ws(a + 1) + 1;
                     puts_(&b, "_utf16 X'");
