@@ -541,11 +541,11 @@ Public Class ctrl_lv
     End Property
 
     ''' <summary>
-    ''' Reads the count from the native control rather than the SelectedItems collection.
+    ''' The count of selected items (Mono's list view answers no native LVM_GETSELECTEDCOUNT).
     ''' </summary>
     Public ReadOnly Property SelectCount() As Integer
         Get
-            Return SendMessage0(Me.Handle.ToInt32, LVM_GETSELECTEDCOUNT, 0, 0)
+            Return Me.SelectedItems.Count
         End Get
     End Property
 

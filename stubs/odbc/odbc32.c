@@ -314,8 +314,17 @@ SQLRETURN SQL_API SQLSetScrollOptions(SQLHSTMT s, SQLUSMALLINT c, SQLLEN k, SQLU
     return rc;
 }
 SQLRETURN SQL_API SQLNumResultCols(SQLHSTMT s, SQLSMALLINT *n) { FWD(SQLNumResultCols, (SQLHSTMT, SQLSMALLINT *), s, n); }
+/* MariaDB names an expression column by its rewritten text, which may not fit the caller's name
+   buffer: the name is cut to the buffer and the call succeeds, as it does for SQL Anywhere's names. */
 SQLRETURN SQL_API SQLDescribeCol(SQLHSTMT s, SQLUSMALLINT c, SQLCHAR *name, SQLSMALLINT max, SQLSMALLINT *len, SQLSMALLINT *type, SQLULEN *size, SQLSMALLINT *scale, SQLSMALLINT *nullable)
-{ FWD(SQLDescribeCol, (SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *), s, c, name, max, len, type, size, scale, nullable); }
+{
+    static SQLRETURN (*p)(SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *);
+    SQLRETURN rc;
+    if (!p) p = (SQLRETURN (*)(SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *)) sym("SQLDescribeCol");
+    rc = p(s, c, name, max, len, type, size, scale, nullable);
+    if (rc == SQL_SUCCESS_WITH_INFO && name && len && *len >= max) rc = SQL_SUCCESS;
+    return rc;
+}
 SQLRETURN SQL_API SQLExecute(SQLHSTMT s) { FWD(SQLExecute, (SQLHSTMT), s); }
 SQLRETURN SQL_API SQLTransact(SQLHENV e, SQLHDBC d, SQLUSMALLINT t) { FWD(SQLTransact, (SQLHENV, SQLHDBC, SQLUSMALLINT), e, d, t); }
 SQLRETURN SQL_API SQLGetInfo(SQLHDBC d, SQLUSMALLINT t, SQLPOINTER v, SQLSMALLINT max, SQLSMALLINT *len)

@@ -109,7 +109,7 @@ Public Class TempRechteTests
         Period(f, Today.AddDays(1).AddHours(8), Today.AddDays(2).AddHours(17))
         f.cmdOk.PerformClick()
         Pump(300)
-        Assert.Equal("ok", CStr(f.Tag))
+        Assert.True(CStr(f.Tag) = "ok", String.Join("|", Messages) & " " & f.lvStamms.SelectCount & f.lvDevices.SelectCount & f.lvZeitzonen.SelectCount & f.cmdOk.Enabled)
         Assert.Equal("77101", Value("Device_TempRechte", "ZeitzonenNrZuvor", "where StammNr=77101 and DeviceNr=77101 and ZeitzonenNr=77102"))
 
         main.cmdRefresh.PerformClick()
