@@ -27,6 +27,7 @@ Public Class TempRechteTests
         For Each t In {"Stamms where StammNr", "Devices where DeviceNr", "Zeitzonen where ZeitzonenNr", "Users where UserNr"}
             Exec("delete from quadalin." & t & " between 77101 and 77199")
         Next
+        Exec("delete from quadalin.Zeitzonen where ZeitzonenNr in (71, 72)")
         Exec("delete from quadalin.Stamm_Typen where StammTyp='00'")
         Exec("insert into quadalin.Users (UserNr, user_name, Zugriffsrechte, MandantNr) values (77101, 'TMPRECHT', '" & New String("O"c, 60) & "', 0)")
         Exec("insert ignore into quadalin.Device_Typen (DeviceTyp, Beschreibung) values ('11', 'Reader')")
@@ -34,10 +35,10 @@ Public Class TempRechteTests
         Exec("insert into quadalin.Stamm_Typen (StammTyp, Beschreibung, Feld1) values ('00', 'Persons', 'Dept')")
         Exec("insert into quadalin.Stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, KartenNr, Name, Vorname, gesperrt, MandantNr) values (77101, '00', '01', '00077101', '7101', 'Temp', 'Tina', 0, 0)")
         Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, Status, MandantNr) values (77101, '11', '00077101', '7101', 'Door 77101', 7, 1, 0)")
-        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, Beschreibung) values (77101, 'Office hours')")
-        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, Beschreibung) values (77102, 'Always')")
+        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, Beschreibung) values (71, 'Office hours')")
+        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, Beschreibung) values (72, 'Always')")
         ' the person's right at the door before any temporary one
-        Exec("insert into quadalin.Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (77101, 77101, 77101)")
+        Exec("insert into quadalin.Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (77101, 77101, 71)")
         Answer.Start()
     End Sub
 
@@ -87,7 +88,7 @@ Public Class TempRechteTests
         Pump(300)
         For Each lv In {f.lvStamms, f.lvDevices, f.lvZeitzonen}
             For Each it As ListViewItem In lv.ListItems
-                it.Selected = it.Name.EndsWith("-77101") OrElse it.Name.EndsWith("-77102")
+                it.Selected = it.Name.EndsWith("-77101") OrElse it.Name = "ZZNR-72"
             Next
         Next
         Return f
@@ -110,7 +111,7 @@ Public Class TempRechteTests
         f.cmdOk.PerformClick()
         Pump(300)
         Assert.True(CStr(f.Tag) = "ok", String.Join("|", Messages) & " " & f.lvStamms.SelectCount & f.lvDevices.SelectCount & f.lvZeitzonen.SelectCount & f.cmdOk.Enabled)
-        Assert.Equal("77101", Value("Device_TempRechte", "ZeitzonenNrZuvor", "where StammNr=77101 and DeviceNr=77101 and ZeitzonenNr=77102"))
+        Assert.Equal("71", Value("Device_TempRechte", "ZeitzonenNrZuvor", "where StammNr=77101 and DeviceNr=77101 and ZeitzonenNr=72"))
 
         main.cmdRefresh.PerformClick()
         Pump(800)
@@ -119,15 +120,15 @@ Public Class TempRechteTests
 
         ' the line service has activated it: the door holds the temporary time zone now
         Exec("update quadalin.Device_TempRechte set gu_von_aktivieren=0 where DeviceNr=77101")
-        Exec("update quadalin.Device_Rechte set ZeitzonenNr=77102 where DeviceNr=77101")
+        Exec("update quadalin.Device_Rechte set ZeitzonenNr=72 where DeviceNr=77101")
         main.cmdRefresh.PerformClick()
         Pump(800)
         main.lvTempRechte.UnSelectAll()
         main.lvTempRechte.ListItems.Cast(Of ListViewItem).Single(Function(it) it.Text.StartsWith("Temp")).Selected = True
         main.cmdDelete.PerformClick()
         Pump(800)
-        Assert.Equal("0", Value("Device_TempRechte", "count(*)", "where DeviceNr=77101"))
-        Assert.Equal("77101", Value("Device_Rechte", "ZeitzonenNr", "where StammNr=77101 and DeviceNr=77101"))
+        Assert.True(Value("Device_TempRechte", "count(*)", "where DeviceNr=77101") = "0", String.Join("|", Messages))
+        Assert.Equal("71", Value("Device_Rechte", "ZeitzonenNr", "where StammNr=77101 and DeviceNr=77101"))
         Assert.Equal("ZU", Value("OnlineCmd", "Kommando", "where DeviceNr=77101 and StammNr=77101 and LineNr=7"))
         Assert.DoesNotContain(main.lvTempRechte.ListItems.Cast(Of ListViewItem), Function(it) it.Text.StartsWith("Temp"))
     End Sub
