@@ -133,4 +133,17 @@ Public Class TempRechteTests
         Assert.DoesNotContain(main.lvTempRechte.ListItems.Cast(Of ListViewItem), Function(it) it.Text.StartsWith("Temp"))
     End Sub
 
+    <Fact>
+    Public Sub APeriodThatEndsBeforeItStartsIsRefused()
+        Dim f = NewRights()
+        Messages.Clear()
+        Period(f, Today.AddDays(3).AddHours(8), Today.AddDays(2).AddHours(17))
+        f.cmdOk.PerformClick()
+        Pump(300)
+        Assert.Equal("cancel", CStr(f.Tag))
+        Assert.Contains(Messages, Function(m) m.Contains(" lies before the start "))
+        Assert.Equal("0", Value("Device_TempRechte", "count(*)", "where DeviceNr=77101 and Gueltig_von > now() + interval 2 day"))
+        f.Close()
+    End Sub
+
 End Class
