@@ -144,8 +144,8 @@ Public Class RtiTests
         Dim p1 As String = d.Pack_PacketData(DevTyp, DevSNr, &H45, &H80, "")
         d.NextIsPacketRetry = True
         Dim p2 As String = d.Pack_PacketData(DevTyp, DevSNr, &H45, &H80, "")
-        Assert.Equal(Mid(p1, 47, 8), Mid(p2, 47, 8))
-        Assert.Equal("07000000", Mid(p1, 47, 8))
+        Assert.Equal(Mid(p1, 75, 8), Mid(p2, 75, 8))
+        Assert.Equal("07000000", Mid(p1, 75, 8))
         Assert.Equal(8, d.RTI_PacketCounter)
         Dim bCmd As Byte, bStat As Byte = &H80, data As String = ""
         Assert.Throws(Of ArgumentException)(Sub() d.Unpack_PacketData(DevTyp, DevSNr, p1, bCmd, bStat, data))
