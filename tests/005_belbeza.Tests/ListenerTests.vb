@@ -1,16 +1,19 @@
+Imports System.Data.Odbc
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Xunit
 Imports belbeza
 
-' An intelligent reader's event, forwarded as the PSRV does (SDATA, the reader's address, the
-' 87-byte dialog), goes through belbeza's own start, device list and listener. The tests begin
-' behind the licence row (SM_ANLAGEN_NR, set from quadalin.ELS_Config) and the database login.
+' An intelligent reader's event, forwarded as els5psrv does (SDATA, the reader's address, the
+' 87-byte dialog), goes through belbeza's own start, device list, listener and database lookup.
+' The tests begin behind the licence row quadalin.ELS_Config: they set what Get_ELS_Config would
+' have read from it (plant number 7, configuration 0) and the connection state it leaves.
 Public Class ListenerTests
 
-    Public Declare Function DIALOGS_packPacket4 Lib "vbntsvc5.dll" (ByRef pRespBuf_0 As Byte, ByVal iRespBufSize As Integer, ByRef dstRoutingInfo_0 As Byte, ByVal utc_time As Long, ByVal cnt As Integer, ByVal subcnt As Integer, ByVal packet_timeout As Byte, ByVal packet_type As Byte, ByRef pPacket_data_0 As Byte, ByVal packet_data_len As Integer, ByRef pTypSnr_0 As Byte) As Integer
-    Public Declare Function DIALOGS_unpackPacket4 Lib "vbntsvc5.dll" (ByRef pDataBuf_0 As Byte, ByVal iDataBufSize As Integer, ByRef pReqBuf_0 As Byte, ByVal iReqLen As Integer, ByRef srcRoutingInfo_0 As Byte, ByVal utc_time As Long, ByRef packet_timeout As Integer, ByRef pTypSnr_0 As Byte, ByRef pNonce_0 As Byte) As Integer
+    Private Shared Form As belbezaF
+    Private Shared Server As IPEndPoint
+    Private Shared Failure As String
 
     ' psrv-dx1.dat as els5line writes it: one active MF5 reader 2F/00001234 at 127.0.0.1 with its
     ' shared key, plant number 7, then the end record; every block AES-encrypted with ELS2Key.
@@ -39,49 +42,135 @@ Public Class ListenerTests
         FileClose(1)
     End Sub
 
-    <Fact>
-    Public Sub ReaderEventIsAnsweredDbDownWhileTheDatabaseIsNotReached()
+    ' belbeza's start as the program makes it, once for all tests: the reader 2F/00001234 is device
+    ' 12 in the database, and person 42 holds card 0C/00000055 with time zone 5 on it.
+    Private Shared Sub Start()
+        If Failure IsNot Nothing Then Return
+        Failure = ""
+        Using db As New OdbcConnection("DSN=els5db-els5;UID=quadalin;PWD=")
+            db.Open()
+            Sql(db, "delete from quadalin.Device_Rechte where StammNr=? or DeviceNr=?", 42, 12)
+            Sql(db, "delete from quadalin.Devices where DeviceNr=? or DeviceSerienNr=?", 12, "00001234")
+            Sql(db, "delete from quadalin.Stamms where StammNr=? or TransponderSNr in (?,?)", 42, "00000055", "00000066")
+            Sql(db, "insert into quadalin.Devices (DeviceNr,DeviceTyp,DeviceSerienNr) values (?,?,?)", 12, "2F", "00001234")
+            Sql(db, "insert into quadalin.Stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,Name,Vorname,gesperrt,Gueltig_von,Gueltig_bis,ExtensionParticipation) values (?,?,?,?,?,?,?,?,?,?)",
+                42, "0", "0C", "00000055", "Muster", "Eva", 0, "2020-01-01 00:00:00", "2090-12-31 23:00:00", 0)
+            Sql(db, "insert into quadalin.Device_Rechte (StammNr,DeviceNr,ZeitzonenNr) values (?,?,?)", 42, 12, 5)
+        End Using
         WriteDeviceList(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "psrv-dx1.dat"))
-        Assert.True(ITT_MAIN.MainInit())
-        ITT_MAIN.SM_ANLAGEN_NR = "0100000007"
-        Dim f As New belbezaF
-        f.Show()
+        ' the program's start on its own thread: MainInit, then the main form (its default instance)
+        Dim ui As New Threading.Thread(Sub()
+                                           If Not ITT_MAIN.MainInit() Then Failure = "MainInit" : Return
+                                           ITT_MAIN.ANLAGEN_NR = 7
+                                           ITT_MAIN.SM_ANLAGEN_NR = "0100000007"
+                                           ITT_MAIN.PRO_TRSCONFIG = 0
+                                           ITT_MAIN.ElsConOk = True
+                                           ITT_MAIN.IDE_ACTIVE = True ' /DISPLAYWINDOW
+                                           Form = Global.belbeza.My.MyProject.Forms.belbezaF
+                                           Try
+                                               Application.Run(Form)
+                                           Catch ex As Exception
+                                               Failure = ex.ToString()
+                                           End Try
+                                       End Sub)
+        ui.IsBackground = True
+        ui.Start()
+        WaitFor(20000, Function() Failure <> "" OrElse (Form IsNot Nothing AndAlso Form.stb2.Items(0).Text.EndsWith(")")))
+        Assert.Equal("", Failure)
+        WaitFor(1000, Function() False)
+        ' the address belbeza reports in its status line, "ELS5 ISRV1: host (address)"
+        Dim s As String = Form.stb2.Items(0).Text
+        Server = New IPEndPoint(IPAddress.Parse(s.Substring(s.LastIndexOf("("c) + 1).TrimEnd(")"c)), ITT_MAIN.udpConnectPort)
+    End Sub
+
+    Private Shared Sub Sql(ByVal db As OdbcConnection, ByVal q As String, ByVal ParamArray v() As Object)
+        Dim c As New OdbcCommand(q, db)
+        For Each x As Object In v
+            c.Parameters.AddWithValue("p" & c.Parameters.Count, x)
+        Next
+        c.ExecuteNonQuery()
+    End Sub
+
+    Private Shared Sub WaitFor(ByVal ms As Integer, ByVal done As Func(Of Boolean))
+        Dim t As Date = Now.AddMilliseconds(ms)
+        While Not done() AndAlso Now < t
+            Threading.Thread.Sleep(5)
+        End While
+    End Sub
+
+    Private Shared ReadOnly Dst() As Byte = {1, 0, 0, 0, 7}
+    Private Shared ReadOnly Self() As Byte = {&H26, 0, 0, &H12, &H34}
+
+    ' the reader's event for card 0C/<snr>, as the PSRV forwards it from the reader's port
+    Private Shared Sub SendEvent(ByVal reader As UdpClient, ByVal snr As Byte)
+        Dim port As Integer = CType(reader.Client.LocalEndPoint, IPEndPoint).Port
+        Dim data(33) As Byte
+        data(0) = &HDF : data(1) = 32 : data(2) = &HC : data(6) = snr : data(30) = 10
+        Dim pkt(255) As Byte
+        Dim n As Integer = ITT_MAIN.DIALOGS_packPacket4(pkt(0), pkt.Length, Dst(0), 1000L, 3, 4, 20, 5, data(0), data.Length, Self(0))
+        Dim dgram As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("SDATA"))
+        dgram.AddRange({127, 0, 0, 1, CByte(port \ 256), CByte(port And 255)})
+        dgram.AddRange(pkt.Take(n))
+        Assert.Equal(98, dgram.Count)
+        reader.Send(dgram.ToArray(), dgram.Count, Server)
+    End Sub
+
+    Private Shared Function Unpack(ByVal p() As Byte, ByVal n As Integer) As Byte()
+        Dim outbuf(255) As Byte, nonce(23) As Byte, tmo As Integer
+        Dim k As Integer = ITT_MAIN.DIALOGS_unpackPacket4(outbuf(0), 250, p(0), n, Dst(0), 0L, tmo, Self(0), nonce(0))
+        Return outbuf.Take(k).ToArray()
+    End Function
+
+    ' belbeza's answer to the event on the reader's UDP port
+    Private Shared Function Answer(ByVal reader As UdpClient) As Byte()
+        WaitFor(10000, Function() reader.Available > 0)
+        Assert.True(reader.Available > 0)
+        Dim from As IPEndPoint = Nothing
+        Dim reply() As Byte = reader.Receive(from)
+        Return Unpack(reply, reply.Length)
+    End Function
+
+    <Fact>
+    Public Sub KnownCardGetsDF00AndItsTimeZoneProgrammed()
+        Start()
         Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-            Dim port As Integer = CType(reader.Client.LocalEndPoint, IPEndPoint).Port
-            Dim dst() As Byte = {1, 0, 0, 0, 7}
-            Dim self() As Byte = {&H26, 0, 0, &H12, &H34}
-            Dim data(33) As Byte
-            data(0) = &HDF : data(1) = 32 : data(2) = &H11 : data(6) = &H55
-            Dim pkt(255) As Byte
-            Dim n As Integer = DIALOGS_packPacket4(pkt(0), pkt.Length, dst(0), 1000L, 3, 4, 20, 5, data(0), data.Length, self(0))
-            Dim dgram As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("SDATA"))
-            dgram.AddRange({127, 0, 0, 1, CByte(port \ 256), CByte(port And 255)})
-            dgram.AddRange(pkt.Take(n))
-            Assert.Equal(98, dgram.Count)
-            Dim t As Date = Now.AddSeconds(1)
-            While Now < t
-                Application.DoEvents()
-            End While
-            Dim srv As IPEndPoint = Nothing
-            For Each a As IPAddress In Dns.GetHostEntry("").AddressList
-                If a.AddressFamily = AddressFamily.InterNetwork AndAlso srv Is Nothing Then srv = New IPEndPoint(a, ITT_MAIN.udpConnectPort)
-            Next
-            reader.Send(dgram.ToArray(), dgram.Count, srv)
-            t = Now.AddSeconds(10)
-            While reader.Available = 0 AndAlso Now < t
-                Application.DoEvents()
-            End While
-            Assert.True(reader.Available > 0)
-            Dim from As IPEndPoint = Nothing
-            Dim reply() As Byte = reader.Receive(from)
-            Dim outbuf(255) As Byte, nonce(23) As Byte, tmo As Integer
-            Dim k As Integer = DIALOGS_unpackPacket4(outbuf(0), 250, reply(0), reply.Length, dst(0), 0L, tmo, self(0), nonce(0))
-            ' DF02: the reader is told that the database is down; the nonce is the request's own
-            Assert.Equal(New Byte() {&HDF, 1, 2}, outbuf.Take(k).ToArray())
-            Assert.Equal(New Byte() {&HE8, 3, 0, 0, 0, 0, 0, 0, 3, 0, 0, 0, 4, 0, 0, 0}, nonce.Take(16).ToArray())
-            ' the listener thread ends at its next datagram
-            DATABASE1.CancelProgram = True
-            reader.Send(New Byte() {0}, 1, srv)
+            Dim tcp As New TcpListener(CType(reader.Client.LocalEndPoint, IPEndPoint))
+            tcp.Start()
+            SendEvent(reader, &H55)
+            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
+            ' the terminal is programmed command by command; it answers each with result 00
+            WaitFor(10000, Function() tcp.Pending())
+            Dim cmds As New List(Of String)
+            Using c As TcpClient = tcp.AcceptTcpClient(), s As NetworkStream = c.GetStream()
+                Dim buf(1023) As Byte
+                While True
+                    WaitFor(4000, Function() s.DataAvailable)
+                    If Not s.DataAvailable Then Exit While
+                    Dim d() As Byte = Unpack(buf, s.Read(buf, 0, buf.Length))
+                    cmds.Add(BitConverter.ToString(d).Replace("-", ""))
+                    Dim ok() As Byte = {d(0), 1, 0}, pkt(255) As Byte
+                    Dim n As Integer = ITT_MAIN.DIALOGS_packPacket4(pkt(0), pkt.Length, Dst(0), 1000L, 1, 0, 20, 5, ok(0), 3, Self(0))
+                    s.Write(pkt, 0, n)
+                End While
+            End Using
+            tcp.Stop()
+            ' the right's time zone 5 goes out as access code 06 in the first A7 command
+            Assert.Equal(New String() {"EC", "EC", "EC", "F4", "A7"}, cmds.Select(Function(x) x.Substring(0, 2)).ToArray())
+            Assert.Equal("A713000C00000055000000A0010000FFFFFF061F00", cmds(4))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnknownCardGetsDF00AndNothingProgrammed()
+        Start()
+        Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim tcp As New TcpListener(CType(reader.Client.LocalEndPoint, IPEndPoint))
+            tcp.Start()
+            SendEvent(reader, &H66)
+            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
+            WaitFor(3000, Function() tcp.Pending())
+            Assert.False(tcp.Pending())
+            tcp.Stop()
         End Using
     End Sub
 
