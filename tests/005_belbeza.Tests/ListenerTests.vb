@@ -130,9 +130,21 @@ Public Class ListenerTests
         Return Unpack(reply, reply.Length)
     End Function
 
+    ' The same reader shows first a card that no person holds, then person 42's card: both events
+    ' get DF00 at once (belbeza answers before it looks the card up); only the known card's terminal
+    ' is then programmed, and its right's time zone 5 goes out as access code 06.
     <Fact>
-    Public Sub KnownCardGetsDF00AndItsTimeZoneProgrammed()
+    Public Sub ReaderEventIsAnsweredAndOnlyAKnownCardIsProgrammed()
         Start()
+        Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim tcp As New TcpListener(CType(reader.Client.LocalEndPoint, IPEndPoint))
+            tcp.Start()
+            SendEvent(reader, &H66)
+            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
+            WaitFor(3000, Function() tcp.Pending())
+            Assert.False(tcp.Pending())
+            tcp.Stop()
+        End Using
         Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             Dim tcp As New TcpListener(CType(reader.Client.LocalEndPoint, IPEndPoint))
             tcp.Start()
@@ -157,20 +169,6 @@ Public Class ListenerTests
             ' the right's time zone 5 goes out as access code 06 in the first A7 command
             Assert.Equal(New String() {"EC", "EC", "EC", "F4", "A7"}, cmds.Select(Function(x) x.Substring(0, 2)).ToArray())
             Assert.Equal("A713000C00000055000000A0010000FFFFFF061F00", cmds(4))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub UnknownCardGetsDF00AndNothingProgrammed()
-        Start()
-        Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-            Dim tcp As New TcpListener(CType(reader.Client.LocalEndPoint, IPEndPoint))
-            tcp.Start()
-            SendEvent(reader, &H66)
-            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
-            WaitFor(3000, Function() tcp.Pending())
-            Assert.False(tcp.Pending())
-            tcp.Stop()
         End Using
     End Sub
 
