@@ -38,15 +38,16 @@ Public Class ImportTests
         Return Run("mariadb", "-N quadalin", text, "/var/lib/els5-" & port)
     End Function
 
-    ' Both servers with a new ELS database; the destination holds its customer row.
+    ' Both servers with a new ELS database as db/setup.sh makes it (no customer row).
     Private Shared Sub NewDatabases()
-        For Each s In {New With {.Dsn = "els5import17-els5", .Port = SrcPort}, New With {.Dsn = "IMPORT-els5", .Port = DstPort}}
-            Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & s.Dsn & " " & s.Port)
-            Sql(s.Port, "drop database quadalin; drop database domtronic;")
-            Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & s.Dsn & " " & s.Port)
-        Next
-        Sql(DstPort, "insert into ELS_Config (Kunden_SerienNr, Kunden_Name, Max_Mandanten, Optionen) values ('0506-0-2', 'Ziel', 1, 0);")
-        Sql(DstPort, "update ELS_VarConfig set I8 = 50506;")
+        NewDatabase("IMPORT-els5", DstPort)
+        NewDatabase("els5import17-els5", SrcPort)
+    End Sub
+
+    Private Shared Sub NewDatabase(dsn As String, port As Integer)
+        Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & dsn & " " & port)
+        Sql(port, "drop database quadalin; drop database domtronic;")
+        Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & dsn & " " & port)
     End Sub
 
     Private Shared Sub SourceData()
@@ -61,16 +62,19 @@ Public Class ImportTests
     ' Answers every message box of the job with Yes (OK) and keeps its text.
     Private Sub AnswerMessages(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name.Contains("MessageBox") Then
+            If TypeOf f Is els5import.selectF Then
+                CType(f, els5import.selectF).cmdOK.PerformClick() ' the preselected mandant
+            ElseIf f.GetType().Name.Contains("MessageBox") Then
                 Messages.Add(String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
                 f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
             End If
         Next
     End Sub
 
-    ' What importF does from its start to cmdOk in ODBC mode: MainInit, the DSN list, the
+    ' What importF does from its start to cmdOk in ODBC mode: MainInit (config True: the start
+    ' option CONFIG, the configuration with the customer row is copied too), the DSN list, the
     ' entered source and destination, then the copy.
-    Private Sub RunImport()
+    Private Sub RunImport(Optional config As Boolean = True)
         Environment.SetEnvironmentVariable("SQLANY17", "/opt/sqlanywhere17")
         Dim sourceFile = Path.Combine(Path.GetTempPath(), "els.db")
         File.WriteAllText(sourceFile, "")
@@ -80,6 +84,7 @@ Public Class ImportTests
             Array.Clear(els5import.IMPORT1.lg, 0, els5import.IMPORT1.lg.Length) ' a program starts once
             Assert.True(els5import.IMPORT1.MainInit())
             Assert.True(els5import.IMPORT1.DO_ODBC2)
+            els5import.IMPORT1.DO_CONFIG = config
             Using f As New els5import.importF
                 els5import.IMPWSQL2.GetDSNsAndDrivers(f.lstSort, f.cbDSN)
                 f.cbDSN.SelectedIndex = f.cbDSN.Items.IndexOf("IMPORT-els5")
@@ -104,6 +109,25 @@ Public Class ImportTests
         Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(42)))
     End Sub
 
+    ' A database of two mandants, the second one empty, takes a one-mandant database as its
+    ' second mandant: the program's copy job makes it from the first, then the mandant import.
+    <Fact>
+    Public Sub MandantImportAddsOneMandantsRows()
+        NewDatabases()
+        SourceData()
+        Sql(SrcPort, "update ELS_Config set Max_Mandanten = 2; insert into Mandanten (MandantNr, Beschreibung) values (2, 'Zweig');")
+        RunImport()
+        NewDatabase("els5import17-els5", SrcPort)
+        SourceData()
+        Messages.Clear()
+        RunImport(config:=False)
+        Assert.Equal("6", Sql(DstPort, "select count(*) from Stamms"))
+        Assert.Equal("3", Sql(DstPort, "select count(*) from Stamms where MandantNr = 2"))
+        Assert.Equal("4", Sql(DstPort, "select count(*) from Devices"))
+        Assert.Equal("8", Sql(DstPort, "select count(*) from Device_Rechte"))
+        Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(42)))
+    End Sub
+
     <Fact>
     Public Sub RefusesADestinationThatHoldsDevices()
         NewDatabases()
@@ -118,7 +142,7 @@ Public Class ImportTests
     Public Sub DestinationWithoutCustomerDataNeedsALicence()
         NewDatabases()
         SourceData()
-        Sql(DstPort, "update ELS_Config set Kunden_SerienNr = '0-0-0';")
+        Sql(DstPort, "insert into ELS_Config (Kunden_SerienNr, Max_Mandanten, Optionen) values ('0-0-0', 1, 0);")
         RunImport()
         Assert.Equal("0", Sql(DstPort, "select count(*) from Stamms"))
         Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(106)))
