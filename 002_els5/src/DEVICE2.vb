@@ -2809,4 +2809,23 @@ X1:
 
     End Sub
 
+    ''' <summary>
+    ''' Card number (KartenNr) from a transponder data block given as hex text: its last four bytes
+    ''' hold the number in BCD, e.g. "00012345" gives "12345". A block that holds no BCD number
+    ''' (an unwritten card reads "FFFFFFFF") gives "".
+    ''' </summary>
+    Public Function Build_DOM_LfdNr(ByVal HexData As String) As String
+        Dim s As String = Right(HexData, 8)
+        If Not s Like "########" Then Return ""
+        Return CStr(CLng(s))
+    End Function
+
+    ''' <summary>
+    ''' Number of the mandant's add-on modules (device type 15 with outputs, DX_I4 not 0), the devices
+    ''' whose control bytes a record can be given.
+    ''' </summary>
+    Public Function Get_AddModuleCnt(ByVal MandantNr As Integer, ByRef DbError As Boolean) As Integer
+        Return Get_Count("quadalin.Devices", Using1I("where DeviceTyp='15' and not (DX_I4 = 0) and MandantNr=#", MandantNr), 0, DbError)
+    End Function
+
 End Module

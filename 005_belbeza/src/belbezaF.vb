@@ -36,6 +36,8 @@ Public Class belbezaF
     Private ListenerStartOk As Boolean
 
     Private SetNotifyIcon As Boolean
+    Public SQLConnectionELSTA As System.Data.SqlClient.SqlConnection
+    Public SQLCommandELSTA As System.Data.SqlClient.SqlCommand
 
 #Region "Form-EventProcedures"
 
@@ -92,7 +94,7 @@ Public Class belbezaF
             ' Invoke blocks the calling thread until the UI thread has written the text.
             If rtb2.InvokeRequired Then
                 Dim d As New AddRtbCallback2(AddressOf AddToRtb2) 'Selbstreferenz!
-                Me.Invoke(d, New Object() {txt, SelCol, WriteRtbAnyway})
+                rtb2.Invoke(d, New Object() {txt, SelCol, WriteRtbAnyway})
                 Exit Sub
             End If
 
@@ -2417,7 +2419,7 @@ label1:
         ' TimeString begins with the 24-hour hour. tm marks the current hour. At the first tick of
         ' a new hour all marks are cleared, the date is logged in debug or IDE mode, and Wochentag
         ' is reset.
-        Std = CInt(Strings.Left(zeitStr, 2))
+        Std = CInt(Microsoft.VisualBasic.Left(zeitStr, 2))
         If Not tm(Std) Then
 
             Array.Clear(tm, 0, tm.Length)

@@ -170,10 +170,10 @@ static char *rewrite(const char *sql)
             return b.s;
         }
     }
-    /* select first n ... -> select ... limit n */
-    if (word_at(sql, p, "select") && word_at(sql, q = skip_ws(p + 6), "first")) {
+    /* select first n ... / select top n ... -> select ... limit n */
+    if (word_at(sql, p, "select") && (word_at(sql, q = skip_ws(p + 6), "first") || word_at(sql, q, "top"))) {
         char *end;
-        q = skip_ws(q + 5);
+        q = skip_ws(q + (tolower((unsigned char)*q) == 't' ? 3 : 5));
         limit = strtol(q, &end, 10);
         if (end == q) limit = 1; else q = end;
         put(&b, sql, p + 6 - sql);
@@ -211,8 +211,19 @@ static char *rewrite(const char *sql)
                 close = close_paren(a + 1, &comma);
                 #define IS(name) (n == strlen(name) && !strncasecmp(w, name, n))
                 if (IS("now") && *skip_ws(a + 1) == '*' && *skip_ws(skip_ws(a + 1) + 1) == ')') {
+                    const char *o;
                     puts_(&b, "now()");
                     p = skip_ws(skip_ws(a + 1) + 1) + 1;
+                    o = skip_ws(p);                 /* now(*) - n: n days, not n seconds */
+                    if ((*o == '-' || *o == '+') && isdigit((unsigned char)*skip_ws(o + 1))) {
+                        char *end;
+                        long d = strtol(skip_ws(o + 1), &end, 10);
+                        if (!isalnum((unsigned char)*end) && *end != '.') {
+                            snprintf(num, sizeof num, " %c interval %ld day", *o, d);
+                            puts_(&b, num);
+                            p = end;
+                        }
+                    }
                     continue;
                 }
                 if (IS("list")) { puts_(&b, "group_concat"); continue; }
