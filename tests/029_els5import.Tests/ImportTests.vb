@@ -50,19 +50,21 @@ Public Class ImportTests
         Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & dsn & " " & port)
     End Sub
 
-    Private Shared Sub SourceData()
-        Sql(SrcPort, "update ELS_VarConfig set I8 = 50506;" &
+    ' site: the first digit of the card and device serial numbers, so that two sites differ.
+    Private Shared Sub SourceData(Optional site As String = "0")
+        Sql(SrcPort, ("update ELS_VarConfig set I8 = 50506;" &
             "insert into ELS_Config (Kunden_SerienNr, Kunden_Name, Max_Mandanten, Optionen) values ('0506-0-1', 'Quelle', 1, 0);" &
             "insert into Mandanten (MandantNr, Beschreibung) values (1, 'Haupt');" &
             "insert into Stamms (StammNr, KartenNr, Name, Vorname, MandantNr) values (1, '00A1', 'Meier', 'Anna', 1), (2, '00A2', 'Huber', 'Max', 1), (3, '00A3', 'Roth', 'Eva', 1);" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, MandantNr) values (1, '11', '00000001', 'T1', 'Tür 1', 0, 1), (2, '11', '00000002', 'T2', 'Tür 2', 0, 1);" &
-            "insert into Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (1, 1, 1), (1, 2, 1), (2, 1, 1), (3, 2, 2);")
+            "insert into Zeitzonen (ZeitzonenNr, Beschreibung) values (1, 'Immer'), (2, 'Tag');" &
+            "insert into Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (1, 1, 1), (1, 2, 1), (2, 1, 1), (3, 2, 2);").Replace("'00", "'" & site & "0"))
     End Sub
 
     ' Answers every message box of the job with Yes (OK) and keeps its text.
     Private Sub AnswerMessages(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If TypeOf f Is els5import.selectF Then
+            If TypeOf f Is els5import.selectF AndAlso f.Visible Then
                 CType(f, els5import.selectF).cmdOK.PerformClick() ' the preselected mandant
             ElseIf f.GetType().Name.Contains("MessageBox") Then
                 Messages.Add(String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
@@ -118,13 +120,14 @@ Public Class ImportTests
         Sql(SrcPort, "update ELS_Config set Max_Mandanten = 2; insert into Mandanten (MandantNr, Beschreibung) values (2, 'Zweig');")
         RunImport()
         NewDatabase("els5import17-els5", SrcPort)
-        SourceData()
+        SourceData("1")
         Messages.Clear()
         RunImport(config:=False)
         Assert.Equal("6", Sql(DstPort, "select count(*) from Stamms"))
         Assert.Equal("3", Sql(DstPort, "select count(*) from Stamms where MandantNr = 2"))
-        Assert.Equal("4", Sql(DstPort, "select count(*) from Devices"))
-        Assert.Equal("8", Sql(DstPort, "select count(*) from Device_Rechte"))
+        Assert.Equal("2", Sql(DstPort, "select count(*) from Devices where MandantNr = 2"))
+        ' the rights join the new numbers of the imported persons and devices
+        Assert.Equal("4", Sql(DstPort, "select count(*) from Device_Rechte r join Stamms s on s.StammNr = r.StammNr join Devices d on d.DeviceNr = r.DeviceNr where s.MandantNr = 2 and d.MandantNr = 2"))
         Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(42)))
     End Sub
 
