@@ -124,7 +124,7 @@ ErrExit:
         Resume ExitEdit
     End Sub
 
-    Private WithEvents cmEdit As System.Windows.Forms.ContextMenuStrip
+    Private WithEvents cmEdit As New System.Windows.Forms.ContextMenuStrip
     Default Property mStamm_TypenX_Visible(ByVal mStamm_TypenX As System.Windows.Forms.ToolStripMenuItem) As Boolean
         Get
             ' Visibility is read from Tag ("1" or "0"), not from Visible. A ToolStripItem reports

@@ -21,7 +21,7 @@ Partial Friend Class els5F
         End With
         UnloadMode = UnloadModeEnum.ulUnload
     End Sub
-    Private WithEvents UnloadTimer As System.Windows.Forms.Timer
+    Private WithEvents UnloadTimer As New System.Windows.Forms.Timer
 
     Public Sub Unload()
         ' Cleanup runs only while ELS_5.els5F_loaded is set. Otherwise the unload mode is set and
