@@ -63,6 +63,9 @@ Module CONSTS
     Public Const TH_AES_RECV As String = "Error message: <AES> received.!"
     Public Const TH_BSY_RECV As String = "Error message: <BSY> received.!"
 
+    Public Const STX As Integer = &H2
+    Public Const ETX As Integer = &H3
+
     Public Const IP_NONE As String = "0.0.0.0"
     Public Const BROADCAST_IP As String = "255.255.255.255"
 

@@ -15,7 +15,7 @@ Private LastPort As String = ""
 
 Public Function NetworkIpv4Cards(ByVal PCName As String, ByVal SearchForIP As String, ByRef IPfoundIdx As Integer) As String()
 
-Dim Get_RemoteIP  As New IpQuery
+Dim Get_RemoteIP  As New IP_FCT
 Dim RIp(3)  As String
 Dim i As Integer
 Dim NetworkIpCount As Integer = -1

@@ -98,6 +98,12 @@ HexToPaddedString = right(StringS("0", stellen) & Hex$(x), stellen)
 
 End Function
 
+Public Function hex0(ByVal x As Integer, ByVal stellen As Integer) As String
+
+hex0 = HexToPaddedString(x, stellen)
+
+End Function
+
 Public Function valI(ByVal v As String) As Integer
 
 On Error GoTo ErrHandler

@@ -9,7 +9,7 @@ Imports System.IO
 Public Class IPConfigF
 
     WithEvents wsock As winsock
-    Private IPF As IpQuery
+    Private IPF As IP_FCT
     Private AES As AES128
     Private dallevex As CONSTS.DallevexType
     Private PC_NAME As String
@@ -692,7 +692,7 @@ ErrHandler:
             Exit Function
         End If
 
-        Dim IPF As New IpQuery
+        Dim IPF As New IP_FCT
         newip = Mid$(retinfo, 11, 8)
         longIP = valHexStrI(newip)
         newip = IPF.LongToIP(longIP)
@@ -1283,7 +1283,7 @@ ExitPoint:
         Dim res As Integer
 
         dirx = My.Application.Info.DirectoryPath
-        If Strings.Right(dirx, 1) <> "\" Then dirx = dirx & "\"
+        If Microsoft.VisualBasic.Strings.Right(dirx, 1) <> "\" Then dirx = dirx & "\"
         dirx = dirx & "SolnoRio-IPLogData"
 
         Dim di As DirectoryInfo = New DirectoryInfo(dirx)
@@ -1330,7 +1330,7 @@ ExitPoint:
         Dim writer As StreamWriter
 
         dirx = My.Application.Info.DirectoryPath
-        If Strings.Right(dirx, 1) <> "\" Then dirx = dirx & "\"
+        If Microsoft.VisualBasic.Strings.Right(dirx, 1) <> "\" Then dirx = dirx & "\"
         dirx = dirx & "SolnoRio-IPLogData"
         Dim di As DirectoryInfo = New DirectoryInfo(dirx)
         If Not di.Exists Then
@@ -1391,7 +1391,7 @@ ExitPoint:
 
         Dim language As String
 
-        Me.IPF = New IpQuery
+        Me.IPF = New IP_FCT
         Me.AES = New AES128
         ' The communication objects are created and linked before any later line can trigger a
         ' port change or a send.
@@ -1409,6 +1409,7 @@ ExitPoint:
         LoadFormSettings(Me)
         Me.Text = "SolnoRio-IPConfig" & " - " & "V5.0"
         Me.frmX.Text = ""
+        LoadLanguage(GetSetting("SolnoRio-IPConfig", "Settings", "Language", "GR"))
         LoadFormText()
 
         Me.lblLocalIP.Enabled = False

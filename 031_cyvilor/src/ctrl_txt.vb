@@ -12,6 +12,7 @@ Public Class ctrl_txt
     Event MouseDownX(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
     Public Enum KeyCheckEnum
         kcNone = 0
+        None = 0
         kcAlpha = 1
         kcInteger = 2
         kcHex = 3
