@@ -489,7 +489,7 @@ Bind_Failed:
         ' The loop indexes buf by character position, so it assumes one byte per character. Each
         ' byte is forced to the character's Asc code, so the text goes out as raw single bytes in
         ' the ANSI code page.
-        buf = Encoding.Default.GetBytes(xdata)
+        buf = Encoding.GetEncoding(1252).GetBytes(xdata)
         imax = CInt(xdata.Length)
         For i = 1 To imax
             c = Asc(Mid(xdata, i, 1))
@@ -696,7 +696,7 @@ Bind_Failed:
 
         ' This mirrors the byte patch in SendData. Each received byte replaces the character at
         ' the same position, so xdata keeps one character per byte.
-        xdata = Encoding.Default.GetString(recvBuffer, 0, cbRecv)
+        xdata = Encoding.GetEncoding(1252).GetString(recvBuffer, 0, cbRecv)
         imax = cbRecv
         For i = 1 To imax
             c = recvBuffer(i - 1)

@@ -203,7 +203,7 @@ j = Len(t)
 If j > le Then
   i = j - le
   tmp = s
-  s = Mid(tmp, 1, p - 1) & Space(i) & Mid(tmp, p)
+  s = Mid(tmp, 1, p - 1) & Microsoft.VisualBasic.Space(i) & Mid(tmp, p)
   le = j
 End If
 
@@ -238,7 +238,7 @@ j = Len(p1)
 If j > le Then
   i = j - le
   tmp = s
-  s = Mid(tmp, 1, p - 1) & Space(i) & Mid(tmp, p)
+  s = Mid(tmp, 1, p - 1) & Microsoft.VisualBasic.Space(i) & Mid(tmp, p)
   le = j
 End If
 
@@ -272,7 +272,7 @@ If j > le Then
 	i = j - le
 	If p13 > 0 Then p13 = p13 + i
   tmp = s
-	s = Mid(tmp, 1, p - 1) & Space(i) & Mid(tmp, p)
+	s = Mid(tmp, 1, p - 1) & Microsoft.VisualBasic.Space(i) & Mid(tmp, p)
 	le = j
 End If
 Mid(s, p, le) = p1
@@ -293,7 +293,7 @@ Next
 j = Len(p2)
 If j > le Then
 	tmp = s
-	s = Mid(tmp, 1, p23 - 1) & Space(j - le) & Mid(tmp, p23)
+	s = Mid(tmp, 1, p23 - 1) & Microsoft.VisualBasic.Space(j - le) & Mid(tmp, p23)
 	le = j
 End If
 Mid(s, p23, le) = p2

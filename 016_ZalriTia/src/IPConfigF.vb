@@ -321,7 +321,7 @@ Public Class IPConfigF
         On Error GoTo ErrHandler
         With wsock
             .Protocol = Net.Sockets.ProtocolType.Udp
-            .RemoteHost = "255.255.255.255"
+            .RemoteHost = GetSetting("SolnoRio-IPConfig", "Settings", "BroadcastIP", BROADCAST_IP)
             .RemotePort = UDP_BroadcastPort
             lclIPHost = xSock1.LocalHostIP2
             If lclIPHost = "" Then
@@ -378,7 +378,7 @@ Public Class IPConfigF
             txt = txt & IPF.IpToString4Hex(dallevex.IP_Gate)
             txt = BuildDallevexCmd(txt)
             WaitTimer(4000, 1)
-            wsock.RemoteHost = "255.255.255.255"
+            wsock.RemoteHost = GetSetting("SolnoRio-IPConfig", "Settings", "BroadcastIP", BROADCAST_IP)
             wsock.RemotePort = UDP_BroadcastPort
             wsock.SendData(txt)
             msg = "(Broadcast: Set NetManager IP data)"
