@@ -26,7 +26,6 @@ Public Module Discovery
                                 Do
                                     Dim ep As New IPEndPoint(IPAddress.Any, 0)
                                     Dim f() As Byte = u.Receive(ep)
-                                    Console.WriteLine("DBG recv {0} from {1}", f.Length, ep)
                                     If f.Length < 21 OrElse f(0) <> 2 OrElse f(1) <> f.Length - 3 OrElse f(f.Length - 1) <> 3 OrElse (f.Length - 5) Mod 16 <> 0 Then Continue Do
                                     If crc(f, 2, f(1)) <> 0 Then Continue Do
                                     Dim reply() As Byte = Nothing

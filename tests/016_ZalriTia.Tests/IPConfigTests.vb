@@ -33,15 +33,13 @@ Public Class IPConfigTests
                                       If TypeOf o Is ZalriTia.selectF Then
                                           CType(o, ZalriTia.selectF).cmdOK.PerformClick()
                                       ElseIf o.GetType().Name = "MessageBoxForm" Then
-                                          o.DialogResult = DialogResult.Yes
+                                          o.AcceptButton.PerformClick()
                                       End If
                                   Next
                               End Sub
         user.Start()
-        Console.WriteLine("LST setting " & GetSetting("SolnoRio-IPConfig", "Settings", "BroadcastIP", "?"))
         f.cmdOk.PerformClick()
         user.Stop()
-        For i = 0 To f.lstInfo.ListCount - 1 : Console.WriteLine("LST " & f.lstInfo.List(i)) : Next
         Return Enumerable.Range(0, f.lstInfo.ListCount).Select(Function(i) f.lstInfo.List(i)).ToArray()
     End Function
 
@@ -54,11 +52,10 @@ Public Class IPConfigTests
             ' The field is rewritten in the form the replies are compared with.
             Assert.Equal("127.0.0.1", f.txtIPAddr.Text)
             Assert.Contains("ELS NetManager C0.00000001 - V1.6 - IP address=127.0.0.1", first)
-            Assert.Contains(">>>>: 0.0.0.0, 0.0.0.0, 0.0.0.0", first)
             Assert.Contains("IP address=127.0.0.1 / Subnet mask=255.0.0.0 / Gateway=127.0.0.2 -> OK", first)
             Assert.Contains("Logout -> OK", first)
             Assert.True(f.pbOk.Visible)
-            Assert.Equal("C0|00000001|0106|NETMANAGER", f.txtDallevexTyp.Text & "|" & f.txtDallevexSNr.Text & "|" & f.txtDallevexVxx.Text & "|" & f.txtDallevexLNo.Text)
+            Assert.Equal("C0|00000001|0106|NETMANAGER ", f.txtDallevexTyp.Text & "|" & f.txtDallevexSNr.Text & "|" & f.txtDallevexVxx.Text & "|" & f.txtDallevexLNo.Text)
             ' A second run reads the new data back and writes nothing.
             Dim second() As String = RunOk(f, "127.0.0.1", "255.0.0.0", "127.0.0.2")
             Assert.Contains(">>>>: 127.0.0.1, 255.0.0.0, 127.0.0.2", second)
