@@ -1,4 +1,4 @@
-' Stand-in for the UDP discovery of an ELS NetManager (beside NetManager.vb, which starts it): on
+' Stand-in for the UDP discovery of an ELS NetManager (beside NetManager.vb, which starts it on its port 19000): on
 ' 127.0.0.1, port 19001 (type C0) or 19011 (C1, RF NetManager), it answers the "V" broadcast with
 ' its type, serial number, version and label, and a "P" broadcast for its own type and serial
 ' number by taking the IP address, mask and gateway (H_ reads them back) and echoing them. Frames

@@ -31,7 +31,7 @@ Public Module NetManager
         If args.Length > 2 Then SNr = Convert.ToUInt32(args(2), 16)
         Dim l As New TcpListener(IPAddress.Loopback, port)
         l.Start()
-        Discovery.Start(Typ, SNr, Lock, AddressOf Decode, AddressOf Frame, AddressOf Crc, Sub(p) IpPara = p)
+        If port = 19000 Then Discovery.Start(Typ, SNr, Lock, AddressOf Decode, AddressOf Frame, AddressOf Crc, Sub(p) IpPara = p)
         Console.WriteLine("NetManager {0:X2}{1:X8} on 127.0.0.1:{2}", Typ, SNr, port)
         Do
             Dim c As TcpClient = l.AcceptTcpClient()
