@@ -797,6 +797,7 @@ Public IsProgramer As Boolean
 Public IsModem As Boolean
 Public IsArea As Boolean
 <VBFixedString(2)> Public DeviceTyp As FixedLengthString
+Public DevKey As String
 
 Public Sub Initialize()
  DeviceTyp = New FixedLengthString(2, " ")
@@ -1102,6 +1103,44 @@ ulCancel = 1
 ulOk = 2
 ulUnload = 3
 ulLoading = 4
+End Enum
+
+
+'--- VB6 runtime names that the compatibility library does not hold ---
+Enum MousePointerConstants
+vbDefault = 0
+vbArrow = 1
+vbHourglass = 11
+vbArrowHourglass = 13
+vbAppStarting = 13
+End Enum
+Public Const vbDefault As Integer = MousePointerConstants.vbDefault
+Public Const vbHourglass As Integer = MousePointerConstants.vbHourglass
+Public Const vbArrowHourglass As Integer = MousePointerConstants.vbArrowHourglass
+Public Const vbAppStarting As Integer = MousePointerConstants.vbAppStarting
+''' <summary>Help topics named in the code; 0 opens the table of contents, as the other RF and IP forms do.</summary>
+Enum HelpContextID
+ELS5_Konfiguration_RF_Kommunikation_ = 0
+End Enum
+''' <summary>Whether a device output is switched on.</summary>
+Enum OutputEnableEnum
+oeDisabled = 0
+oeEnabled = 1
+End Enum
+Enum FormWindowStateConstants
+vbNormal = 0
+vbMinimized = 1
+vbMaximized = 2
+End Enum
+''' <summary>
+''' Numbers of the language file entries that are named in the code (LG(LangID.i9) = LG(9)).
+''' </summary>
+Enum LangID
+i9 = 9
+i10 = 10
+i290 = 290
+i1559 = 1559
+i1560 = 1560
 End Enum
 
 End Module

@@ -3,7 +3,6 @@ Option Explicit On
 
 Partial Module DOMCOM1
 
-    Public Property domcom5e As Global.domcom5e.domcom
 
     <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining Or System.Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Public Function PRO_SetSharedKey(ByVal DeviceTyp As String, ByVal DeviceSNr As String, ByVal DeviceDesc As String, ByRef KeyNotFound As Boolean, ByVal SendViaIP As Boolean, ByVal SetLastDevice As Boolean) As Boolean
@@ -501,7 +500,7 @@ EXITP:
 
         LoadTxt = "xsock5"
         OcxName = "skwsock5.dll"
-        xsock5 = New Global.skwsock5.xsock
+        xsock5 = New Global.sylevio.xsock
 
         LoadTxt = "dalvobex"
         OcxName = "dalvobex.dll"

@@ -34,7 +34,7 @@ Partial Class els5F
         ' so its children load only on the first expand; once real children are added this test
         ' fails and they are not loaded again.
         If xN.GetNodeCount(False) = 1 _
-        And Strings.Right(xN.FirstNode.Name, Len("_x")) = "_x" Then
+        And Microsoft.VisualBasic.Strings.Right(xN.FirstNode.Name, Len("_x")) = "_x" Then
             iMp = MousePointer
             MousePointer = 11
             ' The placeholder is removed first so it does not remain beside the loaded children.
@@ -177,7 +177,7 @@ Partial Class els5F
             Else
                 ' The placeholder is already gone, so an unknown node ends up with no children and
                 ' the check at the exit runs ClearExpand.
-                ELS5_FCT.MsgBoxDbg(ELS5_FCT.using2S("Unknown xNode.Key: ""#"" in ""#"".!", xN.Name, xN.Text), _
+                ELS5_FCT.MsgBoxDbg(USINGX.using2S("Unknown xNode.Key: ""#"" in ""#"".!", xN.Name, xN.Text), _
                     MsgBoxStyle.Exclamation, "")
             End If
 

@@ -21,7 +21,7 @@ Partial Friend Class els5F
         End With
         UnloadMode = UnloadModeEnum.ulUnload
     End Sub
-    Private WithEvents UnloadTimer As System.Windows.Forms.Timer
+    Private WithEvents UnloadTimer As New System.Windows.Forms.Timer
 
     Public Sub Unload()
         ' Cleanup runs only while ELS_5.els5F_loaded is set. Otherwise the unload mode is set and
@@ -41,7 +41,7 @@ Partial Friend Class els5F
             If IsRuntimeEngine Then
                 ' The connection flag is cleared before the database disconnect. This applies only
                 ' to the runtime engine.
-                IsQuadalinCon = False
+                QuadalinConnected = False
                 Call DATABASE.DisconnectQuadalin()
             End If
             DATABASE.DisconnectUser()
@@ -333,7 +333,7 @@ Partial Friend Class els5F
                             If iPP = 11 Then
                                 Dim ii As Integer
                                 For ii = 1 To 4
-                                    If StrEqual(Strings.Left(s, 10), "importCli" & ii) Then
+                                    If StrEqual(Microsoft.VisualBasic.Strings.Left(s, 10), "importCli" & ii) Then
                                         ok = False
                                         Exit For
                                     End If
@@ -342,7 +342,7 @@ Partial Friend Class els5F
                             If ok Then
                                 ' The default title is the part before the dot. It is replaced by
                                 ' ELS_Client#_Title when that key is set.
-                                t = Strings.Left(s, iPP - 1)
+                                t = Microsoft.VisualBasic.Strings.Left(s, iPP - 1)
                                 t = SearchIniString(ELS5_Inifile, "Settings", "ELS_Client" & i & "_Title", t)
 
                                 If StrEqual(s, "FenvoLioCli.ELS_Client") Then
@@ -393,9 +393,7 @@ Partial Friend Class els5F
 #End Region
 
 #Region "Form-Variable"
-    Private atomXA$, atomXK$, atomTR$, atomAV$, atomEE$
-    Private NeedToActualizeTv1 As Boolean
-    Private ShowLogo As Boolean
+    Private atomXA$
 #End Region
 
 #Region "Events: Form, mFile and mHelp"

@@ -15,6 +15,8 @@ Friend Class searchstammF
         Me.Close()
     End Sub
 #End Region
+    ' The person types are the rows of xFeld (one menu item of els5F.mStamm_Typen each).
+    Private ReadOnly MaxTypes As Integer = UBound(xFeld, 1) + 1, MaxKartentypen As Integer = UBound(xFeld, 1)
     Private AddToWhere As String = ""
     Private AddToWhereInfo As String = ""
     Private FormMousePtr As Integer
@@ -123,8 +125,8 @@ Friend Class searchstammF
             Case Else
                 iFields = 6
                 aa = str0(VB6.GetItemData(cb1, iSearchIndex), 4)
-                a = "'" + Strings.Left(aa, 2) + "'"
-                sFeld = "Feld" + CStr(Val(Strings.Right(aa, 2)))
+                a = "'" + Microsoft.VisualBasic.Strings.Left(aa, 2) + "'"
+                sFeld = "Feld" + CStr(Val(Microsoft.VisualBasic.Strings.Right(aa, 2)))
                 sFeldnameShort = "StammNr,StammTyp,Name,Vorname,KartenNr," + sFeld ' Felder für Select
                 sort = "order by " + sFeld + ",Name,Vorname" ' Zusützlich sortieren nach Name Vorname
                 sFeldWhere = "where StammTyp in (" & a & ")"

@@ -592,7 +592,7 @@ L1:     MsgBoxDbg(using2S(lg(164), modulnamex, dllname) & _
         ' The names are set before each creation, so the message names the part that failed.
         modulnamex = "xsock"
         dllname = "skwsock5.dll"
-        xsock5 = New Global.skwsock5.xsock()
+        xsock5 = New skwsock5.xsock()
         Create_DomCom5e = True
 
         Exit Function
@@ -1188,7 +1188,7 @@ L1:
         End If
 
         For i = le To 1 Step -1
-            If (Mid$(dd, i, 1) = "\") Then
+            If (Mid$(dd, i, 1) = "\") Or (Mid$(dd, i, 1) = IO.Path.DirectorySeparatorChar) Then
                 ExtractFileName = Mid$(dd, i + 1)
                 Exit Function
             End If
@@ -1267,7 +1267,7 @@ L1:
         End If
 
         ' ChDrive is needed because ChDir does not change the current drive.
-        ChDrive(AppDir0)
+        If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0)
         ChDir(AppDir0)
         AppDir = AppDir0
 
@@ -1342,7 +1342,7 @@ L1:
                 xLG_PG = 1
         End Select
 
-        lgelsx = LCase$(AppDir & "els5line.lg")
+        lgelsx = AppDir & "els5line.lg"
         If (Not FileExists(lgelsx, False)) Then
             If (StrEqual(s5, "GR")) Then
                 s3 = using1S("Textfile: # nicht gefunden !", lgelsx)

@@ -212,7 +212,7 @@ ErrorHandler:
         End If
 
         ' Relative paths resolve in the program folder from here.
-        ChDrive(selfpath)
+        If Mid(selfpath, 2, 1) = ":" Then ChDrive(selfpath)
         ChDir(selfpath)
 
         If Right$(selfpath, 1) <> "\" Then selfpath = selfpath & "\"
@@ -242,7 +242,7 @@ ErrorHandler:
         End Select
 
         'language file
-        lgfile = LCase(selfpath & "els5-pdaGate.lg")
+        lgfile = selfpath & "els5-pdaGate.lg"
         If Not FileExists(lgfile, False) Then
             ' From here the language setting picks the text instead.
             If StrEqual(Language, "GR") Then

@@ -170,10 +170,10 @@ static char *rewrite(const char *sql)
             return b.s;
         }
     }
-    /* select first n ... -> select ... limit n */
-    if (word_at(sql, p, "select") && word_at(sql, q = skip_ws(p + 6), "first")) {
+    /* select first n ... / select top n ... -> select ... limit n */
+    if (word_at(sql, p, "select") && (word_at(sql, q = skip_ws(p + 6), "first") || word_at(sql, q, "top"))) {
         char *end;
-        q = skip_ws(q + 5);
+        q = skip_ws(q + (tolower((unsigned char)*q) == 't' ? 3 : 5));
         limit = strtol(q, &end, 10);
         if (end == q) limit = 1; else q = end;
         put(&b, sql, p + 6 - sql);
@@ -211,13 +211,25 @@ static char *rewrite(const char *sql)
                 close = close_paren(a + 1, &comma);
                 #define IS(name) (n == strlen(name) && !strncasecmp(w, name, n))
                 if (IS("now") && *skip_ws(a + 1) == '*' && *skip_ws(skip_ws(a + 1) + 1) == ')') {
+                    const char *o;
                     puts_(&b, "now()");
                     p = skip_ws(skip_ws(a + 1) + 1) + 1;
+                    o = skip_ws(p);                 /* now(*) - n: n days, not n seconds */
+                    if ((*o == '-' || *o == '+') && isdigit((unsigned char)*skip_ws(o + 1))) {
+                        char *end;
+                        long d = strtol(skip_ws(o + 1), &end, 10);
+                        if (!isalnum((unsigned char)*end) && *end != '.') {
+                            snprintf(num, sizeof num, " %c interval %ld day", *o, d);
+                            puts_(&b, num);
+                            p = end;
+                        }
+                    }
                     continue;
                 }
                 if (IS("list")) { puts_(&b, "group_concat"); continue; }
                 if (IS("string")) { puts_(&b, "concat_ws(''"); p = a + 1; if (*skip_ws(p) != ')') puts_(&b, ","); continue; }
                 if (IS("user_name") && *skip_ws(a + 1) == ')') { puts_(&b, "substring_index(user(),'@',1)"); p = skip_ws(a + 1) + 1; continue; }
+                if (IS("db_name") && *skip_ws(a + 1) == ')') { puts_(&b, "database()"); p = skip_ws(a + 1) + 1; continue; }
                 if (IS("unistr") && *skip_ws(a + 1) == '\'') {      /* UNISTR('\uXXXX..') */
                     const char *s = skip_ws(a + 1) + 1;
                     puts_(&b, "_utf16 X'");
@@ -298,11 +310,32 @@ SQLRETURN SQL_API SQLSetParam(SQLHSTMT s, SQLUSMALLINT i, SQLSMALLINT ct, SQLSMA
 SQLRETURN SQL_API SQLFetch(SQLHSTMT s) { FWD(SQLFetch, (SQLHSTMT), s); }
 SQLRETURN SQL_API SQLExtendedFetch(SQLHSTMT s, SQLUSMALLINT t, SQLLEN r, SQLULEN *n, SQLUSMALLINT *st)
 { FWD(SQLExtendedFetch, (SQLHSTMT, SQLUSMALLINT, SQLLEN, SQLULEN *, SQLUSMALLINT *), s, t, r, n, st); }
+/* The MariaDB driver takes the keyset size for the row array size, so a fetch would fill
+   SQL_KEYSET_DRIVEN (-1) rows into one row's buffers: set the three statement attributes instead. */
 SQLRETURN SQL_API SQLSetScrollOptions(SQLHSTMT s, SQLUSMALLINT c, SQLLEN k, SQLUSMALLINT r)
-{ FWD(SQLSetScrollOptions, (SQLHSTMT, SQLUSMALLINT, SQLLEN, SQLUSMALLINT), s, c, k, r); }
+{
+    static SQLRETURN (*set)(SQLHSTMT, SQLINTEGER, SQLPOINTER, SQLINTEGER);
+    SQLULEN type = k == SQL_SCROLL_FORWARD_ONLY ? SQL_CURSOR_FORWARD_ONLY : k == SQL_SCROLL_STATIC ? SQL_CURSOR_STATIC
+                 : k == SQL_SCROLL_DYNAMIC ? SQL_CURSOR_DYNAMIC : SQL_CURSOR_KEYSET_DRIVEN;
+    SQLRETURN rc;
+    if (!set) set = (SQLRETURN (*)(SQLHSTMT, SQLINTEGER, SQLPOINTER, SQLINTEGER)) sym("SQLSetStmtAttr");
+    rc = set(s, SQL_ATTR_CONCURRENCY, (SQLPOINTER)(SQLULEN)c, 0);
+    if (SQL_SUCCEEDED(rc)) rc = set(s, SQL_ATTR_CURSOR_TYPE, (SQLPOINTER)type, 0);
+    if (SQL_SUCCEEDED(rc)) rc = set(s, SQL_ROWSET_SIZE, (SQLPOINTER)(SQLULEN)r, 0);
+    return rc;
+}
 SQLRETURN SQL_API SQLNumResultCols(SQLHSTMT s, SQLSMALLINT *n) { FWD(SQLNumResultCols, (SQLHSTMT, SQLSMALLINT *), s, n); }
+/* MariaDB names an expression column by its rewritten text, which may not fit the caller's name
+   buffer: the name is cut to the buffer and the call succeeds, as it does for SQL Anywhere's names. */
 SQLRETURN SQL_API SQLDescribeCol(SQLHSTMT s, SQLUSMALLINT c, SQLCHAR *name, SQLSMALLINT max, SQLSMALLINT *len, SQLSMALLINT *type, SQLULEN *size, SQLSMALLINT *scale, SQLSMALLINT *nullable)
-{ FWD(SQLDescribeCol, (SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *), s, c, name, max, len, type, size, scale, nullable); }
+{
+    static SQLRETURN (*p)(SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *);
+    SQLRETURN rc;
+    if (!p) p = (SQLRETURN (*)(SQLHSTMT, SQLUSMALLINT, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *, SQLSMALLINT *, SQLULEN *, SQLSMALLINT *, SQLSMALLINT *)) sym("SQLDescribeCol");
+    rc = p(s, c, name, max, len, type, size, scale, nullable);
+    if (rc == SQL_SUCCESS_WITH_INFO && name && len && *len >= max) rc = SQL_SUCCESS;
+    return rc;
+}
 SQLRETURN SQL_API SQLExecute(SQLHSTMT s) { FWD(SQLExecute, (SQLHSTMT), s); }
 SQLRETURN SQL_API SQLTransact(SQLHENV e, SQLHDBC d, SQLUSMALLINT t) { FWD(SQLTransact, (SQLHENV, SQLHDBC, SQLUSMALLINT), e, d, t); }
 SQLRETURN SQL_API SQLGetInfo(SQLHDBC d, SQLUSMALLINT t, SQLPOINTER v, SQLSMALLINT max, SQLSMALLINT *len)

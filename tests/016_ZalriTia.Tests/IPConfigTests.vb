@@ -10,10 +10,7 @@ Public Class IPConfigTests
     Private Shared ReadOnly Started As Boolean = Start()
 
     Private Shared Function Start() As Boolean
-        Dim t As New Thread(Sub() devices.NetManager.Main({"19000", "C0", "00000001"}))
-        t.IsBackground = True
-        t.Start()
-        Thread.Sleep(300)
+        devices.NetManager.Start({"19000", "C0:00000001"})
         SaveSetting("SolnoRio-IPConfig", "Settings", "BroadcastIP", "127.0.0.1")
         SaveSetting("SolnoRio-IPConfig", "Settings", "IPConfigLAN", "1")
         SaveSetting("SolnoRio-IPConfig", "Settings", "IPConfigRF", "0")
