@@ -2,7 +2,9 @@
 # The database of this machine: MariaDB stands in for the SQL Anywhere server. Configures and
 # starts the installed MariaDB (see .ci/run for the packages), creates the databases quadalin and
 # domtronic with db/schema.sql, the SQL Anywhere user list sys.sysuserperms, the first els5 user
-# and the ODBC DSN ELSSRV-els5 that els5.ini names. Run as root; quick once all is there.
+# and the ODBC DSN ELSSRV-els5 that els5.ini names, and has System.Data.Odbc load the SQL Anywhere
+# stand-in stubs/odbc/bin/libodbc32.so (built by stubs/odbc/odbc32.targets). Run as root; quick once
+# all is there.
 set -e
 cd "$(dirname "$0")"
 DSNS="ELSSRV-els5:quadalin els5db-els5:quadalin ELSSRV-evt5:evt5"   # ELSSRV-evt5: the archive of evt5-export
@@ -53,3 +55,9 @@ done
 # Its logins (042's login functions name them; their passwords are not known, so none is set here).
 mariadb -e "CREATE USER IF NOT EXISTS 'quadalin'@'%'; CREATE USER IF NOT EXISTS 'DOMITTDBA'@'%';
   GRANT ALL ON quadalin.* TO 'quadalin'@'%', 'DOMITTDBA'@'%'; GRANT ALL ON domtronic.* TO 'quadalin'@'%', 'DOMITTDBA'@'%';"
+
+# System.Data.Odbc (005_belbeza, 042_PELSAZO, 004_els5line) goes through the SQL Anywhere stand-in
+# too: Mono reads this config for System.Data alone, and its P/Invokes name libodbc.so.2.
+mkdir -p /etc/mono/assemblies/System.Data
+printf '<configuration>\n  <dllmap dll="libodbc.so.2" target="%s/bin/libodbc32.so" />\n</configuration>\n' \
+  "$(cd ../stubs/odbc && pwd)" > /etc/mono/assemblies/System.Data/System.Data.config

@@ -1,10 +1,13 @@
 /* odbc32.c - stand-in for odbc32.dll and for the SQL Anywhere server behind it.
  *
  * Mono loads this library in place of odbc32.dll for 011_hli2odbc4 and 039_torrarix (dllmap in
- * stubs/odbc/dllmap.config). MariaDB stands in for SQL Anywhere: every ODBC call that their
- * Declares make is handed on to unixODBC (libodbc.so.2); on the way
+ * stubs/odbc/dllmap.config), and in place of libodbc.so.2 for System.Data.Odbc (the dllmap in
+ * /etc/mono/assemblies/System.Data that db/setup.sh writes). MariaDB stands in for SQL Anywhere:
+ * every ODBC call that their Declares and System.Data.Odbc make is handed on to unixODBC
+ * (libodbc.so.2); on the way
  *  - statement text gets the SQL Anywhere forms that MariaDB lacks rewritten (rewrite below),
- *  - SQLError gives the SQL Anywhere native codes that the callers test (sa_code below),
+ *  - SQLError gives the SQL Anywhere native codes that the callers test (sa_code below; the
+ *    callers of System.Data.Odbc test the SQLSTATE only),
  *  - ANSI statement text (UTF-8 from Mono) goes on through the wide calls, so that it does not
  *    depend on the connection's character set.
  * Built by gcc from stubs/odbc/odbc32.targets.
@@ -177,6 +180,7 @@ static char *rewrite(const char *sql)
         limit = strtol(q, &end, 10);
         if (end == q) limit = 1; else q = end;
         put(&b, sql, p + 6 - sql);
+        puts_(&b, " ");
         p = q;
     } else p = sql;
 
@@ -422,3 +426,54 @@ SQLRETURN SQL_API SQLPrepare(SQLHSTMT s, SQLCHAR *t, SQLINTEGER n)
     free(sql);
     return rc;
 }
+
+/* ---- the calls of System.Data.Odbc ---- */
+#define W_ SQLWCHAR *
+SQLRETURN SQL_API SQLAllocHandle(SQLSMALLINT t, SQLHANDLE in, SQLHANDLE *out) { FWD(SQLAllocHandle, (SQLSMALLINT, SQLHANDLE, SQLHANDLE *), t, in, out); }
+SQLRETURN SQL_API SQLFreeHandle(SQLSMALLINT t, SQLHANDLE h) { FWD(SQLFreeHandle, (SQLSMALLINT, SQLHANDLE), t, h); }
+SQLRETURN SQL_API SQLSetEnvAttr(SQLHENV e, SQLINTEGER a, SQLPOINTER v, SQLINTEGER n) { FWD(SQLSetEnvAttr, (SQLHENV, SQLINTEGER, SQLPOINTER, SQLINTEGER), e, a, v, n); }
+SQLRETURN SQL_API SQLSetConnectAttrW(SQLHDBC d, SQLINTEGER a, SQLPOINTER v, SQLINTEGER n) { FWD(SQLSetConnectAttrW, (SQLHDBC, SQLINTEGER, SQLPOINTER, SQLINTEGER), d, a, v, n); }
+SQLRETURN SQL_API SQLGetConnectAttrW(SQLHDBC d, SQLINTEGER a, SQLPOINTER v, SQLINTEGER n, SQLINTEGER *len) { FWD(SQLGetConnectAttrW, (SQLHDBC, SQLINTEGER, SQLPOINTER, SQLINTEGER, SQLINTEGER *), d, a, v, n, len); }
+SQLRETURN SQL_API SQLSetStmtAttrW(SQLHSTMT s, SQLINTEGER a, SQLPOINTER v, SQLINTEGER n) { FWD(SQLSetStmtAttrW, (SQLHSTMT, SQLINTEGER, SQLPOINTER, SQLINTEGER), s, a, v, n); }
+SQLRETURN SQL_API SQLGetStmtAttrW(SQLHSTMT s, SQLINTEGER a, SQLPOINTER v, SQLINTEGER n, SQLINTEGER *len) { FWD(SQLGetStmtAttrW, (SQLHSTMT, SQLINTEGER, SQLPOINTER, SQLINTEGER, SQLINTEGER *), s, a, v, n, len); }
+SQLRETURN SQL_API SQLSetDescFieldW(SQLHDESC h, SQLSMALLINT r, SQLSMALLINT f, SQLPOINTER v, SQLINTEGER n) { FWD(SQLSetDescFieldW, (SQLHDESC, SQLSMALLINT, SQLSMALLINT, SQLPOINTER, SQLINTEGER), h, r, f, v, n); }
+SQLRETURN SQL_API SQLGetDescFieldW(SQLHDESC h, SQLSMALLINT r, SQLSMALLINT f, SQLPOINTER v, SQLINTEGER n, SQLINTEGER *len) { FWD(SQLGetDescFieldW, (SQLHDESC, SQLSMALLINT, SQLSMALLINT, SQLPOINTER, SQLINTEGER, SQLINTEGER *), h, r, f, v, n, len); }
+SQLRETURN SQL_API SQLDriverConnectW(SQLHDBC d, SQLHWND w, W_ in, SQLSMALLINT nin, W_ out, SQLSMALLINT nmax, SQLSMALLINT *nout, SQLUSMALLINT c)
+{ FWD(SQLDriverConnectW, (SQLHDBC, SQLHWND, W_, SQLSMALLINT, W_, SQLSMALLINT, SQLSMALLINT *, SQLUSMALLINT), d, w, in, nin, out, nmax, nout, c); }
+SQLRETURN SQL_API SQLEndTran(SQLSMALLINT t, SQLHANDLE h, SQLSMALLINT c) { FWD(SQLEndTran, (SQLSMALLINT, SQLHANDLE, SQLSMALLINT), t, h, c); }
+SQLRETURN SQL_API SQLGetInfoW(SQLHDBC d, SQLUSMALLINT t, SQLPOINTER v, SQLSMALLINT max, SQLSMALLINT *len) { FWD(SQLGetInfoW, (SQLHDBC, SQLUSMALLINT, SQLPOINTER, SQLSMALLINT, SQLSMALLINT *), d, t, v, max, len); }
+SQLRETURN SQL_API SQLGetFunctions(SQLHDBC d, SQLUSMALLINT f, SQLUSMALLINT *v) { FWD(SQLGetFunctions, (SQLHDBC, SQLUSMALLINT, SQLUSMALLINT *), d, f, v); }
+SQLRETURN SQL_API SQLGetDiagRecW(SQLSMALLINT t, SQLHANDLE h, SQLSMALLINT r, W_ state, SQLINTEGER *native, W_ msg, SQLSMALLINT max, SQLSMALLINT *len)
+{ FWD(SQLGetDiagRecW, (SQLSMALLINT, SQLHANDLE, SQLSMALLINT, W_, SQLINTEGER *, W_, SQLSMALLINT, SQLSMALLINT *), t, h, r, state, native, msg, max, len); }
+SQLRETURN SQL_API SQLGetDiagFieldW(SQLSMALLINT t, SQLHANDLE h, SQLSMALLINT r, SQLSMALLINT f, SQLPOINTER v, SQLSMALLINT max, SQLSMALLINT *len)
+{ FWD(SQLGetDiagFieldW, (SQLSMALLINT, SQLHANDLE, SQLSMALLINT, SQLSMALLINT, SQLPOINTER, SQLSMALLINT, SQLSMALLINT *), t, h, r, f, v, max, len); }
+SQLRETURN SQL_API SQLPrepareW(SQLHSTMT s, SQLWCHAR *t, SQLINTEGER n)
+{
+    char *sql = from_wide(t, n);
+    SQLRETURN rc = exec_wide(s, sql, 1);
+    free(sql);
+    return rc;
+}
+SQLRETURN SQL_API SQLCancel(SQLHSTMT s) { FWD(SQLCancel, (SQLHSTMT), s); }
+SQLRETURN SQL_API SQLCloseCursor(SQLHSTMT s) { FWD(SQLCloseCursor, (SQLHSTMT), s); }
+SQLRETURN SQL_API SQLMoreResults(SQLHSTMT s) { FWD(SQLMoreResults, (SQLHSTMT), s); }
+SQLRETURN SQL_API SQLRowCount(SQLHSTMT s, SQLLEN *n) { FWD(SQLRowCount, (SQLHSTMT, SQLLEN *), s, n); }
+SQLRETURN SQL_API SQLGetData(SQLHSTMT s, SQLUSMALLINT c, SQLSMALLINT t, SQLPOINTER v, SQLLEN n, SQLLEN *ind)
+{ FWD(SQLGetData, (SQLHSTMT, SQLUSMALLINT, SQLSMALLINT, SQLPOINTER, SQLLEN, SQLLEN *), s, c, t, v, n, ind); }
+SQLRETURN SQL_API SQLColAttributeW(SQLHSTMT s, SQLUSMALLINT c, SQLUSMALLINT f, SQLPOINTER v, SQLSMALLINT max, SQLSMALLINT *len, SQLLEN *num)
+{ FWD(SQLColAttributeW, (SQLHSTMT, SQLUSMALLINT, SQLUSMALLINT, SQLPOINTER, SQLSMALLINT, SQLSMALLINT *, SQLLEN *), s, c, f, v, max, len, num); }
+SQLRETURN SQL_API SQLGetTypeInfo(SQLHSTMT s, SQLSMALLINT t) { FWD(SQLGetTypeInfo, (SQLHSTMT, SQLSMALLINT), s, t); }
+SQLRETURN SQL_API SQLTablesW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ t, SQLSMALLINT nt, W_ ty, SQLSMALLINT nty)
+{ FWD(SQLTablesW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT), s, c, nc, o, no, t, nt, ty, nty); }
+SQLRETURN SQL_API SQLColumnsW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ t, SQLSMALLINT nt, W_ col, SQLSMALLINT ncol)
+{ FWD(SQLColumnsW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT), s, c, nc, o, no, t, nt, col, ncol); }
+SQLRETURN SQL_API SQLPrimaryKeysW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ t, SQLSMALLINT nt)
+{ FWD(SQLPrimaryKeysW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT), s, c, nc, o, no, t, nt); }
+SQLRETURN SQL_API SQLStatisticsW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ t, SQLSMALLINT nt, SQLUSMALLINT u, SQLUSMALLINT r)
+{ FWD(SQLStatisticsW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, SQLUSMALLINT, SQLUSMALLINT), s, c, nc, o, no, t, nt, u, r); }
+SQLRETURN SQL_API SQLSpecialColumnsW(SQLHSTMT s, SQLUSMALLINT i, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ t, SQLSMALLINT nt, SQLUSMALLINT sc, SQLUSMALLINT nu)
+{ FWD(SQLSpecialColumnsW, (SQLHSTMT, SQLUSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, SQLUSMALLINT, SQLUSMALLINT), s, i, c, nc, o, no, t, nt, sc, nu); }
+SQLRETURN SQL_API SQLProceduresW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ pr, SQLSMALLINT np)
+{ FWD(SQLProceduresW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT), s, c, nc, o, no, pr, np); }
+SQLRETURN SQL_API SQLProcedureColumnsW(SQLHSTMT s, W_ c, SQLSMALLINT nc, W_ o, SQLSMALLINT no, W_ pr, SQLSMALLINT np, W_ col, SQLSMALLINT ncol)
+{ FWD(SQLProcedureColumnsW, (SQLHSTMT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT, W_, SQLSMALLINT), s, c, nc, o, no, pr, np, col, ncol); }
