@@ -132,7 +132,8 @@ Public Class ListenerTests
 
     ' The same reader shows first a card that no person holds, then person 42's card: both events
     ' get DF00 at once (belbeza answers before it looks the card up); only the known card's terminal
-    ' is then programmed, and its right's time zone 5 goes out as access code 06.
+    ' is then programmed, and its right's time zone 5 goes out as access code 06; the known card
+    ' shown once more is answered too.
     <Fact>
     Public Sub ReaderEventIsAnsweredAndOnlyAKnownCardIsProgrammed()
         Start()
@@ -169,6 +170,18 @@ Public Class ListenerTests
             ' the right's time zone 5 goes out as access code 06 in the first A7 command
             Assert.Equal(New String() {"EC", "EC", "EC", "F4", "A7"}, cmds.Select(Function(x) x.Substring(0, 2)).ToArray())
             Assert.Equal("A713000C00000055000000A0010000FFFFFF061F00", cmds(4))
+        End Using
+        ' the programmed card is written back (ST_T1=now(*)) and the listener goes on: the card
+        ' shown again is answered as well
+        Using db As New OdbcConnection("DSN=els5db-els5;UID=quadalin;PWD=")
+            db.Open()
+            Dim t1 As New OdbcCommand("select ST_T1 from quadalin.Stamms where StammNr=42", db)
+            WaitFor(5000, Function() Not IsDBNull(t1.ExecuteScalar()))
+            Assert.IsType(Of Date)(t1.ExecuteScalar())
+        End Using
+        Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            SendEvent(reader, &H55)
+            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
         End Using
     End Sub
 

@@ -10,6 +10,15 @@ Namespace My
             If Not ITT_MAIN.MainInit Then
                 e.Cancel = True
             End If
+            ' Timer2 polls the database only while the network is there; starting offline counts
+            ' as a state change.
+            ITT_MAIN.NetworkAvailable = My.Computer.Network.IsAvailable
+            ITT_MAIN.NetworkStateChanged = Not ITT_MAIN.NetworkAvailable
+        End Sub
+
+        Private Sub MyApplication_NetworkAvailabilityChanged(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.Devices.NetworkAvailableEventArgs) Handles Me.NetworkAvailabilityChanged
+            ITT_MAIN.NetworkAvailable = e.IsNetworkAvailable
+            ITT_MAIN.NetworkStateChanged = True
         End Sub
 
     End Class
