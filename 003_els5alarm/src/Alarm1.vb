@@ -93,7 +93,7 @@ Module ALARM1
 
         s = ""
         For i = idx To idx + (sLen - 1)
-            s = s & Chr$(buffer(i))
+            s = s & Chr(buffer(i))
         Next i
         BufToSTRING = s
     End Function
@@ -121,7 +121,7 @@ Module ALARM1
         Length = CONSTS.GetWindowTextLength(hwnd)
         If Length > 0 Then
             Length = Length + 1
-            Title = New String(Chr$(0), Length)
+            Title = New String(Chr(0), Length)
             retLen = CONSTS.GetWindowText(hwnd, Title, Length)
             If retLen > 0 Then
                 Dim strFindIn As String
@@ -483,10 +483,10 @@ FOpen_E:
         PauseTimer = False
         Select Case mode
             Case 1
-                i = CInt(Timer * 100)
+                i = CInt(Microsoft.VisualBasic.Timer * 100)
                 j = msec \ 10
             Case 2
-                wTime = CInt(Timer * 100)
+                wTime = CInt(Microsoft.VisualBasic.Timer * 100)
 
                 If ((i > wTime) Or (wTime - i > j)) Then
                     j = 0
@@ -508,10 +508,10 @@ FOpen_E:
 
         'START TIME (ST)
         If aktion = 1 Then
-            k = CInt(Timer * 100)
+            k = CInt(Microsoft.VisualBasic.Timer * 100)
         Else
             'END Time (ET)
-            Stoppuhr = (CInt(Timer * 100) - k) * 10
+            Stoppuhr = (CInt(Microsoft.VisualBasic.Timer * 100) - k) * 10
         End If
 
     End Function
@@ -523,10 +523,10 @@ FOpen_E:
         xTimer1 = False
         Select Case mode
             Case 1
-                l = CInt(Timer * 100)
+                l = CInt(Microsoft.VisualBasic.Timer * 100)
                 m = msec \ 10
             Case 2
-                wTime = CInt(Timer * 100)
+                wTime = CInt(Microsoft.VisualBasic.Timer * 100)
                 If ((l > wTime) Or (wTime - l > m)) Then
                     m = 0
                     xTimer1 = True
@@ -541,10 +541,10 @@ FOpen_E:
         xTimer2 = False
         Select Case mode
             Case 1
-                n = CInt(Timer * 100)
+                n = CInt(Microsoft.VisualBasic.Timer * 100)
                 p = msec \ 10
             Case 2
-                wTime = CInt(Timer * 100)
+                wTime = CInt(Microsoft.VisualBasic.Timer * 100)
                 If ((n > wTime) Or (wTime - n > p)) Then
                     p = 0
                     xTimer2 = True
@@ -559,10 +559,10 @@ FOpen_E:
         xTimer3 = False
         Select Case mode
             Case 1
-                q = CInt(Timer * 100)
+                q = CInt(Microsoft.VisualBasic.Timer * 100)
                 r = msec \ 10
             Case 2
-                wTime = CInt(Timer * 100)
+                wTime = CInt(Microsoft.VisualBasic.Timer * 100)
                 If ((q > wTime) Or (wTime - q > r)) Then
                     r = 0
                     xTimer3 = True
@@ -854,20 +854,20 @@ Stop_E:
             If Not xwhere = "" Then XTYP = XTYP & " " & xwhere
             If Not xorder = "" Then XTYP = XTYP & " " & xorder
 
-            fc = ALARM2.SendWsqlExec(XTYP, rix, 1, r, "")
+            fc = DATABASE.SendWsqlExec(XTYP, rix, 1, r, "")
             If fc Then
-                fc = ALARM2.SendWsqlExec("DECLARE C1 CURSOR FOR S1", rix, 0, r, "")
+                fc = DATABASE.SendWsqlExec("DECLARE C1 CURSOR FOR S1", rix, 0, r, "")
             End If
 
             If fc Then
                 If IgnoreRet = -141 Then
-                    fc = ALARM2.SendWsqlExec("OPEN C1", rix, IgnoreRet, r, "")
+                    fc = DATABASE.SendWsqlExec("OPEN C1", rix, IgnoreRet, r, "")
                     If fc AndAlso r Then
                         ReadXRowsXFields = True
                         fc = False
                     End If
                 Else
-                    fc = ALARM2.SendWsqlExec("OPEN C1", rix, 0, r, XTYP)
+                    fc = DATABASE.SendWsqlExec("OPEN C1", rix, 0, r, XTYP)
                 End If
             End If
 
@@ -879,7 +879,7 @@ Stop_E:
                         recfound = recfound - 1
                         Exit Do
                     End If
-                    If Not ALARM2.FetchSqlDb(256, maxcol, b, 1, IgnoreRet, r) Then
+                    If Not DATABASE.FetchSqlDb(256, maxcol, b, 1, IgnoreRet, r) Then
                         recfound = recfound - 1      '// null row / no data
                         Exit Do
                     End If
@@ -895,8 +895,8 @@ Stop_E:
                     Next i
                 Loop
 
-                ALARM2.SendWsqlExec("CLOSE C1", rix, 0, r, "")
-                ALARM2.SendWsqlExec("DROP STATEMENT S1", rix, 0, r, "")
+                DATABASE.SendWsqlExec("CLOSE C1", rix, 0, r, "")
+                DATABASE.SendWsqlExec("DROP STATEMENT S1", rix, 0, r, "")
                 ReadXRowsXFields = True
             End If
             y = False
@@ -1186,13 +1186,13 @@ Stop_E:
         Dim Si As String
         Dim s, qi1, qi2, ini As String
 
-        qi1 = section & Chr$(0)
-        qi2 = SearchString & Chr$(0)
-        s = DefaultString & Chr$(0)
+        qi1 = section & Chr(0)
+        qi2 = SearchString & Chr(0)
+        s = DefaultString & Chr(0)
 
         i = 1024
-        Si = New String(Chr$(0), i)
-        ini = Inifile & Chr$(0)
+        Si = New String(Chr(0), i)
+        ini = Inifile & Chr(0)
         i = CONSTS.GetPrivateProfileString(qi1, qi2, s, Si, i, ini)
 
         SearchIniString = Mid(Si, 1, i)
@@ -1436,10 +1436,10 @@ Stop_E:
         'ESC ini-String
         Dim s, qi1, qi2, ini As String
 
-        qi1 = section & Chr$(0)
-        qi2 = KeyString & Chr$(0)
-        s = WriteString & Chr$(0)
-        ini = Inifile & Chr$(0)
+        qi1 = section & Chr(0)
+        qi2 = KeyString & Chr(0)
+        s = WriteString & Chr(0)
+        ini = Inifile & Chr(0)
 
         WriteIniString2 = (CONSTS.WritePrivateProfileString(qi1, qi2, s, ini) <> 0)
     End Function
@@ -1750,11 +1750,11 @@ Stop_E:
         Dim reserved As String
         Const MM = 256
 
-        reserved = New String(Chr$(0), MM)
+        reserved = New String(Chr(0), MM)
         ls = MM
         CONSTS.GetComputerName(reserved, ls)
 
-        Get_ComputerName = LCase(ALARM2.Remove0(reserved))
+        Get_ComputerName = LCase(DATABASE.Remove0(reserved))
     End Function
 
     Function MinI(ByVal a As Integer, ByVal b As Integer) As Integer

@@ -151,7 +151,7 @@ Friend Class eventxdevF
                 ' Type 42 takes its event set from the subtype stored under DeviceTyp. If the
                 ' lookup fails, the function returns False and the list is left as it was, not
                 ' cleared.
-                OK = Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DeviceTyp2)
+                OK = ALARM1.Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DeviceTyp2)
                 If OK = True Then
                     Select Case DeviceTyp2
                         Case "22"
@@ -493,7 +493,7 @@ InitEnd:
 
         ' vbDefault is 0, and any other pointer means a save is in progress, so a second click
         ' only beeps.
-        If MousePointer <> vbDefault Then
+        If MousePointer <> 0 Then
             Call Beep()
             Exit Sub
         End If
@@ -645,7 +645,7 @@ InitEnd:
 
 WriteIniEnd:
 
-        MousePointer = vbDefault
+        MousePointer = 0
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
         Exit Sub
@@ -654,7 +654,7 @@ WriteIniEnd:
 ' retry or escape.
 WriteError:
 
-        MousePointer = vbDefault
+        MousePointer = 0
 
 
 ' This is reached from the Cancel answer, before the cursor was changed.
@@ -704,7 +704,7 @@ InitEnd:
 
 
         ' Closing is refused while a save is running, which matches the check in cmdOk_Click.
-        If MousePointer <> vbDefault Then
+        If MousePointer <> 0 Then
 
             Call Beep()
             eventArgs.Cancel = True

@@ -73,7 +73,7 @@ Friend Class eventzuoF
         Case "3F" : mIX = 13  ' Reader-Controll
         Case "42"
           mAA = ""
-          If Get_DeviceOtherData(mDeviceNr, 300, "DeviceTyp", mAA) = False Then Exit Function
+          If ALARM1.Get_DeviceOtherData(mDeviceNr, 300, "DeviceTyp", mAA) = False Then Exit Function
           Select Case mAA
             Case "22" : mIX = 12
             Case "26" : mIX = 10

@@ -608,7 +608,7 @@ L1:
         tr5 = SendDevice.FieldSeparator
         If SendDevice.IncludeDateTime Then
             tr1 = tr5
-            sDatum = Mid2(erDatum, 1, 16)
+            sDatum = Mid(erDatum, 1, 16)
         End If
         If SendDevice.IncludeDeviceID Then
             tr2 = tr5
