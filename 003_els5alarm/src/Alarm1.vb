@@ -1305,7 +1305,7 @@ Stop_E:
         End If
 
         AppTitle = "ELSALARM"
-        ChDrive(AppDir)                 'switch the drive as so
+        If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir) 'switch the drive as so
         ChDir(AppDir)
         AddBS(AppDir)
         If Right$(CommandLine, 2) = "\ " Then
