@@ -255,6 +255,11 @@ static char *rewrite(const char *sql)
                 }
                 #undef IS
             }
+            if (p - w == 5 && !strncasecmp(w, "dummy", 5)) {      /* SQL Anywhere's one-row table */
+                const char *f = w;
+                while (f > sql && isspace((unsigned char)f[-1])) f--;
+                if (f - sql >= 4 && word_at(sql, f - 4, "from")) { puts_(&b, "dual"); continue; }
+            }
             put(&b, w, p - w);
             continue;
         }

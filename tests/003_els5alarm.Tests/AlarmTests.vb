@@ -1,0 +1,99 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+Imports els5alarm
+
+' Runs on the MariaDB of db/setup.sh. It begins behind MainInit's atom and licence checks
+' (Check_Online2 and Check_TcpIpOnAlarm_IniFile): what MainInit sets, then the program's own
+' Start_els5db, ConnectAsQuadalin and Initialize_SendDevice. Its rows are its own: device 93001,
+' event 42, booking 1.
+Public Class AlarmTests
+
+    Private Shared ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
+    Private Shared ReadOnly View As alarmviewF
+
+    Shared Sub New()
+        Dim exeDir As String = IO.Path.GetDirectoryName(GetType(alarmviewF).Assembly.Location) & "/"
+        AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "els5alarm-" & Process.GetCurrentProcess().Id) & "/"
+        IO.Directory.CreateDirectory(AppDir)
+        ELS5_IniFile = exeDir & "els5.ini"
+        AppTitle = "ELSALARM"
+        Assert.True(LOAD_LG.LoadTextFile(exeDir & "els5-alarm.lg", "UK", MAX_SZ))
+        xLG_PG = LG_UK
+        AppTitle = "ELS5 " & lg(52)
+        LogAlarmData = True
+        Listener.Start()
+        Alarm_IniFile = AppDir & "els5-alarm.ini"
+        IO.File.WriteAllText(Alarm_IniFile, "[TCP_IP_ON_ALARM]" & vbLf & "SendDevice=93001" & vbLf & "SendWhat=ER" & vbLf &
+            "RemoteHost=127.0.0.1" & vbLf & "RemotePort=" & CType(Listener.LocalEndpoint, IPEndPoint).Port & vbLf &
+            "IncludeDateTime=1" & vbLf & "IncludeDeviceID=1" & vbLf & "IncludeEventNr=1" & vbLf &
+            "FieldSeparator=;" & vbLf & "EndMessageWith=13,10" & vbLf)
+        Initialize_SendDevice()
+        Assert.True(Start_els5db())
+        Assert.True(ConnectAsQuadalin())
+        Exec("delete from quadalin.Ereignisse where DeviceNr = 93001")
+        Exec("delete from quadalin.Devices where DeviceNr = 93001")
+        Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, LeserNr, Beschreibung, LineNr, DX_C4) values (93001, '11', '1', 'Door 93001', 1, '2A')")
+        Exec("delete from quadalin.Ereignis_Nummern where EreignisNr = 42")
+        Exec("insert into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_1, Beschreibung_2, EreignisLogNr) values (42, 'Sabotage', 'Tamper alarm', 2)")
+        Exec("delete from quadalin.ZE_Buchungen where ZE_Buchung = 1")
+        Exec("insert into quadalin.ZE_Buchungen (ZE_Buchung, Beschreibung) values (1, 'In')")
+        View = Global.els5alarm.My.MyProject.Forms.alarmviewF
+        View.Show()
+        Pump(500)
+    End Sub
+
+    Private Shared Sub Exec(ByVal sql As String)
+        Dim done As Boolean
+        Assert.True(SQL_ExecSqlStatement(sql, IGNORE_NOTHING, done, True))
+    End Sub
+
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim t = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ' One poll as Timer1 runs it every 10 s
+    Private Shared Sub Poll()
+        GetType(Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View.Timer1, {EventArgs.Empty})
+        Pump(300)
+    End Sub
+
+    Private Shared Function NewAlarm() As Integer
+        Exec("insert into quadalin.Ereignisse (SystemDatum, EreignisDatum, EreignisNr, EreignisLogNr, DeviceNr, DeviceTyp, LeserNr, DeviceDesc, KartenNr) " &
+             "values (now(), '2024-05-06 07:08:09', 42, 2, 93001, '11', '1', 'Door 93001', '4711')")
+        Return CInt(Get_Field("quadalin.Ereignisse", "max(LfdNr)", "where DeviceNr = 93001", False))
+    End Function
+
+    <Fact>
+    Public Sub AnAlarmEventShowsAfterOnePollIsForwardedAndIsAcknowledged()
+        Dim nr As Integer = NewAlarm()
+        Dim accept = Listener.AcceptTcpClientAsync()
+        Poll()
+        Assert.Equal(1, View.lvAlarms.ListItems.Count)
+        Dim it = View.lvAlarms.ListItems(0)
+        Assert.Equal(CStr(nr), it.SubItems(5).Text)
+        Assert.Equal("Tamper alarm", it.SubItems(3).Text)
+        Assert.Equal("Ok", it.SubItems(6).Text)
+        Assert.Contains("Tamper alarm", View.ReadAlarmFile(nr, "AlarmText"))
+
+        ' the line the code writes: date;device;event;text CR LF
+        Assert.True(accept.Wait(5000))
+        Using c = accept.Result, r As New IO.StreamReader(c.GetStream(), Text.Encoding.Default)
+            Assert.Equal("2024-05-06 07:08;93001;042;Tamper alarm" & vbCrLf, r.ReadToEnd())
+        End Using
+
+        it.Selected = True
+        View.GetType().GetMethod("lvAlarmsDblClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View, {False})
+        Assert.Equal(0, View.lvAlarms.ListItems.Count)
+        Assert.NotEqual("", View.ReadAlarmFile(nr, "AckDateTime"))
+        Dim last = View.lvEvents.ListItems(View.lvEvents.ListItems.Count - 1)
+        Assert.Equal(CStr(nr), last.SubItems(5).Text)
+    End Sub
+
+End Class
