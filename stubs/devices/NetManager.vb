@@ -63,6 +63,7 @@ Public Module NetManager
         Dim l As New TcpListener(IPAddress.Loopback, If(args.Length > 0, CInt(args(0)), 19000))
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        If port = 19000 Then Discovery.Start(Typ, SNr, Lock, AddressOf Decode, AddressOf Frame, AddressOf Crc, Sub(p) IpPara = p)
         Console.WriteLine("NetManager {0:X2}{1:X8}, {2} devices on 127.0.0.1:{3}", Typ, SNr, devs.Count, port)
         RadioLink.Start(port, devs)
         Dim th As New Thread(Sub()
