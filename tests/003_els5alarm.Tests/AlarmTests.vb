@@ -96,4 +96,32 @@ Public Class AlarmTests
         Assert.Equal(CStr(nr), last.SubItems(5).Text)
     End Sub
 
+    <Fact>
+    Public Sub ANoteOnAnAcknowledgedAlarmIsSavedAndShownAgain()
+        Dim nr As Integer = NewAlarm()
+        Dim accept = Listener.AcceptTcpClientAsync()
+        Poll()
+        accept.Result.Close()
+        View.lvAlarms.ListItems(0).Selected = True
+        View.GetType().GetMethod("lvAlarmsDblClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(View, {False})
+        View.lvEvents.ListItems(View.lvEvents.ListItems.Count - 1).Selected = True
+
+        Dim f As New alarmtextF
+        f.Show()
+        Pump(200)
+        Assert.Equal(CStr(nr), f._lblAlarm_5.Text)
+        f.txtText.Text = "Guard sent" & vbCrLf & "door closed"
+        f.cmdOk.PerformClick()
+        Assert.Equal(DialogResult.OK, f.DialogResult)
+        f.Dispose()
+        Assert.Equal("Guard sent{CrLf}door closed", View.ReadAlarmFile(nr, "XxxText"))
+        Assert.NotEqual("", View.ReadAlarmFile(nr, "XxxDateTime"))
+
+        f = New alarmtextF
+        f.Show()
+        Pump(200)
+        Assert.Equal("Guard sent" & vbCrLf & "door closed", f.txtText.Text)
+        f.Dispose()
+    End Sub
+
 End Class
