@@ -47,6 +47,7 @@ Public Module NetManager
 
     ' Listens on args(0) (0: a free port) for the devices args(1..); returns the port.
     Public Function Start(ByVal args() As String) As Integer
+        args = IONet.Start(args)
         Dim devs As New List(Of Device)
         For Each a As String In args.Skip(1)
             Dim p() As String = Split(a, ":")

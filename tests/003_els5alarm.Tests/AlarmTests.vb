@@ -124,4 +124,28 @@ Public Class AlarmTests
         f.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub AnOutputOfTheMkcIoNetModuleIsSwitchedAndStaysSwitched()
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        devices.NetManager.Start({"0", "IONET:" & port})
+        SendDeviceMKC.RemoteHost = "127.0.0.1"
+        SendDeviceMKC.RemotePort = port
+        Dim msg As String = ""
+        Assert.True(Set_D_OUT_MKC_IONet(1, True, msg))
+        Assert.Equal(6, D_OUT_cnt)
+        Assert.Equal(1, D_OUT_data(1).IO_Value)
+        ' a new connection reads the module's outputs back
+        Assert.True(Set_D_OUT_MKC_IONet(3, True, msg))
+        Assert.Equal(1, D_OUT_data(1).IO_Value)
+        Assert.True(Set_D_OUT_MKC_IONet(1, False, msg))
+        Assert.Equal(0, D_OUT_data(1).IO_Value)
+        Assert.Equal(1, D_OUT_data(3).IO_Value)
+        ' an output the module lacks
+        Assert.False(Set_D_OUT_MKC_IONet(6, True, msg))
+        Assert.Equal("<D-OUT: 6 not available>", msg)
+    End Sub
+
 End Class
