@@ -148,4 +148,18 @@ Public Class AlarmTests
         Assert.Equal("<D-OUT: 6 not available>", msg)
     End Sub
 
+    <Fact>
+    Public Sub TheLoginBeforeTheEventSetupChecksTheUserAndLeavesThePollRunning()
+        Dim f As New loginF
+        f.Show()
+        f.txtUserName.Text = "admin"
+        f.txtPassword.Text = "els5admin"
+        f.cmdOk.PerformClick()
+        Assert.True(LoginOk)
+        Assert.Equal("ADMIN", bediener)
+        Assert.False(UserConnected)
+        Assert.NotEqual("", Get_Field("quadalin.Devices", "DX_C4", "where DeviceNr = 93001", False))
+        f.Dispose()
+    End Sub
+
 End Class
