@@ -9,6 +9,9 @@ Namespace Global.skwcomm4
     ''' Serial port object of the device links: COM port number, settings "baud,parity,data,stop"
     ''' ("9600,e,8,1"), open/close, and raw bytes in and out, one character a byte. On Linux,
     ''' COMn is the device /dev/ttyS(n-1).
+    ''' Mono's SerialPort sets the modem lines (ioctl TIOCMGET) when it opens a port, which a pty
+    ''' rejects ("Inappropriate ioctl for device"). Such a port is opened through Mono's own serial
+    ''' helper with the same settings and no modem lines; Fd is its handle while it is open so.
     ''' </summary>
     Public Class xcomm
 
@@ -22,6 +25,18 @@ Namespace Global.skwcomm4
         Private ReadOnly Port As New SerialPort()
         Private xCommPort As Integer = 1
         Private xSettings As String = "9600,n,8,1"
+        Private Fd As Integer = -1
+
+        Private Declare Function open_serial Lib "MonoPosixHelper" (ByVal portName As String) As Integer
+        Private Declare Function close_serial Lib "MonoPosixHelper" (ByVal fd As Integer) As Integer
+        Private Declare Function set_attributes Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal baudRate As Integer, ByVal parity As Parity, ByVal dataBits As Integer, ByVal stopBits As StopBits, ByVal handshake As Handshake) As Boolean
+        Private Declare Function get_bytes_in_buffer Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal input As Integer) As Integer
+        Private Declare Function read_serial Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer) As Integer
+        Private Declare Function write_serial Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer, ByVal timeout As Integer) As Integer
+
+        Private Function SetAttributes() As Boolean
+            Return set_attributes(Fd, Port.BaudRate, Port.Parity, Port.DataBits, Port.StopBits, Port.Handshake)
+        End Function
 
         Public Property CommPort() As Integer
             Get
@@ -54,6 +69,7 @@ Namespace Global.skwcomm4
                     Case Else : Port.StopBits = StopBits.One
                 End Select
                 xSettings = value
+                If Fd >= 0 AndAlso Not SetAttributes() Then Throw New System.IO.IOException("COM" & xCommPort & ": " & value)
             End Set
         End Property
 
@@ -91,17 +107,28 @@ Namespace Global.skwcomm4
 
         Public Property PortOpen() As Boolean
             Get
-                Return Port.IsOpen
+                Return Port.IsOpen OrElse Fd >= 0
             End Get
             Set(ByVal value As Boolean)
-                If value = Port.IsOpen Then Exit Property
+                If value = PortOpen Then Exit Property
                 If value Then
                     If Environment.OSVersion.Platform = PlatformID.Unix Then
                         Port.PortName = "/dev/ttyS" & (xCommPort - 1)
                     Else
                         Port.PortName = "COM" & xCommPort
                     End If
-                    Port.Open()
+                    Try
+                        Port.Open()
+                    Catch ex As System.IO.IOException When Environment.OSVersion.Platform = PlatformID.Unix
+                        Fd = open_serial(Port.PortName)
+                        If Fd >= 0 AndAlso SetAttributes() Then Exit Property
+                        If Fd >= 0 Then close_serial(Fd)
+                        Fd = -1
+                        Throw
+                    End Try
+                ElseIf Fd >= 0 Then
+                    close_serial(Fd)
+                    Fd = -1
                 Else
                     Port.Close()
                 End If
@@ -111,17 +138,20 @@ Namespace Global.skwcomm4
         ''' <summary>Number of received bytes not yet read.</summary>
         Public ReadOnly Property InBufferCount() As Integer
             Get
-                Return Port.BytesToRead
+                If Fd < 0 Then Return Port.BytesToRead
+                Dim n As Integer = get_bytes_in_buffer(Fd, 1)
+                If n < 0 Then Throw New System.IO.IOException("COM" & xCommPort & ": no input count")
+                Return n
             End Get
         End Property
 
         ''' <summary>All received bytes, one character each.</summary>
         Public ReadOnly Property Input() As String
             Get
-                Dim n As Integer = Port.BytesToRead
+                Dim n As Integer = InBufferCount
                 If n = 0 Then Return ""
                 Dim b(n - 1) As Byte
-                n = Port.Read(b, 0, n)
+                If Fd >= 0 Then n = read_serial(Fd, b, 0, n) Else n = Port.Read(b, 0, n)
                 Dim s As New System.Text.StringBuilder(n)
                 For i As Integer = 0 To n - 1
                     s.Append(Chr(b(i)))
@@ -137,7 +167,11 @@ Namespace Global.skwcomm4
                 For i As Integer = 0 To Len(value) - 1
                     b(i) = CByte(Asc(value(i)) And &HFF)
                 Next
-                Port.Write(b, 0, b.Length)
+                If Fd < 0 Then
+                    Port.Write(b, 0, b.Length)
+                ElseIf write_serial(Fd, b, 0, b.Length, Port.WriteTimeout) < 0 Then
+                    Throw New System.IO.IOException("COM" & xCommPort & ": write failed")
+                End If
             End Set
         End Property
 
