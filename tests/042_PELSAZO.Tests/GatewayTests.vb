@@ -46,8 +46,9 @@ Public Class GatewayTests
         Next
     End Sub
 
+    ' One byte a character in the ANSI code page, as Chr makes them and the gateway's winsock reads them.
     Private Shared Function Bytes(ByVal s As String) As Byte()
-        Return s.Select(Function(c) CByte(AscW(c) And 255)).ToArray()
+        Return s.Select(Function(c) CByte(Asc(c) And 255)).ToArray()
     End Function
 
     ' UDP 19021 frame: STX, length, one AES block (AES(False)) of header &H10+n and n bytes, CRC16, ETX.
@@ -96,9 +97,8 @@ Public Class GatewayTests
     End Sub
 
     ' UDP 10002, ITT command "K": the holidays are stored in the ITT database. InitProgram opens
-    ' UDP 10002 only after COM A and B, and skwcomm4.xcomm can't open a pty yet (IOException
-    ' "Inappropriate ioctl for device"), so the listener never starts here.
-    <Fact(Skip:="COM A on a pty: skwcomm4.xcomm fails to open it")>
+    ' UDP 10002 only after COM A and B, which are the pty pairs here.
+    <Fact>
     Public Sub Udp10002_HolidayFrameIsStoredInTheIttDatabase()
         Dim plain(14) As Byte
         plain(0) = 14 : plain(1) = 1 : plain(2) = &H3F
