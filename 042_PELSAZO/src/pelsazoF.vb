@@ -120,6 +120,10 @@ Partial Public Class pelsazoF
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ' Mono builds the window anew when ShowInTaskbar changes on a shown form, which inside Load
+        ' runs Load twice and never raises Shown; set before the window exists, Load's own
+        ' assignment changes nothing.
+        If Not DO_DEBUGMODE Then Me.ShowInTaskbar = False
     End Sub
 
     'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
