@@ -8,7 +8,7 @@
 ' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
 ' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
-' Serial (COM) links are not served: Mono's SerialPort cannot open a pty (its modem-line ioctls fail).
+' An argument that is a path serves a serial line there (SerialLink.vb).
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -49,6 +49,7 @@ Public Module NetManager
     Public Function Start(ByVal args() As String) As Integer
         Dim devs As New List(Of Device)
         For Each a As String In args.Skip(1)
+            If a.StartsWith("/") Then SerialLink.Start(a, devs) : Continue For
             Dim p() As String = Split(a, ":")
             Dim t As Byte = Convert.ToByte(p(0), 16)
             If t >= &HC0 And t <= &HCF Then

@@ -96,6 +96,40 @@ Public Class GatewayTests
         End Using
     End Sub
 
+    ' Device frame (1-based as the gateway builds them, b(0) = length) scrambled by the gateway's Crypto.
+    Private Shared Function Scrambled(ByVal plain() As Byte, ByVal snr As Integer) As Byte()
+        Dim wire(plain.Length - 1) As Byte
+        Dim f As Object = FormatterServices.GetUninitializedObject(GetType(PELSAZO.pelsazoF))
+        GetType(PELSAZO.pelsazoF).GetMethod("Crypto", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {CByte(&H3F), snr, plain, wire})
+        Return wire
+    End Function
+
+    ' UDP 10002, a device command ("R", status): the gateway passes it on over COM A to the device
+    ' stand-in on the pty's other end and sends the device's answer back.
+    <Fact>
+    Public Sub Udp10002_DeviceCommandIsAnsweredByTheDeviceOnComA()
+        devices.NetManager.Start({"0", "3F:00000042", "/tmp/pelsazo-ttyS6"})
+        Dim plain() As Byte = {10, &H41, &H3F, 0, 0, 0, &H42, CByte(Asc("R")), 0, 0, 13}
+        plain(9) = CByte((&H3F + &H42 + Asc("R")) And 255)
+        Dim wire() As Byte = Scrambled(plain, &H42)
+        Dim frame() As Byte = Bytes(PELSAZO1.Encode_1_15(String.Concat(wire.Skip(1).Select(Function(x) Chr(x)))))
+        Dim answer() As Byte = Nothing
+        Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            For i As Integer = 1 To 30
+                answer = Ask(udp, 10002, frame, 1000)
+                If answer IsNot Nothing Then Exit For
+            Next
+        End Using
+        Assert.NotNull(answer)
+        Dim done As Boolean
+        Dim a As String = PELSAZO1.Decode_1_15(String.Concat(answer.Select(Function(x) Chr(x))), done)
+        Dim r() As Byte = Scrambled(New Byte() {CByte(Len(a))}.Concat(Bytes(a)).ToArray(), &H42)
+        ' 61 | 3F | 00000042 | "r" | LEN | the request's checksum | status | data | sum | 0D
+        Assert.Equal(New Byte() {&H61, &H3F, 0, 0, 0, &H42, CByte(Asc("r"))}, r.Skip(1).Take(7).ToArray())
+        Assert.Equal(plain(9), r(9))
+        Assert.Equal(13, r(r.Length - 1))
+    End Sub
+
     ' UDP 10002, ITT command "K": the holidays are stored in the ITT database. InitProgram opens
     ' UDP 10002 only after COM A and B, which are the pty pairs here.
     <Fact>

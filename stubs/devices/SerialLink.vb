@@ -1,0 +1,41 @@
+' Serial side of the device stand-in: the locks and readers on a serial line, as 042_PELSAZO
+' reaches its device on COM A. The line is a pty, the free end of a socat pair whose other end
+' stands for the COM port. Standard frames read from it (41 | type | SNr | cmd | LEN | ..., LEN
+' unscrambled in byte 8) are answered by Device.vb as on a TCP line; bytes before a frame start
+' are dropped. PRO frames are not served here.
+' Start: an argument of NetManager.vb that is a path, e.g. mono devices.exe 0 3F:00000042 /tmp/pelsazo-ttyS6
+Option Strict On
+Imports System.IO
+Imports System.Threading
+
+Public Module SerialLink
+
+    Public Sub Start(ByVal path As String, ByVal devs As List(Of Device))
+        Dim s As New FileStream(path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+        Dim th As New Thread(Sub()
+                                 Dim buf As New List(Of Byte)
+                                 Dim b(511) As Byte
+                                 Do
+                                     Dim n As Integer = s.Read(b, 0, b.Length)
+                                     If n <= 0 Then Exit Do
+                                     buf.AddRange(b.Take(n))
+                                     Do
+                                         While buf.Count > 0 AndAlso buf(0) <> &H41
+                                             buf.RemoveAt(0)
+                                         End While
+                                         If buf.Count < 8 OrElse buf.Count < buf(7) + 10 Then Exit Do
+                                         Dim f() As Byte = buf.Take(buf(7) + 10).ToArray()
+                                         buf.RemoveRange(0, f.Length)
+                                         Dim reply() As Byte = Nothing
+                                         For Each d As Device In devs
+                                             If reply Is Nothing Then reply = d.Answer(f)
+                                         Next
+                                         If reply IsNot Nothing Then s.Write(reply, 0, reply.Length) : s.Flush()
+                                     Loop
+                                 Loop
+                             End Sub)
+        th.IsBackground = True
+        th.Start()
+    End Sub
+
+End Module
