@@ -40,7 +40,8 @@ Public Class GatewayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not Gateway.HasExited Then Gateway.Kill()
+        ' Xvfb resets when its last client goes: the next gateway starts only after this one is gone.
+        If Not Gateway.HasExited Then Gateway.Kill() : Gateway.WaitForExit()
         For Each p As Process In Ports
             If Not p.HasExited Then p.Kill()
         Next
@@ -139,9 +140,7 @@ Public Class GatewayTests
         For i As Integer = 3 To 6 : plain(i) = &HFF : Next
         plain(7) = Asc("K") : plain(8) = 4
         plain(9) = 24 : plain(10) = 12 : plain(11) = 30 : plain(12) = 5
-        Dim wire(14) As Byte
-        Dim f As Object = FormatterServices.GetUninitializedObject(GetType(PELSAZO.pelsazoF))
-        GetType(PELSAZO.pelsazoF).GetMethod("Crypto", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {CByte(&H3F), -1, plain, wire})
+        Dim wire() As Byte = Scrambled(plain, -1)
         Dim s As New StringBuilder
         For i As Integer = 1 To 14 : s.Append(Chr(wire(i))) : Next
         Dim frame() As Byte = Bytes(PELSAZO1.Encode_1_15(s.ToString()))
