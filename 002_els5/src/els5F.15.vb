@@ -123,7 +123,7 @@ Partial Friend Class els5F
 
     Private Sub mStamm_TempRechte_Start_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mStamm_TempRechte_Start.Click
         AtomTempRechte = StartWithAtom(ELS5_TEMPRECHTE_EXE, "RPHWD59255", atomTR, _
-                                       "DIR=" & AppDir & ";USER=" & bediener & ";MNDT=" & mandant.MandantNr)
+                                       " DIR=" & AppDir & ";USER=" & bediener & ";MNDT=" & mandant.MandantNr)
     End Sub
 
     Private Sub mDomCom_Alarm_Start_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mDomCom_Alarm_Start.Click
@@ -131,7 +131,7 @@ Partial Friend Class els5F
     End Sub
 
     Private Sub mDomCom_EvtExport_Start_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mDomCom_EvtExport_Start.Click
-        AtomEvtExport = StartWithAtom(EVT5_EXP_EXE, "SZTWV93625", atomEE, "DIR=" & AppDir & ";USER=" & bediener)
+        AtomEvtExport = StartWithAtom(EVT5_EXP_EXE, "SZTWV93625", atomEE, " DIR=" & AppDir & ";USER=" & bediener)
     End Sub
 
 End Class
