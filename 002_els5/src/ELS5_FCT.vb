@@ -1376,6 +1376,8 @@ End Function
         If InStr(p, "\") = 0 And InStr(p, "/") = 0 Then
             If System.IO.File.Exists(AppDir & p) Then p = AppDir & p
         End If
+        ' The runtime takes the program's folder from this path, so it gets this system's separator.
+        p = p.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
         Try
             Shell(AddChr34(p) & para, IIf(ShowNormal, AppWinStyle.NormalFocus, AppWinStyle.MinimizedNoFocus))
             StartProgramm = True
