@@ -151,9 +151,8 @@ Friend Class clientF
         ReadCsvFileX = False
 
 
-        ' Encoding.Default is the system ANSI code page. The header check for "Händler" only
-        ' matches if the file uses that code page.
-        a = System.IO.File.ReadAllLines(f, Encoding.Default)
+        ' The file is ANSI (Windows-1252), so the header check for "Händler" matches.
+        a = System.IO.File.ReadAllLines(f, Encoding.GetEncoding(1252))
 
         ' ReadAllLines gives an empty array for an empty file, so UBound is -1.
         If UBound(a) = -1 Then
