@@ -103,6 +103,12 @@ Module INC_CLIENT
         valHexStrB = z
     End Function
     '**************************************************************************************************
+    Public Sub usHex_check(ByRef v As String)
+        ' Leaves the hex digits in the form CByte("&H" & v) reads: without the spaces around them,
+        ' in upper case. Anything else stays for that conversion to refuse.
+        v = UCase(Trim(v))
+    End Sub
+    '**************************************************************************************************
     Public Function minI(ByVal a As Integer, ByVal b As Integer) As Integer
         If a < b Then
             minI = a
@@ -170,10 +176,10 @@ Module INC_CLIENT
             Case TIMER_START
                 ' Timer counts seconds since midnight, and times 100 gives hundredths, so 250 ms
                 ' becomes a delay of 25. Delays under 10 ms become 0 and end at the first poll.
-                mStartTime = Timer * 100
+                mStartTime = DateAndTime.Timer * 100
                 mDelay = msec \ 10
             Case TIMER_DONE
-                mTimeNow = Timer * 100
+                mTimeNow = DateAndTime.Timer * 100
                 ' A start time later than now means midnight has passed and Timer restarted at 0.
                 ' The wait then ends at once instead of hanging.
                 If mStartTime > mTimeNow Or (mTimeNow - mStartTime) >= mDelay Then

@@ -36,7 +36,7 @@ Module USINGX
                 anz = slen1 - slen
 
                 uu = s1
-                s1 = Mid(uu, 1, so - 1) & Strings.Space(anz) & Mid(uu, so)
+                s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
 
                 slen = slen1
             End If
@@ -66,7 +66,7 @@ Module USINGX
                 anz = slen1 - slen
 
                 uu = s1
-                s1 = Mid(uu, 1, so - 1) & Strings.Space(anz) & Mid(uu, so)
+                s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
 
                 slen = slen1
 
@@ -108,7 +108,7 @@ Module USINGX
                 spos2 = spos2 + anz
 
                 uu = s1
-                s1 = Mid(uu, 1, so - 1) & Strings.Space(anz) & Mid(uu, so)
+                s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
 
                 slen = slen1
             End If
@@ -134,7 +134,7 @@ Module USINGX
                 anz = slen1 - stp2
 
                 uu = s1
-                s1 = Mid(uu, 1, enp1 - 1) & Strings.Space(anz) & Mid(uu, enp1)
+                s1 = Mid(uu, 1, enp1 - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, enp1)
 
                 stp2 = slen1
 
@@ -171,7 +171,7 @@ Module USINGX
                 spos2 = spos2 + anz
 
                 uu = s1
-                s1 = Mid(uu, 1, so - 1) & Strings.Space(anz) & Mid(uu, so)
+                s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
 
                 slen = slen1
             End If
@@ -194,7 +194,7 @@ Module USINGX
                 anz = slen1 - stp2
 
                 uu = s1
-                s1 = Mid(uu, 1, enp1 - 1) & Strings.Space(anz) & Mid(uu, enp1)
+                s1 = Mid(uu, 1, enp1 - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, enp1)
 
                 stp2 = slen1
 

@@ -165,9 +165,8 @@ Friend Class clientF
 
         FileListView.Clear(True)
 
-        ' The file is read with the system ANSI code page, so the umlaut header titles only match
-        ' files saved in that encoding.
-        a = System.IO.File.ReadAllLines(f, System.Text.Encoding.Default)
+        ' The file is ANSI (Windows-1252), so the umlaut header titles match.
+        a = System.IO.File.ReadAllLines(f, System.Text.Encoding.GetEncoding(1252))
 
         i = UBound(a)
         If i = -1 Then
@@ -535,7 +534,7 @@ xErr:
 
             isX = False
             ' A version ending in "XL" raises the l2 value for several types.
-            isX = (Strings.Right(LV.SubItems(ixResl).Text, 2) = "XL")
+            isX = (Microsoft.VisualBasic.Strings.Right(LV.SubItems(ixResl).Text, 2) = "XL")
 
             ' hier: w2 = Modulgehäuse (GTE-Laenge)
             w2 = Trim(LV.SubItems(ixType).Text)
