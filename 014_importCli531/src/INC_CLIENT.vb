@@ -84,6 +84,19 @@ Friend Module INC_CLIENT
 		valI = CInt(Val(v))
 	End Function
 	
+	' valHexStrB and valHexStrI: the transponder type and serial number of the person import
+	' (importCli553). Text that is not hex gives 0.
+	Public Function valHexStrB(ByVal v As String) As Byte
+		On Error Resume Next
+		valHexStrB = CByte("&H" & v)
+	End Function
+	
+	Public Function valHexStrI(ByVal v As String) As Integer
+		On Error Resume Next
+		' Eight digits above 7FFFFFFF give the negative Integer of the same bits.
+		valHexStrI = Convert.ToInt32(v, 16)
+	End Function
+	
 	Public Function minI(ByVal a As Integer, ByVal b As Integer) As Integer
 		If a < b Then minI = a Else minI = b
 	End Function

@@ -1,7 +1,11 @@
 Option Compare Text
 Module LOAD_LG
 	
+#If IMPORTCLI5X3 Then
+    Private Const MAX_SZ As Integer = 63 ' importCli5x3.lg of the person import (importCli553)
+#Else
     Private Const MAX_SZ As Integer = 48
+#End If
     Public lg(MAX_SZ) As String
 	
     Function LoadTextFile(ByVal f As String, ByVal LgExt As String) As Boolean

@@ -131,14 +131,14 @@ cont_i:
     Private Function FormatXX(ByVal sx As String) As String
         ' Removes double quotes and turns single quotes into an acute accent (U+00B4), so no quote
         ' characters reach the list.
-        FormatXX = Replace(Replace(Trim(sx), Chr$(34), ""), Chr$(39), ChrW(&HB4))
+        FormatXX = Replace(Replace(Trim(sx), Chr(34), ""), Chr(39), ChrW(&HB4))
         '
     End Function
     '-----------------------------------------
     Private Function ReadCsvFileX(ByVal f As String) As Boolean
         lv1.Clear(True)
-        ' Encoding.Default is the system ANSI code page, not UTF-8.
-        Dim q() As String = System.IO.File.ReadAllLines(f, System.Text.Encoding.Default)
+        ' The file is ANSI (Windows-1252).
+        Dim q() As String = System.IO.File.ReadAllLines(f, System.Text.Encoding.GetEncoding(1252))
         ' An empty file returns False without any message.
         If UBound(q) = -1 Then Return False
         '
