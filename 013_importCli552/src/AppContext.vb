@@ -38,7 +38,7 @@ Module AppContext
         AppDir0 = CurDir()
         ' The ini and language files are looked up in the working directory at start, not in the
         ' program's own folder.
-        ChDrive(AppDir0)
+        If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
         ChDir(AppDir0)
         AppDir = AppDir0
         If Right(AppDir, 1) <> "\" Then AppDir = AppDir & "\"

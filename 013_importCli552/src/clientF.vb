@@ -354,7 +354,7 @@ xErr:
                 SaveSetting(AppContext.AppTitle, "xSettings", "LastOpenDir", DlgPath)
                 ' With RestoreDirectory False the dialog can change the current directory; this
                 ' sets it back to AppDir0.
-                ChDrive(AppContext.AppDir0)
+                If Mid(AppContext.AppDir0, 2, 1) = ":" Then ChDrive(AppContext.AppDir0) ' a path with a drive letter
                 ChDir(AppContext.AppDir0)
                 lblCount.Text = ""
                 FileListView.Clear(False)

@@ -263,7 +263,7 @@ ex_:
                 s2 = Replace(.FileName, .SafeFileName, "", 1, 1, CompareMethod.Text)
                 SaveSetting(AppTitle, "xSettings", "LastOpenDir", s2)
                 '
-                ChDrive(AppDir0)
+                If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
                 ChDir(AppDir0)
                 '
                 lblCount.Text = ""

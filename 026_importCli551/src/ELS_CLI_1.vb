@@ -20,7 +20,7 @@ Module ELS_CLI_1
         AppTitle = "Transponderdaten-Import (*.csv)"
 
         AppDir0 = CurDir()
-        ChDrive(AppDir0)
+        If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
         ChDir(AppDir0)
 
         AppDir = AppDir0

@@ -334,7 +334,7 @@ ERROR1:
                 SaveSetting(AppTitle, "xSettings", "LastOpenDir", sPath)
                 ' With RestoreDirectory = False the dialog can change the current directory, so it
                 ' is set back to AppDir0.
-                ChDrive(AppDir0)
+                If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
                 ChDir(AppDir0)
                 lblCount.Text = ""
                 lv1.Clear(False)
