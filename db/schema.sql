@@ -172,7 +172,7 @@ CREATE TABLE IF NOT EXISTS quadalin.devices (
   Status              INT,
   ZE_Buchung          INT DEFAULT 0,
   SP_EreigLogs        VARCHAR(255),
-  SP_Ereignis         VARCHAR(255),
+  SP_Ereignis         VARCHAR(256),
   LetzteAenderung_am  DATETIME,
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0,

@@ -137,7 +137,7 @@ Public Class ClientFunctions50
         xErr = 0
         Select Case sTypNr
             Case 0 To 4
-                If Not els5F.mStamm_Typen(sTypNr).Visible Then
+                If Not els5F.mStamm_Typen(sTypNr).Available Then
                     enumAppErr = FunctionResult.app_NotFound : xErr = enumAppErr : Exit Function
                 End If
                 If Not els5F.mStamm_Typen(sTypNr).Enabled Then
@@ -588,7 +588,7 @@ L1:
 
     Private Function Get_StammtypDescI(ByVal sTypNr As Byte, ByRef xErr As Integer) As String
         xErr = 0
-        If Not els5F.mStamm_Typen(sTypNr).Visible Then
+        If Not els5F.mStamm_Typen(sTypNr).Available Then
             enumAppErr = FunctionResult.app_NotFound : xErr = enumAppErr : Get_StammtypDescI = "" : Exit Function
         End If
         Get_StammtypDescI = els5F.mStamm_Typen(sTypNr).Text

@@ -1051,12 +1051,21 @@ ex_HLI2ODBC:
             ByVal xorder As String, ByVal MandantCheck As Boolean, ByVal MaxRows As Integer, _
             ByRef Count As Integer, ByRef MoreData As Boolean) As String
         Dim d(,) As String
+        ' Fields are named separated by tabs (ClientFunctions50's Get_Next* calls); the rows come
+        ' back separated by ChrW(16), the fields of a row by tabs.
+        Dim nf As Integer = UBound(Split(xfield, vbTab)) + 1
         If MaxRows < 1 Then MaxRows = 1
-        ReDim d(MaxRows, 1)
+        ReDim d(MaxRows, nf)
         CheckMandant = MandantCheck
         Get_FieldWithOrderX = ""
-        If ReadXRowsXFields(xtable, xfield, xwhere, xorder, 1, MaxRows, d, 100, Count, MoreData) Then
-            If Count > 0 Then Get_FieldWithOrderX = d(1, 1)
+        If ReadXRowsXFields(xtable, Replace(xfield, vbTab, ","), xwhere, xorder, nf, MaxRows, d, 100, Count, MoreData) Then
+            For r As Integer = 1 To Count
+                If r > 1 Then Get_FieldWithOrderX &= ChrW(16)
+                For c As Integer = 1 To nf
+                    If c > 1 Then Get_FieldWithOrderX &= vbTab
+                    Get_FieldWithOrderX &= d(r, c)
+                Next
+            Next
         End If
     End Function
 
