@@ -165,9 +165,8 @@ Friend Class clientF
 
         FileListView.Clear(True)
 
-        ' The file is read with the system ANSI code page, so the umlaut header titles only match
-        ' files saved in that encoding.
-        a = System.IO.File.ReadAllLines(f, System.Text.Encoding.Default)
+        ' The file is ANSI (Windows-1252), so the umlaut header titles match.
+        a = System.IO.File.ReadAllLines(f, System.Text.Encoding.GetEncoding(1252))
 
         i = UBound(a)
         If i = -1 Then
@@ -355,7 +354,7 @@ xErr:
                 SaveSetting(AppContext.AppTitle, "xSettings", "LastOpenDir", DlgPath)
                 ' With RestoreDirectory False the dialog can change the current directory; this
                 ' sets it back to AppDir0.
-                ChDrive(AppContext.AppDir0)
+                If Mid(AppContext.AppDir0, 2, 1) = ":" Then ChDrive(AppContext.AppDir0) ' a path with a drive letter
                 ChDir(AppContext.AppDir0)
                 lblCount.Text = ""
                 FileListView.Clear(False)
@@ -535,7 +534,7 @@ xErr:
 
             isX = False
             ' A version ending in "XL" raises the l2 value for several types.
-            isX = (Strings.Right(LV.SubItems(ixResl).Text, 2) = "XL")
+            isX = (Microsoft.VisualBasic.Strings.Right(LV.SubItems(ixResl).Text, 2) = "XL")
 
             ' hier: w2 = Modulgehäuse (GTE-Laenge)
             w2 = Trim(LV.SubItems(ixType).Text)
