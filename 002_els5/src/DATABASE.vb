@@ -325,10 +325,10 @@ End Function
             Write_Journal = True : Exit Function
         End If
         Select Case SqlWhat1
-            Case "D" : s = CheckSql(lg(101))
-            Case "I" : s = CheckSql(lg(102))
-            Case "O" : s = CheckSql(lg(103))
-            Case "U" : s = CheckSql(lg(104))
+            Case "D" : s = CheckSql(LG(429))
+            Case "I" : s = CheckSql(LG(427))
+            Case "O" : s = CheckSql(LG(527))
+            Case "U" : s = CheckSql(LG(428))
             Case Else : Exit Function
         End Select
         If jTable = TBL_LESER Then
@@ -413,14 +413,13 @@ End Function
                                 If p > 0 Then
                                     Dim rechte_l As String
                                     rechte_l = Mid(s, p + 12)
-                                    MsgBox1(USINGX.using1S(lg(97), rechte_l), 48, "") ' Exclamation
+                                    MsgBox1(LG(418) & " (" & rechte_l & ")", 48, "") ' Exclamation
                                 Else
                                     MsgBox1(cmd & vbCrLf & vbCrLf & s, 48, AppTitle & " (SQL-EXEC)") ' Exclamation
                                 End If
                             End If
                         Case INVALID_LOGIN
-                            s = lg(95) & vbCrLf
-                            s = s & lg(96) ' bitte wenden sie sich an quadalin
+                            s = LG(1)
                             MsgBox1(s, 64, AppTitle & " (SQL-EXEC)") ' Information
                         Case DBENGINE_NOT_RUNNING
                             If QuadalinConnected Then
@@ -439,7 +438,6 @@ End Function
                                     ' code 1 info !!! dabei ist aber kein fehler aufgetreten sondern gibt information zum start (DB_NAME...)
                                     SendWsqlExec = True : Exit Function
                                 End If
-                                s = s & vbCrLf & lg(98) ' bitte wenden sie sich an quadalin
                                 MsgBox1(s, 48, "") ' Exclamation
                             Else
                                 If USE_MSSQL AndAlso LastSqlError = 1 Then

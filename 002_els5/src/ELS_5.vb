@@ -457,4 +457,98 @@ End Function
     ''' <summary>Whether the number of transponders per device is checked (Check_MaxTransponder).</summary>
     Public CheckTransponder As Boolean = True
 
+
+    ''' <summary>
+    ''' The licence row (quadalin.VELS_Config) and what follows from it, read after the login as the
+    ''' sibling programs do: limits, version and device flags from the option bits, then I3
+    ''' (installation number), I4 (object password), S5 (extra device types), S3 (master cards),
+    ''' I7 (BUT id) and I6 (PTG) of ELS_VarConfig. Without a licence row the login is refused.
+    ''' </summary>
+    Public Function Get_ELS_Config() As Boolean
+        Dim c(,) As String, recfound As Int32, DbError As Boolean, ci As Int32, lm As Int32
+        ReDim c(1, 7)
+        If Not ReadXRowsXFields("quadalin.VELS_Config", "kunden_seriennr,kunden_name,max_personen,max_user,max_mandanten,max_geraete,optionen", _
+                                "", "", 7, 1, c, 0, recfound) Then Exit Function
+        If recfound = 0 Then MsgBox1(LG(643) & " (ELS_Config)", MsgBoxStyle.Critical) : Exit Function
+        KUNDEN_SERIENNR = c(1, 1) : KUNDEN_NAME = c(1, 2)
+        MAX_PERSON = valI(c(1, 3)) : MAX_USER = valI(c(1, 4)) : MAX_MANDANT = valI(c(1, 5))
+        MAX_LESER = valI(c(1, 6)) + 25
+        OPTIONEN = valI(c(1, 7))
+        DEMO_VERSION = (KUNDEN_SERIENNR = "0-0-0")
+        ' The installation number is the hex part of the serial before its first dash, less the
+        ' last four characters; ELS_VarConfig I3 replaces it after a master card change (MASTERCARD1).
+        lm = InStr(1, KUNDEN_SERIENNR, "-", CompareMethod.Text)
+        If lm > 7 Then ANLAGEN_NR = valHexStrI(Mid(KUNDEN_SERIENNR, 1, lm - 5))
+        ci = valI(Read_VarConfig("I3", DbError)) : If DbError Then Exit Function
+        If ci <> 0 Then
+            ANLAGEN_NR_ALT = ANLAGEN_NR
+            ANLAGEN_NR = valI(hex0(ci, 8))
+            If ANLAGEN_NR = ANLAGEN_NR_ALT Then ANLAGEN_NR_ALT = 0
+        End If
+        ELSLINE_ONLINE2 = (OPTIONEN And &H2) = &H2
+        KOMGEH = (OPTIONEN And &HC) > 0
+        EXTERN_KOMGEH = (OPTIONEN And &H8) = &H8
+        ELS_ZA_KOMGEH = (OPTIONEN And &HC) = &HC
+        AUSSENSTELLEN = (OPTIONEN And &H10) = &H10
+        USE_AREA_ZUO = (OPTIONEN And &H20) = &H20
+        HAENDLER_VERSION = (OPTIONEN And &H80) = &H80
+        MANDANTEN_VERSION = (MAX_MANDANT > 1)
+        ' The highest of the bits 13 .. 8 names the version (PRO, ACM, BUT, OEM); none gives ELS.
+        PRO_TRSMODE_INTELLIGENT = (OPTIONEN And &H2000) = &H2000
+        PRO_TRSMODE_INDIZIERT = Not PRO_TRSMODE_INTELLIGENT And (OPTIONEN And &H1000) = &H1000
+        PRO_TRSCONFIG = 0
+        If PRO_TRSMODE_INTELLIGENT Then PRO_TRSCONFIG = CByte(((OPTIONEN And &H800) \ &H800) Or ((OPTIONEN And &H1000) \ &H800))
+        PRO_VERSION = (OPTIONEN And &H3800) <> 0
+        ACM_VERSION = Not PRO_VERSION And (OPTIONEN And &H400) = &H400
+        BUT_VERSION = Not (PRO_VERSION Or ACM_VERSION) And (OPTIONEN And &H200) = &H200
+        OEM_VERSION = Not (PRO_VERSION Or ACM_VERSION Or BUT_VERSION) And (OPTIONEN And &H100) = &H100
+        ELS_VERSION = Not (OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION)
+        XXX_PRO_DEVICES = PRO_VERSION : XXX_ACM_DEVICES = PRO_VERSION Or ACM_VERSION
+        XXX_BUT_DEVICES = BUT_VERSION : XXX_OEM_DEVICES = OEM_VERSION : XXX_ELS_DEVICES = ELS_VERSION
+        ' Persons, groups and holiday calendars come with every licence: no option bit names them.
+        XXX_TRANSPONDER = True : XXX_GRUPPEN = True : XXX_FEIERTAGE = True
+        If Not Check_ObjectPWD() Then Exit Function
+        ' S5 adds device types to the licence's (properties1F writes it); &H2 turns the ELS devices off.
+        ci = valI(Read_VarConfig("S5", DbError)) : If DbError Then Exit Function
+        If (ci And &H1) = &H1 Then XXX_ELS_DEVICES = True
+        If (ci And &H2) = &H2 Then XXX_ELS_DEVICES = False
+        If (ci And &H4) = &H4 Then XXX_OEM_DEVICES = True
+        If (ci And &H8) = &H8 Then XXX_BUT_DEVICES = True
+        If (ci And &H10) = &H10 Then XXX_ACM_DEVICES = True
+        If (ci And &H20) = &H20 Then XXX_PRO_DEVICES = True
+        ci = valI(Read_VarConfig("S3", DbError)) : If DbError Then Exit Function
+        AutoDbMasterCard = ci
+        MASTERCARD_INSERT_OK = (ci And 1) = 1 : MASTERCARD_DELETE_1_OK = (ci And 2) = 2 : MASTERCARD_DELETE_ALL_OK = (ci And 4) = 4
+        ci = valI(Read_VarConfig("I7", DbError)) : If DbError Then Exit Function
+        ButIdProgOk = (ci > 0)
+        If ButIdProgOk Then OBJECT_ID6 = str0(ci, 6) Else OBJECT_ID6 = StringS("-", 6)
+        ci = valI(Read_VarConfig("I6", DbError)) : If DbError Then Exit Function
+        XXX_PTG_DEVICES = (ci > 0) : XXX_PRO_DEISTER = XXX_PTG_DEVICES
+        LINE1.MultiLine = SearchIniString(AppDir & "els5line.ini", "Settings", "MultiLine", "0") = "1"
+        Get_ELS_Config = True
+    End Function
+
+    ''' <summary>
+    ''' The logged-in user's rights: a DBA holds every right (15), another user those of his
+    ''' Zugriffsrechte in quadalin.VUsers (character - 64 per right); and his mandant.
+    ''' </summary>
+    Public Function Check_User(ByVal uid As String) As Boolean
+        Dim s(,) As String, recfound As Int32, i As Int32, nv As Int32
+        ReDim s(1, 2)
+        UserIsDBA = Get_User_DBAauth(uid, False)
+        If Not ReadXRowsXFields("quadalin.VUsers", "Zugriffsrechte,MandantNr", using1S("where user_name='#'", Replace(uid, "'", "''")), _
+                                "", 2, 1, s, 100, recfound) Then Exit Function
+        For i = 1 To USER1.MAX_ZUGRIFFSRECHTE
+            nv = 0
+            If UserIsDBA Then
+                nv = 15
+            ElseIf i <= Len(s(1, 1)) Then
+                nv = Asc(Mid(s(1, 1), i, 1)) - 64
+            End If
+            If nv >= 0 And nv <= 15 Then USER1.ZUGRIFFSRECHT(i) = nv Else USER1.ZUGRIFFSRECHT(i) = 0
+        Next i
+        mandant.MandantNr = valI(s(1, 2))
+        Check_User = recfound > 0 Or UserIsDBA
+    End Function
+
 End Module

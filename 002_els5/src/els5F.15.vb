@@ -134,4 +134,57 @@ Partial Friend Class els5F
         AtomEvtExport = StartWithAtom(EVT5_EXP_EXE, "SZTWV93625", atomEE, "DIR=" & AppDir & ";USER=" & bediener)
     End Sub
 
+
+    ' Read or write a transponder with a handheld: the drop-down item's Tag is the handheld's
+    ' DeviceNr; deviceF starts the card action that HHELD_ACTION names once it is shown.
+    Private Sub tbToolBar_HHeldClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles _tbToolBar_Button22.DropDownItemClicked, _
+            _tbToolBar_Button23.DropDownItemClicked
+        DEVICE1.HHELD_ACTION = CStr(CType(sender, ToolStripItem).Tag)
+        Edit_Device(valI(CStr(e.ClickedItem.Tag), False))
+        DEVICE1.HHELD_ACTION = ""
+    End Sub
+
+    Private Sub mHelp_Info1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mHelp_Info1.Click
+        loadinfoF.ShowDialog()
+        loadinfoF.Dispose()
+    End Sub
+
+    ' The line menu works on the line selected in the lines' list, else on line 1.
+    Private Function MenuLineNr() As Integer
+        MenuLineNr = 1
+        If CStr(lv2.Tag) = "Key_Lines" AndAlso SelectedKey <> "" AndAlso SelectedKey <> "multiselect" Then MenuLineNr = valI(Mid(SelectedKey, 6), False)
+    End Function
+
+    Private Sub mLine_Properties_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mLine_Properties.Click
+        lineF.Tag = "update"
+        lineF.UsedLineNr = MenuLineNr()
+        lineF.ShowDialog()
+        DoEvents(False)
+        lineF.Unload()
+    End Sub
+
+    Private Sub mLine_Start_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mLine_Start.Click
+        StartProgramm(Me, AppDir & ELS5_LINE_EXE, " /LINE:" & MenuLineNr() & " /min", False)
+    End Sub
+
+    ' The line ends itself on its command XX in quadalin.OnlineCmd (lineF's Stop).
+    Private Sub mLine_Stop_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mLine_Stop.Click
+        Send_OnlineCmd("XX", 0 - MenuLineNr(), 0, PC_NAME, True, 0, False)
+    End Sub
+
+    Private Sub mStamm_MastercardDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mStamm_MastercardDelete.Click
+        Dim masterCardForm As New mastercardF With {.ShowEditMasterCards = True}
+        masterCardForm.ShowDialog()
+        pause(50)
+        masterCardForm.Unload()
+    End Sub
+
+    ' A person type of the Stamm menu: its node under the persons' root lists its persons.
+    Private Sub mStamm_Typen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mStamm_Typen.Click
+        Dim Index As Short = mStamm_Typen.GetIndex(CType(sender, ToolStripMenuItem))
+        Select_RootItem(tvlv_trspndr)
+        Select_RootItem(tvlv_trspndr & "_" & str0(Index, 2))
+        mStamm_Typen(Index).Checked = True
+    End Sub
+
 End Class

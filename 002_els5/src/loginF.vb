@@ -257,7 +257,7 @@ REIN:
         End If
 
         MousePointer = 11 ' hourglass
-        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, Retricted)
+        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, Retricted) AndAlso Get_ELS_Config() AndAlso Check_User(ELS_5.bediener)
         MousePointer = 0 ' default
         If Connected Then
             txtUsername.Text = ""
