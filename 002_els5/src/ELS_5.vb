@@ -468,7 +468,7 @@ End Function
         Dim c(,) As String, recfound As Int32, DbError As Boolean, ci As Int32, lm As Int32
         ReDim c(1, 7)
         If Not ReadXRowsXFields("quadalin.VELS_Config", "kunden_seriennr,kunden_name,max_personen,max_user,max_mandanten,max_geraete,optionen", _
-                                "", "", 7, 1, c, 0, recfound) Then Exit Function
+                                "", "", 7, 1, c, 100, recfound) Then Exit Function
         If recfound = 0 Then MsgBox1(LG(643) & " (ELS_Config)", MsgBoxStyle.Critical) : Exit Function
         KUNDEN_SERIENNR = c(1, 1) : KUNDEN_NAME = c(1, 2)
         MAX_PERSON = valI(c(1, 3)) : MAX_USER = valI(c(1, 4)) : MAX_MANDANT = valI(c(1, 5))

@@ -1,0 +1,53 @@
+Imports Xunit
+Imports System.Windows.Forms
+
+' Runs on the MariaDB of db/setup.sh with its first user (README: ADMIN / els5admin). The program's
+' own start (MainInit: els5.ini, els5.lg, database engine) and login connect; the licence row that
+' Get_ELS_Config reads ships with no database, so the tests begin behind it and set what it sets for
+' a plain ELS licence with the line option (OPTIONEN &H2).
+Public Class LoginTests
+
+    Private Shared ReadOnly Started As Boolean
+
+    Shared Sub New()
+        Started = MainInit("")
+    End Sub
+
+    ' Each test connects under its own connection name.
+    Private Shared Function Login(ByVal pw As String, ByRef Refused As Boolean) As Boolean
+        UserConnName = ConnectionName() & Len(pw)
+        Return ConnectAsUser("ADMIN", pw, -103, Refused)
+    End Function
+
+    <Fact>
+    Public Sub AWrongPasswordIsRefused()
+        Assert.True(Started)
+        Dim refused As Boolean
+        Assert.False(Login("wrong", refused))
+        Assert.True(refused)
+    End Sub
+
+    <Fact>
+    Public Sub TheReadmeUserReachesTheMainWindowWithItsTreeFilled_AndAToolbarButtonRunsItsCommand()
+        Assert.True(Started)
+        Dim refused As Boolean
+        Assert.True(Login("els5admin", refused))
+        Assert.False(refused)
+        OPTIONEN = &H2 : ELSLINE_ONLINE2 = True : ELS_VERSION = True : XXX_ELS_DEVICES = True
+        XXX_TRANSPONDER = True : XXX_GRUPPEN = True : XXX_FEIERTAGE = True : MAX_LESER = 25
+        Assert.True(Check_User("ADMIN"))
+        Assert.True(UserIsDBA)
+        Dim f As els5F = Global.els5.My.MyProject.Forms.els5F
+        f.Show()
+        Application.DoEvents()
+        Dim keys = f.tv1.Nodes(0).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Name).ToList()
+        For Each k In {"tvlv-zzone", "tvlv-geraet", "tvlv-gruppe", "tvlv-user", "tvlv-ftagkl", "tvlv-szeit", "tvlv-trspndr", "tvlv-rfnm"}
+            Assert.Contains(k, keys)
+        Next
+        ' Toolbar button 18 (Tag ViewDetails) runs View, List mode, Details.
+        f._tbToolBar_Button18.PerformClick()
+        Assert.Equal(View.Details, f.lv1.View)
+        Assert.True(f.mView_ListMode(3).Checked)
+    End Sub
+
+End Class
