@@ -27,6 +27,25 @@ Public Class LoginTests
         Assert.True(refused)
     End Sub
 
+    ' No licence row ships: the licence load refuses (its message box, Mono's, is read and closed by a timer).
+    <Fact>
+    Public Sub WithoutALicenceRowTheLoginIsRefused()
+        Assert.True(Started)
+        Dim refused As Boolean
+        UserConnName = ConnectionName() & "L"
+        Assert.True(ConnectAsUser("ADMIN", "els5admin", -103, refused))
+        Dim shown As String = ""
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each fx As Form In Application.OpenForms
+                                   If fx.Modal Then shown = CStr(fx.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(fx)) : fx.Close() : t.Stop() : Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Assert.False(Get_ELS_Config())
+        Assert.Contains("ELS_Config", shown)
+    End Sub
+
     <Fact>
     Public Sub TheReadmeUserReachesTheMainWindowWithItsTreeFilled_AndAToolbarButtonRunsItsCommand()
         Assert.True(Started)
