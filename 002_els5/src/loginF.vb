@@ -272,6 +272,8 @@ REIN:
         Else
             ' The counter is reset in loginF_Shown. Since xTry > 2 ends the dialog, the third
             ' failed connect closes it.
+            ' A connection that the licence or user check refused is closed for the next try.
+            If UserConnected Then DisconnectUser()
             xTry = xTry + 1
 
             If xTry > 2 Then
