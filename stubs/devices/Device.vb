@@ -55,7 +55,7 @@ Public Class Device
     End Function
 
     ' A key presented at the device: logged as an event with the device's clock.
-    Public Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
+    Public Overridable Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
         SyncLock Me
             Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
             Dim n As Date = Now + ClockOffset

@@ -49,6 +49,7 @@ Public Module NetManager
     Public Function Start(ByVal args() As String) As Integer
         args = IONet.Start(args)
         Dim devs As New List(Of Device)
+        args = IttReader.Start(args, devs)
         For Each a As String In args.Skip(1)
             If a.StartsWith("/") Then SerialLink.Start(a, devs) : Continue For
             Dim p() As String = Split(a, ":")
