@@ -125,8 +125,8 @@ Public Class IttReader
                 Dim n As Integer = s.Read(b, 0, b.Length)
                 If n <= 0 Then Exit Do
                 buf.AddRange(b.Take(n))
-                While buf.Count >= 13 AndAlso buf.Count >= 39 + (buf(12) + 15) \ 16 * 16
-                    Dim p() As Byte = buf.Take(39 + (buf(12) + 15) \ 16 * 16).ToArray()
+                While buf.Count >= 13 AndAlso buf.Count >= 39 + ((buf(12) + 15) \ 16) * 16
+                    Dim p() As Byte = buf.Take(39 + ((buf(12) + 15) \ 16) * 16).ToArray()
                     buf.RemoveRange(0, p.Length)
                     Dim nonce(23) As Byte
                     Dim d() As Byte = Unpack(p, nonce)

@@ -43,19 +43,22 @@ Public Class ListenerTests
     End Sub
 
     ' belbeza's start as the program makes it, once for all tests: the reader 2F/00001234 is device
-    ' 12 in the database, and person 42 holds card 0C/00000055 with time zone 5 on it.
+    ' 12 in the database; persons 42 and 43 hold cards 0C/00000055 and 0C/00000077, each with time
+    ' zone 5 on it.
     Private Shared Sub Start()
         If Failure IsNot Nothing Then Return
         Failure = ""
         Using db As New OdbcConnection("DSN=els5db-els5;UID=quadalin;PWD=")
             db.Open()
-            Sql(db, "delete from quadalin.Device_Rechte where StammNr=? or DeviceNr=?", 42, 12)
+            Sql(db, "delete from quadalin.Device_Rechte where StammNr in (?,?) or DeviceNr=?", 42, 43, 12)
             Sql(db, "delete from quadalin.Devices where DeviceNr=? or DeviceSerienNr=?", 12, "00001234")
-            Sql(db, "delete from quadalin.Stamms where StammNr=? or TransponderSNr in (?,?)", 42, "00000055", "00000066")
+            Sql(db, "delete from quadalin.Stamms where StammNr in (?,?) or TransponderSNr in (?,?,?)", 42, 43, "00000055", "00000066", "00000077")
             Sql(db, "insert into quadalin.Devices (DeviceNr,DeviceTyp,DeviceSerienNr) values (?,?,?)", 12, "2F", "00001234")
-            Sql(db, "insert into quadalin.Stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,Name,Vorname,gesperrt,Gueltig_von,Gueltig_bis,ExtensionParticipation) values (?,?,?,?,?,?,?,?,?,?)",
-                42, "0", "0C", "00000055", "Muster", "Eva", 0, "2020-01-01 00:00:00", "2090-12-31 23:00:00", 0)
-            Sql(db, "insert into quadalin.Device_Rechte (StammNr,DeviceNr,ZeitzonenNr) values (?,?,?)", 42, 12, 5)
+            For Each p As Object() In {New Object() {42, "00000055", "Muster", "Eva"}, New Object() {43, "00000077", "Beispiel", "Udo"}}
+                Sql(db, "insert into quadalin.Stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,Name,Vorname,gesperrt,Gueltig_von,Gueltig_bis,ExtensionParticipation) values (?,?,?,?,?,?,?,?,?,?)",
+                    p(0), "0", "0C", p(1), p(2), p(3), 0, "2020-01-01 00:00:00", "2090-12-31 23:00:00", 0)
+                Sql(db, "insert into quadalin.Device_Rechte (StammNr,DeviceNr,ZeitzonenNr) values (?,?,?)", p(0), 12, 5)
+            Next
         End Using
         WriteDeviceList(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "psrv-dx1.dat"))
         ' the program's start on its own thread: MainInit, then the main form (its default instance)
@@ -182,6 +185,22 @@ Public Class ListenerTests
         Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             SendEvent(reader, &H55)
             Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
+        End Using
+    End Sub
+
+    ' The device stand-in's intelligent reader 2F/00001234, pointed at belbeza's address, shows
+    ' person 43's card: belbeza answers it and programs it over TCP, and writes the card back
+    ' only when the reader has answered every command with 00.
+    <Fact>
+    Public Sub DeviceStandInReaderIsAnsweredAndProgrammed()
+        Start()
+        devices.NetManager.Start({"0", "ITT:2F:00001234:" & Server.Address.ToString() & ":" & Server.Port & ":00000007"})
+        devices.NetManager.Find(&H2F, &H1234UI).Present(&HC, &H77UI)
+        Using db As New OdbcConnection("DSN=els5db-els5;UID=quadalin;PWD=")
+            db.Open()
+            Dim t1 As New OdbcCommand("select ST_T1 from quadalin.Stamms where StammNr=43", db)
+            WaitFor(15000, Function() Not IsDBNull(t1.ExecuteScalar()))
+            Assert.IsType(Of Date)(t1.ExecuteScalar())
         End Using
     End Sub
 
