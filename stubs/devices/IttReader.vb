@@ -1,6 +1,6 @@
 ' Stand-in for an intelligent reader (device type 2E/2F, S-Line) that reports to belbeza, the ISRV
 ' of its line (part of the device stand-in program, see NetManager.vb for its start). A key
-' presented at it is sent as its event: DF | 20 | key type | key number | 3 bytes 0 | block 1 |
+' presented at it (input line "key 2F SSSSSSSS KT KKKKKKKK", Device.Present) is sent as its event: DF | 20 | key type | key number | 3 bytes 0 | block 1 |
 ' object password | download counter (low byte first), packed by the win32 stand-in's
 ' DIALOGS_packPacket4 from type 26 and its serial number to the plant (01 + plant number), with
 ' the prefix SDATA | its IPv4 address | its port, as els5psrv forwards it, to belbeza's UDP port.
