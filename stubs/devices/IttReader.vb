@@ -1,15 +1,16 @@
 ' Stand-in for an intelligent reader (device type 2E/2F, S-Line) that reports to belbeza, the ISRV
 ' of its line (part of the device stand-in program, see NetManager.vb for its start). A key
-' presented at it (input line "key 2F SSSSSSSS KT KKKKKKKK", Device.Present) is sent as its event: DF | 20 | key type | key number | 3 bytes 0 | block 1 |
-' object password | download counter (low byte first), packed by the win32 stand-in's
-' DIALOGS_packPacket4 from type 26 and its serial number to the plant (01 + plant number), with
-' the prefix SDATA | its IPv4 address | its port, as els5psrv forwards it, to belbeza's UDP port.
-' The answer (DF00, DF02) comes back to that port and is printed; belbeza then programs the reader
-' over TCP on the same port number. Each packet (command | length | data) is answered
-' command | 01 | 00 in a packet with the same time and counter; EC writes a block of the key last
-' presented (block number in data byte 0, word offset and word count in bytes 4 and 5, the words
-' from byte 38), A7 and F4 are kept per key, other commands get result 01. The key's blocks 1 and 2
-' (object password in bytes 12-15) and the highest counter received go out with its next event.
+' presented at it (input line "key 2F SSSSSSSS KT KKKKKKKK", Device.Present) is sent as its event:
+' DF | 20 | key type | key number | 3 bytes 0 | block 1 | object password | download counter (low
+' byte first), packed by the win32 stand-in's DIALOGS_packPacket4 from type 26 and its serial
+' number to the plant (01 + plant number), with the prefix SDATA | its IPv4 address | its port, as
+' els5psrv forwards it, to belbeza's UDP port. The answer (DF00, DF02) comes back to that port and
+' is printed; belbeza then programs the reader over TCP on the same port number. Each packet
+' (command | length | data) is answered command | 01 | 00 in a packet with the same time and
+' counter; EC writes a block of the key last presented (block number in data byte 0, word offset
+' and word count in bytes 4 and 5, the words from byte 38), A7 and F4 are kept per key, other
+' commands get result 01. The key's blocks 1 and 2 (object password in bytes 12-15) and the
+' highest counter received go out with its next event.
 ' Start: an argument ITT:TT:SSSSSSSS:address:port:plant of devices.exe, e.g.
 '   ITT:2F:00001234:<belbeza's address>:47141:00000007   (port 47140 + line number; plant: the 8
 '   digits after 01 of belbeza's plant address). It listens on 127.0.0.1 on a free port (printed).
