@@ -9,7 +9,7 @@ Partial Friend Class deviceF
 
     Public WithEvents _TabX_SPS As System.Windows.Forms.TabPage
     Public WithEvents cmdMasterCard As System.Windows.Forms.Button
-    Private WithEvents UnloadTimer As System.Windows.Forms.Timer
+    Private WithEvents UnloadTimer As New System.Windows.Forms.Timer
 
     Private Sub StartUnloadTimer()
         UnloadTimer.Interval = 40
@@ -360,5 +360,148 @@ L0:
 L1:
         Resume L0
     End Function
+
+    Private Sub UnloadTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UnloadTimer.Tick
+        UnloadTimer.Enabled = False
+        Unload()
+    End Sub
+
+    ' The tab in front is kept, as cmdOk and Unload keep it.
+    Private Sub TabX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabX.SelectedIndexChanged
+        If Not (Activating Or Deactivating) Then LastTabIndex = TabX.SelectedIndex
+    End Sub
+
+    ' The context menu chosen by a key (menuSEL: 1 assigned devices, 2 IO configuration) opens
+    ' after the key event has returned.
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        Timer1.Enabled = False
+        If menuSEL.Value = "2" Then
+            cmsZuo.Show(cbSPSConfig, 0, cbSPSConfig.Height)
+        Else
+            cmsZuo.Show(lstDevice, 0, lstDevice.Height)
+        End If
+    End Sub
+
+    ' Ctrl+Shift+F8 / F9 (deviceF_KeyDown): the key is kept in Form_Keycode; no function of the
+    ' form is bound to it.
+    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        Timer2.Enabled = False
+        Form_Keycode = 0
+    End Sub
+
+    ' The LP mode bit is read from the check box when the IO configuration is saved (SPS1).
+    Private Sub chkLPMode_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkLPMode.CheckedChanged
+        If Not Activating Then cmdOk.Enabled = True
+    End Sub
+
+    ' The IP configuration of the NetManager (conf_ipF) or of an MF device (conf_ipmfF); both read
+    ' this button's caption and the address field.
+    Private Sub cmdConfigIPDevice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdConfigIPDevice.Click
+        If MousePointer <> 0 Then BeepZ() : Exit Sub
+        If IsXxxMFDevice Then
+            conf_ipmfF.Tag = ""
+            conf_ipmfF.ShowDialog()
+            DoEvents(False)
+            conf_ipmfF.Unload()
+        Else
+            conf_ipF.Tag = ""
+            conf_ipF.Left = Me.Left + 20
+            conf_ipF.Top = Me.Top + 36
+            conf_ipF.ShowDialog()
+            DoEvents(False)
+            conf_ipF.Unload()
+        End If
+    End Sub
+
+    ' The IO configuration is saved with the form left open and written to the device by the
+    ' programming dialog (progdevF, step L: Config_SPS_* / Config_PTG_IO / Config_PRO_IO).
+    Private Sub cmdConfigSPS_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdConfigSPS.Click
+        If MousePointer <> 0 Then BeepZ() : Exit Sub
+        Dim SPS_changed As Boolean
+        If Not Check_SPS_Config(SPS_changed) Then Exit Sub
+        cmdOkX_Click(False)
+        If device.DeviceNr > 0 Then Execute_Progdev(CStr(device.DeviceNr), _DeviceTyp, "<" & ar(DESC_IDX) & ">")
+    End Sub
+
+    Private Sub lblEdit_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblEdit.DoubleClick
+        ' The label of a text box puts the cursor there.
+        Dim Index As Short = lblEdit.GetIndex(CType(sender, System.Windows.Forms.Label))
+        If Index <= MAX_EDIT AndAlso txtEdit(Index).Visible AndAlso txtEdit(Index).Enabled Then xSetFocus(txtEdit(Index), False)
+    End Sub
+
+    Private Sub lstDevice_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstDevice.Enter
+        menuSEL.Value = "1"
+        tsmZuo_Insert.Visible = cmdGetDevices.Visible
+        tsmZuo_Insert.Enabled = cmdGetDevices.Enabled
+        tsmZuo_Delete.Enabled = lstDevice.ListIndex >= 0 And lstDevice.Enabled
+    End Sub
+
+    ' Delete opens the context menu of the list, as in cbSPSConfig_KeyDown.
+    Private Sub lstDevice_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lstDevice.KeyDown
+        If e.KeyCode = Keys.Delete AndAlso Not (e.Shift Or e.Control Or e.Alt) AndAlso lstDevice.ListIndex >= 0 Then
+            lstDevice_Enter(sender, e)
+            Timer1.Interval = 10
+            Timer1.Enabled = True
+        End If
+    End Sub
+
+    Private Sub lstDevice_MouseDownX(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Handles lstDevice.MouseDownX
+        If Button = 2 Then lstDevice_Enter(lstDevice, EventArgs.Empty)
+    End Sub
+
+    ' Insert reads the devices of the handheld into the list (cmdGetDevices).
+    Private Sub tsmZuo_Insert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmZuo_Insert.Click
+        If menuSEL.Value = "1" AndAlso cmdGetDevices.Visible AndAlso cmdGetDevices.Enabled Then cmdGetDevices_Click(cmdGetDevices, e)
+    End Sub
+
+    ' menuSEL 2 deletes the selected IO configuration; otherwise the selected device leaves the
+    ' list, and OK deletes its assignment (cmdOkX_Click compares the list with hhDev).
+    Private Sub tsmZuo_Delete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmZuo_Delete.Click
+        If menuSEL.Value = "2" Then
+            Dim DisplayInfo As Boolean
+            If SPS1.Delete_SPS_Config(_DeviceTyp2, SPS_ConfigNr, cbSPSConfig.Items.Count, cbSPSConfig.Text, DisplayInfo) Then Get_SPS_Config()
+        ElseIf lstDevice.ListIndex >= 0 Then
+            lstDevice.Items.RemoveAt(lstDevice.ListIndex)
+            cmdOk.Enabled = True
+        End If
+        tsmZuo_Insert.Visible = True
+    End Sub
+
+    ' The time is shown in the 15-minute steps that SPS1 stores.
+    Private Sub txtAPDuration_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtAPDuration.LostFocus
+        If txtAPDuration.Text <> "" Then txtAPDuration.Text = TimeStrToValidMinutes15(txtAPDuration.Text)
+    End Sub
+
+    Private Sub txtAPReset_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtAPReset.LostFocus
+        If txtAPReset.Text <> "" Then txtAPReset.Text = TimeStrToValidMinutes15(txtAPReset.Text)
+    End Sub
+
+    ' A field is entered with its text selected.
+    Private Sub txtEdit_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEdit.Enter
+        Dim Index As Short = txtEdit.GetIndex(CType(sender, System.Windows.Forms.TextBox))
+        txtEdit(Index).SelectAll()
+    End Sub
+
+    ' Enter goes to the next field (deviceF_KeyPress), an IP field takes digits and dots only.
+    Private Sub txtEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtEdit.KeyPress
+        Dim Index As Short = txtEdit.GetIndex(CType(sender, System.Windows.Forms.TextBox))
+        Select Case Index
+            Case DXS3_IDX, IP_G_TXT
+                If Not (Char.IsDigit(e.KeyChar) Or e.KeyChar = "."c Or e.KeyChar = vbBack) Then
+                    BeepZ()
+                    e.Handled = True
+                End If
+            Case IP_P_TXT
+                If Not (Char.IsDigit(e.KeyChar) Or e.KeyChar = vbBack) Then
+                    BeepZ()
+                    e.Handled = True
+                End If
+        End Select
+    End Sub
+
+    ' OK turns on with the first change of a field.
+    Private Sub txtEdit_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtEdit.KeyUp
+        If Not Activating AndAlso Not SelectOnly Then cmdOk.Enabled = True
+    End Sub
 
 End Class

@@ -170,7 +170,7 @@ Imports cyvilor
     ''' A fixed-length string pads or cuts its value to the declared length. Comparisons against it
     ''' must allow for trailing padding.
     ''' </summary>
-    Private menuSEL As Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString
+    Private menuSEL As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(1)
     Private HhDevCnt As Integer
     Private DeviceMandant As Integer
     Private SPS_ConfigNr As Integer

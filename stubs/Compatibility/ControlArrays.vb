@@ -70,6 +70,7 @@ End Class
 
 Public Class LabelArray
     Inherits BaseControlArray
+    Public Event DoubleClick As EventHandler
     Public Sub New()
     End Sub
     Public Sub New(ByVal Container As IContainer)
@@ -80,6 +81,9 @@ Public Class LabelArray
             Return DirectCast(BaseGetItem(Index), Label)
         End Get
     End Property
+    Protected Overrides Sub HookUpControlEvents(ByVal o As Object)
+        AddHandler DirectCast(o, Label).DoubleClick, Sub(s, e) RaiseEvent DoubleClick(s, e)
+    End Sub
 End Class
 
 Public Class TextBoxArray
