@@ -1,0 +1,89 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' The device jobs of els5 as its main window runs them, behind the licence (what a licensed
+' admin login sets, no licence row), against the device stand-in on 127.0.0.1 (a lock, type 11,
+' serial 00950001, device 95001 of line 0; numbers 95001-95099 are this file's own).
+Public Class DeviceJobTests
+
+    Private Shared Port As Integer
+    Private Shared St As String
+    Private Shared ReadOnly Messages As New List(Of String)
+
+    Private Shared Function Sql(text As String) As String
+        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using pr = Process.Start(p)
+            pr.StandardInput.Write(text)
+            pr.StandardInput.Close()
+            Dim out = pr.StandardOutput.ReadToEnd()
+            pr.WaitForExit()
+            Return out.Trim()
+        End Using
+    End Function
+
+    Private Shared Started As Boolean
+    Private Shared Sub StartEls5()
+        If Started Then Return
+        Started = True
+        Assert.True(els5.ELS5_FCT.MainInit(""))
+        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
+        Dim restricted As Boolean
+        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        els5.ELS_5.bediener = "ADMIN"
+        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
+        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
+            els5.USER1.ZUGRIFFSRECHT(i) = 15
+        Next
+        Port = devices.NetManager.Start({"0", "11:00950001"})
+        Sql("delete from Devices where DeviceNr between 95001 and 95099;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
+            "(95001, '11', '00950001', '127.0.0.1', " & Port & ", 'Door 95001', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+        els5.My.MyProject.Forms.els5F.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Runs act on the first visible form of the given class while a modal dialog runs; message
+    ' boxes are answered OK/Yes and their texts kept.
+    Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
+        Dim done As Boolean
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Not f.Visible Then Continue For
+                                       If f.GetType().Name.Contains("MessageBox") Then
+                                           Messages.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+                                       ElseIf f.GetType().Name = formName AndAlso Not done Then
+                                           done = True
+                                           act(f)
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            run()
+        End Using
+    End Sub
+
+    ' Device > Properties (Handle_Devices 1, deviceF): OK refuses an address that is no IP
+    ' address and leaves the dialog open; the stored address stays.
+    <Fact>
+    Public Sub DeviceProperties_RefuseAMalformedAddress()
+        StartEls5()
+        Dim shown As String = ""
+        WithDialog("deviceF", Sub(f)
+                                  Dim d = CType(f, els5.deviceF)
+                                  shown = d.txtEdit(5).Text
+                                  d.txtEdit(5).Text = "127.0.0"
+                                  d.cmdOk.PerformClick()
+                                  shown &= "|" & d.Visible
+                                  d.cmdEsc.PerformClick()
+                              End Sub,
+                   Sub()
+                       els5.ELS_5.SelectedKey = "ge11_95001"
+                       els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                   End Sub)
+        Assert.Equal("127.0.0.1|True", shown)
+        Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
+    End Sub
+
+End Class
