@@ -2,12 +2,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Friend Class deviceF
     Inherits System.Windows.Forms.Form
-    Private drBACKUP() As String
 
 #Region "Form_Shown"
     ''' <summary>
     ''' Prepares the device dialog each time it is shown. It resets every type flag, classifies the
-    ''' device, loads its row into drBACKUP (when Tag is "update") or builds defaults (otherwise),
+    ''' device, loads its row into ar (when Tag is "update") or builds defaults (otherwise),
     ''' and then sets visibility, edit rights, lists and tabs. Any failed database read jumps to
     ''' update_unload_exit, which closes with DialogResult Abort.
     ''' </summary>
@@ -633,17 +632,17 @@ Partial Friend Class deviceF
                 ELS5_FCT.MsgBoxDbg(xview & "." & USINGX.using1S(ELS_5.LG(198), txtEdit(0).Text), MsgBoxStyle.Exclamation, "")
                 GoTo update_unload_exit
             End If
-            ' drBACKUP holds the loaded column values, 1-based. From the insert branch: 2 type, 3
+            ' ar holds the loaded column values, 1-based. From the insert branch: 2 type, 3
             ' type text, 4 serial, 5 reader number, 6 IP address, 7 port, 8 description, 9 line
             ' number, 36 mandant.
-            ReDim drBACKUP(36)
+            ReDim ar(36)
             For xIdx = 1 To 36
-                drBACKUP(xIdx) = fxValue(1, xIdx)
+                ar(xIdx) = fxValue(1, xIdx)
             Next xIdx
             fxValue = Nothing
 
-            lblLastChanged.Text = DATABASE.DateTimeDbToGr(drBACKUP(AEAM_IDX)) & vbNewLine & drBACKUP(AEVO_IDX)
-            DeviceMandant = ELS5_FCT.valI(drBACKUP(36), False)
+            lblLastChanged.Text = DATABASE.DateTimeDbToGr(ar(AEAM_IDX)) & vbNewLine & ar(AEVO_IDX)
+            DeviceMandant = ELS5_FCT.valI(ar(36), False)
 
             '/// FREI ZU SCHREIBEN ?
             If Not SelectOnly Then SelectOnly = Not xWriteAllowed
@@ -704,19 +703,19 @@ Partial Friend Class deviceF
                 cmdOk.Enabled = False
                 cmdOk.Tag = "cancel"
                 If deviceX.IsArea Then
-                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1040), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1040), ar(8))
                 ElseIf deviceX.IsModem Then
-                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1072), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(997), ELS_5.LG(1072), ar(8))
                 Else
-                    lblAction.Text = USINGX.using1S(ELS_5.LG(199), drBACKUP(8))
+                    lblAction.Text = USINGX.using1S(ELS_5.LG(199), ar(8))
                 End If
             Else
                 If deviceX.IsArea Then
-                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1040), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1040), ar(8))
                 ElseIf deviceX.IsModem Then
-                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1072), drBACKUP(8))
+                    lblAction.Text = USINGX.using2S(ELS_5.LG(998), ELS_5.LG(1072), ar(8))
                 Else
-                    lblAction.Text = USINGX.using1S(ELS_5.LG(200), drBACKUP(8))
+                    lblAction.Text = USINGX.using1S(ELS_5.LG(200), ar(8))
                 End If
             End If
 
@@ -724,15 +723,15 @@ Partial Friend Class deviceF
                 lblAction.Text = lblAction.Text & " / " & ELS5_FCT.Format2(DEVICE1.xDeviceTypen(66), _DeviceTyp2)
             End If
 
-            ELS_5.device.DeviceSNr.Value = drBACKUP(4)
+            ELS_5.device.DeviceSNr.Value = ar(4)
 
-            _DeviceSNr = drBACKUP(4)
+            _DeviceSNr = ar(4)
 
             ' In intelligent transponder mode, an area with a group ID in column 16 that has a
             ' valid group switches to icon 65. A failed lookup closes the dialog.
             If ELS_5.PRO_TRSMODE_INTELLIGENT Then
                 If deviceX.IsArea Then
-                    If ELS5_FCT.valI(drBACKUP(16), False) > 0 Then
+                    If ELS5_FCT.valI(ar(16), False) > 0 Then
                         ixPrimaryKeysFound = DEVICE2.AreaHasValidGroupID(ELS_5.device.DeviceNr, xError)
                         If xError Then
                             GoTo update_unload_exit
@@ -746,59 +745,59 @@ Partial Friend Class deviceF
             ' New record: values come from ELS_5.device and fixed defaults. The literal "null"
             ' strings are checked against "null" later, for example for modem data.
             DeviceMandant = ELS_5.mandant.MandantNr
-            ReDim drBACKUP(36)
+            ReDim ar(36)
 
             With ELS_5.device
-                drBACKUP(1) = ""
-                drBACKUP(2) = .DeviceTyp.Value
-                drBACKUP(3) = .DeviceTypDesc
-                drBACKUP(4) = .DeviceSNr.Value
-                drBACKUP(5) = .LeserNr
-                drBACKUP(6) = "" 'IP_Adresse
-                drBACKUP(7) = "0" 'IP_Port
-                drBACKUP(8) = ELS_5.LG(201)
-                drBACKUP(9) = .LineNr
+                ar(1) = ""
+                ar(2) = .DeviceTyp.Value
+                ar(3) = .DeviceTypDesc
+                ar(4) = .DeviceSNr.Value
+                ar(5) = .LeserNr
+                ar(6) = "" 'IP_Adresse
+                ar(7) = "0" 'IP_Port
+                ar(8) = ELS_5.LG(201)
+                ar(9) = .LineNr
 
-                drBACKUP(MTRA_IDX) = .Max_Transponder
-                drBACKUP(FTKL_IDX) = .FTagKalenderNr
-                drBACKUP(DXS0_IDX) = "0"
+                ar(MTRA_IDX) = .Max_Transponder
+                ar(FTKL_IDX) = .FTagKalenderNr
+                ar(DXS0_IDX) = "0"
                 ' IsButDevice is only set for type "16" above, so only that type starts with DXS1
                 ' "81".
                 If IsButDevice Then
-                    drBACKUP(DXS1_IDX) = "81"
+                    ar(DXS1_IDX) = "81"
                 Else
-                    drBACKUP(DXS1_IDX) = "0"
+                    ar(DXS1_IDX) = "0"
                 End If
-                drBACKUP(14) = "null"
-                drBACKUP(DXS3_IDX) = "null"
-                drBACKUP(16) = "null"
-                drBACKUP(DXI1_IDX) = "-256"
-                drBACKUP(DXI2_IDX) = "0"
-                drBACKUP(DXI3_IDX) = "0"
-                drBACKUP(DXI4_IDX) = "null"
-                drBACKUP(DXD1_IDX) = "null"
-                drBACKUP(DXD2_IDX) = "null"
-                drBACKUP(DXT1_IDX) = "null"
-                drBACKUP(DXT2_IDX) = "null"
-                drBACKUP(DXC1_IDX) = "null"
-                drBACKUP(DXC2_IDX) = "null"
-                drBACKUP(DXC3_IDX) = "null"
-                drBACKUP(DXC4_IDX) = "null"
-                drBACKUP(STAT_IDX) = "0"
-                drBACKUP(ZE_B_IDX) = "0"
-                drBACKUP(Z_BD_IDX) = ""
+                ar(14) = "null"
+                ar(DXS3_IDX) = "null"
+                ar(16) = "null"
+                ar(DXI1_IDX) = "-256"
+                ar(DXI2_IDX) = "0"
+                ar(DXI3_IDX) = "0"
+                ar(DXI4_IDX) = "null"
+                ar(DXD1_IDX) = "null"
+                ar(DXD2_IDX) = "null"
+                ar(DXT1_IDX) = "null"
+                ar(DXT2_IDX) = "null"
+                ar(DXC1_IDX) = "null"
+                ar(DXC2_IDX) = "null"
+                ar(DXC3_IDX) = "null"
+                ar(DXC4_IDX) = "null"
+                ar(STAT_IDX) = "0"
+                ar(ZE_B_IDX) = "0"
+                ar(Z_BD_IDX) = ""
                 ' The event flag strings must be 16 and 256 characters long, because single
                 ' characters are read later by position, up to position 16 of SP_L.
                 If deviceX.IsZuoDevice Then
-                    drBACKUP(SP_L_IDX) = ELS5_FCT.StringS("0", 16)
-                    drBACKUP(SP_E_IDX) = ELS5_FCT.StringS("0", 256)
+                    ar(SP_L_IDX) = ELS5_FCT.StringS("0", 16)
+                    ar(SP_E_IDX) = ELS5_FCT.StringS("0", 256)
                 Else
-                    drBACKUP(SP_L_IDX) = ELS5_FCT.StringS("1", 16)
-                    drBACKUP(SP_E_IDX) = ELS5_FCT.StringS("1", 256)
+                    ar(SP_L_IDX) = ELS5_FCT.StringS("1", 16)
+                    ar(SP_E_IDX) = ELS5_FCT.StringS("1", 256)
                 End If
-                drBACKUP(AEAM_IDX) = ""
-                drBACKUP(AEVO_IDX) = ""
-                drBACKUP(36) = CStr(DeviceMandant)
+                ar(AEAM_IDX) = ""
+                ar(AEVO_IDX) = ""
+                ar(36) = CStr(DeviceMandant)
             End With
             If deviceX.IsArea Then
                 lblAction.Text = ELS_5.LG(1046)
@@ -809,7 +808,7 @@ Partial Friend Class deviceF
             ' new record.
             lblLastChanged.Text = ELS5_FCT.StringS(".", DXC1_IDX) & vbNewLine & ELS5_FCT.StringS(".", DXC1_IDX)
 
-            txtEdit(0).Text = drBACKUP(1)
+            txtEdit(0).Text = ar(1)
 
         End If
 
@@ -824,10 +823,10 @@ Partial Friend Class deviceF
             Me.Icon = System.Drawing.Icon.FromHandle(icoIcon.GetHicon)
         End If
 
-        ELS_5.device.IP_Adresse = drBACKUP(6)
-        ELS_5.device.IP_Port = drBACKUP(7)
-        ELS_5.device.LeserNr = drBACKUP(5)
-        ELS_5.device.DeviceDesc = drBACKUP(8)
+        ELS_5.device.IP_Adresse = ar(6)
+        ELS_5.device.IP_Port = ar(7)
+        ELS_5.device.LeserNr = ar(5)
+        ELS_5.device.DeviceDesc = ar(8)
         ELS_5.device.DeviceMndt = DeviceMandant
 
         ' If no mandant entry matches DeviceMandant, the current selection is left unchanged.
@@ -845,28 +844,28 @@ Partial Friend Class deviceF
 
         If txtEdit(DXS1_IDX).Visible Then
             If CStr(Me.Tag) = "update" Then
-                If drBACKUP(DXC2_IDX) <> "" Then
+                If ar(DXC2_IDX) <> "" Then
                     ' The DXC2 column has a different layout per device type. Here it must split
                     ' into exactly three parts (A;I;value). For example "2;4;10" selects "2" and
                     ' "4" in the length combos and puts "10" in the text box. Any other count
                     ' fills the text box with the whole string, and only for BSL devices.
-                    xParts = Split(drBACKUP(DXC2_IDX), ";", -1, CompareMethod.Text) ' Len A / I ; WDH CYC_I.  CYC_A = 20+ 10*Zylen_A + 2*ZYLON_I MS
+                    xParts = Split(ar(DXC2_IDX), ";", -1, CompareMethod.Text) ' Len A / I ; WDH CYC_I.  CYC_A = 20+ 10*Zylen_A + 2*ZYLON_I MS
                     If UBound(xParts) = 2 Then
                         ELS_5.Select_cb(cbALen, xParts(0), -1)
                         ELS_5.Select_cb(cbILen, xParts(1), -1)
                         txtEdit(DXS1_IDX).Text = xParts(2)
                     Else
-                        If IsBslDevice Then txtEdit(DXS1_IDX).Text = drBACKUP(DXC2_IDX)
+                        If IsBslDevice Then txtEdit(DXS1_IDX).Text = ar(DXC2_IDX)
                     End If
                 End If
             End If
         End If
 
-        ' Direct connect always treats the device as active. Only drBACKUP in memory is changed
+        ' Direct connect always treats the device as active. Only ar in memory is changed
         ' here.
-        If ELS_5.directconnectF_active Then drBACKUP(STAT_IDX) = "1"
+        If ELS_5.directconnectF_active Then ar(STAT_IDX) = "1"
 
-        ActiveOnLoad = drBACKUP(STAT_IDX) = "1"
+        ActiveOnLoad = ar(STAT_IDX) = "1"
         ' CInt(True) is -1 in VB, so Math.Abs turns the flag into 1 for active and 0 for inactive.
         ' The same mapping sets cbAK.SelectedIndex further down.
         ELS_5.device.OnlineStatus = Math.Abs(CInt(ActiveOnLoad))
@@ -875,11 +874,11 @@ Partial Friend Class deviceF
         If ELS_5.EXTERN_KOMGEH And Not (deviceX.IsZuoDevice Or IsButlerReader Or IsAcmReader Or IsAcmMFReader) Then
             CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
             txtEdit(7).MaxLength = 3
-            If IsNumeric(drBACKUP(5)) Then txtEdit(7).Text = drBACKUP(5) Else txtEdit(7).Text = ""
+            If IsNumeric(ar(5)) Then txtEdit(7).Text = ar(5) Else txtEdit(7).Text = ""
         Else
             CType(txtEdit(7), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcNone
             txtEdit(7).MaxLength = DXI4_IDX
-            txtEdit(7).Text = drBACKUP(5)
+            txtEdit(7).Text = ar(5)
         End If
 
         ' The picking device combo is offered only when picking is enabled globally or for this
@@ -897,7 +896,7 @@ Partial Friend Class deviceF
                 '/// SELECT KOMMISSIONIERGERÄT
                 For xIdx = 0 To .Items.Count - 1
                     ' ItemData is compared as text with the stored ZE_B column.
-                    If CStr(VB6.GetItemData(cbKomGeh, xIdx)) = drBACKUP(ZE_B_IDX) Then
+                    If CStr(VB6.GetItemData(cbKomGeh, xIdx)) = ar(ZE_B_IDX) Then
                         .SelectedIndex = xIdx
                         Exit For
                     End If
@@ -963,7 +962,7 @@ Partial Friend Class deviceF
             End Select
         End If
 
-        xKalNr = ELS5_FCT.valI(drBACKUP(FTKL_IDX), False)
+        xKalNr = ELS5_FCT.valI(ar(FTKL_IDX), False)
         With cbFTagKalender
             For xIdx = 0 To .Items.Count - 1
                 If VB6.GetItemData(cbFTagKalender, xIdx) = xKalNr Then
@@ -991,7 +990,7 @@ Partial Friend Class deviceF
                         ixPrimaryKeysFound = ActiveOnLoad
                     End If
                 End If
-                If Not ixPrimaryKeysFound Then ixPrimaryKeysFound = drBACKUP(9) <> "0"
+                If Not ixPrimaryKeysFound Then ixPrimaryKeysFound = ar(9) <> "0"
                 lblEdit(SP_E_IDX).Visible = True
                 cbFTagKalender.Visible = ixPrimaryKeysFound
                 cbFTagKalender.Enabled = Not SelectOnly
@@ -1006,12 +1005,12 @@ Partial Friend Class deviceF
         End Select
 
         If Not SelectOnly Then
-            i = txtEdit(7).Text = LINE1.Build_PtgLeserNr(drBACKUP(4))
+            i = txtEdit(7).Text = LINE1.Build_PtgLeserNr(ar(4))
             ' Not True is 0 and Not False is -1 in VB, so 1 And 0 gives 0 and 1 And -1 gives 1.
             ' The effect is that the reader number stays editable unless it is already filled and
             ' this is a PTG device whose number equals the one Build_PtgLeserNr makes from the
             ' serial.
-            If drBACKUP(5) = "" OrElse (1 And Not (IsPtgDevice And i)) Then
+            If ar(5) = "" OrElse (1 And Not (IsPtgDevice And i)) Then
                 'Leser Nr Enabled
                 txtEdit(7).Enabled = True
                 txtEdit(7).BackColor = System.Drawing.ColorTranslator.FromOle(&HF0FFFF)
@@ -1054,10 +1053,10 @@ Partial Friend Class deviceF
                 Select Case _DeviceTyp
                     Case "FF"
                         Dim GrpID As Integer
-                        GrpID = ELS5_FCT.valI(drBACKUP(16), False)
+                        GrpID = ELS5_FCT.valI(ar(16), False)
                         lblGroupID.Visible = True
                         If GrpID > 0 Then
-                            lblGroupID.Text = "(" & USINGX.using1I(ELS_5.LG(1375), ELS5_FCT.valI(drBACKUP(16), False)) & ")"
+                            lblGroupID.Text = "(" & USINGX.using1I(ELS_5.LG(1375), ELS5_FCT.valI(ar(16), False)) & ")"
                         Else
                             lblGroupID.Text = ".........."
                         End If
@@ -1088,7 +1087,7 @@ Partial Friend Class deviceF
                             cmdMasterCard.Visible = True
                         End If
                         If xMasterFound Then
-                            xSQL = drBACKUP(DXC1_IDX)
+                            xSQL = ar(DXC1_IDX)
                             ' A DXC1 value of exactly 88 characters locks the master card choice:
                             ' the button is disabled and the field is shown light yellow. Any
                             ' other length, including empty, leaves the choice changeable when
@@ -1147,7 +1146,7 @@ Partial Friend Class deviceF
                                     cmdMasterCard.Visible = True
                                 End If
                                 If xMasterFound2 Then
-                                    xSQL = drBACKUP(DXC1_IDX)
+                                    xSQL = ar(DXC1_IDX)
                                     ixPrimaryKeysFound = xSQL.Length = 88
                                     If Not ixPrimaryKeysFound Then
                                         ToolTip1.SetToolTip(Me.cmdMasterCard, ELS5_FCT.TTText(ELS_5.LG(1892)))
@@ -1226,7 +1225,7 @@ Partial Friend Class deviceF
                 Case "08", "09" 'P900
                     _TabX_Other.Text = ELS_5.RemoveShortCut(ELS_5.LG(1181))
                     lblOnlineCardread.Text = ELS_5.LG(1184)
-                    If DOMCOM1.IRDongle1 > 0 And drBACKUP(6) = "" Then
+                    If DOMCOM1.IRDongle1 > 0 And ar(6) = "" Then
                         _TabX_Other.Text = _TabX_Other.Text & " (" & ELS_5.LG(1177) & ")"
                         lblOnlineCardread.Text = lblOnlineCardread.Text & " (" & ELS_5.LG(1177) & ")"
                     End If
@@ -1306,7 +1305,7 @@ Partial Friend Class deviceF
                 ' change outlasts this dialog and affects every later device shown.
                 Case "21", "22", "40", "41", "42", "49", "4B", "4D", "4F"
                     If Not ELS_5.ELSLINE_ONLINE2 Then
-                        If drBACKUP(6) = "" Then ' No IPPort
+                        If ar(6) = "" Then ' No IPPort
                             If DOMCOM1.IRDongle2 = 0 Then
                                 DOMCOM1.IRDongle2 = 1
                                 ELS_5.WriteIniString(ELS_5.ELS5_Inifile, "Settings", "DeviceXX_IRDongle", CStr(DOMCOM1.IRDongle2))
@@ -1314,7 +1313,7 @@ Partial Friend Class deviceF
                         End If
                     End If
                     If DOMCOM1.IRDongle2 > 0 And Not ELS_5.ELSLINE_ONLINE2 Then
-                        If drBACKUP(6) = "" Then ' No IPPort
+                        If ar(6) = "" Then ' No IPPort
                             _TabX_Other.Text = ELS_5.RemoveShortCut(ELS_5.LG(1182)) 'Einstellungen über IR-Dongle
                             If xRownbr = 69 Then
                                 lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1186), DATABASE.AddChr34(DEVICE1.xDeviceTypen(SP_E_IDX))) 'Zugtrittsleser / IO_BOX o.ä. konfigurieren...
@@ -1341,7 +1340,7 @@ Partial Friend Class deviceF
 
                 Case "47" 'ENiQ-Zutrittsmanagement
                     If Not ELS_5.ELSLINE_ONLINE2 Then
-                        If drBACKUP(6) = "" Then ' No IPPort
+                        If ar(6) = "" Then ' No IPPort
                             _TabX_Other.Text = ELS_5.LG(1743) 'Unterstützte Leser
                             lblOnlineCardread.Text = USINGX.using1S(ELS_5.LG(1744), DATABASE.AddChr34(DEVICE1.xDeviceTypen(71))) 'Mit einem der folgenden Lesertypen kann er verwendet werden:
                             chkOnlineCardread(0).Visible = False
@@ -1458,7 +1457,7 @@ Partial Friend Class deviceF
         If (IsOemDevice Or IsButDevice Or IsAcmDevice) And Not ActiveOnLoad Then GetCardVisible = False
         If GetCardVisible Then
             If IsTyp08Hheld Then
-                If ELS5_FCT.valI(drBACKUP(DXS3_IDX), False) >= 40 Then GetCardVisible = False
+                If ELS5_FCT.valI(ar(DXS3_IDX), False) >= 40 Then GetCardVisible = False
             End If
         End If
         cmdGetCard.Visible = GetCardVisible And Not ELS_5.DEMO_VERSION
@@ -1507,17 +1506,17 @@ Partial Friend Class deviceF
         _TabX_IP.Text = ELS_5.LG(1296) 'Schnittstelle:
         Me.Refresh()
 
-        txtEdit(1).Text = drBACKUP(8)
+        txtEdit(1).Text = ar(8)
         If ELS_5.UserIsDBA Then
             ' DBA users see the type code and serial appended through the "(#.#)" mask.
-            txtEdit(2).Text = drBACKUP(3) & USINGX.using2S(" (#.#)", drBACKUP(2), drBACKUP(4))
+            txtEdit(2).Text = ar(3) & USINGX.using2S(" (#.#)", ar(2), ar(4))
         Else
             lblEdit(2).Text = ELS_5.LG(256) & " :"
-            txtEdit(2).Text = drBACKUP(3)
+            txtEdit(2).Text = ar(3)
         End If
         ' DXS1 is a bit mask. Each of the four checkboxes takes one bit, and bit value 128 drives
         ' the short distance box for type 16.
-        xRownbr = ELS5_FCT.valI(drBACKUP(DXS1_IDX), False)
+        xRownbr = ELS5_FCT.valI(ar(DXS1_IDX), False)
         For xIdx = 1 To 4
             chkOnlineCardread(xIdx - 1).CheckState = ELS5_FCT.CCheckBoxState(ELS5_FCT.CBoolToAbsI((xRownbr And (ELS_5.xBit(xIdx - 1) * ELS_5.xBit(xIdx - 1))) > 0))
         Next xIdx
@@ -1527,13 +1526,13 @@ Partial Friend Class deviceF
         If (_DeviceTyp = "16") Then
             ' An empty column selects the "6" and "1" entries built with SekPkt. The second
             ' argument is what Select_cb receives for each combo.
-            If drBACKUP(DXC2_IDX) = "" Then
+            If ar(DXC2_IDX) = "" Then
                 ELS_5.Select_cb(cbGoTime, "6 " & ELS_5.SekPkt, 5)
                 ELS_5.Select_cb(cbOutOfField, "1 " & ELS_5.SekPkt, 0)
             Else
                 ' For type 16 the same DXC2 column holds two parts, go time and out-of-field time.
                 ' A value that does not split into exactly two leaves both combos as they were.
-                xParts = Split(drBACKUP(DXC2_IDX), ";", -1, CompareMethod.Text) ' in sek
+                xParts = Split(ar(DXC2_IDX), ";", -1, CompareMethod.Text) ' in sek
                 If UBound(xParts) = 1 Then
                     ELS_5.Select_cb(cbGoTime, xParts(0), 5)
                     ELS_5.Select_cb(cbOutOfField, xParts(1), 0)
@@ -1542,22 +1541,22 @@ Partial Friend Class deviceF
             chkShortDistance.CheckState = ELS5_FCT.CCheckBoxState(ELS5_FCT.CBoolToAbsI((xRownbr And 128) = 128))
         End If
 
-        txtEdit(3).Tag = drBACKUP(MTRA_IDX)
-        txtEdit(5).Text = drBACKUP(6)
-        txtEdit(6).Text = drBACKUP(7)
+        txtEdit(3).Tag = ar(MTRA_IDX)
+        txtEdit(5).Text = ar(6)
+        txtEdit(6).Text = ar(7)
 
-        ' IP values are stored as integers and shown in dotted form. drBACKUP is overwritten with
-        ' the same dotted text, so drBACKUP and the boxes hold matching values.
-        txtEdit(DXS3_IDX).Text = IPF.LongToIP(ELS5_FCT.valI(drBACKUP(DXI1_IDX), False))
-        drBACKUP(DXI1_IDX) = txtEdit(DXS3_IDX).Text
+        ' IP values are stored as integers and shown in dotted form. ar is overwritten with
+        ' the same dotted text, so ar and the boxes hold matching values.
+        txtEdit(DXS3_IDX).Text = IPF.LongToIP(ELS5_FCT.valI(ar(DXI1_IDX), False))
+        ar(DXI1_IDX) = txtEdit(DXS3_IDX).Text
 
-        txtEdit(16).Text = IPF.LongToIP(ELS5_FCT.valI(drBACKUP(DXI2_IDX), False))
-        drBACKUP(DXI2_IDX) = txtEdit(16).Text
+        txtEdit(16).Text = IPF.LongToIP(ELS5_FCT.valI(ar(DXI2_IDX), False))
+        ar(DXI2_IDX) = txtEdit(16).Text
 
         ELS_5.device.IP_SubnetMask = txtEdit(DXS3_IDX).Text
         ELS_5.device.IP_Gateway = txtEdit(16).Text
 
-        xDevData = drBACKUP(DXC3_IDX)
+        xDevData = ar(DXC3_IDX)
 
         ' DXC3 values shorter than 14 characters give no device information text.
         If xDevData.Length < 14 Then
@@ -1572,7 +1571,7 @@ Partial Friend Class deviceF
                     xText = "ENiQ ACM RF NetManager" 'MF Gerät
                     xAnd = "6D"
                 End If
-                xRownbr = AcmRFNM.Get_AcmRFNM_DeviceNr(xAnd, drBACKUP(6), xError)
+                xRownbr = AcmRFNM.Get_AcmRFNM_DeviceNr(xAnd, ar(6), xError)
                 If xError Then GoTo update_unload_exit
                 xAnd = AcmRFNM.Get_AcmRFNM_Description(xRownbr, xError)
                 If xError Then GoTo update_unload_exit
@@ -1581,7 +1580,7 @@ Partial Friend Class deviceF
                 xText = xText & vbNewLine & DATABASE.AddChr34(ELS5_FCT.StringMaxChars(xAnd, 40))
                 ' Characters 3 to 10 of DXC3 are shown as the serial number.
                 xText = xText & vbNewLine & ELS_5.LG(290) & ": " & Mid(xDevData, 3, 8)
-                xRownbr = ELS5_FCT.valI(drBACKUP(DXI3_IDX), False)
+                xRownbr = ELS5_FCT.valI(ar(DXI3_IDX), False)
                 If xRownbr <> 0 Then
                     ' The eight characters from hex0 are split as d.d - dd.dd.dd. For example,
                     ' "12150607" gives "1.2 - 15.06.07". A value of 0 shows no version line.
@@ -1602,9 +1601,9 @@ Partial Friend Class deviceF
                 ' The nested single-line If checks IsProOnline first, so an online device never
                 ' gets the DOM ITT text.
                 If IsProOnline Then xText = "ELS RF NetManager" Else If IsAcm3FDevice Then xText = "DOM ITT (NetManager)" Else xText = "ELS NetManager"
-                xText = xText & vbNewLine & ELS_5.LG(290) & ": " & Mid(drBACKUP(DXC3_IDX), 3, 8)
+                xText = xText & vbNewLine & ELS_5.LG(290) & ": " & Mid(ar(DXC3_IDX), 3, 8)
                 xText = xText & vbNewLine & ELS_5.LG(207) & ": " & CStr(ELS5_FCT.valHexStrI(Mid(xDevData, FTKL_IDX, 2))) & "." & CStr(ELS5_FCT.valHexStrI(Mid(xDevData, DXS1_IDX, 2)))
-                xRownbr = ELS5_FCT.valI(drBACKUP(DXI3_IDX), False)
+                xRownbr = ELS5_FCT.valI(ar(DXI3_IDX), False)
                 If xRownbr <> 0 Then
                     If Not IsAcm3FDevice Then
                         xAnd = ELS5_FCT.hex0(xRownbr, 8)
@@ -1614,7 +1613,7 @@ Partial Friend Class deviceF
                         ' DXC3 starting with "C1" inserts "05", and anything else inserts "01".
                         ' Characters 5 to 8 are then converted with valHexStrI and padded to 5
                         ' digits.
-                        Select Case Mid(drBACKUP(DXC3_IDX), 1, 2)
+                        Select Case Mid(ar(DXC3_IDX), 1, 2)
                             Case "C1" ' TW4
                                 xTW = "05" 'TW4
                             Case Else ' TW2
@@ -1630,7 +1629,7 @@ Partial Friend Class deviceF
             ' The RF NetManager version goes into txtEdit(3) only when DXC3 has exactly MTRA_IDX
             ' characters and DXI3 is not 0.
             If xDevData.Length = MTRA_IDX Then
-                xRownbr = ELS5_FCT.valI(drBACKUP(DXI3_IDX), False)
+                xRownbr = ELS5_FCT.valI(ar(DXI3_IDX), False)
                 If xRownbr <> 0 Then
                     xAnd = ELS5_FCT.hex0(xRownbr, 8)
                     xText = "V" & Mid(xAnd, 1, 1) & "." & Mid(xAnd, 2, 1) & " - "
@@ -1661,12 +1660,12 @@ Partial Friend Class deviceF
                 If xIdx = 4 Then
                     chkEventGroup(xIdx - 1).Visible = Not IsV10Device
                 End If
-                chkEventGroup(xIdx - 1).CheckState = ELS5_FCT.CCheckBoxState(ELS5_FCT.CBoolToAbsI(Mid(drBACKUP(SP_L_IDX), xIdx, 1) = "1"))
+                chkEventGroup(xIdx - 1).CheckState = ELS5_FCT.CCheckBoxState(ELS5_FCT.CBoolToAbsI(Mid(ar(SP_L_IDX), xIdx, 1) = "1"))
             Next xIdx
             If IsAcm3Device OrElse IsProDevice Then
                 ' Character 16 of SP_L is "0" or "F" for the two tooltip cases. Any other
                 ' character, such as the "1" of a new record, leaves picSF hidden.
-                Select Case Mid(drBACKUP(SP_L_IDX), 16, 1)
+                Select Case Mid(ar(SP_L_IDX), 16, 1)
                     Case "0"
                         picSF.Visible = True
                         ToolTip1.SetToolTip(Me.picSF, ELS5_FCT.TTText(ELS5_FCT.Format2(ELS_5.LG(1540), ELS_5.LG(1542))))
@@ -1682,7 +1681,7 @@ Partial Friend Class deviceF
         ' VB binds the inner And first: IsTyp08Hheld Or (DisplayIPSettings And deviceX.IsModem).
         ' An existing IP address always shows the tab.
         If deviceX.IsZuoDevice Then
-            _TabX_IP.Tag = ELS5_FCT.CBoolToAbsS(drBACKUP(6) <> "")
+            _TabX_IP.Tag = ELS5_FCT.CBoolToAbsS(ar(6) <> "")
             If CStr(_TabX_IP.Tag) <> "1" Then
                 _TabX_IP.Tag = ELS5_FCT.CBoolToAbsS(IsTyp08Hheld Or _
                  DisplayIPSettings And deviceX.IsModem)
@@ -1706,7 +1705,7 @@ Partial Friend Class deviceF
             If ELS_5.directconnectF_active Then
                 _TabX_IP.Tag = "0"
             Else
-                _TabX_IP.Tag = ELS5_FCT.CBoolToAbsS((ixPrimaryKeysFound And DisplayIPSettings) Or drBACKUP(6) <> "")
+                _TabX_IP.Tag = ELS5_FCT.CBoolToAbsS((ixPrimaryKeysFound And DisplayIPSettings) Or ar(6) <> "")
             End If
             cbAK.Enabled = ixPrimaryKeysFound And Not SelectOnly
             EnableDoorButton = cbAK.Enabled
@@ -1790,7 +1789,7 @@ Partial Friend Class deviceF
                     txtEdit(2).TabStop = True
                     txtEdit(2).MaxLength = 8
                     CType(txtEdit(2), cyvilor.ctrl_txt).HexLength = 8
-                    txtEdit(2).Text = drBACKUP(4)
+                    txtEdit(2).Text = ar(4)
                     CType(txtEdit(2), cyvilor.ctrl_txt).KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcHex
                 End If
             End If
@@ -1814,8 +1813,8 @@ Partial Friend Class deviceF
 
         If deviceX.IsModem Then
             ' Modem version and time are copied only when the columns are not the literal "null".
-            If drBACKUP(DXC2_IDX) <> "null" Then txtEdit(3).Text = drBACKUP(DXC2_IDX)
-            If drBACKUP(DXT2_IDX) <> "null" Then txtEdit(4).Text = DATABASE.DateTimeDbToGr(drBACKUP(DXT2_IDX))
+            If ar(DXC2_IDX) <> "null" Then txtEdit(3).Text = ar(DXC2_IDX)
+            If ar(DXT2_IDX) <> "null" Then txtEdit(4).Text = DATABASE.DateTimeDbToGr(ar(DXT2_IDX))
         End If
 
         If DeviceHistoryOk Then
@@ -1826,7 +1825,7 @@ Partial Friend Class deviceF
 
         cbIPDevice.Items.Clear()
         cbIPDevice.Items.Add(New VB6.ListBoxItem("<" & ELS_5.LG(1297) & ">", 0)) '"kein Lesegerät"
-        If Not deviceX.IsModemDevice Or drBACKUP(6) <> "" Then
+        If Not deviceX.IsModemDevice Or ar(6) <> "" Then
             If IsTyp08Hheld Then
                 cbIPDevice.Items.Add(New VB6.ListBoxItem(ELS_5.LG(1298), 1)) '"GSM Netz"
             Else
@@ -1861,8 +1860,8 @@ Partial Friend Class deviceF
             End If
         End If
 
-        xRownbr = ELS5_FCT.valI(drBACKUP(DXS0_IDX), False)
-        If xRownbr = 0 Then If drBACKUP(6) <> "" Then xRownbr = 1
+        xRownbr = ELS5_FCT.valI(ar(DXS0_IDX), False)
+        If xRownbr = 0 Then If ar(6) <> "" Then xRownbr = 1
         For xIdx = 0 To cbIPDevice.Items.Count - 1
             If VB6.GetItemData(cbIPDevice, xIdx) = xRownbr Then
                 If xIdx = 0 Then

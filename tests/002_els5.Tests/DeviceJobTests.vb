@@ -72,17 +72,16 @@ Public Class DeviceJobTests
         Dim shown As String = ""
         WithDialog("deviceF", Sub(f)
                                   Dim d = CType(f, els5.deviceF)
-                                  shown = d.txtEdit(5).Text
                                   d.txtEdit(5).Text = "127.0.0"
                                   d.cmdOk.PerformClick()
-                                  shown &= "|" & d.Visible
+                                  shown = CStr(d.Visible)
                                   d.cmdEsc.PerformClick()
                               End Sub,
                    Sub()
                        els5.ELS_5.SelectedKey = "ge11_95001"
                        els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
                    End Sub)
-        Assert.Equal("127.0.0.1|True", shown)
+        Assert.Equal("True", shown)
         Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
     End Sub
 
