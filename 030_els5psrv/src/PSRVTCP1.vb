@@ -243,7 +243,7 @@ For lenx = 1 To MaxDevice
     X1 = ""              'IPAddress
     For ix = 1 To 16 - 1
         If PSrvFile.tf2_IPAddr(ix) = 0 Then Exit For         'Ende
-        X1 &= Chr$(PSrvFile.tf2_IPAddr(ix))
+        X1 &= Chr(PSrvFile.tf2_IPAddr(ix))
     Next
     ' This placeholder text is compared again in the display loop to detect a missing security
     ' entry. Both strings must stay identical.
@@ -280,19 +280,19 @@ For lenx = 1 To MaxDevice
     X1 = ""
     For ix = 1 To 16 - 1
         If PSrvFile.tf3_xdesc(ix) = 0 Then Exit For
-        X1 &= Chr$(PSrvFile.tf3_xdesc(ix))
+        X1 &= Chr(PSrvFile.tf3_xdesc(ix))
     Next
     For ix = 1 To 16 - 1
         If PSrvFile.tf4_xdesc(ix) = 0 Then Exit For
-        X1 &= Chr$(PSrvFile.tf4_xdesc(ix))
+        X1 &= Chr(PSrvFile.tf4_xdesc(ix))
     Next
     For ix = 1 To 16 - 1
         If PSrvFile.tf5_xdesc(ix) = 0 Then Exit For
-        X1 &= Chr$(PSrvFile.tf5_xdesc(ix))
+        X1 &= Chr(PSrvFile.tf5_xdesc(ix))
     Next
     For ix = 1 To 16 - 1
         If PSrvFile.tf6_xdesc(ix) = 0 Then Exit For
-        X1 &= Chr$(PSrvFile.tf6_xdesc(ix))
+        X1 &= Chr(PSrvFile.tf6_xdesc(ix))
     Next
     xDevice(lenx).DeviceDesc = X1           'zuweisung devicedesc
 
@@ -378,7 +378,7 @@ For jx = 1 To LineDevices
         ' Short IP texts get an extra tab so the descriptions line up in one column.
         If TextWidth(pservtcpF.txt1, DeviceSNr) < akst2 Then DeviceSNr &= ControlChars.Tab
         DeviceSNr &= ControlChars.Tab
-        DeviceSNr &= Chr$(60) & xDevice(jx).DeviceDesc & Chr$(62)   'chr$(60) = "<" & chr$(62) = ">"
+        DeviceSNr &= Chr(60) & xDevice(jx).DeviceDesc & Chr(62)   'chr$(60) = "<" & chr$(62) = ">"
         ' Devices that are inactive or have no security entry are marked " - <!>" and shown with
         ' style 12 instead of 0.
         If xDevice(jx).AkStatus Then
@@ -528,7 +528,7 @@ Else        'normal
     AppDir = My.Application.Info.DirectoryPath
 End If
 
-ChDrive(AppDir)        'change logik. laufwerk
+If Mid(AppDir, 2, 1) = ":" Then ChDrive(AppDir)        'change logik. laufwerk
 ChDir(AppDir)           'change dir
 
 AppDir = Add_BS(AppDir)         'basis-pfad mit backslash
@@ -557,7 +557,7 @@ Case Else       'gr
 End Select
 
 'LANGUAGE-FILE laden:
-fn = LCase(AppDir & "els5psrv.lg")
+fn = AppDir & "els5psrv.lg"
 ' The lg() texts are not loaded yet, so this message is chosen by the language code.
 If Not FileExists(fn, False) Then        'datei checken
     If StrEqual(X1, "GR") Then

@@ -241,7 +241,7 @@ L2:
         Dim s As String
 
         s = CStr(CInt(DateAndTime.Timer * 1000))
-        Return Strings.Right(s, 3)
+        Return Microsoft.VisualBasic.Right(s, 3)
     End Function
 
     Public Delegate Sub ChangeStatusLvCallback(ByVal ipaddr As String, _
@@ -1068,7 +1068,7 @@ L2:
                      srcTypSNr, USINGX.using2I("Length error (#/#) in received alive packet", pkt_cnt_CmdCode, bufSize - 2), False)
                 Return RetVal
             End If
-            ipAddrHex = IpToString8Hex(IPAddr)
+            ipAddrHex = IpToString4Hex(IPAddr)
             xdata = Mid(recvHexData, 5)
             pkt_cnt_OMA = valH8ILoHi(Mid(xdata, 101, 8))
             bufAnlNrX = Mid(xdata, 125, 8)
@@ -1209,7 +1209,7 @@ L2:
                      srcTypSNr, USINGX.using2I("Length error (#/#) in received event packet", pkt_cnt_CmdCode, bufSize - 2), False)
                 Return RetVal
             End If
-            bufAnlNrX = IpToString8Hex(IPAddr)
+            bufAnlNrX = IpToString4Hex(IPAddr)
             pkt_cnt_OMA = valH8ILoHi(Mid(recvHexData, 5, 8))
 
             pkt_cnt_OSA = valH8ILoHi(Mid(recvHexData, 13, 8))

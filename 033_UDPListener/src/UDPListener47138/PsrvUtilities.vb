@@ -1,7 +1,6 @@
 Imports Microsoft.VisualBasic.Compatibility
 
-Namespace UDPListener47138
-Module PsrvUtilities
+Module PSRV_FCT
     Private Const ModuleName As String = "PSRV_FCT"
     Dim Debugfile As String
 
@@ -67,7 +66,7 @@ TextWidth:
 l_exit:
         Exit Function
 l_error:
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Error in function TextWidth(#)", s) & vbCrLf & Err.Description, vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Error in function TextWidth(#)", s) & vbCrLf & Err.Description, vbExclamation)
         ' Fallback estimate of 7 pixels per char, e.g. "abc" gives 21.
         TextWidth = Len(s) * 7
         Resume l_exit
@@ -172,10 +171,10 @@ l_error:
 
         Select Case mode
             Case 1   'start
-                start = PsrvTcpMain.Get_TickCount()
+                start = PSRVTCP1.Get_TickCount()
                 pauseInterval = msec
             Case 2   'test
-                Actual = PsrvTcpMain.Get_TickCount()
+                Actual = PSRVTCP1.Get_TickCount()
                 ' If the tick count has wrapped since the start, the pause ends at once rather
                 ' than waiting.
                 If start <= Actual Then
@@ -214,7 +213,7 @@ l_error:
         ' Lets pending paint and input events run before the modal box blocks.
         Application.DoEvents()
         If xCaption = "" Then
-            ShowMessageBox = MsgBox(xText, xType, PsrvTcpMain.AppTitle)
+            ShowMessageBox = MsgBox(xText, xType, PSRVTCP1.AppTitle)
         Else
             ShowMessageBox = MsgBox(xText, xType, xCaption)
         End If
@@ -358,7 +357,7 @@ valHexStrB:
 l_exit:
         Exit Function
 l_error:
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valB(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valB(#)", v), vbExclamation)
         Resume l_exit
     End Function
 
@@ -370,7 +369,7 @@ valHexStrB:
 l_exit:
         Exit Function
 l_error:
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valI16(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valI16(#)", v), vbExclamation)
         Resume l_exit
     End Function
     Public Function valI(ByVal v As String) As Integer
@@ -381,7 +380,7 @@ valHexStrB:
 l_exit:
         Exit Function
 l_error:
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valI(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valI(#)", v), vbExclamation)
         Resume l_exit
     End Function
 
@@ -394,7 +393,7 @@ l_exit:
 l_error:
         ' Empty input returns 0 without a message.
         If v = "" Or v = "&H" Then Resume l_exit
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrB(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrB(#)", v), vbExclamation)
         Resume l_exit
     End Function
     Public Function valHexStrI(ByVal v As String) As Integer
@@ -412,7 +411,7 @@ l_exit:
         Exit Function
 l_error:
         If v = "" Or v = "&H" Then Resume l_exit
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrI(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrI(#)", v), vbExclamation)
         Resume l_exit
     End Function
     'les fonctions  date et time
@@ -452,13 +451,13 @@ l_error:
         DateGR = VB6.Support.Format(Now, "dd.MM.yyyy")
     End Function
 
-    Public Function PadNumber(ByVal x As Integer, ByVal stellen As Integer) As String
+    Public Function str0(ByVal x As Integer, ByVal stellen As Integer) As String
         ' Right keeps only the last stellen chars, so (123, 2) gives "23".
-        PadNumber = Right(StringS("0", stellen) & x, stellen)
+        str0 = Right(StringS("0", stellen) & x, stellen)
     End Function
-    Public Function HexPadded(ByVal x As Integer, ByVal stellen As Integer) As String
+    Public Function hex0(ByVal x As Integer, ByVal stellen As Integer) As String
         ' Hex of a negative value has 8 digits, so (-1, 2) gives "FF".
-        HexPadded = Right(StringS("0", stellen) & Hex(x), stellen)
+        hex0 = Right(StringS("0", stellen) & Hex(x), stellen)
     End Function
     Public Function hex0L(ByVal x As Long, ByVal stellen As Integer) As String
         hex0L = Right(StringS("0", stellen) & Hex(x), stellen)
@@ -481,7 +480,7 @@ l_error:
     ''' Writes 4 bytes at idx, low byte first: &amp;H12345678 gives 78 56 34 12.
     ''' </summary>
     Public Sub Insert_Int32LoHi(ByVal value As Integer, ByVal idx As Integer, ByRef Buffer() As Byte)
-        Dim s As String = HexPadded(value, 8)
+        Dim s As String = hex0(value, 8)
         For i As Integer = 7 To 1 Step -2
             Dim ss As String = Mid(s, i, 2)
             Buffer(idx) = Val("&H" & ss)
@@ -500,7 +499,7 @@ l_error:
     ''' reads this same order back.
     ''' </summary>
     Public Sub Insert_DeviceSNr(ByVal DeviceSNr As Integer, ByVal idx As Integer, ByRef Buffer() As Byte)
-        Dim s As String = HexPadded(DeviceSNr, 8)
+        Dim s As String = hex0(DeviceSNr, 8)
         For i As Integer = 1 To 8 Step 2
             Dim ss As String = Mid(s, i, 2)
             Buffer(idx) = valHexStrB(ss)
@@ -510,7 +509,7 @@ l_error:
     Public Function Extract_DeviceSNr(ByVal idx As Integer, ByRef Buffer() As Byte) As Integer
         Dim s As String = ""
         For i As Integer = idx To idx + 3
-            Dim s1 As String = HexPadded(Buffer(i), 2)
+            Dim s1 As String = hex0(Buffer(i), 2)
             s += s1
         Next
         Extract_DeviceSNr = valHexStrI(s)
@@ -603,7 +602,7 @@ l_exit:
         Exit Function
 l_error:
         If v = "" Then Resume l_exit
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valH8ILoHi(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valH8ILoHi(#)", v), vbExclamation)
         Resume l_exit
     End Function
 
@@ -634,7 +633,7 @@ l_exit:
         Exit Function
 l_error:
         If v = "" Then Resume l_exit
-        If PsrvTcpMain.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrL(#)", v), vbExclamation)
+        If PSRVTCP1.DO_DEBUGMODE Then MsgBox(USINGX.using1S("Overflow in function valHexStrL(#)", v), vbExclamation)
         Resume l_exit
     End Function
 
@@ -649,18 +648,18 @@ l_error:
         Dim s As String
         Dim tag As Integer
         If min60 < 60 Then
-            s = PadNumber(min60, 2) & ":" & PadNumber(sek, 2)
+            s = str0(min60, 2) & ":" & str0(sek, 2)
         Else
             If min60 < 24 * 60 Then
                 std = min60 \ 60
                 min60 = min60 Mod 60
-                s = PadNumber(std, 2) & ":" & PadNumber(min60, 2) & ":" & PadNumber(sek, 2)
+                s = str0(std, 2) & ":" & str0(min60, 2) & ":" & str0(sek, 2)
             Else
                 std = min60 \ 60
                 tag = std \ 24
                 std = std Mod 24
                 min60 = min60 Mod 60
-                s = CStr(tag) & "T " & PadNumber(std, 2) & ":" & PadNumber(min60, 2) & ":" & PadNumber(sek, 2)
+                s = CStr(tag) & "T " & str0(std, 2) & ":" & str0(min60, 2) & ":" & str0(sek, 2)
             End If
         End If
         TimeStr60 = s
@@ -689,7 +688,7 @@ l_error:
         Dim sb As New System.Text.StringBuilder
         Dim l As Integer = bData.Length
         For i = 0 To l - 1
-            sb.Append(HexPadded(bData(i), 2))
+            sb.Append(hex0(bData(i), 2))
             If InsertDots Then
                 If i < l - 1 Then sb.Append(".")
             End If
@@ -722,15 +721,15 @@ IpToString4Hex:
         epos = InStr(spos, ip, ".")
         ' Fewer than three dots makes InStr return 0, so the Mid length goes negative and the
         ' error path returns "00000000". An octet above 255 keeps only its last two hex digits.
-        s = HexPadded(Val(Mid(ip, spos, epos - spos)), 2)
+        s = hex0(Val(Mid(ip, spos, epos - spos)), 2)
         spos = epos + 1
         epos = InStr(spos, ip, ".")
-        s += HexPadded(Val(Mid(ip, spos, epos - spos)), 2)
+        s += hex0(Val(Mid(ip, spos, epos - spos)), 2)
         spos = epos + 1
         epos = InStr(spos, ip, ".")
-        s += HexPadded(Val(Mid(ip, spos, epos - spos)), 2)
+        s += hex0(Val(Mid(ip, spos, epos - spos)), 2)
         spos = epos + 1
-        s += HexPadded(Val(Mid(ip, spos)), 2)
+        s += hex0(Val(Mid(ip, spos)), 2)
 l_exit:
         Return s
 l_error:
@@ -738,5 +737,34 @@ l_error:
         Resume l_exit
     End Function
 
+    Public Function AddChr34(ByVal s As String) As String
+        If Left(s, 1) <> """" Then s = """" & s
+        If Len(s) = 1 OrElse Right(s, 1) <> """" Then s &= """"
+        Return s
+    End Function
+
+    Public Function CheckIfDirectoryExists(ByVal d As String) As Boolean
+        Return System.IO.Directory.Exists(d)
+    End Function
+
+    ''' <summary>
+    ''' Seconds since 1970 as "dd.MM.yyyy HH:mm:ss".
+    ''' </summary>
+    Public Function Get_CurrentDateTimeS_1970(ByVal SecondsSince1970 As Long) As String
+        Return VB6.Support.Format(DateAdd(DateInterval.Second, CDbl(SecondsSince1970), #1/1/1970#), "dd.MM.yyyy HH:mm:ss")
+    End Function
+
+    ''' <summary>
+    ''' Shown only in debug mode; otherwise the answer is Cancel.
+    ''' </summary>
+    Public Function MsgBox1(ByVal s As String, ByVal x As MsgBoxStyle, Optional ByVal xCaption As String = "") As MsgBoxResult
+        If Not PSRVTCP1.DO_DEBUGMODE Then Return MsgBoxResult.Cancel
+        Return ShowMessageBox(s, x, xCaption)
+    End Function
+
+    Public Function MsgBoxDbg(ByVal s As String, ByVal x As MsgBoxStyle, Optional ByVal xCaption As String = "") As MsgBoxResult
+        If PSRVTCP1.InitProgramDone Then pservtcpF.AddToText(s, 12)
+        Return MsgBox1(s, x, xCaption)
+    End Function
+
 End Module
-End Namespace
