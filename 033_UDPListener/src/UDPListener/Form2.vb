@@ -22,7 +22,7 @@ Public Class Form2
     Private Function TimerXXX() As String
         ' Last three digits of the milliseconds since midnight: Timer 45296.789 gives 45296789 and
         ' "789". Values under 100 give fewer digits.
-        Return Strings.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
+        Return Microsoft.VisualBasic.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
     End Function
 
     Private Sub AddToRtb(ByVal txt As String, ByVal SelCol As System.Drawing.Color)

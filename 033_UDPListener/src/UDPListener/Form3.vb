@@ -17,7 +17,7 @@ Public Class Form3
     Private ExitDo As Boolean
 
     Private Function TimerXXX() As String
-        Return Strings.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
+        Return Microsoft.VisualBasic.Right(CStr(CInt(DateAndTime.Timer * 1000)), 3)
     End Function
     Private Sub AddToRtb(ByVal txt As String, ByVal SelCol As System.Drawing.Color)
         If rtb1.InvokeRequired Then

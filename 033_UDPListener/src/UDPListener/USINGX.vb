@@ -12,7 +12,7 @@ Module USINGX
     ''' Replaces the first run of # characters in u with p1; u comes back unchanged when it has no
     ''' #. Example: "Error: #" with 12345 gives "Error: 12345".
     ''' </summary>
-    Function using1I(ByVal u As String, ByVal p1 As Integer) As String
+    <System.Runtime.CompilerServices.Extension()> Function using1I(ByVal u As String, ByVal p1 As Integer) As String
         Dim posStart, lenT, LenD, zu, i, j, posd As Integer
         Dim retU, temp As String
 
@@ -154,7 +154,7 @@ Module USINGX
     ''' <summary>
     ''' String form of using2I; Format2 uses it to build "s1 (s2)".
     ''' </summary>
-    Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As String
+    <System.Runtime.CompilerServices.Extension()> Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As String
         Dim posStart, lenT, LenD, zu, i, j, posd As Integer
         Dim retU, temp As String
         Dim preLen, posd11 As Integer
