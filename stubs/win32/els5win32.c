@@ -530,15 +530,23 @@ static int pack(uint8_t *out, int size, const uint8_t *route, int64_t time, int 
 }
 
 /* data length, -1 for a broken packet, -2 when the output is too small; nonce_out gets the nonce */
-static int unpack(uint8_t *out, int size, const uint8_t *pkt, int plen, int nonce, int *timeout, uint8_t *nonce_out)
+static int unpack(uint8_t *out, int size, const uint8_t *pkt, int plen, int nonce, int *timeout, uint8_t *nonce_out,
+                  const uint8_t *route)
 {
-    if (plen < 15 + nonce || (uint16_t)CRC16_DataOnTransponder(pkt, plen) != 0) return -1;
+    if (plen < 15 || (uint16_t)CRC16_DataOnTransponder(pkt, plen) != 0) return -1;
     int len = pkt[12], area = nonce == 24 ? (len + 15) / 16 * 16 : len;
-    if (13 + area + nonce + 2 != plen) return -1;
+    /* packet 4 as the IP devices send it to 030: the data unpadded, then for an encrypted one
+       (routing info byte 43) the nonce and 14 zero bytes, else 2 zero bytes: an event of 30
+       bytes makes 83 or 47 */
+    int enc = route && route[43];
+    if (13 + area + nonce + 2 != plen) {
+        if (nonce != 24 || 13 + len + (enc ? 40 : 4) != plen) return -1;
+        area = len, nonce = enc ? 24 : 0;
+    }
     if (len > size) return -2;
     memcpy(out, pkt + 13, len);
     if (timeout) *timeout = pkt[11];
-    if (nonce_out) memcpy(nonce_out, pkt + 13 + area, 16 < nonce ? 16 : nonce);
+    if (nonce_out && nonce) memcpy(nonce_out, pkt + 13 + area, 16 < nonce ? 16 : nonce);
     return len;
 }
 
@@ -551,8 +559,8 @@ EXPORT int DIALOGS_packPacket4(uint8_t *buf, int size, const uint8_t *route, int
 EXPORT int DIALOGS_unpackPacket4(uint8_t *out, int size, const uint8_t *pkt, int plen, const uint8_t *route,
                                  int64_t now, int *timeout, const uint8_t *self, uint8_t *nonce)
 {
-    (void)route; (void)now; (void)self;
-    return unpack(out, size, pkt, plen, 24, timeout, nonce);
+    (void)now; (void)self;
+    return unpack(out, size, pkt, plen, 24, timeout, nonce, route);
 }
 
 EXPORT int DIALOGS_packPacket3(uint8_t *buf, int size, const uint8_t *route, int64_t time, int cnt, int timeout,
@@ -565,7 +573,7 @@ EXPORT int DIALOGS_unpackPacket3(uint8_t *out, int size, const uint8_t *pkt, int
                                  int64_t now, int cnt, const uint8_t *self)
 {
     (void)route; (void)now; (void)cnt; (void)self;
-    return unpack(out, size, pkt, plen, 12, NULL, NULL);
+    return unpack(out, size, pkt, plen, 12, NULL, NULL, NULL);
 }
 
 /* ---------------------------------------------------------------- service manager: none */
