@@ -151,9 +151,8 @@ Friend Class clientF
         ReadCsvFileX = False
 
 
-        ' Encoding.Default is the system ANSI code page. The header check for "Händler" only
-        ' matches if the file uses that code page.
-        a = System.IO.File.ReadAllLines(f, Encoding.Default)
+        ' The file is ANSI (Windows-1252), so the header check for "Händler" matches.
+        a = System.IO.File.ReadAllLines(f, Encoding.GetEncoding(1252))
 
         ' ReadAllLines gives an empty array for an empty file, so UBound is -1.
         If UBound(a) = -1 Then
@@ -335,7 +334,7 @@ ERROR1:
                 SaveSetting(AppTitle, "xSettings", "LastOpenDir", sPath)
                 ' With RestoreDirectory = False the dialog can change the current directory, so it
                 ' is set back to AppDir0.
-                ChDrive(AppDir0)
+                If Mid(AppDir0, 2, 1) = ":" Then ChDrive(AppDir0) ' a path with a drive letter
                 ChDir(AppDir0)
                 lblCount.Text = ""
                 lv1.Clear(False)
