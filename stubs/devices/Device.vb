@@ -27,9 +27,9 @@ Public Class Device
     Private ReadOnly Eprom(65535) As Byte
     Private ClockOffset As TimeSpan
     Private Dates() As Byte = {0, 0, 0, 0, 0, 0, 0, 0}
-    Private ReadOnly Keys As New List(Of Byte())
+    Public ReadOnly Keys As New List(Of Byte())
     Private Holidays() As Byte = {}
-    Private ReadOnly Zones As New Dictionary(Of Byte, Byte())
+    Public ReadOnly Zones As New Dictionary(Of Byte, Byte())
     Private ReadOnly Events As New List(Of Byte())
     Private Door As Byte = 0
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing

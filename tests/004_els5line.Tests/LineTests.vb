@@ -81,4 +81,47 @@ Public Class LineTests
         Assert.Equal(1, Count("quadalin.Ereignisse", "where DeviceNr=90402"))
     End Sub
 
+    ' els5 queues a time zone (ZE) for one lock and a key whose validity begins (GU, G+) for the
+    ' whole line: the lock with the right gets the zone and the key, the other lock neither, and
+    ' both rows are deleted.
+    <Fact>
+    Public Sub ZoneAndRightsReachTheDevice()
+        Exec("delete from quadalin.OnlineCmd where LfdNr between 90401 and 90499")
+        Exec("delete from quadalin.Zeitzonen where ZeitzonenNr=27")
+        Exec("delete from quadalin.Stamms where StammNr=90401")
+        Exec("delete from quadalin.Device_Rechte where StammNr=90401")
+        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, ZeitenString) values (27, '" & Replace(Space(7), " ", "073017450000000000000000") & "')")
+        Exec("insert into quadalin.Stamms (StammNr, TransponderTyp, TransponderSNr, gesperrt, Gueltig_von, Gueltig_bis) values (90401, '01', '00904103', 0, now() - interval 1 day, now() + interval 1 day)")
+        Exec("insert into quadalin.Device_Rechte (StammNr, DeviceNr, ZeitzonenNr) values (90401, 90401, 27)")
+        Exec("insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Parameter, Datum) values (90402, 9, 'ZE', 90401, 0, 1, '27', now()), (90403, 9, 'GU', 0, 90401, 1, 'G+', now())")
+        For i As Integer = 1 To ActiveDevices
+            Send_Status_Command(xDevice(i))
+        Next
+        Execute_OnlineCmd("90402", "", "ZE", 90401, 0, "27")
+        Execute_OnlineCmd("90403", "", "GU", 0, 90401, "G+")
+        Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr between 90402 and 90403"))
+        ' Monday's first interval 07:30-17:45 as the lock keeps it (3 bytes packed), the others empty.
+        Dim d1 As devices.Device = devices.NetManager.Find(&H11, &H904001), d2 As devices.Device = devices.NetManager.Find(&H11, &H904002)
+        Assert.Equal(New Byte() {&H78, &H78, &HAD, 255, 255, 255}, d1.Zones(27).Take(6).ToArray())
+        Assert.Equal(New Byte() {1, 0, &H90, &H41, 3, 27}, d1.Keys.Last())
+        Assert.False(d2.Zones.ContainsKey(27) OrElse d2.Keys.Count > 0)
+    End Sub
+
+    ' A command for a device that is not polled on this line is deleted and logged as failed: for
+    ' one that stands on the line (an offline type) it is queued in OnlineCmd_Failed, for one that
+    ' no line holds it is only logged.
+    <Fact>
+    Public Sub ACommandForAnUnpolledDeviceIsLoggedAsFailed()
+        Exec("delete from quadalin.OnlineCmd_Failed where DeviceNr in (90403, 90499)")
+        Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, Status) values (90403, '21', '00904003', 'L3', 'Offline 3', 9, 1)")
+        Exec("delete from quadalin.OnlineCmd where LfdNr between 90404 and 90405")
+        Exec("insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Parameter, Datum) values (90404, 9, 'ZE', 90403, 0, 1, '26', now()), (90405, 9, 'ZE', 90499, 0, 1, '26', now())")
+        Execute_OnlineCmd("90404", "", "ZE", 90403, 0, "26")
+        Execute_OnlineCmd("90405", "", "ZE", 90499, 0, "26")
+        Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr between 90404 and 90405"))
+        Assert.Equal(1, Count("quadalin.OnlineCmd_Failed", "where DeviceNr=90403 and Kommando='ZE' and Parameter='26'"))
+        Assert.Equal(0, Count("quadalin.OnlineCmd_Failed", "where DeviceNr=90499"))
+        Assert.Contains(vbTab & "90499 failed", Log())
+    End Sub
+
 End Class
