@@ -37,7 +37,7 @@ Public Class AlarmTests
         Exec("delete from quadalin.Devices where DeviceNr = 93001")
         Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, LeserNr, Beschreibung, LineNr, DX_C4) values (93001, '11', '1', 'Door 93001', 1, '2A')")
         Exec("delete from quadalin.Ereignis_Nummern where EreignisNr = 42")
-        Exec("insert into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_1, Beschreibung_2, EreignisLogNr) values (42, 'Sabotage', 'Tamper alarm', 2)")
+        Exec("insert into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_1, Beschreibung_2, EreignisLogNr, LetzteAenderung_am) values (42, 'Sabotage', 'Tamper alarm', 2, now(*))")
         Exec("delete from quadalin.ZE_Buchungen where ZE_Buchung = 1")
         Exec("insert into quadalin.ZE_Buchungen (ZE_Buchung, Beschreibung) values (1, 'In')")
         View = Global.els5alarm.My.MyProject.Forms.alarmviewF

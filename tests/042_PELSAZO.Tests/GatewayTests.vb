@@ -28,6 +28,9 @@ Public Class GatewayTests
             Ports.Add(Process.Start("socat", "pty,link=/dev/ttyS" & n & ",raw,echo=0 pty,link=/tmp/pelsazo-ttyS" & n & ",raw,echo=0"))
         Next
         Threading.Thread.Sleep(500)
+        ' Xvfb resets when its last client goes, and a gateway that starts meanwhile finds no display:
+        ' this process opens the display once and stays its client.
+        Windows.Forms.Application.DoEvents()
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "PELSAZO.exe") & """") With {.UseShellExecute = False}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Gateway = Process.Start(psi)
@@ -40,7 +43,6 @@ Public Class GatewayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' Xvfb resets when its last client goes: the next gateway starts only after this one is gone.
         If Not Gateway.HasExited Then Gateway.Kill() : Gateway.WaitForExit()
         For Each p As Process In Ports
             If Not p.HasExited Then p.Kill()
