@@ -423,9 +423,9 @@ End Function
     End Function
 Public Function Extract_Pathname(ByVal f As String) As String
 Dim i As Int32
-' "C:\a\b.txt" gives "C:\a". No backslash, or only a leading one, gives "".
+' "C:\a\b.txt" gives "C:\a", "/a/b.txt" gives "/a". No separator, or only a leading one, gives "".
 For i = Len(f) To 1 Step -1
-    If Mid(f, i, 1) = "\" Then
+    If Mid(f, i, 1) = "\" Or Mid(f, i, 1) = "/" Then
         If i > 1 Then
             Extract_Pathname = Mid(f, 1, i - 1)
             Exit Function

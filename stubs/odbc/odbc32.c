@@ -234,6 +234,7 @@ static char *rewrite(const char *sql)
                 if (IS("string")) { puts_(&b, "concat_ws(''"); p = a + 1; if (*skip_ws(p) != ')') puts_(&b, ","); continue; }
                 if (IS("user_name") && *skip_ws(a + 1) == ')') { puts_(&b, "substring_index(user(),'@',1)"); p = skip_ws(a + 1) + 1; continue; }
                 if (IS("db_name") && *skip_ws(a + 1) == ')') { puts_(&b, "database()"); p = skip_ws(a + 1) + 1; continue; }
+                if (IS("db_property") && !strncasecmp(skip_ws(a + 1), "'File'", 6) && *close) { puts_(&b, "concat(@@datadir, database())"); p = close + 1; continue; }   /* the database's file */
                 if (IS("unistr") && *skip_ws(a + 1) == '\'') {      /* UNISTR('\uXXXX..') */
                     const char *s = skip_ws(a + 1) + 1;
                     puts_(&b, "_utf16 X'");
