@@ -705,7 +705,7 @@ Resume done
 End Sub
     Public Function InitSQL() As Boolean
         Dim i As Integer
-        For i = 1 To 1
+        For i = 1 To 3 ' cursors C1 to C3 (C3: time evaluation, picture data)
             cx(i) = USINGX.using1I("C#", i)
         Next
         If Create_HLI2ODBC() Then
@@ -924,12 +924,12 @@ ex_HLI2ODBC:
     Public Const INVALID_LOGIN As Integer = -103
     Public IsActionCommand As Boolean
     Public IsFetchCommand As Boolean
-    Public LastPrepare(1) As String
+    Public LastPrepare(3) As String
     Public Const NO_PERMISSION As Integer = -121
     Public NoPermission As Boolean
     Public QuadalinConnected As Boolean
     Public RowNotFound As Boolean
-    Public cx(1) As String
+    Public cx(3) As String
 
     Public Const DB_DATENOW As String = "date(now(*))"
     Public Const DB_NOW As String = "now(*)"

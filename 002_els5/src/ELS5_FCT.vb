@@ -785,6 +785,8 @@ TBL_BEDIENER = "Bediener" : TBL_BILDDATEN = "Bilddaten" : TBL_LINE = "Lines" : T
 TBL_SPSCONFIG = "SpsConfig" : TBL_SPSZUORDNUNG = "SpsZuordnung" : TBL_GERAETEZUORDNUNG = "Geraetezuordnung"
 TBL_HANDHELD_CMD = "HandheldCmd" : TBL_HANDHELD_STAMM = "HandheldStamm" : TBL_AUFENTHALT = "Aufenthalt"
 TBL_EREIGNIS = "Ereignis" : TBL_EREIGNISINFO = "EreignisInfo"
+' The Excel exports (time evaluation, locking plan) are offered when Excel's automation server starts.
+Try : ExcelAvailable = CreateObject("Excel.Application") IsNot Nothing : Catch : ExcelAvailable = False : End Try
 MainInit = Start_els5db()
 End Function
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32

@@ -87,6 +87,7 @@ Partial Friend Class els5F
     End Sub
 
     Private Sub mZeitausw_Anzeigen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mZeitausw_Anzeigen.Click
+        zeitauswF.Tag = "Key_nothing" ' every person with time bookings
         zeitauswF.Show()
         zeitauswF.Activate()
     End Sub
