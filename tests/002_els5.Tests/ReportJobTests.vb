@@ -51,7 +51,7 @@ Public Class ReportJobTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        Assert.True(els5.ELS5_FCT.MainInit(""))
+        If els5.ELS_5.AppTitle = "" Then Assert.True(els5.ELS5_FCT.MainInit("")) ' once a process, as the program starts
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
         Dim restricted As Boolean
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
