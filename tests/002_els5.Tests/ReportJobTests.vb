@@ -51,7 +51,9 @@ Public Class ReportJobTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        If els5.ELS_5.AppTitle = "" Then Assert.True(els5.ELS5_FCT.MainInit("")) ' once a process, as the program starts
+        ' MainInit runs once a process, as the program starts: LoginTests' start runs it.
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(LoginTests).TypeHandle)
+        Assert.Equal("ELS5", els5.ELS_5.AppTitle)
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
         Dim restricted As Boolean
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
