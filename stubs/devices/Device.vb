@@ -27,9 +27,9 @@ Public Class Device
     Private ReadOnly Eprom(65535) As Byte
     Private ClockOffset As TimeSpan
     Private Dates() As Byte = {0, 0, 0, 0, 0, 0, 0, 0}
-    Private ReadOnly Keys As New List(Of Byte())
+    Public ReadOnly Keys As New List(Of Byte())
     Private Holidays() As Byte = {}
-    Private ReadOnly Zones As New Dictionary(Of Byte, Byte())
+    Public ReadOnly Zones As New Dictionary(Of Byte, Byte())
     Private ReadOnly Events As New List(Of Byte())
     Private Door As Byte = 0
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
@@ -55,7 +55,7 @@ Public Class Device
     End Function
 
     ' A key presented at the device: logged as an event with the device's clock.
-    Public Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
+    Public Overridable Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
         SyncLock Me
             Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
             Dim n As Date = Now + ClockOffset
