@@ -423,9 +423,9 @@ End Function
     End Function
 Public Function Extract_Pathname(ByVal f As String) As String
 Dim i As Int32
-' "C:\a\b.txt" gives "C:\a". No backslash, or only a leading one, gives "".
+' "C:\a\b.txt" gives "C:\a", "/a/b.txt" gives "/a". No separator, or only a leading one, gives "".
 For i = Len(f) To 1 Step -1
-    If Mid(f, i, 1) = "\" Then
+    If Mid(f, i, 1) = "\" Or Mid(f, i, 1) = "/" Then
         If i > 1 Then
             Extract_Pathname = Mid(f, 1, i - 1)
             Exit Function
@@ -785,6 +785,8 @@ TBL_BEDIENER = "Bediener" : TBL_BILDDATEN = "Bilddaten" : TBL_LINE = "Lines" : T
 TBL_SPSCONFIG = "SpsConfig" : TBL_SPSZUORDNUNG = "SpsZuordnung" : TBL_GERAETEZUORDNUNG = "Geraetezuordnung"
 TBL_HANDHELD_CMD = "HandheldCmd" : TBL_HANDHELD_STAMM = "HandheldStamm" : TBL_AUFENTHALT = "Aufenthalt"
 TBL_EREIGNIS = "Ereignis" : TBL_EREIGNISINFO = "EreignisInfo"
+' The Excel exports (time evaluation, locking plan) are offered when Excel's automation server starts.
+Try : ExcelAvailable = CreateObject("Excel.Application") IsNot Nothing : Catch : ExcelAvailable = False : End Try
 MainInit = Start_els5db()
 End Function
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32
