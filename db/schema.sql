@@ -790,8 +790,16 @@ CREATE OR REPLACE VIEW quadalin.vdevice_zuordnung2 AS
   SELECT z.DeviceNr, z.HandheldNr, h.Beschreibung AS ZuoDeviceDesc, h.DeviceTyp AS ZuoDeviceTyp
   FROM quadalin.device_zuordnung z JOIN quadalin.devices h ON h.DeviceNr = z.HandheldNr;
 
+-- Column order as stammF reads select * (its *_IDX constants): 3 and 6 the type texts, 14 Eintrittsdatum,
+-- 21-25 lock, validity, ZE, 26-29 ST_S1/ST_S2/ST_I1/ST_I2, 32-35 ST_T1/ST_T2/ST_C1/ST_C2, 36 Bemerkung,
+-- 37/38 last change, 39 MandantNr; the slots it doesn't read take the other ST_ columns.
 CREATE OR REPLACE VIEW quadalin.vstamms AS
-  SELECT s.*, t.Beschreibung AS ST_Beschreibung, tt.Beschreibung AS TT_Beschreibung
+  SELECT s.StammNr, s.StammTyp, t.Beschreibung AS ST_Beschreibung, s.TransponderTyp, s.TransponderSNr,
+         tt.Beschreibung AS TT_Beschreibung, s.KartenNr, s.Name, s.Vorname, s.Feld1, s.Feld2, s.Feld3,
+         s.ST_C3, s.Eintrittsdatum, s.ST_C4, s.ST_C5, s.ST_C6, s.ST_C7, s.ST_C8, s.ST_S3,
+         s.gesperrt, s.Gueltig_von, s.Gueltig_bis, s.gu_von_aktivieren, s.ZE_Buchung_Ok,
+         s.ST_S1, s.ST_S2, s.ST_I1, s.ST_I2, s.ST_S4, s.ST_S5, s.ST_T1, s.ST_T2, s.ST_C1, s.ST_C2,
+         s.Bemerkung, s.LetzteAenderung_am, s.LetzteAenderung_von, s.MandantNr, s.ExtensionParticipation
   FROM quadalin.stamms s
   LEFT JOIN quadalin.stamm_typen t ON t.StammTyp = s.StammTyp
   LEFT JOIN quadalin.transponder_typen tt ON tt.TransponderTyp = s.TransponderTyp;
