@@ -70,6 +70,7 @@ End Class
 
 Public Class LabelArray
     Inherits BaseControlArray
+    Public Event DoubleClick As EventHandler
     Public Sub New()
     End Sub
     Public Sub New(ByVal Container As IContainer)
@@ -80,6 +81,9 @@ Public Class LabelArray
             Return DirectCast(BaseGetItem(Index), Label)
         End Get
     End Property
+    Protected Overrides Sub HookUpControlEvents(ByVal o As Object)
+        AddHandler DirectCast(o, Label).DoubleClick, Sub(s, e) RaiseEvent DoubleClick(s, e)
+    End Sub
 End Class
 
 Public Class TextBoxArray
@@ -219,6 +223,7 @@ Public Class ListViewArray
     Public Event SelectedIndexChanged As EventHandler
     Public Event DoubleClick As EventHandler
     Public Event KeyDown As KeyEventHandler
+    Public Event Enter As EventHandler
     Public Sub New()
     End Sub
     Public Sub New(ByVal Container As IContainer)
@@ -234,6 +239,7 @@ Public Class ListViewArray
         AddHandler c.SelectedIndexChanged, Sub(s, e) RaiseEvent SelectedIndexChanged(s, e)
         AddHandler c.DoubleClick, Sub(s, e) RaiseEvent DoubleClick(s, e)
         AddHandler c.KeyDown, Sub(s, e) RaiseEvent KeyDown(s, e)
+        AddHandler c.Enter, Sub(s, e) RaiseEvent Enter(s, e)
     End Sub
 End Class
 
