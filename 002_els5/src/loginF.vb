@@ -257,7 +257,7 @@ REIN:
         End If
 
         MousePointer = 11 ' hourglass
-        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, Retricted)
+        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, Retricted) AndAlso Get_ELS_Config() AndAlso Check_User(ELS_5.bediener)
         MousePointer = 0 ' default
         If Connected Then
             txtUsername.Text = ""
@@ -272,6 +272,8 @@ REIN:
         Else
             ' The counter is reset in loginF_Shown. Since xTry > 2 ends the dialog, the third
             ' failed connect closes it.
+            ' A connection that the licence or user check refused is closed for the next try.
+            If UserConnected Then DisconnectUser()
             xTry = xTry + 1
 
             If xTry > 2 Then
