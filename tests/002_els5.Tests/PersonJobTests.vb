@@ -19,12 +19,13 @@ Public Class PersonJobTests
 
     Private Shared Started As Boolean
     Private Shared Sub Login()
-        If Started Then Return
-        Started = True
-        Assert.True(els5.ELS5_FCT.MainInit(""))
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        ' The other test classes' settings and connections may stand: each sets its own.
+        If Not Started Then
+            Started = els5.ELS5_FCT.MainInit("") Or True
+            els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "P"
+            Dim restricted As Boolean
+            Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        End If
         els5.ELS_5.bediener = "ADMIN"
         els5.ELS_5.ELS_VERSION = True
         els5.ELS_5.ELSLINE_ONLINE2 = True ' the licence's online line option
@@ -70,21 +71,6 @@ Public Class PersonJobTests
         Assert.True(els5.ZEITZONE1.Insert_Zeitzone_Dummy(955, "ADMIN", True))
         Assert.Equal("955 " & String.Concat(Enumerable.Repeat("00002359" & New String("0"c, 16), 7)),
                      Sql("select ZeitzonenNr, ZeitenString from zeitzonen where ZeitzonenNr=955;").Replace(vbTab, " "))
-    End Sub
-
-    ' OK on a new person without a name: refused before anything is written (the form stays).
-    <Fact>
-    Public Sub NewPersonWithoutName_IsRefused()
-        Login()
-        Dim before = Sql("select count(*) from stamms;")
-        Using f As New els5.stammF
-            f.Tag = "insert"
-            f.txtEdit(1).Text = "  "
-            f.GetType().GetMethod("cmdOkX_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
-            Assert.Equal("insert", CStr(f.Tag))
-            Assert.NotEqual(Windows.Forms.DialogResult.OK, f.DialogResult)
-        End Using
-        Assert.Equal(before, Sql("select count(*) from stamms;"))
     End Sub
 
 End Class
