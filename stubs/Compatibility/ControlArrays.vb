@@ -223,6 +223,7 @@ Public Class ListViewArray
     Public Event SelectedIndexChanged As EventHandler
     Public Event DoubleClick As EventHandler
     Public Event KeyDown As KeyEventHandler
+    Public Event Enter As EventHandler
     Public Sub New()
     End Sub
     Public Sub New(ByVal Container As IContainer)
@@ -238,6 +239,7 @@ Public Class ListViewArray
         AddHandler c.SelectedIndexChanged, Sub(s, e) RaiseEvent SelectedIndexChanged(s, e)
         AddHandler c.DoubleClick, Sub(s, e) RaiseEvent DoubleClick(s, e)
         AddHandler c.KeyDown, Sub(s, e) RaiseEvent KeyDown(s, e)
+        AddHandler c.Enter, Sub(s, e) RaiseEvent Enter(s, e)
     End Sub
 End Class
 
