@@ -86,13 +86,21 @@ Public Class PsrvTests
         Return d
     End Function
 
+    ' Read shared for writing: a read that denies it makes els5psrv's FileOpen fail (error 75).
+    Private Shared Function EventFile() As Byte()
+        Using f As New IO.FileStream(Dir & "psrv-ev1.dat", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+            Dim b(CInt(f.Length) - 1) As Byte
+            f.Read(b, 0, b.Length)
+            Return b
+        End Using
+    End Function
+
     Private Shared Function PtrIn() As Integer
-        Dim b() As Byte = IO.File.ReadAllBytes(Dir & "psrv-ev1.dat")
-        Return BitConverter.ToInt32(b, 64000 * 32)
+        Return BitConverter.ToInt32(EventFile(), 64000 * 32)
     End Function
 
     Private Shared Function Record(ByVal n As Integer) As Byte()
-        Return IO.File.ReadAllBytes(Dir & "psrv-ev1.dat").Skip((n - 1) * 32).Take(32).ToArray()
+        Return EventFile().Skip((n - 1) * 32).Take(32).ToArray()
     End Function
 
     <Fact>
