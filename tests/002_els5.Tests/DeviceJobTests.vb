@@ -4,6 +4,7 @@ Imports Xunit
 ' The device jobs of els5 as its main window runs them, behind the licence (what a licensed
 ' admin login sets, no licence row), against the device stand-in on 127.0.0.1 (a lock, type 11,
 ' serial 00950001, device 95001 of line 0; numbers 95001-95099 are this file's own).
+<Collection("els5")>
 Public Class DeviceJobTests
 
     Private Shared Port As Integer
@@ -25,8 +26,7 @@ Public Class DeviceJobTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        Assert.True(els5.ELS5_FCT.MainInit(""))
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
+        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "D"
         Dim restricted As Boolean
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
         els5.ELS_5.bediener = "ADMIN"

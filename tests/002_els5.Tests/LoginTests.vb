@@ -5,12 +5,13 @@ Imports System.Windows.Forms
 ' own start (MainInit: els5.ini, els5.lg, database engine) and login connect; the licence row that
 ' Get_ELS_Config reads ships with no database, so the tests begin behind it and set what it sets for
 ' a plain ELS licence with the line option (OPTIONEN &H2).
+<Collection("els5")>
 Public Class LoginTests
 
-    Private Shared ReadOnly Started As Boolean
+    Private ReadOnly Started As Boolean
 
-    Shared Sub New()
-        Started = MainInit("")
+    Public Sub New(start As Els5Start)
+        Started = start.Started
     End Sub
 
     ' Each test connects under its own connection name.

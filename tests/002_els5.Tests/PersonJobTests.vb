@@ -4,6 +4,7 @@ Imports Xunit
 ' The administration jobs through els5's own modules on the database, logged in as admin
 ' (db/setup.sh) behind the licence: the rights a licensed admin login gives are set as the load
 ' would set them. Numbers 955xx are this file's own.
+<Collection("els5")>
 Public Class PersonJobTests
 
     Private Shared Function Sql(text As String) As String
@@ -21,7 +22,7 @@ Public Class PersonJobTests
     Private Shared Sub Login()
         ' The other test classes' settings and connections may stand: each sets its own.
         If Not Started Then
-            Started = els5.ELS5_FCT.MainInit("") Or True
+            Started = True
             els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "P"
             Dim restricted As Boolean
             Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))

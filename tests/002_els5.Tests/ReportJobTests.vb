@@ -9,6 +9,7 @@ Imports Xunit
 ' main window: els5 started and logged in as admin (db/setup.sh), with the rights a licensed admin
 ' login gives (no licence row is made). Dialogs are answered as a user would; message boxes OK/Yes.
 ' Number range of these tests: StammNr and EreignisInfoNr 97401-97402.
+<Collection("els5")>
 Public Class ReportJobTests
 
     Private Shared BackupDir As String = Path.Combine(Path.GetTempPath(), "els5-reportjobs-backup")
@@ -51,8 +52,6 @@ Public Class ReportJobTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        ' MainInit runs once a process, as the program starts: LoginTests' start runs it.
-        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(LoginTests).TypeHandle)
         Assert.Equal("ELS5", els5.ELS_5.AppTitle)
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName()
         Dim restricted As Boolean

@@ -3,6 +3,7 @@ Imports Xunit
 ' The broadcast path of 002's V2/5e radio devices: a device's broadcast comes through the stick
 ' stand-in to STKCom2Dll's receive thread; RFSTICK1 unpacks it with domcom5e, passes over other
 ' device types and hands the address bytes and broadcast data on (as waitbroadcast2F reads them).
+<Collection("els5")>
 Public Class RfStickTests
 
     Private Const CpuId As String = "0102030405060708090A0B0C"

@@ -3,6 +3,7 @@ Imports Xunit
 ' els5 starts its sibling programs by exe name from its own folder, where the build puts them:
 ' Stamm > KomGeh > Start adds komgeh's global atom and starts els5-komgeh.exe, which finds the
 ' atom and deletes it; without the atom it would refuse to start.
+<Collection("els5")>
 Public Class SiblingStartTests
 
     Private Shared Function RunningKomGeh() As Integer()
