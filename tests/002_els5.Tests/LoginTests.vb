@@ -3,8 +3,8 @@ Imports System.Windows.Forms
 
 ' Runs on the MariaDB of db/setup.sh with its first user (README: ADMIN / els5admin). The program's
 ' own start (MainInit: els5.ini, els5.lg, database engine) and login connect; the licence row that
-' Get_ELS_Config reads ships with no database, so the tests begin behind it and set what it sets for
-' a plain ELS licence with the line option (OPTIONEN &H2).
+' Get_ELS_Config reads ships with no database, so the tests begin behind it: the shared start
+' (Els5Start) sets what it sets for a plain ELS licence with the line option (OPTIONEN &H2).
 <Collection("els5")>
 Public Class LoginTests
 
@@ -53,8 +53,6 @@ Public Class LoginTests
         Dim refused As Boolean
         Assert.True(Login("els5admin", refused))
         Assert.False(refused)
-        OPTIONEN = &H2 : ELSLINE_ONLINE2 = True : ELS_VERSION = True : XXX_ELS_DEVICES = True
-        XXX_TRANSPONDER = True : XXX_GRUPPEN = True : XXX_FEIERTAGE = True : MAX_LESER = 25
         Assert.True(Check_User("ADMIN"))
         Assert.True(UserIsDBA)
         Dim f As els5F = Global.els5.My.MyProject.Forms.els5F
