@@ -1661,7 +1661,7 @@ L0:
         If Not CheckConnect2(xErr) Then Exit Function
         If Not AccessCheck(2, 1, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
-        xwhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         DeviceIpParameter = "TCP_HostAdresse" + vbTab + _
                             "LineNr" + vbTab + _
                             "DX_I1" + vbTab + "DX_I2" + vbTab + _
@@ -1804,7 +1804,7 @@ L0:
                 OtherErrorCode = 110 : xErr = FunctionResult.app_OtherError : Exit Function
         End Select
 
-        xwhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         j = "TCP_HostAdresse" + vbTab + _
             "TCP_HostPort" + vbTab + _
             "LineNr" + vbTab + _
@@ -2473,7 +2473,7 @@ L0:
         If Not AccessCheck(2, 4, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
 
-        xwhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         dpsstr = "DeviceSerienNr" + vbTab + "TCP_HostAdresse" + vbTab + "LineNr" + vbTab + "DX_S0" + vbTab + "DX_I1" + vbTab + "DX_I2" + vbTab + "DX_C1" + vbTab + "DX_C3" + vbTab + "Status"
         If Not app_Get_Field("quadalin.Devices", dpsstr, xwhere, "", False, dpsstr, xErr) Then
             Exit Function
@@ -2550,7 +2550,7 @@ L0:
         If Not CheckActiveForm(xErr) Then Exit Function
         If Not AccessCheck(2, 4, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
-        xwhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         dpsstr = "DeviceSerienNr" + vbTab + _
                  "TCP_HostAdresse" + vbTab + _
                  "LineNr" + vbTab + _
@@ -2710,7 +2710,7 @@ L0:
         If Not CheckConnect2(xErr) Then Exit Function
         If Not AccessCheck(2, 1, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
-        xwhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         Para = "Datum" + vbTab + "Status" + vbTab + "Version"
         If app_Get_Field("quadalin.OnlineStat", Para, xwhere, "", False, Para, xErr) Then
             Para2 = Split(Para, vbTab)

@@ -379,20 +379,5 @@ Partial Module DEVICE1
             Get_AdditionalReader = True
         End If
     End Function
-    Public Function Get_DeviceOtherData(ByVal DeviceNr As Integer, ByVal LeserIdx As Integer, ByVal xfield As String, ByRef xdata As String, Optional ByVal DefaultValue As String = "") As Boolean
-        Dim hBez, whe As String
-        hBez = "quadalin.Device_OtherData"
-        whe = WhereDeviceNr(DeviceNr) & " and LeserIdx=" & CStr((LeserIdx))
-        Dim selectOK As Boolean
-        xdata = Get_Field(hBez, xfield, whe, selectOK, False)
-        If selectOK = False Then
-            ' An empty field is replaced by DefaultValue. On a failed read the function returns
-            ' False, and xdata keeps whatever Get_Field gave back.
-            If xdata = "" Then
-                xdata = DefaultValue
-            End If
-            Get_DeviceOtherData = True
-        End If
-    End Function
 
 End Module

@@ -246,7 +246,7 @@ Partial Module DEVICE1
         Const xtable As String = "quadalin.Devices"
         Dim xset1 As String
         Dim xstmt As String
-        Dim xwhere As String = DEVICE2.WhereDeviceNr(DeviceNr)
+        Dim xwhere As String = DATABASE.WhereDeviceNr(DeviceNr)
 
 
         If xset = "null" Then

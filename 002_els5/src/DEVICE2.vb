@@ -137,11 +137,6 @@ Module DEVICE2
         RenameIfRFOrITTNM = txt
     End Function
 
-    Function WhereDeviceNr(ByVal DeviceNr As Integer) As String
-        'e.g. "where DeviceNr=4"
-        WhereDeviceNr = "where DeviceNr=" & DeviceNr
-    End Function
-
     ''' <summary>
     ''' These checks read DX_S3 through GetDxVersion. A database error gives False, and a version at
     ''' or above the number in the name gives True.

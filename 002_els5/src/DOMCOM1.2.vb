@@ -35,7 +35,7 @@ Partial Module DOMCOM1
         If DeviceTyp = "42" Then
             tmp_DeviceNr = DEVICE1.Get_DeviceNr(DeviceTyp, DeviceSNr, not_avail)
             If not_avail Then Err.Raise(10000, , "Database error")
-            If DEVICE1.Get_DeviceOtherData(tmp_DeviceNr, 300, "DeviceTyp", DeviceTyp2, "") = False Then Err.Raise(10000, , "Database error")
+            If DATABASE.Get_DeviceOtherData(tmp_DeviceNr, 300, "DeviceTyp", DeviceTyp2, "") = False Then Err.Raise(10000, , "Database error")
         Else
             DeviceTyp2 = DeviceTyp
         End If

@@ -116,7 +116,7 @@ Partial Friend Class els5F
                                     ' the TW/ENiQ check.
                                     Dim DevTyp As String = stat1
                                     If stat1 = "42" Then
-                                        DEVICE1.Get_DeviceOtherData(ListIndex, 300, "DeviceTyp", DevTyp, stat1)
+                                        DATABASE.Get_DeviceOtherData(ListIndex, 300, "DeviceTyp", DevTyp, stat1)
                                     End If
                                     If Not CheckOff Then
                                         If MIFARE1.IsElsTWDevice(DevTyp, False) OrElse MIFARE1.IsENiQDevice(DevTyp, False) Then

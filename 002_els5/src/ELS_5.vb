@@ -535,7 +535,7 @@ End Function
     Public Function Check_User(ByVal uid As String) As Boolean
         Dim s(,) As String, recfound As Int32, i As Int32, nv As Int32
         ReDim s(1, 2)
-        UserIsDBA = Get_User_DBAauth(uid, False)
+        UserIsDBA = USER1.Get_User_DBAauth(uid, False)
         If Not ReadXRowsXFields("quadalin.VUsers", "Zugriffsrechte,MandantNr", using1S("where user_name='#'", Replace(uid, "'", "''")), _
                                 "", 2, 1, s, 100, recfound) Then Exit Function
         For i = 1 To USER1.MAX_ZUGRIFFSRECHTE

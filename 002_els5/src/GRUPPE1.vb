@@ -1965,7 +1965,7 @@ ErrorExit:
                 Dim dxS4 As Int32
                 DeviceNr = valI(ColDat(rp, 2), False)
                 dxS4 = Get_Result("quadalin.Devices", "DX_S4", _
-                                  DEVICE2.WhereDeviceNr(DeviceNr), DbError)
+                                  DATABASE.WhereDeviceNr(DeviceNr), DbError)
                 If DbError Then GoTo ErrorExit
                 If dxS4 > 0 Then
                     Dim GroupIdOk As Boolean

@@ -182,7 +182,7 @@ Module LINE1
         If DbError Or DeviceNr = 0 Then Exit Function
         '-----------
         FeldList = "DX_S0"
-        sql = DEVICE2.WhereDeviceNr(DeviceNr)
+        sql = DATABASE.WhereDeviceNr(DeviceNr)
         IPItemData = Get_Result("quadalin.Devices", FeldList, sql, DbError)
         If DbError Then Exit Function
         CheckForDoubleIPAddress = True

@@ -89,7 +89,7 @@ Module ONLINE
                 Dim uTyp As String = ""
                 ' Type 42 is decided by the sub-type stored in slot 300. If the lookup fails, the
                 ' result is False.
-                If Not DEVICE1.Get_DeviceOtherData(DeviceNr, 300, _
+                If Not DATABASE.Get_DeviceOtherData(DeviceNr, 300, _
                                               "DeviceTyp", uTyp, "") Then Exit Function
                 Select Case uTyp
                     Case "22", "26", "36", "47", "48", "28", "29", "4B", "4F"
@@ -118,7 +118,7 @@ Module ONLINE
             Case "42"
                 'Systemkartenleser:
                 Dim uTyp As String = ""
-                If Not DEVICE1.Get_DeviceOtherData(DeviceNr, 300, _
+                If Not DATABASE.Get_DeviceOtherData(DeviceNr, 300, _
                                               "DeviceTyp", uTyp, "") Then Exit Function
                 Select Case uTyp
                     Case "22", "26", "47", "48", "28", "29", "4B", "4F"

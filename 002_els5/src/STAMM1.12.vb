@@ -27,7 +27,7 @@ Partial Module STAMM1
         found = 0
 
         SFields = "count(*)"
-        SWhere = DEVICE2.WhereDeviceNr(DeviceNr)
+        SWhere = DATABASE.WhereDeviceNr(DeviceNr)
 
         ' Counting all rights of the device gives the row budget. With a StammNr only that one
         ' person is read, so one row is enough.
@@ -50,7 +50,7 @@ Partial Module STAMM1
 
             ' If the type "42" lookup fails, the function ends and returns False with found still
             ' 0.
-            If DEVICE1.Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", iGeraetetyp2, "") Then
+            If DATABASE.Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", iGeraetetyp2, "") Then
                 GoTo no_sondercode
             Else : GoTo nextprevious
             End If

@@ -38,7 +38,7 @@ Partial Module STAMM1
         ' fails, the function returns False with DbError still clear, and the caller treats this
         ' as a transponder refusal.
         If TrspTyp2 = "42" Then
-            If Not DEVICE1.Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DeviceTyp2, "") Then Exit Function
+            If Not DATABASE.Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DeviceTyp2, "") Then Exit Function
         Else
             DeviceTyp2 = TrspTyp2
         End If

@@ -809,7 +809,7 @@ StatusExit:
 				dallevex.LabelNr = LabelNr2
 				
 				DXI3 = CStr(Build_LabelNrI())
-				DeviceNr = DEVICE2.WhereDeviceNr(device.DeviceNr)
+				DeviceNr = DATABASE.WhereDeviceNr(device.DeviceNr)
 				str = Get_Field("quadalin.Devices", "DX_I3", DeviceNr, DbError, False)
 				If Not DbError Then
 					If DXI3 = str OrElse UpdateX_DeviceFeldX(device.DeviceNr, "DX_I3", DXI3, True) Then

@@ -173,7 +173,7 @@ Partial Friend Class conf_ipmfF
 
             ' SET LABELNR AT DEVICETABLE
             Dim nrI3 As String = Build_LabelNrI()
-            Dim devnr As String = DEVICE2.WhereDeviceNr(device.DeviceNr)
+            Dim devnr As String = DATABASE.WhereDeviceNr(device.DeviceNr)
             Dim notf As Boolean
             Dim exist_nrI3 As String = ELS5.ELS_5.Get_Field("domtronic.Devices", "DX_I3", devnr, notf, False)
             ' If the device row is not found, the function returns False before anything is

@@ -55,7 +55,7 @@ Friend Class conf_rfnmF
     Private Function CheckForVDX(ByVal sDeviceNr As String, ByVal lvTypSNr As String) As String
         If VB.Mid$(lvTypSNr, 1, 2) = "42" Then
             Dim DeviceTyp As String = ""
-            If Not DEVICE1.Get_DeviceOtherData(ELS5_FCT.valI(sDeviceNr, False), 300, "DeviceTyp", DeviceTyp, "") Then Return ""
+            If Not DATABASE.Get_DeviceOtherData(ELS5_FCT.valI(sDeviceNr, False), 300, "DeviceTyp", DeviceTyp, "") Then Return ""
             Mid$(lvTypSNr, 1, 2) = DeviceTyp
         End If
         Return lvTypSNr

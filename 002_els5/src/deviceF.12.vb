@@ -150,7 +150,7 @@ Partial Friend Class deviceF
         ' both kinds.
         If _DeviceTyp = "42" Then ' Virtual Device
             _DeviceTyp2 = ""
-            If Not DEVICE1.Get_DeviceOtherData(ELS_5.device.DeviceNr, 300, "DeviceTyp", _DeviceTyp2, "") Then
+            If Not DATABASE.Get_DeviceOtherData(ELS_5.device.DeviceNr, 300, "DeviceTyp", _DeviceTyp2, "") Then
                 GoTo update_unload_exit
             End If
             If _DeviceTyp2 = "" Then _DeviceTyp2 = _DeviceTyp

@@ -80,7 +80,7 @@ Partial Friend Class deviceF
         IsTW = MIFARE1.IsElsTWDevice(ELS_5.device.DeviceTyp2.Value, True)
 
         Nr = "DX_S5"
-        s = DEVICE2.WhereDeviceNr(ELS_5.device.DeviceNr)
+        s = DATABASE.WhereDeviceNr(ELS_5.device.DeviceNr)
         Num = ELS_5.Get_Field("quadalin.Devices", Nr, s, info, False)
 
         ' On a read error the list stays visible but empty.

@@ -334,7 +334,7 @@ ErrHandler:
         ' For type "42" the type code used for the icon and flags is read from other data 300.
         ' ProMS later adds it to the type description.
         If xdev.DeviceTyp.Value = "42" Then
-            If Not DEVICE1.Get_DeviceOtherData(xdev.DeviceNr, 300, "DeviceTyp", uMNR, "") Then GoTo ErrExit
+            If Not DATABASE.Get_DeviceOtherData(xdev.DeviceNr, 300, "DeviceTyp", uMNR, "") Then GoTo ErrExit
             ProMS = True
         Else
             uMNR = xdev.DeviceTyp.Value

@@ -102,7 +102,7 @@ Friend Class conf_le2F
         tbl = "quadalin.Device_OtherData"
 
         SqlT = "Beschreibung,KBez20,ZE_Buchung"
-        SqlS = DEVICE2.WhereDeviceNr(DeviceNr)
+        SqlS = DATABASE.WhereDeviceNr(DeviceNr)
         SqlS = SqlS & " and DeviceTyp=" & AddHk("43")
         ' Type 43 and LeserIdx=1 must match the WHERE clause of the update and the values written
         ' by the insert, or a saved row is not found again.

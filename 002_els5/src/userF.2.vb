@@ -326,7 +326,7 @@ Schluss:
         End If
 
         tb(1).Text = ar(2)
-        EditedUserIsDBA = Get_User_DBAauth(ar(2), True)
+        EditedUserIsDBA = USER1.Get_User_DBAauth(ar(2), True)
         ' Compared as text, so only the exact string "0" counts.
         EditedUserIsMndt0 = (ar(7) = "0")
 

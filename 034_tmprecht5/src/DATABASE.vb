@@ -37,9 +37,10 @@ Module DATABASE
     '               MS SQL/FB SQL Code :            '
     Public Const SQL_SUCCESS_WITH_INFO As Integer = 1
     ''''''''''''''''''''''''''''''''''''''''
-    Public LastPrepare(1) As String '
-    Private cx(1) As String
+    Public LastPrepare(3) As String '
+    Private cx(3) As String
     Public LastSqlError As Integer  ' zur auswertung in folgenden funktionen falls der returncode nur 1 ist
+    Public LastFetchError As Integer ' return code of the last FETCH
     Public QuadalinConnected As Boolean '                      !!! initV2.ConnectAsQuadalin !!!
     Public UserConnected As Boolean '      bei USE_MSSQL = true muss zuerst changeDomToUser im initV2 durchgeführt werden
     Public SQLSERVER As Boolean
@@ -53,7 +54,7 @@ Module DATABASE
     Private IsFetchCommand As Boolean
     Private IsActionCommand As Boolean
     Private NoPermission As Boolean
-    Private StartDatabase As Boolean
+    Public StartDatabase As Boolean
     Public Function Get_FieldList(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
     ByRef DbError As Boolean, Optional ByVal IgnoreValueTruncated As Boolean = False) As String
 
@@ -176,7 +177,7 @@ ex_HLI2ODBC:
     End Function
     Public Function InitSQL() As Boolean
         Dim i As Integer
-        For i = 1 To 1
+        For i = 1 To 3 ' cursors C1 to C3
             cx(i) = USINGX.using1I("C#", i)
         Next
         If Create_HLI2ODBC() Then
@@ -184,11 +185,11 @@ ex_HLI2ODBC:
             InitSQL = True
         End If
     End Function
-    Public Function CheckSql(ByVal s1 As String) As String
+    Public Function CheckSql(ByVal s1 As String, Optional ByVal DoTrim As Boolean = True) As String
         ' kontrolliert auf sql-übergabeparameter
         Dim c As String
         Dim s As String, i As Integer
-        s = Trim(s1)
+        If DoTrim Then s = Trim(s1) Else s = s1
         For i = 1 To Len(s) ' Paramerter-Text auswerten
             c = Mid(s, i, 1)
             If c = "'" Then
@@ -510,6 +511,7 @@ ex_HLI2ODBC:
         Ok = SendWsqlExec(cmd, ret, IgnoreRet, IgnoreRetDone)
         IsFetchCommand = False
         If Ok Then
+            LastFetchError = ret
             If ret <> 0 Then
                 If ret = IGNORE_ROWNOTFOUND Then
                     RowNotFound = True
@@ -581,7 +583,7 @@ ex_HLI2ODBC:
             Remove0 = RTrim(cstring)
         End If
     End Function
-    Public Function Write_Journal(ByVal SqlWhat1 As String, ByVal jTable As String, ByVal jTypeCheck As String, ByVal journal As String, ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Public Function Write_Journal(ByVal SqlWhat1 As String, ByVal jTable As String, ByVal jTypeCheck As String, ByVal journal As String, Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim s As String, t As String
         Dim xtable As String
         Dim cmd As String
@@ -598,7 +600,7 @@ ex_HLI2ODBC:
             Case "U" : s = CheckSql(lg(104))
             Case Else : Exit Function
         End Select
-        If jTable = STDX.TBL_LESER Then
+        If jTable = TBL_LESER Then
             Select Case jTypeCheck
                 Case "11", "12", "13", "15", "16", "18", "22", "26", "2E", "2F", _
                     "32", "34", "36", "3C", "3E", "3F", "42", "47", "48", "28", _
@@ -608,7 +610,7 @@ ex_HLI2ODBC:
                     If t = "" Then t = jTable
                 Case Else : t = jTable
             End Select
-        ElseIf jTable = STDX.TBL_ZUTRITTSRECHT Then
+        ElseIf jTable = TBL_ZUTRITTSRECHT Then
             t = lg(85) ' zutrittsrecht_virtual
         Else
             t = jTable
@@ -628,7 +630,7 @@ ex_HLI2ODBC:
     Public Function SQL_ExecInsertStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim jTable As String
         Dim ret As Integer
         Dim Ok As Boolean
@@ -661,7 +663,7 @@ ex_HLI2ODBC:
     Public Function SQL_ExecUpdateStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim jTable As String, E As Integer, C As Integer, p As Integer
         Dim s1 As String, s2 As String, s3 As String
         Dim ret As Integer, er As Boolean
@@ -719,7 +721,7 @@ ex_HLI2ODBC:
     Public Function SQL_ExecDeleteStatement(ByVal jTableX As String, ByVal jTypeCheck As String, _
     ByVal journal As String, ByVal xsql As String, _
     ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, _
-    ByVal uid As String, ByVal MandantNr As Integer, ByVal DoCommit As Boolean) As Boolean
+    Optional ByVal uid As String = "", Optional ByVal MandantNr As Integer = -1, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim ret As Integer, er As Boolean
         Dim Ok As Boolean
         If USE_MSSQL Or USE_FBSQL Then xsql = Check_SQLSyntax(xsql)
@@ -768,7 +770,7 @@ ex_HLI2ODBC:
         End If
     End Function
     Public Function SQL_ExecSqlStatement(ByVal xsql As String, _
-    ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, ByVal DoCommit As Boolean) As Boolean
+    ByVal IgnoreRet As Integer, ByRef IgnoreRetDone As Boolean, Optional ByVal DoCommit As Boolean = True) As Boolean
         Dim ret As Integer
         Dim Ok As Boolean
         IsActionCommand = True
@@ -793,13 +795,14 @@ ex_HLI2ODBC:
         WhereDeviceNr = "where DeviceNr=" & DeviceNr
     End Function
     Public Function Get_DeviceOtherData(ByVal DeviceNr As Integer, _
-    ByVal LeserIdx As Integer, ByVal xfield As String, ByRef xdata As String) As Boolean
+    ByVal LeserIdx As Integer, ByVal xfield As String, ByRef xdata As String, Optional ByVal DefaultValue As String = "") As Boolean
         ' für SQL-Db nötig für dom-server
         ' sqlstart.vb
         Dim xtable As String, xVerzeichnis As String, dbErr As Boolean
         xtable = "quadalin.Device_OtherData"
         xVerzeichnis = WhereDeviceNr(DeviceNr) & " and LeserIdx=" & LeserIdx
         xdata = Get_Field(xtable, xfield, xVerzeichnis, dbErr)
+        If dbErr = False And xdata = "" Then xdata = DefaultValue
         If dbErr = False Then Get_DeviceOtherData = True
     End Function
 
