@@ -5,7 +5,7 @@
 ' USB object the caller hands in; the reply (cmd | LEN | status | data) is unpacked the same way.
 ' The routing info handed to the packet functions holds the RTI_* settings and the shared key.
 ' Keys are agreed by X25519 (32-byte keys as 64 hex digits) from BouncyCastle, as Mono has no
-' managed ECDiffieHellman. A device side unpacks a request with Unpack_PacketData and builds its
+' managed ECDiffieHellman; with RTI_Crypto the packet's data is encrypted with the agreed key. A device side unpacks a request with Unpack_PacketData and builds its
 ' reply with Pack_PacketData.
 Option Strict Off
 Option Explicit On
@@ -243,13 +243,17 @@ Public Class domcom
         Dim routing() As Byte = Build_RoutingInfo(DeviceTyp, DeviceSNr)
         Dim self() As Byte = TypSNr(SourceTyp, SourceSNr)
         Dim pktType As Byte = If(RTI_Crypto <> 0, CByte(5), CByte(0))
-        Dim n As Integer = DIALOGS_packPacket4(buf(0), buf.Length, routing(0), UtcSeconds(), cnt, 0, CByte(Math.Min(timeout \ 100, 255)), pktType, pkt(0), pkt.Length, self(0))
+        Dim t As Long = UtcSeconds()
+        If RTI_Crypto <> 0 Then Crypt(pkt, pkt.Length, BitConverter.GetBytes(t).Concat(BitConverter.GetBytes(cnt)).Concat(New Byte(3) {}).ToArray())
+        Dim n As Integer = DIALOGS_packPacket4(buf(0), buf.Length, routing(0), t, cnt, 0, CByte(Math.Min(timeout \ 100, 255)), pktType, pkt(0), pkt.Length, self(0))
         If n <= 0 Then Return ""
         Return BytesToString(buf, n)
     End Function
 
     ''' <summary>
     ''' Unpacks a packet into cmd | LEN | data...; the count of bytes, negative when it is broken.
+    ''' An encrypted packet (packet type bit 0) is decrypted with RTI_SharedKey32; -4 when its
+    ''' LEN does not fit then (another key).
     ''' </summary>
     Private Function UnpackPacket(ByVal DeviceTyp As Byte, ByVal DeviceSNr As Integer, ByVal inbuf() As Byte, ByRef outbuf() As Byte) As Integer
         Dim routing() As Byte = Build_RoutingInfo(DeviceTyp, DeviceSNr)
@@ -258,8 +262,36 @@ Public Class domcom
         Dim tmo As Integer
         ReDim outbuf(255)
         If inbuf.Length = 0 Then Return -1
-        Return DIALOGS_unpackPacket4(outbuf(0), outbuf.Length, inbuf(0), inbuf.Length, routing(0), UtcSeconds(), tmo, self(0), nonce(0))
+        Dim n As Integer = DIALOGS_unpackPacket4(outbuf(0), outbuf.Length, inbuf(0), inbuf.Length, routing(0), UtcSeconds(), tmo, self(0), nonce(0))
+        If n > 0 AndAlso (inbuf(10) And 1) = 1 Then
+            Crypt(outbuf, n, nonce)
+            If n - outbuf(1) < 2 OrElse n - outbuf(1) > 3 Then Return -4
+        End If
+        Return n
     End Function
+
+    ''' <summary>
+    ''' RTI_Crypto's encryption of cmd | LEN | data with the shared key: AES in counter mode, the
+    ''' counter block the packet's nonce (time, counter, subcounter, low byte first) with the
+    ''' block number in its last byte. Its own inverse.
+    ''' </summary>
+    Private Sub Crypt(ByVal b() As Byte, ByVal n As Integer, ByVal nonce() As Byte)
+        Using c As Aes = Aes.Create()
+            c.Mode = CipherMode.ECB
+            c.Padding = PaddingMode.None
+            c.Key = HexToBytes(RTI_SharedKey32, 32)
+            Dim enc As ICryptoTransform = c.CreateEncryptor()
+            Dim ctr(15) As Byte, ks(15) As Byte
+            For i As Integer = 0 To n - 1
+                If i Mod 16 = 0 Then
+                    Array.Copy(nonce, ctr, 16)
+                    ctr(15) = ctr(15) Xor CByte((i \ 16) And 255)
+                    enc.TransformBlock(ctr, 0, 16, ks, 0)
+                End If
+                b(i) = b(i) Xor ks(i Mod 16)
+            Next
+        End Using
+    End Sub
 
     ''' <summary>
     ''' Unpacks pktData (hex) from DeviceTyp/DeviceSNr; only in DLL_Mode 1. bStat &amp;H80 means the

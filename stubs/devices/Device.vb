@@ -140,7 +140,7 @@ Public Class Device
     End Function
 
     ' The device's own work for one command; returns the data of its answer.
-    Private Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
+    Friend Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
         Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
         Dim n As Date = Now + ClockOffset
         Select Case Chr(cmd)

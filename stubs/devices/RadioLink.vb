@@ -6,6 +6,7 @@
 ' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
 ' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
 ' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard.
+' DIALOGS packets that domcom5e sends over UDP to a device here are answered by Dialogs.vb.
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -21,7 +22,10 @@ Public Module RadioLink
         Dim th As New Thread(Sub()
                                  Do
                                      Dim from As New IPEndPoint(IPAddress.Any, 0)
-                                     Dim a() As Byte = Answer(u.Receive(from), devs)
+                                     Dim q() As Byte = u.Receive(from)
+                                     Dim a() As Byte = Dialogs.Answer(q, devs)
+                                     If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
+                                     a = Answer(q, devs)
                                      Stick = from
                                      If a IsNot Nothing Then
                                          u.Send({2, &H10, 1}, 3, from)

@@ -9,53 +9,9 @@ Public Class RtiTests
     Private Const DevSNr As Integer = &H1234
     Private Const PcSNr As Integer = &H11
 
-    ' The test's device: a UDP reader that unpacks each request with the library's device side,
-    ' answers the alive request (B2*) with its public key at byte 17 of the broadcast data, agrees
-    ' the shared key from a public key it is sent (cmd &H4B) and echoes any other data.
-    Private Class Device
-        Public ReadOnly Lib5 As New domcom5e.domcom
-        Public ReadOnly Udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-        Public ReadOnly PrivateKey As String = Guid.NewGuid().ToString("N") & Guid.NewGuid().ToString("N")
-        Public SharedKey As String = ""
-        Public Broken As Boolean
-
-        Public Sub New()
-            Lib5.Set_SourceDevice(DevTyp, DevSNr)
-            Lib5.DLL_Mode = 1
-            Dim t As New Thread(AddressOf Serve)
-            t.IsBackground = True
-            t.Start()
-        End Sub
-
-        Public ReadOnly Property Port As Integer
-            Get
-                Return CType(Udp.Client.LocalEndPoint, IPEndPoint).Port
-            End Get
-        End Property
-
-        Private Sub Serve()
-            Do
-                Dim peer As New IPEndPoint(IPAddress.Any, 0)
-                Dim req() As Byte = Udp.Receive(peer)
-                Dim bCmd As Byte, bStat As Byte = &H80, data As String = ""
-                If Lib5.Unpack_PacketData(1, PcSNr, BitConverter.ToString(req).Replace("-", ""), bCmd, bStat, data) <> 0 Then Continue Do
-                Select Case bCmd
-                    Case &H62
-                        data = New String("0"c, 34) & Lib5.Create_PublicFromPrivateKey(PrivateKey)
-                    Case &H4B
-                        SharedKey = Lib5.Create_SharedFromPublicAndPrivateKey(data, PrivateKey)
-                        data = ""
-                End Select
-                Dim reply As String = Lib5.Pack_PacketData(1, PcSNr, bCmd, 0, data)
-                Dim b(reply.Length \ 2 - 1) As Byte
-                For i As Integer = 0 To b.Length - 1
-                    b(i) = Convert.ToByte(reply.Substring(2 * i, 2), 16)
-                Next
-                If Broken Then b(b.Length - 1) = b(b.Length - 1) Xor &HFF
-                Udp.Send(b, b.Length, peer)
-            Loop
-        End Sub
-    End Class
+    ' The device stand-in (stubs/devices) with a UDP reader 26/00001234; its answers are packed by
+    ' domcom5e's device side.
+    Private Shared ReadOnly Port As Integer = devices.NetManager.Start({"0", "26:00001234"})
 
     Private Shared Function PcSide(ByVal port As Integer) As domcom5e.domcom
         Dim sock As New sylevio.xsock
@@ -68,43 +24,42 @@ Public Class RtiTests
         Return d
     End Function
 
-    ' The job of 004's Get_AliveRequest and Set_CryptedService: alive request, keys agreed on
-    ' both sides, then a crypted packet sent and its reply unpacked.
+    ' The jobs of 002's Write_RoutingInfo (K2*: the PC's public key to the device) and 004's
+    ' Get_AliveRequest and Set_CryptedService: the alive reply carries the device's public key, both
+    ' sides agree the shared key, and an encrypted write and read of the device's memory is answered
+    ' with what was written.
     <Fact>
     Public Sub RtiExchange_AgreesKeysAndUnpacksTheReply()
-        Dim dev As New Device
-        Dim d As domcom5e.domcom = PcSide(dev.Port)
+        Dim d As domcom5e.domcom = PcSide(Port)
         Dim received As New List(Of String)
         AddHandler d.ReceivedData, Sub(s As String) received.Add(s)
         Dim ret As String = ""
+        Dim pcPriv As String = New String("7"c, 64)
+        d.Set_DataAddr(93, -1)
+        d.Set_DataHexBuf("FE0100000011" & d.Create_PublicFromPrivateKey(pcPriv) & New String("0"c, 110))
+        Assert.Equal(0, d.Send_Command(DevTyp, DevSNr, &H6B, "K2*", 2000, False, True, False, False, ret))
 
         d.Set_DataAddr(18, -1)
         d.Set_DataHexBuf("0326" & "00001234" & New String("0"c, 24))
         Assert.Equal(domcom5e.domcom.rcOK, d.Send_Command(DevTyp, DevSNr, &H62, "B2*", 2000, False, True, False, False, ret))
-        Dim devPub As String = Mid(ret, 35, 64)
-        Assert.Equal(dev.Lib5.Create_PublicFromPrivateKey(dev.PrivateKey), devPub)
-
-        Dim pcPriv As String = New String("7"c, 64)
-        Dim pcPub As String = d.Create_PublicFromPrivateKey(pcPriv)
-        Dim sharedKey As String = d.Create_SharedFromPublicAndPrivateKey(devPub, pcPriv)
-        d.Set_DataAddr(32, -1)
-        d.Set_DataHexBuf(pcPub)
-        Assert.Equal(0, d.Send_Command(DevTyp, DevSNr, &H4B, "K2*", 2000, False, True, False, False, ret))
-        Assert.Equal(64, sharedKey.Length)
-        Assert.Equal(sharedKey, dev.SharedKey)
-        Assert.NotEqual(d.Create_SharedFromPublicAndPrivateKey(devPub, New String("8"c, 64)), sharedKey)
+        Assert.Equal(122, ret.Length)
+        Assert.Equal("01", Mid(ret, 121, 2))
+        Dim sharedKey As String = d.Create_SharedFromPublicAndPrivateKey(Mid(ret, 35, 64), pcPriv)
 
         d.RTI_SharedKey32 = sharedKey
         d.RTI_Crypto = 1
         d.RTI_NonceEnabled = True
         d.RTI_AutoIncrPacketCounter = True
         d.RTI_PacketCounter = 41
-        d.Set_DataAddr(4, -1)
-        d.Set_DataHexBuf("0A0B0C0D")
+        d.Set_DataAddr(7, -1)
+        d.Set_DataHexBuf("0400010A0B0C0D")
+        Assert.Equal(0, d.Send_Command(DevTyp, DevSNr, Asc("B"c), "B*", 2000, False, True, False, False, ret))
+        d.Set_DataAddr(3, -1)
+        d.Set_DataHexBuf("040001")
         received.Clear()
-        Assert.Equal(0, d.Send_Command(DevTyp, DevSNr, &H47, "G2*", 2000, False, True, False, False, ret))
+        Assert.Equal(0, d.Send_Command(DevTyp, DevSNr, Asc("C"c), "C*", 2000, False, True, False, False, ret))
         Assert.Equal("0A0B0C0D", ret)
-        Assert.Equal(42, d.RTI_PacketCounter)
+        Assert.Equal(43, d.RTI_PacketCounter)
         Assert.Single(received)
         Dim bCmd As Byte, bStat As Byte, data As String = ""
         d.DLL_Mode = 1
@@ -112,25 +67,33 @@ Public Class RtiTests
         For Each c As Char In received(0)
             hexReply &= Asc(c).ToString("X2")
         Next
+        Assert.DoesNotContain("0A0B0C0D", hexReply)
         Assert.Equal(0, d.Unpack_PacketData(DevTyp, DevSNr, hexReply, bCmd, bStat, data))
-        Assert.Equal(&H47, CInt(bCmd))
+        Assert.Equal(Asc("C"c), CInt(bCmd))
         Assert.Equal("0A0B0C0D", data)
+
+        ' Another key: the device cannot decrypt the packet and does not answer.
+        d.RTI_SharedKey32 = New String("1"c, 64)
+        Assert.Equal(domcom5e.domcom.rcTimeout, d.Send_Command(DevTyp, DevSNr, Asc("C"c), "C*", 500, False, True, False, False, ret))
     End Sub
 
     ' A reply with a broken CRC is a check error, no reply a timeout, no socket no send.
     <Fact>
     Public Sub SendCommand_ErrorPaths()
-        Dim dev As New Device
-        dev.Broken = True
-        Dim d As domcom5e.domcom = PcSide(dev.Port)
+        Dim peer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+        Dim d As domcom5e.domcom = PcSide(CType(peer.Client.LocalEndPoint, IPEndPoint).Port)
         Dim ret As String = ""
         d.Set_DataAddr(0, -1)
+        Dim t As New Thread(Sub()
+                                Dim from As New IPEndPoint(IPAddress.Any, 0)
+                                Dim req() As Byte = peer.Receive(from)
+                                req(req.Length - 1) = req(req.Length - 1) Xor CByte(&HFF)
+                                peer.Send(req, req.Length, from)
+                            End Sub)
+        t.Start()
         Assert.Equal(domcom5e.domcom.rcChkError, d.Send_Command(DevTyp, DevSNr, &H45, "E*", 1000, False, True, False, False, ret))
-
-        Dim silent As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-        d = PcSide(CType(silent.Client.LocalEndPoint, IPEndPoint).Port)
         Assert.Equal(domcom5e.domcom.rcTimeout, d.Send_Command(DevTyp, DevSNr, &H45, "E*", 300, False, True, False, False, ret))
-        silent.Close()
+        peer.Close()
 
         Assert.Equal(domcom5e.domcom.rcNoCommObject, New domcom5e.domcom().Send_Command(DevTyp, DevSNr, &H45, "E*", 300, False, True, False, False, ret))
     End Sub
