@@ -277,8 +277,8 @@ Module PRINT_LV
         Const PrnDuerch As Integer = 1
         On Error GoTo Err_Handler
         Cursor.Current = Cursors.WaitCursor
-        prnFont = New Font("Arial", fsize)
-        prnFontBold = New Font("Arial", fsize, FontStyle.Bold)
+        prnFont = New Font("Arial", fsize / 0.72F)
+        prnFontBold = New Font("Arial", fsize / 0.72F, FontStyle.Bold)
         prnPen = New Pen(Color.Black)
         strFmt = New StringFormat
         prnPen.Width = prnPen.Width / 4
@@ -361,6 +361,10 @@ Err_Handler:
         Dim stringWidth As Integer
         Dim length As Integer
 
+        ' Mono's printer graphics place text in points whatever the page unit: the page is drawn in
+        ' points scaled to hundredths of an inch (the fonts are larger by as much, PrintTabFile)
+        e.Graphics.PageUnit = GraphicsUnit.Point
+        e.Graphics.ScaleTransform(0.72F, 0.72F)
         '== margins ===
 
         xLeft = e.MarginBounds.Left

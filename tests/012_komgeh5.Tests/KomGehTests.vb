@@ -80,4 +80,55 @@ Public Class KomGehTests
         f.Dispose()
     End Sub
 
+    ' Answers the program's modal boxes as a user would: Yes in the print question, OK in the
+    ' printer dialog. The machine's default printer els5print (CUPS, README) writes the job as
+    ' PostScript into /tmp/els5-print.ps.
+    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each fo As Form In Application.OpenForms
+            If fo.Modal Then
+                For Each b As Button In AllButtons(fo)
+                    If b.Text = "Yes" OrElse b.Text = "OK" Then b.PerformClick() : Exit Sub
+                Next
+            End If
+        Next
+    End Sub
+
+    Private Shared Iterator Function AllButtons(ByVal c As Control) As IEnumerable(Of Button)
+        For Each x As Control In c.Controls
+            If TypeOf x Is Button Then Yield CType(x, Button)
+            For Each b In AllButtons(x)
+                Yield b
+            Next
+        Next
+    End Function
+
+    <Fact>
+    Public Sub ThePrintedListGoesThroughThePrinterIntoItsFile()
+        Const PrintFile As String = "/tmp/els5-print.ps"
+        Exec("delete from quadalin.Aufenthalt where StammNr between 77101 and 77199")
+        Exec("delete from quadalin.Stamms where StammNr between 77101 and 77199")
+        Arrive(77101, "Druck, Dora", "P", 1, 0, 0)
+        IO.File.Delete(PrintFile)
+        Dim f As New komgehF
+        f.Show()
+        Pump(1500)
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, AddressOf AnswerDialogs
+        t.Start()
+        f._cmdList_0.PerformClick()
+        t.Stop()
+        Assert.True(f.Enabled)
+        Dim until = Now.AddSeconds(20)
+        Do Until IO.File.Exists(PrintFile) AndAlso IO.File.ReadAllText(PrintFile).Contains("%%EOF") OrElse Now > until
+            Threading.Thread.Sleep(200)
+        Loop
+        Assert.StartsWith("%!PS", IO.File.ReadAllText(PrintFile))
+        Dim p = Process.Start(New ProcessStartInfo("ps2ascii", PrintFile) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim text As String = p.StandardOutput.ReadToEnd()
+        Assert.Contains("Druck, Dora", text)
+        Assert.Contains(using1I(lg(51), 1), text) ' the footer stays on the page
+        Assert.False(IO.File.Exists(AppDir & "komgeh_lst0.tmp"))
+        f.Dispose()
+    End Sub
+
 End Class
