@@ -525,6 +525,8 @@ End Function
         ci = valI(Read_VarConfig("I6", DbError)) : If DbError Then Exit Function
         XXX_PTG_DEVICES = (ci > 0) : XXX_PRO_DEISTER = XXX_PTG_DEVICES
         LINE1.MultiLine = SearchIniString(AppDir & "els5line.ini", "Settings", "MultiLine", "0") = "1"
+        ' The lines, which every queued command (Send_OnlineCmd) and the remote API read.
+        If Not LINE1.Read_Lines() Then Exit Function
         Get_ELS_Config = True
     End Function
 

@@ -1,8 +1,9 @@
 ''' <summary>
 ''' Main window of the line: the log (txt1), the status bar (stb2: 0 message, 2 busy mark and
 ''' 3..6 persons per area, 8 busy and timeout counts, 9 re-registration) and Timer1, which runs one
-''' step of ONLINE1.DoMainLoop per tick, raises the second, 5-second, minute, hour and day flags and
-''' keeps today's date for HISTORY's event date check.
+''' step of ONLINE1.DoMainLoop per tick, raises the second, 5-second, minute, hour and day flags,
+''' keeps today's date for HISTORY's event date check and, each minute, the alive time that els5's
+''' lineF reads; the window closes when a command (XX) cancels the program.
 ''' </summary>
 Public Class onlineF
     Inherits System.Windows.Forms.Form
@@ -104,6 +105,7 @@ Public Class onlineF
             If Not DbError AndAlso Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() _
                     AndAlso Read_Devices(0, "") Then
                 LastTick = Now
+                SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING_1, xLineNr), Format(LastTick, "yyyy-MM-dd HH:mm:ss"))
                 Timer1.Enabled = True
                 Return
             End If
@@ -113,6 +115,8 @@ Public Class onlineF
 
     Private Sub onlineF_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
         Timer1.Enabled = False
+        ' The line ends on els5's XX (lineF's Stop), whose row stays queued until now.
+        If CancelProgram Then Execute_OnlineCmd("", "", "XX", 0, 0, "")
         CancelProgram = True
         If WindowState <> FormWindowState.Minimized Then SaveFormSettings(Me)
         SaveSetting(AppTitle, "Settings", ONL_WINDOWSTATE, CStr(If(WindowState = FormWindowState.Minimized, 1, 0)))
@@ -132,6 +136,7 @@ Public Class onlineF
                 If DisableNextCounter5 Then DisableNextCounter5 = False Else Counter5 = True
             End If
             If t.Minute <> LastTick.Minute Then
+                SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING_1, xLineNr), Format(t, "yyyy-MM-dd HH:mm:ss"))
                 Counter60xxx = True
                 CheckAutoDial = True
                 CheckAppendZLog = True
@@ -148,7 +153,7 @@ Public Class onlineF
             LastTick = t
         End If
         DoMainLoop()
-        If CancelProgram Then Return
+        If CancelProgram Then Close() : Return
         Timer1.Interval = If(SuspendTimer1 > 0, SuspendTimer1 * 100, 100)
         Timer1.Enabled = True
     End Sub
