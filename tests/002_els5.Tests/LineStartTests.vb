@@ -36,7 +36,7 @@ Public Class LineStartTests
         SaveSetting("ELS5 LINE8", "Settings", "online5F_Running_8", "0") ' as an ended line leaves it
     End Sub
 
-    ' Opens lineF for line 8 as the line's properties do and runs act on it once; the dialog is
+    ' Opens lineF for line nr as the line's properties do and runs act on it once; the dialog is
     ' closed after it.
     Private Shared Sub WithLineF(ByVal nr As Integer, ByVal act As Action(Of lineF))
         Dim done As Boolean
@@ -71,14 +71,15 @@ Public Class LineStartTests
             .Select(Function(p) CInt(p)).ToArray()
     End Function
 
-    ' Start runs els5line.exe beside els5.exe; the line a PC runs is its els5line.ini's LineNr.
-    ' With no licence row that process stops at its licence check and is ended here; line 8 then
-    ' runs in this process past that check. Its window logs both locks polled, a time zone that
-    ' els5 queues reaches the lock, and lineF, which now shows the line running, stops it: the
-    ' line's window closes and the XX row is gone.
+    ' Start runs els5line.exe beside els5.exe; the line a PC runs is its els5line.ini's LineNr
+    ' (the file is put back after). With no licence row that process stops at its licence check
+    ' and is ended here; line 8 then runs in this process past that check. Its window logs both
+    ' locks reached, a time zone that els5 queues reaches the lock, and lineF, which now shows
+    ' the line running, stops it: the line's window closes and the XX row is gone.
     <Fact>
     Public Sub LineF_StartsTheLine_WhichPollsRunsEls5sCommandAndStops()
         Prepare()
+        Dim ini As String = IO.File.ReadAllText(ELS_5.AppDir & "els5line.ini")
         WriteIniString(ELS_5.AppDir & "els5line.ini", "Settings", "LineNr", "8")
         Try
             WithLineF(8, Sub(f) f.cmdStartStop.PerformClick())
@@ -87,8 +88,9 @@ Public Class LineStartTests
             For Each p As Integer In Processes(ELS_5.AppDir & "els5line.exe")
                 Process.GetProcessById(p).Kill()
             Next
+            IO.File.WriteAllText(ELS_5.AppDir & "els5line.ini", ini)
         End Try
-        Dim w As els5line.onlineF = LineHost.Line.Run(ELS_5.AppDir, 8)
+        Dim w As els5line.onlineF = LineHost.Line.Run(8)
         Assert.True(Until(Function() w.txt1.Text.Contains("98001") AndAlso w.txt1.Text.Contains("98002"), 20), w.txt1.Text)
         Assert.True(Send_OnlineCmd("ZE", 98001, 0, "28"))
         Assert.True(Until(Function() devices.NetManager.Find(&H11, &H980001).Zones.ContainsKey(28), 20), w.txt1.Text)
@@ -125,7 +127,7 @@ Public Class LineStartTests
                         sf = pr.StandardOutput.ReadToEnd().Trim()
                     End Using
                 Loop
-                els5line.ONLINE1.xLineNr = 6 : els5line.AppDir = AppContext.BaseDirectory
+                els5line.ONLINE1.xLineNr = 6 : els5line.AppDir = IO.Path.GetTempPath()
                 Global.els5line.My.MyProject.Forms.onlineF.AddToText("Line 6 log", 0, False, False)
                 els5line.SOCKET1.SendRtfFile(sf)
             End Sub) With {.IsBackground = True}
@@ -146,11 +148,12 @@ Public Class LineStartTests
 End Class
 
 Namespace Global.LineHost
-    ' What the line's start runs for line nr in this process (MainInit refuses a host not named
-    ' els5line.exe): MainInit's settings that the polling reads, then onlineF's Load past the
+    ' What the line's start runs for line nr in this process, from the folder of its copy
+    ' (MainInit refuses a host not named els5line.exe): MainInit's settings that the polling reads, then onlineF's Load past the
     ' licence row, whose flags are those of a plain ELS licence; its timer then runs the line.
     Friend Module Line
-        Function Run(ByVal dir As String, ByVal nr As Integer) As onlineF
+        Function Run(ByVal nr As Integer) As onlineF
+            Dim dir As String = IO.Path.GetDirectoryName(GetType(onlineF).Assembly.Location) & "/"
             AppDir = dir : AppDir0 = dir : ELS5_Inifile = dir & "els5.ini" : LINE_Inifile = dir & "els5line.ini"
             xLineNr = nr : AppTitle = "ELS5 LINE" & nr
             Assert.True(LoadTextFile(dir & "els5line.lg", "UK", MAX_SZ))
@@ -164,6 +167,7 @@ Namespace Global.LineHost
             Read_Lines(True, err)
             Assert.True(Not err AndAlso Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() AndAlso Read_Devices(0, ""))
             SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING, nr), "1")
+            SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING_1, nr), Format(Now, "yyyy-MM-dd HH:mm:ss"))
             Dim w As onlineF = Global.els5line.My.MyProject.Forms.onlineF
             w.Handle.ToString() ' the window, not shown: showing it runs the Load with the licence row
             w.Timer1.Enabled = True
