@@ -7,7 +7,7 @@ Module ZEITZONE1
     ''' </summary>
     Public ZzoneDa(32) As Boolean
     '===========================================================================================
-    Public ZE32_xwhere As String
+    Public ZE32_xwhere As String = "where ZeitzonenNr <= " & MAX_ZEITZONE
 
     '===========================================================================================
     'prüft, ob die Zeiten der Zeitzonen auf Viertelstunden liegen

@@ -17,6 +17,7 @@ Partial Friend Class els5F
         CheckDLLClientMenuItems()
         CheckELSClientMenuItems(FenvoLioCliFound)
         CheckLicenseFile()
+        mExcCom_ShowCards.Visible = ExcelAvailable
         Display_LineAndAufenthalt()
         If xLG_PG = 1 Then AppHelpFile = AppDir & "els5-gr.chm" Else AppHelpFile = AppDir & "els5-uk.chm"
         If Not FileExists(AppHelpFile, False) Then AppHelpFile = ""

@@ -1,0 +1,105 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+
+' The locking plan, event history and inquiry, and the File and Help dialogs as a user runs them
+' from els5's main window, logged in as admin (db/setup.sh) with the rights a licensed admin login
+' gives (no licence row is made). Each dialog is answered as the test's own answer says; message
+' boxes OK/Yes. An exception that reaches WinForms fails the test. Numbers 975xx are this file's.
+<Collection("els5")>
+Public Class FileMenuTests
+
+    Private Shared Started As Boolean
+    Private Shared ReadOnly Errors As New List(Of String)
+
+    Private Shared Function Sql(text As String) As String
+        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using pr = Process.Start(p)
+            pr.StandardInput.Write(text)
+            pr.StandardInput.Close()
+            Dim out = pr.StandardOutput.ReadToEnd()
+            pr.WaitForExit()
+            Return out.Trim()
+        End Using
+    End Function
+
+    Private Shared Function Main() As els5.els5F
+        If Not Started Then
+            Started = True
+            AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
+            els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "F"
+            Dim restricted As Boolean
+            Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+            els5.ELS_5.bediener = "ADMIN"
+            els5.ELS_5.kennwort = "els5admin"
+            For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
+                els5.USER1.ZUGRIFFSRECHT(i) = 15
+            Next
+            els5.My.MyProject.Forms.els5F.Show()
+            Application.DoEvents()
+        End If
+        Return els5.My.MyProject.Forms.els5F
+    End Function
+
+    ' Runs a menu command; answer gets each window that shows (the main window aside) and gives
+    ' what the user does there, run after the tick (a dialog it opens has its own loop), or
+    ' Nothing; a message box is confirmed.
+    Private Shared Sub Run(item As ToolStripItem, answer As Func(Of Form, Action), Optional seconds As Integer = 4)
+        Errors.Clear()
+        Dim tick = Sub(s As Object, e As EventArgs)
+                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                           If Not f.Visible OrElse TypeOf f Is els5.els5F Then Continue For
+                           Dim act = answer(f)
+                           If act IsNot Nothing Then
+                               f.BeginInvoke(act)
+                           ElseIf f.GetType().Name.Contains("MessageBox") Then
+                               f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
+                           End If
+                       Next
+                   End Sub
+        Using timer As New Timer With {.Interval = 300}
+            AddHandler timer.Tick, tick
+            timer.Start()
+            Assert.True(item.Available, item.Name)
+            item.PerformClick()
+            Dim t As Date = Now.AddSeconds(seconds)
+            Do While Now < t
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+        End Using
+        Assert.Empty(Errors)
+    End Sub
+
+    ' A person with a key and rights on a door at time zone 3: Abruf > locking plan (Excel) shows
+    ' the plan in Excel, whose workbook (the stand-in's file) holds the zone where the person and
+    ' the door cross.
+    <Fact>
+    Public Sub LockingPlan_WritesTheWorkbookWithThePlan()
+        Dim m = Main()
+        Sql("delete from device_rechte where StammNr=97501 or DeviceNr=97501; delete from stamms where StammNr=97501; delete from devices where DeviceNr=97501;" &
+            "insert into devices (DeviceNr, DeviceTyp, LineNr, LeserNr, Beschreibung) values (97501,'11',0,'9751','Plan door');" &
+            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (97501,'00','00','9750AA01','97501','Plan','Paula',0,'2000-01-01','2099-12-31');" &
+            "insert into device_rechte (StammNr,DeviceNr,ZeitzonenNr) values (97501,97501,3);")
+        Array.ForEach(Directory.GetFiles(".", "Book*.xml"), AddressOf File.Delete)
+        Run(m.mExcCom_ShowCards, Function(f)
+                                     Dim p = TryCast(f, els5.splanF), sel = TryCast(f, els5.selectF)
+                                     If p IsNot Nothing AndAlso p.cmdShow.Enabled Then
+                                         If Directory.GetFiles(".", "Book*.xml").Length = 0 Then Return AddressOf p.cmdShow.PerformClick
+                                         Return AddressOf p.cmdEsc.PerformClick
+                                     End If
+                                     If sel IsNot Nothing Then ' more than 25 devices: ours is picked
+                                         sel.lvSelect.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Text = "D-11-97501").Selected = True
+                                         Return AddressOf sel.cmdOk.PerformClick
+                                     End If
+                                     Return Nothing
+                                 End Function, 8)
+        ' Persons run across, devices down the plan sheet.
+        Dim ss As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
+        Dim sheet = XDocument.Load(Directory.GetFiles(".", "Book*.xml").Single()).Descendants(ss + "Worksheet").Single(Function(w) w.Value.Contains("Plan door"))
+        Dim plan = sheet.Descendants(ss + "Cell").Select(Function(c) New With {.Row = CInt(c.Parent.Attribute(ss + "Index")), .Col = CInt(c.Attribute(ss + "Index")), .Value = c.Value}).ToList()
+        Dim person = plan.Single(Function(c) c.Value = "Plan, Paula"), door = plan.Single(Function(c) c.Value = "Plan door")
+        Assert.Equal("3", plan.Single(Function(c) c.Row = door.Row AndAlso c.Col = person.Col).Value)
+    End Sub
+
+End Class
