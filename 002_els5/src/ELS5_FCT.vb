@@ -771,6 +771,7 @@ stamm.Initialize()
 LGCODE = UCase(SearchIniString(ELS5_Inifile, "Settings", "Language", "@@"))
 xLG_PG = Array.IndexOf(xLG_xx, LGCODE)
 If xLG_PG < 1 Then LGCODE = "GR" : xLG_PG = 1
+xLG_DB = xLG_PG ' the database's texts start in the program's language (File > Language)
 lgz = AppDir & "els5.lg"
 If FileExists(lgz, False, F) = False Then
     MsgBox(using1S(IIf(LGCODE = "GR", "Textfile: # nicht gefunden !", "Language file: # not found !"), lgz), vbCritical + vbApplicationModal, AppTitle)

@@ -102,4 +102,49 @@ Public Class FileMenuTests
         Assert.Equal("3", plan.Single(Function(c) c.Row = door.Row AndAlso c.Col = person.Col).Value)
     End Sub
 
+    ' Two persons' events at a door: Abruf > history asks in the event inquiry (searchF); with one
+    ' person's entry picked, the history lists that person's event alone.
+    <Fact>
+    Public Sub History_InquiryForAPerson_ListsTheInsertedEvent()
+        Dim m = Main()
+        Sql("delete from ereignisse where EreignisInfoNr in (97511,97512); delete from ereignis_infos where EreignisInfoNr in (97511,97512);" &
+            "insert into ereignis_infos (EreignisInfoNr,EreignisDatum,StammNr,KartenNr,EreignisInfo,MandantNr) values (97511,now(),97511,'97511','Event, Emil',0),(97512,now(),97512,'97512','Event, Otto',0);" &
+            "insert into ereignisse (SystemDatum,EreignisDatum,EreignisNr,EreignisLogNr,DeviceNr,DeviceTyp,LeserNr,DeviceDesc,StammNr,KartenNr,EreignisInfoNr) " &
+            "values (now(),now(),42,2,97511,'11','9761','History door',97511,'97511',97511),(now(),now(),42,2,97511,'11','9761','History door',97512,'97512',97512);")
+        Run(m.mDomCom_History, Function(f)
+                                   Dim q = TryCast(f, els5.searchF)
+                                   If q Is Nothing OrElse Not q.cmdOk.Enabled Then Return Nothing
+                                   q.chkErInfoAll.CheckState = CheckState.Unchecked
+                                   q.lvEreignisInfo.ListItems.Cast(Of ListViewItem).Single(Function(i) CStr(i.Tag) = "97511").Selected = True
+                                   Return AddressOf q.cmdOk.PerformClick
+                               End Function)
+        Dim h = els5.HISTORY1.historyFX(0)
+        Try
+            Dim rows = h.lvHistory.ListItems.Cast(Of ListViewItem).ToList()
+            Dim ev = rows.Single()
+            Assert.Equal({"9761", "History door", "97511", "Event, Emil"}, {1, 2, 3, 5}.Select(Function(i) ev.SubItems(i).Text.Trim()))
+        Finally
+            h.Unload()
+        End Try
+    End Sub
+
+    ' Properties (with its second page), licence, program info and language open from the File
+    ' and Help menus and close again without an error.
+    <Fact>
+    Public Sub FileAndHelpDialogs_OpenAndClose()
+        Dim m = Main()
+        Dim more As Boolean
+        Dim close = Function(f As Form) As Action
+                        Dim p = TryCast(f, els5.propertiesF)
+                        If p IsNot Nothing AndAlso Not more Then more = True : Return AddressOf p.cmdMore.PerformClick
+                        If f.GetType().Name.Contains("MessageBox") Then Return Nothing
+                        Dim esc = f.Controls.Find("cmdEsc", True).OfType(Of Button).FirstOrDefault()
+                        If esc IsNot Nothing Then Return AddressOf esc.PerformClick
+                        Return AddressOf f.Close
+                    End Function
+        For Each item In {m.mFile_Properties, m.mHelp_License, m.mHelp_Info1, m.mFile_Language}
+            Run(item, close, 2)
+        Next
+    End Sub
+
 End Class
