@@ -29,9 +29,12 @@ Module SHOW_PDF
         psi.CreateNoWindow = True
         Try
             System.Diagnostics.Process.Start(psi)
-        Catch ex As Exception
+        Catch ex As Exception When Environment.OSVersion.Platform <> PlatformID.Unix OrElse Not System.IO.File.Exists(FileName)
             retinfo = FileName & vbNewLine & ex.Message
             Return False
+        Catch
+            ' Mono's shell execute starts programs only: a document goes to the desktop's opener.
+            Return StartDosProcess("xdg-open", """" & Replace(FileName, "\", "/") & """", retinfo)
         End Try
         Return True
     End Function

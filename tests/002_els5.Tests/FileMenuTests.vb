@@ -11,6 +11,7 @@ Public Class FileMenuTests
 
     Private Shared Started As Boolean
     Private Shared ReadOnly Errors As New List(Of String)
+    Private Shared Boxes As Integer
 
     Private Shared Function Sql(text As String) As String
         Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
@@ -46,6 +47,7 @@ Public Class FileMenuTests
     ' Nothing; a message box is confirmed.
     Private Shared Sub Run(item As ToolStripItem, answer As Func(Of Form, Action), Optional seconds As Integer = 4)
         Errors.Clear()
+        Boxes = 0
         Dim tick = Sub(s As Object, e As EventArgs)
                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                            If Not f.Visible OrElse TypeOf f Is els5.els5F Then Continue For
@@ -53,6 +55,7 @@ Public Class FileMenuTests
                            If act IsNot Nothing Then
                                f.BeginInvoke(act)
                            ElseIf f.GetType().Name.Contains("MessageBox") Then
+                               Boxes += 1
                                f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
                            End If
                        Next
@@ -145,6 +148,37 @@ Public Class FileMenuTests
         For Each item In {m.mFile_Properties, m.mHelp_License, m.mHelp_Info1, m.mFile_Language}
             Run(item, close, 2)
         Next
+    End Sub
+
+    ' Help > licence shows the terms of use (no error box); its datasheet link opens the PDF the
+    ' code names with the desktop's opener (here an xdg-open that notes its argument).
+    <Fact>
+    Public Sub Licence_ShowsTheTerms_AndItsDatasheetLinkOpensThePdf()
+        Dim m = Main()
+        Dim dir = Path.Combine(Path.GetTempPath(), "els5-opener"), opened = Path.Combine(Path.GetTempPath(), "els5-opener", "opened")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > " & opened & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(dir, "xdg-open")).WaitForExit()
+        File.Delete(opened)
+        Dim pdf = els5.ELS_5.AppDir & "Lizenz/datasheet ELS Software_EN.pdf", path0 = Environment.GetEnvironmentVariable("PATH")
+        File.WriteAllText(pdf, "")
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & path0)
+        Try
+            Dim clicked As Boolean
+            Run(m.mHelp_License, Function(f)
+                                     Dim l = TryCast(f, els5.licenseF)
+                                     If l Is Nothing Then Return Nothing
+                                     If clicked Then Return AddressOf l.cmdEsc.PerformClick
+                                     clicked = True
+                                     Return Sub() GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                                         Invoke(l.llblDatasheet, {New LinkLabelLinkClickedEventArgs(l.llblDatasheet.Links(0))})
+                                 End Function)
+            Assert.Equal(0, Boxes)
+            Assert.Equal(pdf.Replace("\", "/"), File.ReadAllText(opened).Trim())
+        Finally
+            Environment.SetEnvironmentVariable("PATH", path0)
+            File.Delete(pdf)
+        End Try
     End Sub
 
 End Class
