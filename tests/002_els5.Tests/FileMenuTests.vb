@@ -46,6 +46,11 @@ Public Class FileMenuTests
     ' what the user does there, run after the tick (a dialog it opens has its own loop), or
     ' Nothing; a message box is confirmed.
     Private Shared Sub Run(item As ToolStripItem, answer As Func(Of Form, Action), Optional seconds As Integer = 4)
+        Assert.True(item.Available, item.Name)
+        Run(AddressOf item.PerformClick, answer, seconds)
+    End Sub
+
+    Private Shared Sub Run(start As Action, answer As Func(Of Form, Action), seconds As Integer)
         Errors.Clear()
         Boxes = 0
         Dim tick = Sub(s As Object, e As EventArgs)
@@ -63,8 +68,7 @@ Public Class FileMenuTests
         Using timer As New Timer With {.Interval = 300}
             AddHandler timer.Tick, tick
             timer.Start()
-            Assert.True(item.Available, item.Name)
-            item.PerformClick()
+            start()
             Dim t As Date = Now.AddSeconds(seconds)
             Do While Now < t
                 Application.DoEvents()
@@ -180,5 +184,40 @@ Public Class FileMenuTests
             File.Delete(pdf)
         End Try
     End Sub
+
+    ' Config > devices lists the devices; Ctrl+F in the list asks for a text (findlvF) and selects
+    ' the device it names; Ctrl+F in the tree does the same for its nodes (findtvF).
+    <Fact>
+    Public Sub FindInListAndTree_SelectsWhatTheTextNames()
+        Dim m = Main()
+        Sql("delete from devices where DeviceNr=97521; insert into devices (DeviceNr, DeviceTyp, LineNr, LeserNr, Beschreibung) values (97521,'11',0,'9752','Find door');")
+        Run(m.mConfig_Device, Function(f) Nothing, 2)
+        Dim ctrlF = Sub(c As Control) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {New KeyEventArgs(Keys.Control Or Keys.F)})
+        Dim node = m.tv1.Nodes(0).Nodes(0)
+        Dim find = Sub(c As Control, text As String)
+                       Dim searched = False
+                       Run(Sub() ctrlF(c), Function(f)
+                                               Dim cb = f.Controls.Find("cbFind", True).FirstOrDefault()
+                                               If cb Is Nothing Then Return Nothing
+                                               If searched Then Return AddressOf CType(f.Controls.Find("cmdEsc", True)(0), Button).PerformClick
+                                               searched = True
+                                               cb.Text = text
+                                               Return AddressOf CType(f.Controls.Find("cmdSearch", True)(0), Button).PerformClick
+                                           End Function, 2)
+                       Assert.True(searched)
+                       Assert.Equal(0, Boxes)
+                   End Sub
+        find(m.lv2, "find door")
+        Assert.Equal("97521", m.lv2.SelectedItems.Cast(Of ListViewItem).Single().SubItems(2).Text)
+        find(m.tv1, node.Text)
+        Assert.Same(node, m.tv1.SelectedNode)
+    End Sub
+
+    Private Shared Iterator Function All(nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        For Each n As TreeNode In nodes
+            Yield n
+            For Each c In All(n.Nodes) : Yield c : Next
+        Next
+    End Function
 
 End Class
