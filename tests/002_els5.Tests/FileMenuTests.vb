@@ -96,7 +96,7 @@ Public Class FileMenuTests
                                          Return AddressOf p.cmdEsc.PerformClick
                                      End If
                                      If sel IsNot Nothing Then ' more than 25 devices: ours is picked
-                                         sel.lvSelect.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Text = "D-11-97501").Selected = True
+                                         sel.lvSelect.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name = "D-11-97501").Selected = True
                                          Return AddressOf sel.cmdOk.PerformClick
                                      End If
                                      Return Nothing
@@ -211,6 +211,30 @@ Public Class FileMenuTests
         Assert.Equal("97521", m.lv2.SelectedItems.Cast(Of ListViewItem).Single().SubItems(2).Text)
         find(m.tv1, node.Text)
         Assert.Same(node, m.tv1.SelectedNode)
+    End Sub
+
+    ' Abruf > show cards: the device list (selectF) picks a door; the card list then shows the
+    ' person with rights on it, with the time zone, as the only one with rights there.
+    <Fact>
+    Public Sub ShowCards_ForAPickedDoor_ListsThePersonWithRights()
+        Dim m = Main()
+        Sql("delete from device_rechte where StammNr=97531 or DeviceNr=97531; delete from stamms where StammNr=97531; delete from devices where DeviceNr=97531;" &
+            "insert into devices (DeviceNr, DeviceTyp, LineNr, LeserNr, Beschreibung) values (97531,'11',0,'9753','Cards door');" &
+            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (97531,'00','00','9753AA01','97531','Card','Carl',0,'2000-01-01','2099-12-31');" &
+            "insert into device_rechte (StammNr,DeviceNr,ZeitzonenNr) values (97531,97531,5);")
+        Run(m.mDomCom_ShowCards, Function(f)
+                                     Dim sel = TryCast(f, els5.selectF)
+                                     If sel Is Nothing Then Return Nothing
+                                     sel.lvSelect.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name = "D-11-97531").Selected = True
+                                     Return AddressOf sel.cmdOk.PerformClick
+                                 End Function)
+        Dim c = els5.My.MyProject.Forms.cardshowF
+        Try
+            Dim withRights = c.lvCardShow.ListItems.Cast(Of ListViewItem).Where(Function(i) i.SubItems(3).Text.Trim() <> "--").Single()
+            Assert.Equal({"Card, Carl", "97531", "5"}, {0, 1, 3}.Select(Function(x) withRights.SubItems(x).Text.Trim()))
+        Finally
+            c.Unload()
+        End Try
     End Sub
 
     Private Shared Iterator Function All(nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
