@@ -237,11 +237,29 @@ Public Class FileMenuTests
         End Try
     End Sub
 
-    Private Shared Iterator Function All(nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
-        For Each n As TreeNode In nodes
-            Yield n
-            For Each c In All(n.Nodes) : Yield c : Next
-        Next
-    End Function
+    ' A person picked in the persons' list: Edit > print form fills the form template (form01UK.rtf
+    ' beside els5.exe) with the person's data and, set to save, writes it to RTF01\<name (nr)>.rtf.
+    <Fact>
+    Public Sub PrintForm_SavesThePersonsFilledForm()
+        Dim m = Main()
+        Sql("delete from stamms where StammNr=97541;" &
+            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (97541,'00','00','9754AA01','97541','Print','Pia',0,'2000-01-01','2099-12-31');")
+        Dim dir = els5.ELS_5.AppDir & "RTF01"
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Run(Sub() m.mStamm_Typen(0).PerformClick(), Function(f) Nothing, 2)
+        m.lv1.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name = "tvlv-trspndr_00_97541").Selected = True
+        m.lv1.DoClick()
+        Run(m.mEdit_PrintForm, Function(f)
+                                   Dim p = TryCast(f, els5.printform01F)
+                                   If p Is Nothing Then Return Nothing
+                                   p.chkFileRTF.CheckState = CheckState.Checked
+                                   Return AddressOf p.cmdOk.PerformClick
+                               End Function)
+        Assert.Equal(0, Boxes)
+        Dim form = File.ReadAllText(Directory.GetFiles(dir).Single())
+        Assert.Contains("Print", form)
+        Assert.Contains("Pia", form)
+        Assert.Contains("97541", form)
+    End Sub
 
 End Class
