@@ -141,7 +141,7 @@ Error_Handler:
 
 		On Error GoTo Error_MkDir
 		GrundFile = AppDir & "RTF01"
-		' An existing RTF01 folder raises error 75, which is resumed past.
+		' An existing RTF01 folder raises error 75 (57 under Mono), which is resumed past.
 		MkDir(GrundFile)
 		On Error GoTo 0
 		GrundFile = GrundFile & using1S("\#.rtf", Format2(xxNameVorname, CStr(StammNr)))
@@ -179,7 +179,7 @@ Error_Handler:
 Error_Noise:
 		Exit Function
 Error_MkDir:
-		If Err.Number = 75 Then
+		If Err.Number = 75 Or Err.Number = 57 Then
 			Resume Next
 		End If
 Error_Handler:

@@ -239,27 +239,44 @@ Public Class FileMenuTests
 
     ' A person picked in the persons' list: Edit > print form fills the form template (form01UK.rtf
     ' beside els5.exe) with the person's data and, set to save, writes it to RTF01\<name (nr)>.rtf.
+    ' Printed again with a second person, the existing form is not overwritten when the question
+    ' (msgbox4F) is answered No; the second person's form is written.
     <Fact>
     Public Sub PrintForm_SavesThePersonsFilledForm()
         Dim m = Main()
-        Sql("delete from stamms where StammNr=97541;" &
-            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (97541,'00','00','9754AA01','97541','Print','Pia',0,'2000-01-01','2099-12-31');")
+        Sql("delete from stamms where StammNr in (97541,97542);" &
+            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values " &
+            "(97541,'00','00','9754AA01','97541','Print','Pia',0,'2000-01-01','2099-12-31'),(97542,'00','00','9754AA02','97542','Print','Paul',0,'2000-01-01','2099-12-31');")
         Dim dir = els5.ELS_5.AppDir & "RTF01"
         If Directory.Exists(dir) Then Directory.Delete(dir, True)
         Run(Sub() m.mStamm_Typen(0).PerformClick(), Function(f) Nothing, 2)
-        m.lv1.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name = "tvlv-trspndr_00_97541").Selected = True
-        m.lv1.DoClick()
-        Run(m.mEdit_PrintForm, Function(f)
-                                   Dim p = TryCast(f, els5.printform01F)
-                                   If p Is Nothing Then Return Nothing
-                                   p.chkFileRTF.CheckState = CheckState.Checked
-                                   Return AddressOf p.cmdOk.PerformClick
-                               End Function)
-        Assert.Equal(0, Boxes)
-        Dim form = File.ReadAllText(Directory.GetFiles(dir).Single())
+        Dim print = Sub(names As String())
+                        m.lv1.UnSelectAll()
+                        For Each n In names
+                            m.lv1.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name = "tvlv-trspndr_00_" & n).Selected = True
+                        Next
+                        m.lv1.DoClick()
+                        Dim ok = False
+                        Run(m.mEdit_PrintForm, Function(f)
+                                                   If TypeOf f Is els5.msgbox4F Then Return AddressOf CType(f, els5.msgbox4F).cmdNo.PerformClick
+                                                   Dim p = TryCast(f, els5.printform01F)
+                                                   If p Is Nothing OrElse ok Then Return Nothing
+                                                   ok = True
+                                                   p.chkFileRTF.CheckState = CheckState.Checked
+                                                   Return AddressOf p.cmdOk.PerformClick
+                                               End Function)
+                        Assert.Equal(0, Boxes)
+                    End Sub
+        print({"97541"})
+        Dim pia = Directory.GetFiles(dir).Single()
+        Dim form = File.ReadAllText(pia)
         Assert.Contains("Print", form)
         Assert.Contains("Pia", form)
         Assert.Contains("97541", form)
+        File.WriteAllText(pia, "kept")
+        print({"97541", "97542"})
+        Assert.Equal("kept", File.ReadAllText(pia))
+        Assert.Contains("Paul", File.ReadAllText(Directory.GetFiles(dir).Single(Function(x) x <> pia)))
     End Sub
 
 End Class
