@@ -3,9 +3,10 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' The locking plan, event history and inquiry, the File and Help dialogs, the list helpers (find,
-' device list, question box) and the person form print as a user runs them from els5's main window, logged in as admin (db/setup.sh) with the rights a licensed admin login
-' gives (no licence row is made). Each dialog is answered as the test's own answer says; message
-' boxes OK/Yes. An exception that reaches WinForms fails the test. Numbers 975xx are this file's.
+' device list, question box) and the person form print as a user runs them from els5's main
+' window, logged in as admin (db/setup.sh) with the rights a licensed admin login gives (no
+' licence row is made). Each dialog is answered as the test's own answer says; message boxes
+' OK/Yes. An exception that reaches WinForms fails the test. Numbers 975xx are this file's.
 <Collection("els5")>
 Public Class FileMenuTests
 
