@@ -128,16 +128,17 @@ CREATE TABLE IF NOT EXISTS quadalin.sommerzeit (
 
 -- ---------------------------------------------------------------- lines and devices
 
--- Positional insert (lineF): LineNr, Beschreibung, PC_Name, two COM numbers, four nulls, a text,
--- a null, change time and user, MandantNr.
+-- Positional insert and select * (lineF): LineNr, Beschreibung, PC_Name, the two COM numbers
+-- (LX_S1, LX_S2, as its update names them), four nulls, the text LX_C1, a null, change time and
+-- user, MandantNr.
 CREATE TABLE IF NOT EXISTS quadalin.lines (
   LineNr              INT NOT NULL PRIMARY KEY,
   Beschreibung        VARCHAR(60),
   PC_Name             VARCHAR(64),
-  LX_I1               INT,
-  LX_I2               INT,
   LX_S1               INT,
   LX_S2               INT,
+  LX_I1               INT,
+  LX_I2               INT,
   LX_S3               INT,
   LX_S4               INT,
   LX_C1               VARCHAR(255),
@@ -775,8 +776,15 @@ CREATE OR REPLACE VIEW quadalin.vusers AS
 CREATE OR REPLACE VIEW quadalin.vbediener2 AS
   SELECT u.user_name AS name, 0 AS groupuid FROM quadalin.users u;
 
+-- Column order as deviceF reads select * (its *_IDX constants): 3 the type text, 31 a slot it
+-- doesn't read (DX_S5), 36 MandantNr; the other columns follow.
 CREATE OR REPLACE VIEW quadalin.vdevices AS
-  SELECT d.*, t.Beschreibung AS DT_Beschreibung
+  SELECT d.DeviceNr, d.DeviceTyp, t.Beschreibung AS DT_Beschreibung, d.DeviceSerienNr, d.LeserNr,
+         d.TCP_HostAdresse, d.TCP_HostPort, d.Beschreibung, d.LineNr, d.Max_Transponder, d.FTagKalenderNr,
+         d.DX_S0, d.DX_S1, d.DX_S2, d.DX_S3, d.DX_S4, d.DX_I1, d.DX_I2, d.DX_I3, d.DX_I4, d.DX_D1, d.DX_D2,
+         d.DX_T1, d.DX_T2, d.DX_C1, d.DX_C2, d.DX_C3, d.DX_C4, d.Status, d.ZE_Buchung, d.DX_S5,
+         d.SP_EreigLogs, d.SP_Ereignis, d.LetzteAenderung_am, d.LetzteAenderung_von, d.MandantNr,
+         d.DX_S6, d.DX_S7, d.DX_I5, d.DX_BI1, d.BuzzerActive
   FROM quadalin.devices d LEFT JOIN quadalin.device_typen t ON t.DeviceTyp = d.DeviceTyp;
 
 CREATE OR REPLACE VIEW quadalin.vdevice_zuordnung AS

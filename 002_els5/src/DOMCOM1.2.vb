@@ -505,6 +505,7 @@ EXITP:
         LoadTxt = "dalvobex"
         OcxName = "dalvobex.dll"
         dalvobex = New Global.dalvobex.domcom
+        dalvobex.CommObject = xcomm1 : dalvobex.SockObject = xsock4
         RFSTICK1.stkcom2 = Nothing
         STKCOM_4.dalradex = Nothing
 
@@ -512,6 +513,7 @@ EXITP:
         OcxName = "domcom5e.dll"
         domcom5e = New Global.domcom5e.domcom
         domcom5e.Set_SourceDevice(1)
+        domcom5e.Comm_Object = xcomm1 : domcom5e.Socket_Object = xsock5
 
         domcom5e.ScrollLockEnabled = DO_DEBUGMODE
         domcom5e.DebugMode = DO_DEBUGMODE

@@ -771,6 +771,8 @@ stamm.Initialize()
 LGCODE = UCase(SearchIniString(ELS5_Inifile, "Settings", "Language", "@@"))
 xLG_PG = Array.IndexOf(xLG_xx, LGCODE)
 If xLG_PG < 1 Then LGCODE = "GR" : xLG_PG = 1
+' The database texts (columns Beschreibung_<n>) follow the program language.
+xLG_DB = xLG_PG
 lgz = AppDir & "els5.lg"
 If FileExists(lgz, False, F) = False Then
     MsgBox(using1S(IIf(LGCODE = "GR", "Textfile: # nicht gefunden !", "Language file: # not found !"), lgz), vbCritical + vbApplicationModal, AppTitle)
@@ -787,7 +789,7 @@ TBL_HANDHELD_CMD = "HandheldCmd" : TBL_HANDHELD_STAMM = "HandheldStamm" : TBL_AU
 TBL_EREIGNIS = "Ereignis" : TBL_EREIGNISINFO = "EreignisInfo"
 ' The Excel exports (time evaluation, locking plan) are offered when Excel's automation server starts.
 Try : ExcelAvailable = CreateObject("Excel.Application") IsNot Nothing : Catch : ExcelAvailable = False : End Try
-MainInit = Start_els5db()
+MainInit = Start_els5db() AndAlso Create_DomCom()
 End Function
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32
 If a < b Then MinI = a Else MinI = b

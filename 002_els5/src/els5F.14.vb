@@ -14,6 +14,7 @@ Partial Friend Class els5F
         Me.Tag = AppTitle
         If MANDANTEN_VERSION Then Display_MandantInfo(True)
         Get_Stamm_Typen(SearchIsVisible)
+        HISTORY1.Read_EventDesc()
         CheckDLLClientMenuItems()
         CheckELSClientMenuItems(FenvoLioCliFound)
         CheckLicenseFile()

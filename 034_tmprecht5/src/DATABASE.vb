@@ -389,7 +389,11 @@ ex_HLI2ODBC:
         If QuadalinConnected Then
             SendWsqlExec("STOP USING DATABASE TempRechtCon", Code, IGNORE_NOTHING, Ignore)
         End If
-        HLI = Nothing 'destroy
+        If UserConnected Then
+            SendWsqlExec("SET CONNECTION " & UserConnName, Code, IGNORE_NOTHING, Ignore)
+        Else
+            HLI = Nothing 'destroy
+        End If
         QuadalinConnected = False
     End Sub
     Public Function ConnectAsUser(ByVal pn As String, ByVal pw As String, _

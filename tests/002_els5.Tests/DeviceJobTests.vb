@@ -64,14 +64,16 @@ Public Class DeviceJobTests
         End Using
     End Sub
 
-    ' Device > Properties (Handle_Devices 1, deviceF): OK refuses an address that is no IP
-    ' address and leaves the dialog open; the stored address stays.
+    ' Device > Properties (Handle_Devices 1, deviceF): the dialog shows the stored address and
+    ' port; OK refuses an address that is no IP address and leaves the dialog open; the stored
+    ' address stays.
     <Fact>
     Public Sub DeviceProperties_RefuseAMalformedAddress()
         StartEls5()
-        Dim shown As String = ""
+        Dim shown As String = "", shownIp As String = ""
         WithDialog("deviceF", Sub(f)
                                   Dim d = CType(f, els5.deviceF)
+                                  shownIp = d.txtEdit(5).Text & ":" & d.txtEdit(6).Text
                                   d.txtEdit(5).Text = "127.0.0"
                                   d.cmdOk.PerformClick()
                                   shown = CStr(d.Visible)
@@ -81,8 +83,23 @@ Public Class DeviceJobTests
                        els5.ELS_5.SelectedKey = "ge11_95001"
                        els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
                    End Sub)
+        Assert.Equal("127.0.0.1:" & Port, shownIp)
         Assert.Equal("True", shown)
         Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
+    End Sub
+
+    ' Device > Read events (Handle_Devices 11, eventF; els5 reads the device itself when the
+    ' licence has no line online option): a key shown at the lock becomes an event there; the
+    ' readout stores it in quadalin.Ereignisse and opens the history.
+    <Fact>
+    Public Sub ReadEvents_StoresTheDevicesEvent()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95001;")
+        devices.NetManager.Find(&H11, &H950001UI).Present(1, &H950055UI)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95001"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("00950055", Sql("select TransponderSNr from Ereignisse where DeviceNr=95001;"))
     End Sub
 
 End Class
