@@ -748,7 +748,7 @@ FileClose(f)
 End Sub
 ''' <summary>
 ''' Start of the main program (and of ClientFunctions50.ELS_MainInit): program folder, els5.ini,
-''' language file els5.lg, the texts the program names and the database engine. The login
+''' language file els5.lg, the texts the program names, the device objects and the database engine. The login
 ''' follows in loginF.
 ''' </summary>
 Public Function MainInit(ByVal CommandPara As String) As Boolean
@@ -789,7 +789,9 @@ TBL_HANDHELD_CMD = "HandheldCmd" : TBL_HANDHELD_STAMM = "HandheldStamm" : TBL_AU
 TBL_EREIGNIS = "Ereignis" : TBL_EREIGNISINFO = "EreignisInfo"
 ' The Excel exports (time evaluation, locking plan) are offered when Excel's automation server starts.
 Try : ExcelAvailable = CreateObject("Excel.Application") IsNot Nothing : Catch : ExcelAvailable = False : End Try
-MainInit = Start_els5db() AndAlso Create_DomCom()
+' The device and socket objects (serial port, TCP, UDP, dalvobex, domcom5e) that the device jobs and lineF use.
+If Not Create_DomCom() Then Exit Function
+MainInit = Start_els5db()
 End Function
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32
 If a < b Then MinI = a Else MinI = b

@@ -102,4 +102,26 @@ Public Class DeviceJobTests
         Assert.Equal("00950055", Sql("select TransponderSNr from Ereignisse where DeviceNr=95001;"))
     End Sub
 
+    ' Line > Properties (Handle_Lines 1, lineF): the dialog shows the stored line; a new name
+    ' and COM port are saved with OK.
+    <Fact>
+    Public Sub LineProperties_AreSaved()
+        StartEls5()
+        Sql("delete from quadalin.Lines where LineNr=95; insert into quadalin.Lines (LineNr, Beschreibung, PC_Name, LX_S1) values (95, 'Line 95', 'els5srv95', 1);")
+        Dim shown As String = ""
+        WithDialog("lineF", Sub(f)
+                                Dim l = CType(f, els5.lineF)
+                                shown = l.txtEdit(1).Text & "/" & l.cbCOM(0).SelectedIndex
+                                l.txtEdit(1).Text = "Line 95 hall"
+                                l.cbCOM(0).SelectedIndex = 1
+                                l.cmdOk.PerformClick()
+                            End Sub,
+                   Sub()
+                       els5.ELS_5.SelectedKey = "li95_95"
+                       els5.LINE1.Handle_Lines(Nothing, Nothing, 1)
+                   End Sub)
+        Assert.Equal("Line 95/0", shown)
+        Assert.Equal("Line 95 hall 2", Sql("select concat(Beschreibung, ' ', LX_S1) from quadalin.Lines where LineNr=95;"))
+    End Sub
+
 End Class
