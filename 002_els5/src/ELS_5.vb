@@ -479,6 +479,8 @@ End Function
         ' last four characters; ELS_VarConfig I3 replaces it after a master card change (MASTERCARD1).
         lm = InStr(1, KUNDEN_SERIENNR, "-", CompareMethod.Text)
         If lm > 7 Then ANLAGEN_NR = valHexStrI(Mid(KUNDEN_SERIENNR, 1, lm - 5))
+        ' The name the program gives a reader (propertiesF writes it as C2).
+        leser = Read_VarConfig("C2", DbError) : If DbError Then Exit Function
         ci = valI(Read_VarConfig("I3", DbError)) : If DbError Then Exit Function
         If ci <> 0 Then
             ANLAGEN_NR_ALT = ANLAGEN_NR

@@ -31,6 +31,7 @@ Public Class DeviceJobTests
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
         els5.ELS_5.bediener = "ADMIN"
         els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
+        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
@@ -122,6 +123,32 @@ Public Class DeviceJobTests
                    End Sub)
         Assert.Equal("Line 95/0", shown)
         Assert.Equal("Line 95 hall 2", Sql("select concat(Beschreibung, ' ', LX_S1) from quadalin.Lines where LineNr=95;"))
+    End Sub
+
+    ' Device > Search (els5F's search, searchdeviceF, RF search with waitbroadcast2F): the
+    ' broadcast of a lock of type 58 on the air reaches the stick, and the search finds the
+    ' device stored under that type and serial number.
+    <Fact>
+    Public Sub DeviceSearch_FindsTheBroadcastingLock()
+        StartEls5()
+        Sql("delete from Devices where DeviceTyp='58' and DeviceSerienNr='00950058';" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (95002, '58', '00950058', 'Door 95002', 0, 1);")
+        Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
+        els5.RFSTICK1.stkcom2 = Nothing     ' no stick opened yet, as after the start (RfStickTests closed its own)
+        Dim search As els5.searchdeviceF = Nothing
+        WithDialog("waitbroadcast2F", Sub(f)
+                                          Dim res As UInteger
+                                          els5.RFSTICK1.stkcom2.SendRawPacket({&H10, 4}, 2, res, False)
+                                          Threading.Thread.Sleep(200)
+                                          devices.RadioLink.Broadcast(RfStickTests.DevicePacket("58", "00950058"), &HFFFF)
+                                      End Sub,
+                   Sub() WithDialog("searchdeviceF", Sub(f)
+                                                         search = CType(f, els5.searchdeviceF)
+                                                         f.BeginInvoke(Sub() search.cmdSearchRFDevice.PerformClick())
+                                                     End Sub,
+                                    Sub() els5.My.MyProject.Forms.els5F.mDomCom_Search.PerformClick()))
+        Assert.True(search.DeviceSearchedByRFOrIR)
+        Assert.Equal("ok", CStr(search.Tag))
     End Sub
 
 End Class

@@ -10,7 +10,7 @@ Public Class RfStickTests
     Private Const PubKey As String = "A1A2A3A4A5A6A7A8A9AAABACADAEAFB0B1B2B3B4B5B6B7B8B9BABBBCBDBEBFC0"
 
     ' The device side: a DIALOGS packet from typ/snr to 01FFFFFFFF with cmd 61 and its data.
-    Private Shared Function DevicePacket(ByVal typ As String, ByVal snr As String) As Byte()
+    Friend Shared Function DevicePacket(ByVal typ As String, ByVal snr As String) As Byte()
         Dim dev As New domcom5e.domcom
         dev.Set_SourceDevice(Convert.ToByte(typ, 16), Convert.ToInt32(snr, 16))
         Dim data As String = typ & snr & CpuId & PubKey & "03" & "05000000" & "07000000" & "000001"
