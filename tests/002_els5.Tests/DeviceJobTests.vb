@@ -151,4 +151,19 @@ Public Class DeviceJobTests
         Assert.Equal("ok", CStr(search.Tag))
     End Sub
 
+    ' Device > Write data (Handle_Devices 10, progselF and progdevF; els5 writes the device itself
+    ' when the licence has no line online option): the time zones go to the lock, which keeps
+    ' them (zone 31 is this test's own).
+    <Fact>
+    Public Sub WriteData_PutsTheTimeZonesIntoTheLock()
+        StartEls5()
+        Sql("delete from zeitzonen where ZeitzonenNr=31;" &
+            "insert into zeitzonen (ZeitzonenNr, Beschreibung, ZeitenString, MandantNr) values (31, 'Zone 31', '0600200000000000000000000600200000000000', 0);")
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+                   Sub() els5.DEVICE1.Execute_Progdev("95001", "11", "<Door 95001>"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
+    End Sub
+
 End Class
