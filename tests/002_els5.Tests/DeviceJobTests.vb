@@ -131,7 +131,7 @@ Public Class DeviceJobTests
     <Fact>
     Public Sub DeviceSearch_FindsTheBroadcastingLock()
         StartEls5()
-        Sql("delete from Devices where DeviceTyp='58' and DeviceSerienNr='00950058';" &
+        Sql("delete from Devices where DeviceNr=95002 or (DeviceTyp='58' and DeviceSerienNr='00950058');" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (95002, '58', '00950058', 'Door 95002', 0, 1);")
         Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
         els5.RFSTICK1.stkcom2 = Nothing     ' no stick opened yet, as after the start (RfStickTests closed its own)
