@@ -31,6 +31,7 @@ Public Class DeviceJobTests
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
         els5.ELS_5.bediener = "ADMIN"
         els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
+        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
@@ -64,14 +65,16 @@ Public Class DeviceJobTests
         End Using
     End Sub
 
-    ' Device > Properties (Handle_Devices 1, deviceF): OK refuses an address that is no IP
-    ' address and leaves the dialog open; the stored address stays.
+    ' Device > Properties (Handle_Devices 1, deviceF): the dialog shows the stored address and
+    ' port; OK refuses an address that is no IP address and leaves the dialog open; the stored
+    ' address stays.
     <Fact>
     Public Sub DeviceProperties_RefuseAMalformedAddress()
         StartEls5()
-        Dim shown As String = ""
+        Dim shown As String = "", shownIp As String = ""
         WithDialog("deviceF", Sub(f)
                                   Dim d = CType(f, els5.deviceF)
+                                  shownIp = d.txtEdit(5).Text & ":" & d.txtEdit(6).Text
                                   d.txtEdit(5).Text = "127.0.0"
                                   d.cmdOk.PerformClick()
                                   shown = CStr(d.Visible)
@@ -81,8 +84,86 @@ Public Class DeviceJobTests
                        els5.ELS_5.SelectedKey = "ge11_95001"
                        els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
                    End Sub)
+        Assert.Equal("127.0.0.1:" & Port, shownIp)
         Assert.Equal("True", shown)
         Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
+    End Sub
+
+    ' Device > Read events (Handle_Devices 11, eventF; els5 reads the device itself when the
+    ' licence has no line online option): a key shown at the lock becomes an event there; the
+    ' readout stores it in quadalin.Ereignisse and opens the history.
+    <Fact>
+    Public Sub ReadEvents_StoresTheDevicesEvent()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95001;")
+        devices.NetManager.Find(&H11, &H950001UI).Present(1, &H950055UI)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95001"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("00950055", Sql("select TransponderSNr from Ereignisse where DeviceNr=95001;"))
+    End Sub
+
+    ' Line > Properties (Handle_Lines 1, lineF): the dialog shows the stored line; a new name
+    ' and COM port are saved with OK.
+    <Fact>
+    Public Sub LineProperties_AreSaved()
+        StartEls5()
+        Sql("delete from quadalin.Lines where LineNr=95; insert into quadalin.Lines (LineNr, Beschreibung, PC_Name, LX_S1) values (95, 'Line 95', 'els5srv95', 1);")
+        Dim shown As String = ""
+        WithDialog("lineF", Sub(f)
+                                Dim l = CType(f, els5.lineF)
+                                shown = l.txtEdit(1).Text & "/" & l.cbCOM(0).SelectedIndex
+                                l.txtEdit(1).Text = "Line 95 hall"
+                                l.cbCOM(0).SelectedIndex = 1
+                                l.cmdOk.PerformClick()
+                            End Sub,
+                   Sub()
+                       els5.ELS_5.SelectedKey = "li95_95"
+                       els5.LINE1.Handle_Lines(Nothing, Nothing, 1)
+                   End Sub)
+        Assert.Equal("Line 95/0", shown)
+        Assert.Equal("Line 95 hall 2", Sql("select concat(Beschreibung, ' ', LX_S1) from quadalin.Lines where LineNr=95;"))
+    End Sub
+
+    ' Device > Search (els5F's search, searchdeviceF, RF search with waitbroadcast2F): the
+    ' broadcast of a lock of type 58 on the air reaches the stick, and the search finds the
+    ' device stored under that type and serial number.
+    <Fact>
+    Public Sub DeviceSearch_FindsTheBroadcastingLock()
+        StartEls5()
+        Sql("delete from Devices where DeviceNr=95002 or (DeviceTyp='58' and DeviceSerienNr='00950058');" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (95002, '58', '00950058', 'Door 95002', 0, 1);")
+        Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
+        els5.RFSTICK1.stkcom2 = Nothing     ' no stick opened yet, as after the start (RfStickTests closed its own)
+        Dim search As els5.searchdeviceF = Nothing
+        WithDialog("waitbroadcast2F", Sub(f)
+                                          Dim res As UInteger
+                                          els5.RFSTICK1.stkcom2.SendRawPacket({&H10, 4}, 2, res, False)
+                                          Threading.Thread.Sleep(200)
+                                          devices.RadioLink.Broadcast(RfStickTests.DevicePacket("58", "00950058"), &HFFFF)
+                                      End Sub,
+                   Sub() WithDialog("searchdeviceF", Sub(f)
+                                                         search = CType(f, els5.searchdeviceF)
+                                                         f.BeginInvoke(Sub() search.cmdSearchRFDevice.PerformClick())
+                                                     End Sub,
+                                    Sub() els5.My.MyProject.Forms.els5F.mDomCom_Search.PerformClick()))
+        Assert.True(search.DeviceSearchedByRFOrIR)
+        Assert.Equal("ok", CStr(search.Tag))
+    End Sub
+
+    ' Device > Write data (Handle_Devices 10, progselF and progdevF; els5 writes the device itself
+    ' when the licence has no line online option): the time zones go to the lock, which keeps
+    ' them (zone 31 is this test's own).
+    <Fact>
+    Public Sub WriteData_PutsTheTimeZonesIntoTheLock()
+        StartEls5()
+        Sql("delete from zeitzonen where ZeitzonenNr=31;" &
+            "insert into zeitzonen (ZeitzonenNr, Beschreibung, ZeitenString, MandantNr) values (31, 'Zone 31', '0600200000000000000000000600200000000000', 0);")
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+                   Sub() els5.DEVICE1.Execute_Progdev("95001", "11", "<Door 95001>"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
     End Sub
 
 End Class
