@@ -132,7 +132,9 @@ Partial Friend Class els5F
     End Sub
 
     Private Sub mDomCom_EvtExport_Start_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mDomCom_EvtExport_Start.Click
-        AtomEvtExport = StartWithAtom(EVT5_EXP_EXE, "SZTWV93625", atomEE, " DIR=" & AppDir & ";USER=" & bediener)
+        ' No DIR=: evt5-export upper-cases its arguments, which breaks a path on a case-sensitive
+        ' file system; started from AppDir, it reads els5.ini there.
+        AtomEvtExport = StartWithAtom(EVT5_EXP_EXE, "SZTWV93625", atomEE, " USER=" & bediener)
     End Sub
 
 
