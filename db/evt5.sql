@@ -71,3 +71,9 @@ CREATE TABLE IF NOT EXISTS ereignis_nummern (
   LetzteAenderung_am  DATETIME,
   LetzteAenderung_von VARCHAR(128)
 );
+
+-- Not the program's: on MariaDB the write time that marks the archive file whose archive this
+-- database holds (032's DATABASE.FollowArchiveFile; the file itself is renamed when it is full).
+CREATE TABLE IF NOT EXISTS archive_file (
+  Stamp BIGINT
+);

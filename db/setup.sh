@@ -39,6 +39,8 @@ GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
 CREATE USER IF NOT EXISTS 'appadmin'@'%' IDENTIFIED BY '';
 GRANT ALL PRIVILEGES ON quadalin.* TO 'appadmin'@'%';
 GRANT ALL PRIVILEGES ON evt5.* TO 'appadmin'@'%';
+-- evt5_<file>: the archives of renamed (full) archive files (032's DATABASE.FollowArchiveFile).
+GRANT ALL PRIVILEGES ON \`evt5\\_%\`.* TO 'appadmin'@'%';
 -- The login of 004_els5line's ConnectAsELSline: elsline, with its empty credential bytes' password.
 CREATE USER IF NOT EXISTS 'elsline'@'%' IDENTIFIED BY ''; GRANT ALL PRIVILEGES ON quadalin.* TO 'elsline'@'%';
 SQL

@@ -159,6 +159,7 @@ Module DATABASE
             If USE_FBSQL Then xDbStart = xDbStart & ";DBNAME=" & xDB
         End If
         EvtConnectAsQuadalin = StartDb(xDbStart, xCon)
+        If EvtConnectAsQuadalin And Not (USE_MSSQL Or USE_FBSQL) Then FollowArchiveFile(xDB)
     End Function
 
     ''' <summary>
@@ -182,6 +183,52 @@ Module DATABASE
     ''' </summary>
     Public Function IsVersion5DB(ByVal xDB As String) As Boolean
         IsVersion5DB = FileExists(AppDir & EVT5_DB0, False) AndAlso FileLen(xDB) = FileLen(AppDir & EVT5_DB0)
+    End Function
+
+    ''' <summary>
+    ''' SQL Anywhere keeps an archive in its file, which evtexportF renames when the archive is full
+    ''' and replaces by a copy of the template. On MariaDB the database evt5 holds the archive of
+    ''' the file connected last, which the connect marks with its write time (archive_file). When
+    ''' that file now has another name, its tables move to the database evt5_&lt;that name&gt;, and
+    ''' the connected file's tables move in from evt5_&lt;its name&gt;, else come from the template.
+    ''' </summary>
+    Public Sub FollowArchiveFile(ByVal xDB As String)
+        Dim f As Boolean, stamp As String, n As String, own As String
+        xDB = Replace(xDB, "\", "/")
+        own = ArchiveDb(xDB)
+        stamp = Get_Field("archive_file", "Stamp", "", f)
+        If f Then Exit Sub
+        If stamp <> "" AndAlso stamp <> CStr(IO.File.GetLastWriteTimeUtc(xDB).Ticks) Then
+            For Each n In IO.Directory.GetFiles(IO.Path.GetDirectoryName(xDB))
+                If CStr(IO.File.GetLastWriteTimeUtc(n).Ticks) <> stamp Then Continue For
+                If Not MoveArchive("evt5", ArchiveDb(n)) Then Exit Sub
+                If Get_Field("information_schema.schemata", "count(*)", "where schema_name = " & AddHk(CheckSql(Mid(own, 2, Len(own) - 2))), f) = "1" Then
+                    If Not (MoveArchive(own, "evt5") AndAlso SQL_ExecSqlStatement("drop database " & own, 0, f, False)) Then Exit Sub
+                Else
+                    For Each stamp In Split(Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(AppDir & EVT5_DB0), "--.*", ""), ";")
+                        If Trim(stamp) <> "" AndAlso Not SQL_ExecSqlStatement(stamp, 0, f, False) Then Exit Sub
+                    Next
+                End If
+                Exit For
+            Next
+        End If
+        IO.File.SetLastWriteTimeUtc(xDB, New Date((Now.ToUniversalTime().Ticks \ 10) * 10, DateTimeKind.Utc))
+        If SQL_ExecSqlStatement("delete from archive_file", 0, f, False) Then
+            SQL_ExecSqlStatement("insert into archive_file values (" & CStr(IO.File.GetLastWriteTimeUtc(xDB).Ticks) & ")", 0, f, True)
+        End If
+    End Sub
+
+    ' The database that keeps the archive of a file while another file's archive is in evt5.
+    Private Function ArchiveDb(ByVal xDB As String) As String
+        ArchiveDb = "`evt5_" & Replace(IO.Path.GetFileNameWithoutExtension(xDB), "`", "") & "`"
+    End Function
+
+    Private Function MoveArchive(ByVal src As String, ByVal dst As String) As Boolean
+        Dim f As Boolean, t As String = "", n As String
+        For Each n In {"evt_config", "mandanten", "devices", "ereignis_infos", "ereignis_info_devices", "ereignisse", "ereignis_nummern", "archive_file"}
+            t = t & ", " & src & "." & n & " to " & dst & "." & n
+        Next
+        MoveArchive = SQL_ExecSqlStatement("create database if not exists " & dst, 0, f, False) AndAlso SQL_ExecSqlStatement("rename table" & Mid(t, 2), 0, f, False)
     End Function
 
     ''' <summary>

@@ -29,11 +29,16 @@ Public Class sqlany4
     Private LogFileLock As Object = New Object
 
     ' wsqlcalt.dll's calls go to DATABASE's HLIFCT4 (ODBC mode). The archive "evt5db:<file>" is
-    ' there the database evt5 of the server (DSN <server>-evt5), and its owner quadalin that
-    ' database itself.
+    ' there the database evt5 of the server (DSN <server>-evt5), which follows the file, and its
+    ' owner quadalin that database itself.
     Public Function wsqlexec(ByVal cmd As String) As Integer
-        If InStr(1, cmd, "START USING DATABASE ", CompareMethod.Text) = 1 Then cmd = "START USING DATABASE " & DB_SERV & ":evt5" & Mid(cmd, InStr(1, cmd, " as ", CompareMethod.Text))
-        Return DATABASE.HLI.wsqlexec(DATABASE.Remove_QuadaLin(cmd))
+        Dim xDB As String = ""
+        If InStr(1, cmd, "START USING DATABASE ", CompareMethod.Text) = 1 Then
+            xDB = Split(Split(cmd, ":", 2)(1), Chr(34))(0)
+            cmd = "START USING DATABASE " & DB_SERV & ":evt5" & Mid(cmd, InStr(1, cmd, " as ", CompareMethod.Text))
+        End If
+        wsqlexec = DATABASE.HLI.wsqlexec(DATABASE.Remove_QuadaLin(cmd))
+        If wsqlexec = 0 AndAlso xDB <> "" Then DATABASE.FollowArchiveFile(xDB)
     End Function
     Public Function wsqlgetfield(ByVal cur As String, ByVal Index As Integer, ByRef ind As Short, ByRef buf As String, ByVal BufLen As Integer) As Integer
         Return DATABASE.HLI.wsqlgetfield(cur, Index, ind, buf, BufLen)

@@ -16,8 +16,10 @@ Public Class ToolStartTests
             .Select(Function(p) CInt(p)).ToArray()
     End Function
 
-    ' Clicks the menu item and runs check while the program it started runs; then ends it.
-    Private Shared Sub StartFromMenu(ByVal item As Func(Of els5F, Windows.Forms.ToolStripMenuItem), ByVal exe As String, ByVal atomName As String, ByVal check As Action)
+    ' Clicks the menu item and runs check while the program it started runs; then ends it. The
+    ' programs with an atom stop at the licence check behind it (no licence row ships): their jobs
+    ' are tested in their own test projects.
+    Private Shared Sub StartFromMenu(ByVal item As Func(Of els5F, Windows.Forms.ToolStripMenuItem), ByVal exe As String, ByVal atomName As String, Optional ByVal check As Action = Nothing)
         ELS_5.AppDir = IO.Path.GetFullPath(IO.Path.Combine(AppContext.BaseDirectory, "../../../../../002_els5/src/bin/Debug/net48")) & "\"
         Assert.True(IO.File.Exists(ELS_5.AppDir & exe))
         Dim atom As String = atomName & vbNullChar
@@ -36,7 +38,7 @@ Public Class ToolStartTests
                 Assert.Equal(0, CInt(GlobalFindAtom(atom)))
             End If
             Assert.NotEmpty(Running(exe))
-            check()
+            If check IsNot Nothing Then check()
         Finally
             For Each p As Integer In Running(exe)
                 Process.GetProcessById(p).Kill()
@@ -47,14 +49,12 @@ Public Class ToolStartTests
 
     <Fact>
     Public Sub AufenthaltStart_RunsTheProgramWithItsAtom()
-        StartFromMenu(Function(f) f.mStamm_Aufenthalt_Start, ELS5_AUFENTHALT_EXE, "QDPRX14875", Sub()
-                                                                                              End Sub)
+        StartFromMenu(Function(f) f.mStamm_Aufenthalt_Start, ELS5_AUFENTHALT_EXE, "QDPRX14875")
     End Sub
 
     <Fact>
     Public Sub EvtExportStart_RunsTheProgramWithItsAtom()
-        StartFromMenu(Function(f) f.mDomCom_EvtExport_Start, EVT5_EXP_EXE, "SZTWV93625", Sub()
-                                                                                         End Sub)
+        StartFromMenu(Function(f) f.mDomCom_EvtExport_Start, EVT5_EXP_EXE, "SZTWV93625")
     End Sub
 
     ' The gateway's ports are els5.ini's [PDA_Settings] beside els5.exe.

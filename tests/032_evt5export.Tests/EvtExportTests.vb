@@ -21,9 +21,16 @@ Public Class EvtExportTests
             nr & ", now() - interval " & daysAgo & " day, now() - interval " & daysAgo & " day, 297, " & logNr & ", 0, '', '', '', 'Tuer', 0, '', '', '1234', 0, 0, 0)")
     End Sub
 
+    ' 10 events 100 days old, one of a group that is off, two newer ones; the archive limit 5.
+    ' At the limit the export ends with the day it is in, the full archive file is renamed after its
+    ' first day and a copy of the template takes its place; the next start's connect finds a new,
+    ' empty archive, and the full one keeps its events with its file (on MariaDB in the database
+    ' evt5_<file name>). The program runs once a process, as it is started.
     <Fact>
-    Public Sub AutoModeMovesTheOldEventsIntoTheArchiveAndEnds()
+    Public Sub AutoModeMovesTheOldEventsIntoTheArchiveWhichRollsOverAtItsLimit()
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "evt5test") & "/"
+        Dim full As String = Format(Now.AddDays(-100), "yyyyMMdd") & "-evt5"
+        If IO.Directory.Exists(dir) Then IO.Directory.Delete(dir, True)
         IO.Directory.CreateDirectory(dir)
         AppDir = IO.Path.GetDirectoryName(GetType(evtexportF).Assembly.Location) & "/"
         IO.File.Copy(AppDir & "evt5.db0", dir & "evt5.db", True)
@@ -41,7 +48,8 @@ Public Class EvtExportTests
         Sql("ELSSRV-els5", "delete from quadalin.Users where UserNr = 97001")
         Sql("ELSSRV-els5", "insert into quadalin.Users (UserNr, user_name, Beschreibung, MandantNr) values (97001, 'ADMIN', 'evt5 test', 0)")
         Sql("ELSSRV-els5", "replace into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_2, EreignisLogNr, LetzteAenderung_am) values (297, 'Door open', 0, now())")
-        Sql("ELSSRV-els5", "update quadalin.ELS_VarConfig set C5 = '" & dir & "', S2 = 1, I5 = null, C4 = null")
+        Sql("ELSSRV-els5", "update quadalin.ELS_VarConfig set C5 = '" & dir & "', S2 = 1, I5 = 5, C4 = null")
+        Sql("ELSSRV-evt5", "drop database if exists `evt5_" & full & "`")
         For Each t In {"ereignisse", "ereignis_info_devices", "ereignis_infos", "devices", "mandanten", "evt_config"}
             Sql("ELSSRV-evt5", "delete from " & t)
         Next
@@ -60,12 +68,20 @@ Public Class EvtExportTests
             Threading.Thread.Sleep(20)
         Loop
         Assert.True(f.IsDisposed)
-
-        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr between 9700001 and 9700010 and KartenNr = '1234'")))
         Assert.Equal(0, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr between 9700001 and 9700011")))
         Assert.Equal(2, CInt(Sql("ELSSRV-els5", "select count(*) from quadalin.Ereignisse where LfdNr in (9700012, 9700013)")))
-        Assert.Equal(0, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse where LfdNr > 9700010")))
-        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select EreigCnt from evt_config")))
+        Assert.True(IO.File.Exists(dir & full & ".db"))
+        Assert.Equal(IO.File.ReadAllBytes(AppDir & "evt5.db0"), IO.File.ReadAllBytes(dir & "evt5.db"))
+
+        ' the next start's connect to the archive, as cmdOk_Click makes it
+        Dim archive As New sqlany4
+        archive.Connect("""evt5db:" & dir & "evt5.db""", "evt5Next", "appadmin", "")
+        archive.Disconnect("evt5Next")
+        Assert.Equal(0, CInt(Sql("ELSSRV-evt5", "select count(*) from ereignisse")))
+        Dim old As String = "`evt5_" & full & "`."
+        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select count(*) from " & old & "ereignisse where LfdNr between 9700001 and 9700010 and KartenNr = '1234'")))
+        Assert.Equal(0, CInt(Sql("ELSSRV-evt5", "select count(*) from " & old & "ereignisse where LfdNr > 9700010")))
+        Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select EreigCnt from " & old & "evt_config")))
     End Sub
 
 End Class
