@@ -139,6 +139,7 @@ Public Class LineStartTests
             Assert.NotEmpty(Processes("capt5psrv.exe" & vbNullChar & file))
         Finally
             LINE1.MultiLine = False
+            Exec("delete from quadalin.Lines where LineNr=6") ' a lower line would take over the valid check of other tests' lines
             For Each p As Integer In Processes("capt5psrv.exe")
                 Process.GetProcessById(p).Kill()
             Next
