@@ -259,10 +259,10 @@ Partial Friend Class stammF
         End If
     End Sub
 
-    ''' <summary>VB6 "Load stammF": makes the default instance ready for the forms that read its controls.</summary>
+    ''' <summary>VB6 "Load stammF": runs the form's Load, so the forms that read its lists find their columns.</summary>
     Public Sub LoadForm()
-        stammF_loaded = True
         If Not IsHandleCreated Then CreateControl()
+        stammF_Load(Me, EventArgs.Empty)
     End Sub
 
     Private Sub TabStamm_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabStamm.SelectedIndexChanged

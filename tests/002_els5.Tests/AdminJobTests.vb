@@ -46,31 +46,37 @@ Public Class AdminJobTests
     Private Shared Sub Run(item As ToolStripItem, ParamArray steps As (Form As String, Act As Action(Of Form))())
         Dim f = els5.My.MyProject.Forms.els5F
         Dim todo As New Queue(Of (Form As String, Act As Action(Of Form)))(steps)
-        Dim busy As Boolean
+        Dim limit = Now.AddSeconds(30)
+        Messages.Clear()
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
                                    For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not w.Visible Then Continue For
-                                       If w.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(String.Join(" ", w.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                       If Not w.Visible OrElse w Is f Then Continue For
+                                       If Now > limit Then ' a dialog the steps don't expect
+                                           Messages.Add("left open: " & w.GetType().Name)
+                                           w.DialogResult = DialogResult.Cancel
+                                       ElseIf w.GetType().Name.Contains("MessageBox") Then
+                                           Messages.Add(CStr(w.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(w)))
                                            w.DialogResult = If(w.Controls.Cast(Of Control).Any(Function(c) c.Text = "Yes" OrElse c.Text = "Ja"), DialogResult.Yes, DialogResult.OK)
-                                       ElseIf Not busy AndAlso todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
-                                           busy = True
-                                           todo.Dequeue().Act(w)
-                                           busy = False
+                                       ElseIf todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
+                                           todo.Dequeue().Act(w) ' a dialog it opens is the next step's
                                        End If
                                    Next
                                End Sub
             t.Start()
             item.PerformClick()
-            Dim limit = Now.AddSeconds(30)
             Do
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             Loop Until (Not f.Timer1.Enabled AndAlso f.MousePointer = 0 AndAlso todo.Count = 0) OrElse Now > limit
         End Using
-        Assert.Empty(todo)
+        Assert.True(todo.Count = 0, String.Join(" | ", Messages))
     End Sub
+
+    ' The key of the main window's list item whose text holds the given text.
+    Private Shared Function KeyOf(text As String) As String
+        Return els5.My.MyProject.Forms.els5F.lv2.ListItems.Cast(Of ListViewItem).Where(Function(i) i.Text.Contains(text)).Select(Function(i) i.Name).FirstOrDefault()
+    End Function
 
     ' Selects the list item of the key in the main window's right list, as a click does.
     Private Shared Sub SelectItem(key As String)
@@ -78,8 +84,8 @@ Public Class AdminJobTests
         lv2.SelectedItems.Clear()
         Dim li = lv2.ListItems(key)
         li.Selected = True : li.Focused = True
+        lv2.DoClick(True)
         Application.DoEvents()
-        els5.ELS_5.SelectedKey = key
     End Sub
 
     ' Config > Time zone, New: zone 31 is picked, named and saved; the list shows it and the
@@ -108,6 +114,130 @@ Public Class AdminJobTests
         Assert.Equal("", Sql("select ZeitzonenNr from zeitzonen where ZeitzonenNr=31;"))
         Assert.Null(f.lv2.ListItems("Z-031"))
         Assert.Equal("ZE 956 0 31" & vbLf & "ZE 956 0 Z-031", Sql("select Kommando, LineNr, DeviceNr, Parameter from onlinecmd where Kommando='ZE' order by LfdNr;"))
+    End Sub
+
+    ' File > Select mandant picks mandant 956; Config > Group, New: a named group is saved for
+    ' it and listed; Delete removes it.
+    <Fact>
+    Public Sub Group_IsSavedShownAndDeleted()
+        Dim f = Main()
+        Sql("delete from gruppen where Beschreibung='T956 Gruppe'; delete from mandanten where MandantNr=956;" &
+            "insert into mandanten (MandantNr, Beschreibung) values (956, 'T956 Mandant');")
+        Run(f.mFile_SelectMandant, ("selectF", Sub(w)
+                                                   Dim s = CType(w, els5.selectF)
+                                                   s.lvSelect.ListItems("M-0956").Selected = True
+                                                   s.cmdOK.PerformClick()
+                                               End Sub))
+        Assert.Equal(956, els5.ELS_5.mandant.MandantNr)
+        Run(f.mConfig_Group)
+        Run(f.mEdit_EditMode_New, ("gruppeF", Sub(w)
+                                                  Dim g = CType(w, els5.gruppeF)
+                                                  g.txtEdit(1).Text = "T956 Gruppe"
+                                                  g.cmdOk.PerformClick()
+                                              End Sub))
+        Dim nr = Sql("select GruppenNr from gruppen where Beschreibung='T956 Gruppe' and MandantNr=956;")
+        Assert.NotEqual("", nr)
+        Run(f.mConfig_Group)
+        Assert.Equal("G-" & nr.PadLeft(4, "0"c), KeyOf("T956 Gruppe"))
+        SelectItem(KeyOf("T956 Gruppe"))
+        Run(f.mEdit_EditMode_Delete)
+        Assert.Equal("", Sql("select GruppenNr from gruppen where Beschreibung='T956 Gruppe';"))
+        Assert.Null(KeyOf("T956 Gruppe"))
+        els5.ELS_5.mandant.MandantNr = 0
+    End Sub
+
+    ' Config > Holiday, New: a named calendar with Christmas Eve is saved, its holiday written and
+    ' the devices told (OnlineCmd FE); the list shows the calendar; Delete removes both.
+    <Fact>
+    Public Sub HolidayCalendarWithHoliday_IsSavedShownAndDeleted()
+        Dim f = Main()
+        Dim year = Today.Year + 1
+        Sql("delete from feiertage where Beschreibung='T956 Heiligabend'; delete from ftagkalender where Beschreibung='T956 Kalender'; delete from onlinecmd where Kommando='FE';")
+        Run(f.mConfig_Holiday)
+        Run(f.mEdit_EditMode_New,
+            ("ftagkalenderF", Sub(w)
+                                  Dim k = CType(w, els5.ftagkalenderF)
+                                  k.txtEdit(1).Text = "T956 Kalender"
+                                  k.cmdNew.PerformClick()
+                                  k.cmdOk.PerformClick()
+                                  k.cmdEsc.PerformClick()
+                              End Sub),
+            ("feiertagF", Sub(w)
+                              Dim h = CType(w, els5.feiertagF)
+                              h.txtEdit(1).Text = "24.12." & year
+                              h.txtEdit(2).Text = "T956 Heiligabend"
+                              h.cmdOk.PerformClick()
+                          End Sub))
+        Dim nr = Sql("select FTagKalenderNr from ftagkalender where Beschreibung='T956 Kalender';")
+        Assert.NotEqual("", nr)
+        Assert.Equal(nr & " " & year & "-12-24", Sql("select FTagKalenderNr, date(Datum) from feiertage where Beschreibung='T956 Heiligabend';"))
+        Assert.Contains("FE 956 0", Sql("select Kommando, LineNr, DeviceNr from onlinecmd where Kommando='FE';"))
+        Run(f.mConfig_Holiday)
+        Assert.Equal("FTKL-" & nr.PadLeft(3, "0"c), KeyOf("T956 Kalender"))
+        SelectItem(KeyOf("T956 Kalender"))
+        Run(f.mEdit_EditMode_Delete)
+        Assert.Equal("", Sql("select FTagKalenderNr from ftagkalender where Beschreibung='T956 Kalender';"))
+        Assert.Equal("", Sql("select Datum from feiertage where Beschreibung='T956 Heiligabend';"))
+    End Sub
+
+    ' Config > User, New: a user with no rights is saved with his login; logged in as him
+    ' (Check_User, as the login does), the person search is hidden from the toolbar and disabled
+    ' in the menu; the admin's rights show it again. Delete removes the user.
+    <Fact>
+    Public Sub UserWithoutRights_HidesThePersonSearch()
+        Dim f = Main()
+        Sql("delete from users where user_name='T956USER';")
+        Run(f.mConfig_User)
+        Run(f.mEdit_EditMode_New,
+            ("selectF", Sub(w)
+                            Dim s = CType(w, els5.selectF)
+                            s.lvSelect.ListItems(0).Selected = True
+                            s.cmdOK.PerformClick()
+                        End Sub),
+            ("userF", Sub(w)
+                          Dim u = CType(w, els5.userF)
+                          u.txtEdit(1).Text = "t956user" : u.txtEdit(2).Text = "T956 Benutzer"
+                          u.txtEdit(3).Text = "pw9560" : u.txtEdit(4).Text = "pw9560"
+                          u.cmdOk.PerformClick()
+                      End Sub))
+        Dim nr = Sql("select UserNr from users where user_name='T956USER';")
+        Assert.NotEqual("", nr)
+        Assert.True(els5.ELS_5.Check_User("T956USER"))
+        Assert.Equal(0, els5.USER1.ZUGRIFFSRECHT(10))
+        Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
+        Assert.False(f.tbToolBar.Items(25).Visible)
+        Assert.False(f.mStamm_Search.Enabled)
+        Assert.True(els5.ELS_5.Check_User("ADMIN"))
+        Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
+        Assert.True(f.tbToolBar.Items(25).Visible)
+        Run(f.mConfig_User)
+        SelectItem(KeyOf("T956USER"))
+        Run(f.mEdit_EditMode_Delete)
+        Assert.Equal("", Sql("select UserNr from users where user_name='T956USER';"))
+    End Sub
+
+    ' Time zone New with an empty name: OK beeps, keeps the dialog open and writes nothing.
+    <Fact>
+    Public Sub TimeZoneWithoutName_IsRefused()
+        Dim f = Main()
+        Sql("delete from zeitzonen where ZeitzonenNr=31;")
+        Dim open As Boolean
+        Run(f.mConfig_Timezone)
+        Run(f.mEdit_EditMode_New,
+            ("selectF", Sub(w)
+                            Dim s = CType(w, els5.selectF)
+                            s.lvSelect.ListItems("Z-31").Selected = True
+                            s.cmdOK.PerformClick()
+                        End Sub),
+            ("zeitzoneF", Sub(w)
+                              Dim z = CType(w, els5.zeitzoneF)
+                              z.txtEdit(1).Text = "  "
+                              z.cmdOk.PerformClick()
+                              open = z.Visible
+                              z.cmdEsc.PerformClick()
+                          End Sub))
+        Assert.True(open)
+        Assert.Equal("", Sql("select ZeitzonenNr from zeitzonen where ZeitzonenNr=31;"))
     End Sub
 
 End Class
