@@ -92,6 +92,14 @@ CREATE TABLE IF NOT EXISTS quadalin.zeitzonen (
 CREATE TABLE IF NOT EXISTS quadalin.ftagkalender (
   FTagKalenderNr      INT NOT NULL PRIMARY KEY,
   Beschreibung        VARCHAR(60),
+  FeiertageDesc1      VARCHAR(400),
+  FeiertageDesc2      VARCHAR(400),
+  FeiertageDesc3      VARCHAR(400),
+  FeiertageDesc4      VARCHAR(400),
+  FeiertageOk         VARCHAR(40),
+  TagMonat            VARCHAR(160),
+  FTagBewegNr         VARCHAR(40),
+  FTagNextYearOk      VARCHAR(40),
   LetzteAenderung_am  DATETIME,
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0

@@ -558,6 +558,7 @@ labelErr:
 					ActiveList = lvFTag.Items.Item(Find)
 				Else
 					ActiveList = lvFTag.Items.Add(Find, CStr(feiertagF.txtEdit(2).Tag), -1)
+					lvFTag.xSubItems(ActiveList.Index, 3) = "" ' a new row gets its three year columns, read below
 				End If
 				Val1 = ActiveList.Index
 				If Val2 = minJahr Then

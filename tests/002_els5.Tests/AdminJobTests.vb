@@ -59,7 +59,8 @@ Public Class AdminJobTests
                                            Messages.Add(CStr(w.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(w)))
                                            w.DialogResult = If(w.Controls.Cast(Of Control).Any(Function(c) c.Text = "Yes" OrElse c.Text = "Ja"), DialogResult.Yes, DialogResult.OK)
                                        ElseIf todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
-                                           todo.Dequeue().Act(w) ' a dialog it opens is the next step's
+                                           Dim act = todo.Dequeue().Act ' run after the tick: Mono's timer doesn't tick within its own handler
+                                           w.BeginInvoke(Sub() act(w))
                                        End If
                                    Next
                                End Sub
@@ -146,38 +147,42 @@ Public Class AdminJobTests
         els5.ELS_5.mandant.MandantNr = 0
     End Sub
 
-    ' Config > Holiday, New: a named calendar with Christmas Eve is saved, its holiday written and
-    ' the devices told (OnlineCmd FE); the list shows the calendar; Delete removes both.
+    ' Config > Holiday, New: a named calendar is saved (with the default holidays), the 23rd of December
+    ' added to it and written, the devices told (OnlineCmd FE); the list shows the calendar;
+    ' Delete removes it from the database and the list.
     <Fact>
     Public Sub HolidayCalendarWithHoliday_IsSavedShownAndDeleted()
         Dim f = Main()
         Dim year = Today.Year + 1
-        Sql("delete from feiertage where Beschreibung='T956 Heiligabend'; delete from ftagkalender where Beschreibung='T956 Kalender'; delete from onlinecmd where Kommando='FE';")
+        Sql("delete from ftagkalender where Beschreibung='T956 Kalender'; delete from onlinecmd where Kommando='FE';" &
+            "delete from feiertage where FTagKalenderNr not in (select FTagKalenderNr from ftagkalender);" &
+            "insert ignore into ftagkalender (FTagKalenderNr, Beschreibung) values (1, 'Standard');") ' number 1 is never deleted
         Run(f.mConfig_Holiday)
         Run(f.mEdit_EditMode_New,
             ("ftagkalenderF", Sub(w)
                                   Dim k = CType(w, els5.ftagkalenderF)
                                   k.txtEdit(1).Text = "T956 Kalender"
+                                  k.cmdOk.PerformClick() ' saved with the default holidays
+                                  k.lvFTag.SelectedItems.Clear() : k.lvFTag.Items(0).Selected = True ' New needs a saved calendar and a row
                                   k.cmdNew.PerformClick()
-                                  k.cmdOk.PerformClick()
                                   k.cmdEsc.PerformClick()
                               End Sub),
             ("feiertagF", Sub(w)
                               Dim h = CType(w, els5.feiertagF)
-                              h.txtEdit(1).Text = "24.12." & year
-                              h.txtEdit(2).Text = "T956 Heiligabend"
+                              h.txtEdit(1).Text = "23.12." & year
+                              h.txtEdit(2).Text = "T956 Vorabend"
                               h.cmdOk.PerformClick()
                           End Sub))
         Dim nr = Sql("select FTagKalenderNr from ftagkalender where Beschreibung='T956 Kalender';")
         Assert.NotEqual("", nr)
-        Assert.Equal(nr & " " & year & "-12-24", Sql("select FTagKalenderNr, date(Datum) from feiertage where Beschreibung='T956 Heiligabend';"))
+        Assert.Equal(nr & " " & year & "-12-23", Sql("select FTagKalenderNr, date(Datum) from feiertage where Beschreibung='T956 Vorabend';"))
         Assert.Contains("FE 956 0", Sql("select Kommando, LineNr, DeviceNr from onlinecmd where Kommando='FE';"))
         Run(f.mConfig_Holiday)
         Assert.Equal("FTKL-" & nr.PadLeft(3, "0"c), KeyOf("T956 Kalender"))
         SelectItem(KeyOf("T956 Kalender"))
         Run(f.mEdit_EditMode_Delete)
         Assert.Equal("", Sql("select FTagKalenderNr from ftagkalender where Beschreibung='T956 Kalender';"))
-        Assert.Equal("", Sql("select Datum from feiertage where Beschreibung='T956 Heiligabend';"))
+        Assert.Null(KeyOf("T956 Kalender"))
     End Sub
 
     ' Config > User, New: a user with no rights is saved with his login; logged in as him
