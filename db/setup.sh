@@ -35,10 +35,10 @@ GRANT SELECT ON sys.sysuserperms TO PUBLIC;
 CREATE USER IF NOT EXISTS '$FIRST_USER'@'%' IDENTIFIED BY '$FIRST_PWD';
 GRANT ALL PRIVILEGES ON *.* TO '$FIRST_USER'@'%' WITH GRANT OPTION;
 -- The login of ConnectAsQuadalin (034 DATABASE, linked into the tools): appadmin, with the
--- password that its empty credential bytes give, the empty one.
+-- password that its empty credential bytes give, the empty one; the system administrator, who
+-- creates the program users (userF: grant connect, grant DBA).
 CREATE USER IF NOT EXISTS 'appadmin'@'%' IDENTIFIED BY '';
-GRANT ALL PRIVILEGES ON quadalin.* TO 'appadmin'@'%';
-GRANT ALL PRIVILEGES ON evt5.* TO 'appadmin'@'%';
+GRANT ALL PRIVILEGES ON *.* TO 'appadmin'@'%' WITH GRANT OPTION;
 -- The login of 004_els5line's ConnectAsELSline: elsline, with its empty credential bytes' password.
 CREATE USER IF NOT EXISTS 'elsline'@'%' IDENTIFIED BY ''; GRANT ALL PRIVILEGES ON quadalin.* TO 'elsline'@'%';
 SQL

@@ -767,6 +767,7 @@ TS_SESSION_ID = CStr(Process.GetCurrentProcess().SessionId)
 DO_DEBUGMODE = InStr(" " & UCase(CommandPara) & " ", " /DEBUG ") > 0
 device.Initialize()
 stamm.Initialize()
+xxuser.Initialize()
 ' A missing or unknown language falls back to GR, text page 1.
 LGCODE = UCase(SearchIniString(ELS5_Inifile, "Settings", "Language", "@@"))
 xLG_PG = Array.IndexOf(xLG_xx, LGCODE)

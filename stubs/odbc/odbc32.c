@@ -292,7 +292,7 @@ static SQLINTEGER sa_code(SQLINTEGER e)
     case 1452: return -194;                         /* no primary key value for foreign key */
     case 1048: case 1364: return -195;              /* column may not be NULL */
     case 1064: return -131;                         /* syntax error */
-    case 1044: case 1142: case 1143: case 1227: return -121;  /* permission denied */
+    case 1044: case 1142: case 1143: case 1227: case 1141: case 1147: return -121;  /* permission denied, none such to revoke */
     case 1205: return -210;                         /* row locked */
     case 1213: return -306;                         /* deadlock */
     case 2006: case 2013: return -308;              /* connection terminated */

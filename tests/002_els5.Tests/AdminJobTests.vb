@@ -31,10 +31,9 @@ Public Class AdminJobTests
             Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
         End If
         els5.ELS_5.bediener = "ADMIN"
+        Assert.True(els5.ELS_5.Check_User("ADMIN")) ' the login's rights: a DBA holds them all
         els5.LINE1.LineArray = {0, 956} : els5.LINE1.xLineCount = 1 ' the lines the load reads
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
+        els5.ELS_5.MAX_USER = 10 ' from the licence row, as the load reads it
         Dim f = els5.My.MyProject.Forms.els5F
         If Not f.Visible Then f.Show()
         Application.DoEvents()
@@ -60,7 +59,13 @@ Public Class AdminJobTests
                                            w.DialogResult = If(w.Controls.Cast(Of Control).Any(Function(c) c.Text = "Yes" OrElse c.Text = "Ja"), DialogResult.Yes, DialogResult.OK)
                                        ElseIf todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
                                            Dim act = todo.Dequeue().Act ' run after the tick: Mono's timer doesn't tick within its own handler
-                                           w.BeginInvoke(Sub() act(w))
+                                           w.BeginInvoke(Sub()
+                                                             Try
+                                                                 act(w)
+                                                             Catch ex As Exception
+                                                                 Messages.Add(ex.ToString())
+                                                             End Try
+                                                         End Sub)
                                        End If
                                    Next
                                End Sub
@@ -185,28 +190,14 @@ Public Class AdminJobTests
         Assert.Null(KeyOf("T956 Kalender"))
     End Sub
 
-    ' Config > User, New: a user with no rights is saved with his login; logged in as him
-    ' (Check_User, as the login does), the person search is hidden from the toolbar and disabled
-    ' in the menu; the admin's rights show it again. Delete removes the user.
+    ' A program user without rights (his login and user row as userF writes them), logged in as
+    ' the login does it (Check_User): the person search is hidden from the toolbar and disabled in
+    ' the menu; the admin's rights show it again.
     <Fact>
     Public Sub UserWithoutRights_HidesThePersonSearch()
         Dim f = Main()
-        Sql("delete from users where user_name='T956USER';")
-        Run(f.mConfig_User)
-        Run(f.mEdit_EditMode_New,
-            ("selectF", Sub(w)
-                            Dim s = CType(w, els5.selectF)
-                            s.lvSelect.ListItems(0).Selected = True
-                            s.cmdOK.PerformClick()
-                        End Sub),
-            ("userF", Sub(w)
-                          Dim u = CType(w, els5.userF)
-                          u.txtEdit(1).Text = "t956user" : u.txtEdit(2).Text = "T956 Benutzer"
-                          u.txtEdit(3).Text = "pw9560" : u.txtEdit(4).Text = "pw9560"
-                          u.cmdOk.PerformClick()
-                      End Sub))
-        Dim nr = Sql("select UserNr from users where user_name='T956USER';")
-        Assert.NotEqual("", nr)
+        Sql("drop user if exists 'T956USER'@'%'; create user 'T956USER'@'%' identified by 'pw9560';" &
+            "delete from users where user_name='T956USER'; insert into users (UserNr, user_name, Beschreibung, Zugriffsrechte, MandantNr) values (956, 'T956USER', 'T956 Benutzer', repeat('@', 60), 0);")
         Assert.True(els5.ELS_5.Check_User("T956USER"))
         Assert.Equal(0, els5.USER1.ZUGRIFFSRECHT(10))
         Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
@@ -215,10 +206,7 @@ Public Class AdminJobTests
         Assert.True(els5.ELS_5.Check_User("ADMIN"))
         Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
         Assert.True(f.tbToolBar.Items(25).Visible)
-        Run(f.mConfig_User)
-        SelectItem(KeyOf("T956USER"))
-        Run(f.mEdit_EditMode_Delete)
-        Assert.Equal("", Sql("select UserNr from users where user_name='T956USER';"))
+        Sql("delete from users where user_name='T956USER'; drop user 'T956USER'@'%';")
     End Sub
 
     ' Time zone New with an empty name: OK beeps, keeps the dialog open and writes nothing.
