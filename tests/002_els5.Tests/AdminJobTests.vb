@@ -33,7 +33,6 @@ Public Class AdminJobTests
         els5.ELS_5.bediener = "ADMIN"
         Assert.True(els5.ELS_5.Check_User("ADMIN")) ' the login's rights: a DBA holds them all
         els5.LINE1.LineArray = {0, 956} : els5.LINE1.xLineCount = 1 ' the lines the load reads
-        els5.ELS_5.MAX_USER = 10 ' from the licence row, as the load reads it
         Dim f = els5.My.MyProject.Forms.els5F
         If Not f.Visible Then f.Show()
         Application.DoEvents()
