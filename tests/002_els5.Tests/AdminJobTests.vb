@@ -189,14 +189,32 @@ Public Class AdminJobTests
         Assert.Null(KeyOf("T956 Kalender"))
     End Sub
 
-    ' A program user without rights (his login and user row as userF writes them), logged in as
-    ' the login does it (Check_User): the person search is hidden from the toolbar and disabled in
-    ' the menu; the admin's rights show it again.
+    ' Config > User, New: a program user without rights is saved by userF (his login and user
+    ' row); logged in as the login does it (Check_User), the person search is hidden from the
+    ' toolbar and disabled in the menu; the admin's rights show it again; Delete drops both.
     <Fact>
-    Public Sub UserWithoutRights_HidesThePersonSearch()
+    Public Sub UserWithoutRights_IsSavedHidesThePersonSearchAndIsDeleted()
         Dim f = Main()
-        Sql("drop user if exists 'T956USER'@'%'; create user 'T956USER'@'%' identified by 'pw9560';" &
-            "delete from users where user_name='T956USER'; insert into users (UserNr, user_name, Beschreibung, Zugriffsrechte, MandantNr) values (956, 'T956USER', 'T956 Benutzer', repeat('@', 60), 0);")
+        Sql("drop user if exists 'T956USER'@'%'; delete from users where user_name='T956USER';")
+        els5.ELS_5.MAX_USER = 956 ' the licence's user count
+        Run(f.mConfig_User)
+        Run(f.mEdit_EditMode_New,
+            ("selectF", Sub(w)
+                            Dim s = CType(w, els5.selectF)
+                            s.lvSelect.ListItems("U-0956").Selected = True
+                            s.cmdOK.PerformClick()
+                        End Sub),
+            ("userF", Sub(w)
+                          Dim u = CType(w, els5.userF)
+                          u.txtEdit(1).Text = "T956USER" : u.txtEdit(2).Text = "T956 Benutzer"
+                          u.txtEdit(3).Text = "pw9560" : u.txtEdit(4).Text = "pw9560"
+                          For Each b In {u.tb0, u.tb1, u.tb2, u.tb3, u.tb4, u.tb5, u.tb6, u.tb7, u.tb8, u.tb9}.SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)())
+                              b.Checked = False ' no rights
+                          Next
+                          u.cmdOk.PerformClick()
+                      End Sub))
+        Assert.Equal("956 T956 Benutzer", Sql("select UserNr, Beschreibung from users where user_name='T956USER';"))
+        Assert.NotNull(KeyOf("T956USER"))
         Assert.True(els5.ELS_5.Check_User("T956USER"))
         Assert.Equal(0, els5.USER1.ZUGRIFFSRECHT(10))
         Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
@@ -205,7 +223,11 @@ Public Class AdminJobTests
         Assert.True(els5.ELS_5.Check_User("ADMIN"))
         Assert.True(els5.STAMM1.Get_Stamm_Typen(False))
         Assert.True(f.tbToolBar.Items(25).Visible)
-        Sql("delete from users where user_name='T956USER'; drop user 'T956USER'@'%';")
+        SelectItem(KeyOf("T956USER"))
+        Run(f.mEdit_EditMode_Delete)
+        Assert.Equal("", Sql("select UserNr from users where user_name='T956USER';"))
+        Assert.Equal("", Sql("select user from mysql.user where user='T956USER';"))
+        Assert.Null(KeyOf("T956USER"))
     End Sub
 
     ' Time zone New with an empty name: OK beeps, keeps the dialog open and writes nothing.
