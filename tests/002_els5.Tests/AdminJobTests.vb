@@ -26,6 +26,7 @@ Public Class AdminJobTests
     Private Shared Function Main() As els5.els5F
         If Not Started Then
             Started = True
+            els5.DATABASE.DisconnectUser() ' as loginF before a login: the earlier classes' logins fill HLI's 8 connections, userF needs one more
             els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "A"
             Dim restricted As Boolean
             Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
