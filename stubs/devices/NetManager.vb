@@ -8,7 +8,8 @@
 ' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
 ' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
-' An argument that is a path serves a serial line there (SerialLink.vb).
+' An argument that is a path serves a serial line there (SerialLink.vb); PSRV:... adds a UDP device
+' that reports its events to els5psrv (PsrvReader.vb).
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -50,6 +51,7 @@ Public Module NetManager
         args = IONet.Start(args)
         Dim devs As New List(Of Device)
         args = IttReader.Start(args, devs)
+        args = PsrvReader.Start(args, devs)
         For Each a As String In args.Skip(1)
             If a.StartsWith("/") Then SerialLink.Start(a, devs) : Continue For
             Dim p() As String = Split(a, ":")
