@@ -7,9 +7,9 @@
 '   answer at once;
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
 '   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
-' Memory written with B is read back with C, keys written with F/G are read back with T, the clock
-' set with D is read with E, holidays (K) and time zones (L) are kept, R gives door state and
-' whether events wait, W/V read out the events (up to 8 a reply). A key presented to the device
+' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
+' them all), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
+' door state and whether events wait, W/V read out the events (up to 8 a reply). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
@@ -180,6 +180,9 @@ Public Class Device
                     Keys.RemoveAll(Function(x) ReadSNr(x, 1) = ReadSNr(k, 1))
                     Keys.Add(k)
                 Next
+                Return {}
+            Case "H"c
+                Keys.Clear()
                 Return {}
             Case "T"c
                 Dim blk As Integer = Math.Max(1, d(0) + If(wide, d(1) * 256, 0))

@@ -152,18 +152,23 @@ Public Class DeviceJobTests
     End Sub
 
     ' Device > Write data (Handle_Devices 10, progselF and progdevF; els5 writes the device itself
-    ' when the licence has no line online option): the time zones go to the lock, which keeps
-    ' them (zone 31 is this test's own).
+    ' when the licence has no line online option): the time zones and the keys of the persons
+    ' with a right on the lock go to it, which keeps them (zone 31 and person 95001 are this
+    ' test's own).
     <Fact>
-    Public Sub WriteData_PutsTheTimeZonesIntoTheLock()
+    Public Sub WriteData_PutsTheTimeZonesAndKeysIntoTheLock()
         StartEls5()
         Sql("delete from zeitzonen where ZeitzonenNr=31;" &
-            "insert into zeitzonen (ZeitzonenNr, Beschreibung, ZeitenString, MandantNr) values (31, 'Zone 31', '0600200000000000000000000600200000000000', 0);")
+            "insert into zeitzonen (ZeitzonenNr, Beschreibung, ZeitenString, MandantNr) values (31, 'Zone 31', '0600200000000000000000000600200000000000', 0);" &
+            "delete from stamms where StammNr=95001; delete from device_rechte where StammNr=95001;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95001, '00', '00', '00950077', 'Person 95001', 0, '2000-01-01', '2099-12-31', 0);" &
+            "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95001, 95001, 31);")
         els5.ELS_5.ELSLINE_ONLINE2 = False
         WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
                    Sub() els5.DEVICE1.Execute_Progdev("95001", "11", "<Door 95001>"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
+        Assert.Contains(devices.NetManager.Find(&H11, &H950001UI).Keys, Function(k) k.SequenceEqual(New Byte() {0, 0, &H95, 0, &H77, 31}))
     End Sub
 
 End Class
