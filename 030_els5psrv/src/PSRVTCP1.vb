@@ -220,10 +220,12 @@ For lenx = 1 To MaxDevice
     xDevice(lenx).IsHTDevice = (Mid$(DevStat1, 15, 2) = "01")        'HT-modul
     xDevice(lenx).IsMF5Device = (Mid$(DevStat1, 15, 2) = "05")
     xDevice(lenx).IsMF7Device = (Mid$(DevStat1, 15, 2) = "07")
+    ' els5line writes a record for each device of the line at its device index, so the loops over
+    ' xDevice run over all records read and pick the UDP devices themselves.
+    LineDeviceCount += 1
     If xDevice(lenx).IsHTDevice OrElse xDevice(lenx).IsMF5Device OrElse xDevice(lenx).IsMF7Device Then
         LineDevices += 1
         If xDevice(lenx).AkStatus Then LineDevicesAkStatus += 1     'nur für ausgabe
-        LineDeviceCount += 1
         If xDevice(lenx).IsMF5Device OrElse xDevice(lenx).IsMF7Device Then
             If xDevice(lenx).IsMF5Device Then
                 xDevice(lenx).ACM_RFNM_SNr = Mid$(DevStat1, 17, 8)
@@ -372,7 +374,7 @@ pservtcpF.AddToText(ControlChars.Tab & X1, 2)
 
 akst2 = TextWidth(pservtcpF.txt1, ControlChars.Tab)       'breite des Tab
 'IPADDRESS-PART
-For jx = 1 To LineDevices
+For jx = 1 To LineDeviceCount
     If xDevice(jx).IsHTDevice OrElse xDevice(jx).IsMF5Device OrElse xDevice(jx).IsMF7Device Then
         DeviceSNr = xDevice(jx).IPAddr
         ' Short IP texts get an extra tab so the descriptions line up in one column.
