@@ -12,14 +12,7 @@ Public Class AdminJobTests
     Private Shared ReadOnly Messages As New List(Of String)
 
     Private Shared Function Sql(text As String) As String
-        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        Using pr = Process.Start(p)
-            pr.StandardInput.Write(text)
-            pr.StandardInput.Close()
-            Dim out = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            Return out.Trim().Replace(vbTab, " ")
-        End Using
+        Return TestDb.Sql(text).Replace(vbTab, " ")
     End Function
 
     Private Shared Started As Boolean

@@ -11,17 +11,6 @@ Public Class DeviceJobTests
     Private Shared St As String
     Private Shared ReadOnly Messages As New List(Of String)
 
-    Private Shared Function Sql(text As String) As String
-        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        Using pr = Process.Start(p)
-            pr.StandardInput.Write(text)
-            pr.StandardInput.Close()
-            Dim out = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            Return out.Trim()
-        End Using
-    End Function
-
     Private Shared Started As Boolean
     Private Shared Sub StartEls5()
         If Started Then Return

@@ -20,3 +20,18 @@ End Class
 Public Class Els5Collection
     Implements ICollectionFixture(Of Els5Start)
 End Class
+
+' The tests' own look at the database: runs text with the mariadb client on quadalin and returns
+' its output (columns separated by tabs, rows by line ends).
+Public Module TestDb
+    Public Function Sql(text As String) As String
+        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using pr = Process.Start(p)
+            pr.StandardInput.Write(text)
+            pr.StandardInput.Close()
+            Dim out = pr.StandardOutput.ReadToEnd()
+            pr.WaitForExit()
+            Return out.Trim()
+        End Using
+    End Function
+End Module

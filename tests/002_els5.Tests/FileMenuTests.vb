@@ -14,17 +14,6 @@ Public Class FileMenuTests
     Private Shared ReadOnly Errors As New List(Of String)
     Private Shared Boxes As Integer
 
-    Private Shared Function Sql(text As String) As String
-        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        Using pr = Process.Start(p)
-            pr.StandardInput.Write(text)
-            pr.StandardInput.Close()
-            Dim out = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            Return out.Trim()
-        End Using
-    End Function
-
     Private Shared Function Main() As els5.els5F
         If Not Started Then
             Started = True

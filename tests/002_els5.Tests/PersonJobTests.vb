@@ -7,17 +7,6 @@ Imports Xunit
 <Collection("els5")>
 Public Class PersonJobTests
 
-    Private Shared Function Sql(text As String) As String
-        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        Using pr = Process.Start(p)
-            pr.StandardInput.Write(text)
-            pr.StandardInput.Close()
-            Dim out = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            Return out.Trim()
-        End Using
-    End Function
-
     Private Shared Started As Boolean
     Private Shared Sub Login()
         ' The other test classes' settings and connections may stand: each sets its own.

@@ -15,17 +15,6 @@ Public Class ReportJobTests
     Private Shared BackupDir As String = Path.Combine(Path.GetTempPath(), "els5-reportjobs-backup")
     Private Shared Started As Boolean
 
-    Private Shared Function Sql(text As String) As String
-        Dim p As New ProcessStartInfo("mariadb", "-N quadalin") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        Using pr = Process.Start(p)
-            pr.StandardInput.Write(text)
-            pr.StandardInput.Close()
-            Dim out = pr.StandardOutput.ReadToEnd()
-            pr.WaitForExit()
-            Return out.Trim()
-        End Using
-    End Function
-
     Private Shared Function Field(o As Object, name As String, Optional t As Type = Nothing) As Object
         Return If(t, o.GetType()).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase).GetValue(o)
     End Function
