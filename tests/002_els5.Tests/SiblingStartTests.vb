@@ -44,6 +44,10 @@ Public Class SiblingStartTests
                 Loop
                 Assert.Equal(0, CInt(GlobalFindAtom(atom)))
             End If
+            Dim t2 As Date = Now.AddSeconds(10) ' a started child shows its exe's name once it has exec'd
+            Do While Running(exe).Length = 0 AndAlso Now < t2
+                Threading.Thread.Sleep(100)
+            Loop
             Assert.NotEmpty(Running(exe))
             If check IsNot Nothing Then check(Running(exe).Single())
         Finally
