@@ -2005,7 +2005,7 @@ DoneSendDallevex_VersionCmd:
 		Else
 			On Error GoTo SearchDallevexError
 			wsock.Protocol = System.Net.Sockets.ProtocolType.Udp
-			wsock.RemoteHost = BROADCAST_IP
+			wsock.RemoteHost = SearchIniString(ELS5_Inifile, "Settings", "BroadcastIP", BROADCAST_IP)
 			wsock.RemotePort = UDP_BroadcastPort
 			IPAddr_PC = xsock4.LocalHostIP2
 			' With LocalHostIP2 empty, the listener binds to every local address; otherwise it
@@ -2062,7 +2062,7 @@ CheckIPAddrCnt:
 				DallevexTypSNrVerDevice = DallevexTypSNrVerDevice & IPF.IpToString4Hex(device.IP_Gateway)
 				DallevexTypSNrVerDevice = BuildDallevexCmd(DallevexTypSNrVerDevice)
 				xTimer1(4000, 1)
-				wsock.RemoteHost = BROADCAST_IP
+				wsock.RemoteHost = SearchIniString(ELS5_Inifile, "Settings", "BroadcastIP", BROADCAST_IP)
 				wsock.RemotePort = UDP_BroadcastPort
 				wsock.SendData(DallevexTypSNrVerDevice)
 				FormatStr = "(Broadcast: Set NetManager IP data)"
@@ -2102,7 +2102,7 @@ SearchVirgin:
 			ActionCmd = "V"
 			DallevexTypSNrVerDevice = BuildDallevexCmd("")
 			xTimer1(4000, 1)
-			wsock.RemoteHost = BROADCAST_IP
+			wsock.RemoteHost = SearchIniString(ELS5_Inifile, "Settings", "BroadcastIP", BROADCAST_IP)
 			wsock.RemotePort = UDP_BroadcastPort
 			wsock.SendData(DallevexTypSNrVerDevice)
 			AddList(wsock.LocalIP & " -> " & "255.255.255.255" & ":" & wsock.RemotePort & " - " & "(Broadcast: Virgin ?)")

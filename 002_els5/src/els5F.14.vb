@@ -20,6 +20,7 @@ Partial Friend Class els5F
         CheckLicenseFile()
         mExcCom_ShowCards.Visible = ExcelAvailable
         Display_LineAndAufenthalt()
+        udpListenerF.Show()
         If xLG_PG = 1 Then AppHelpFile = AppDir & "els5-gr.chm" Else AppHelpFile = AppDir & "els5-uk.chm"
         If Not FileExists(AppHelpFile, False) Then AppHelpFile = ""
         Add_RootItems(RootNode)

@@ -215,6 +215,7 @@ LOK:
 		
 		Me.Tag = "ok"
 		UnloadMode = CONSTS.UnloadModeEnum.ulOk
+		MousePointer = 0
 		Me.DialogResult = System.Windows.Forms.DialogResult.OK
 LNX: 
 		Check = Nothing

@@ -61,6 +61,7 @@ Partial Friend Class netmdataF
 			' code.
 			Tag = txtSolnoRioTyp.Text & txtNetMSNr.Text & "0106"
             UnloadMode = CONSTS.UnloadModeEnum.ulOk
+            MousePointer = 0
             DialogResult = System.Windows.Forms.DialogResult.OK
 		End If
 		' Reset before returning, since FormClosing cancels any close while this is not 0.

@@ -71,6 +71,7 @@ Friend Class netmdatamfF
                 ' "1A2B3C4D" give "261A2B3C4D". It stays "cancel" unless OK succeeds.
                 Me.Tag = txtSolnoRioTyp.Text & Me.txtNetMSNr.Text
                 UnloadMode = CONSTS.UnloadModeEnum.ulOk
+                MousePointer = 0
                 Me.DialogResult = Windows.Forms.DialogResult.OK
             End If
             MousePointer = 0

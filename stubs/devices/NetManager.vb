@@ -3,7 +3,8 @@
 ' serial number. Locks and readers are in Device.vb. The NetManager (device types C0-CF):
 ' it decodes each frame (02 | LEN | AES "1_15" blocks | CRC lo | CRC hi | 03, CRC-16 over the
 ' blocks) with the project's AES128 and answers from its own state: what T_, Q_, K_, L_, S_ and
-' 1_ write is read back by H_, R_, J_ and G_; K_ sets the key it uses after the next logout.
+' 1_ write is read back by H_, R_, J_ and G_; K_ sets the key it uses after the next logout; U_
+' (no login needed, as A_ and V_) gives its version and label.
 ' A frame with a wrong CRC or for another type/serial number is not answered.
 ' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
@@ -153,7 +154,7 @@ Public Module NetManager
         Dim data() As Byte = d.Skip(6).ToArray()
         Dim sn As UInteger = CUInt(d(2)) << 24 Or CUInt(d(3)) << 16 Or CUInt(d(4)) << 8 Or d(5)
         If d(1) <> Typ Or (sn <> SNr And sn <> &HFFFFFFFFUI) Then Return Nothing
-        If cmd <> "I"c And cmd <> "A"c And cmd <> "V"c And cmd <> "0"c And LoggedIn IsNot c Then Return Frame(Err("LOG"), Key)
+        If cmd <> "I"c And cmd <> "A"c And cmd <> "V"c And cmd <> "U"c And cmd <> "0"c And LoggedIn IsNot c Then Return Frame(Err("LOG"), Key)
         Dim r() As Byte = data
         Select Case cmd
             Case "I"c
@@ -161,6 +162,7 @@ Public Module NetManager
                 LoggedIn = c : r = {}
             Case "A"c : r = {0}
             Case "V"c : r = New Byte() {1, 6}.Concat(Text.Encoding.ASCII.GetBytes("NETMANAGER ")).ToArray()
+            Case "U"c : r = New Byte() {1, 6, 0, 0, 0}.Concat(Text.Encoding.ASCII.GetBytes("NETMANAGER ")).Concat({0, 0}).ToArray()
             Case "0"c : r = {}
             Case "T"c : IpPara = data
             Case "H"c : r = IpPara

@@ -1,0 +1,129 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' The IP jobs of a device as els5's main window runs them, behind the licence (what a licensed
+' admin login sets), against the device stand-in on 127.0.0.1: the NetManager C0/00952001 on its
+' port 19000, a lock behind it (device 95201; numbers 95201-95299 are this file's own).
+<Collection("els5")>
+Public Class DeviceIpTests
+
+    Private Shared Started As Boolean
+
+    Private Shared Sub StartEls5()
+        If Started Then Return
+        Started = True
+        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "I"
+        Dim restricted As Boolean
+        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        els5.ELS_5.bediener = "ADMIN"
+        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
+        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
+        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
+            els5.USER1.ZUGRIFFSRECHT(i) = 15
+        Next
+        devices.NetManager.Start({"19000", "C0:00952001"})
+        els5.ELS_5.WriteIniString(els5.ELS_5.ELS5_Inifile, "Settings", "BroadcastIP", "127.0.0.1")
+        Sql("delete from Devices where DeviceNr between 95201 and 95299;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis) values " &
+            "(95201, '11', '00952011', '127.0.0.1', 19000, 'Door 95201', 0, 0, 100, 2, -256, 0, repeat('1', 16), repeat('1', 256));")
+        els5.My.MyProject.Forms.els5F.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Runs run while a timer acts once on the first visible form of each name in acts (each act
+    ' in a timer of its own, so that the dialog it opens gets its turn); message boxes are
+    ' answered Yes/OK.
+    Private Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Not f.Visible Then Continue For
+                                       Dim name = f.GetType().Name
+                                       If name.Contains("MessageBox") Then
+                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+                                       ElseIf acts.ContainsKey(name) Then
+                                           Dim act = acts(name), once As New Timer With {.Interval = 50}
+                                           acts.Remove(name)
+                                           AddHandler once.Tick, Sub()
+                                                                     once.Stop()
+                                                                     act(f)
+                                                                 End Sub
+                                           once.Start()
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            run()
+        End Using
+    End Sub
+
+    ' Device > Properties > IP configuration (deviceF.cmdConfigIPDevice, conf_ipF): the first
+    ' configuration finds the NetManager by the search, picked in selectF, and gives it its
+    ' address, key and settings; the second reads them back; Change IP (ipdataF) refuses an
+    ' incomplete address, then sends the new gateway, which the NetManager holds and the third
+    ' run reads back, and stores it.
+    <Fact>
+    Public Sub IpConfig_ChangesTheNetManagersGateway()
+        StartEls5()
+        Dim info As String = "", refused As Boolean
+        Drive(New Dictionary(Of String, Action(Of Form)) From {
+              {"deviceF", Sub(f)
+                              Dim d = CType(f, els5.deviceF)
+                              d.TabX.SelectedTab = d._TabX_IP
+                              d.cmdConfigIPDevice.PerformClick()
+                              d.cmdEsc.PerformClick()
+                          End Sub},
+              {"conf_ipF", Sub(f)
+                               Dim c = CType(f, els5.conf_ipF)
+                               c.cmdConfig.PerformClick()
+                               c.cmdConfig.PerformClick()
+                               c.cmdChangeIP.PerformClick()
+                               c.lstInfo.Items.Clear()
+                               c.cmdConfig.PerformClick()
+                               info = String.Join(vbLf, c.lstInfo.Items.Cast(Of Object))
+                               c.cmdEsc.PerformClick()
+                           End Sub},
+              {"selectF", Sub(f) CType(f, els5.selectF).cmdOK.PerformClick()},
+              {"ipdataF", Sub(f)
+                              Dim i = CType(f, els5.ipdataF)
+                              i.txtIPAddr.Text = "127.0.0"
+                              i.cmdOk.PerformClick()
+                              refused = i.Visible
+                              i.txtIPAddr.Text = "127.0.0.1"
+                              i.txtGateway.Text = "127.0.0.254"
+                              i.cmdOk.PerformClick()
+                          End Sub}},
+              Sub()
+                  els5.ELS_5.SelectedKey = "ge11_95201"
+                  els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+              End Sub)
+        Assert.True(refused)
+        Assert.Contains(">>>>: 127.0.0.1, 255.255.255.0, 127.0.0.254", info)
+        Assert.Equal("2130706686 46", Sql("select concat(DX_I2, ' ', length(DX_C3)) from Devices where DeviceNr=95201;"))
+    End Sub
+
+    ' The UDP monitor (udpListenerF, started with the main window; shown in debug mode): a
+    ' device's plain alive on port 47138 shows with its sender, and lands in UDPListener.log,
+    ' where the MF IP configuration (conf_ipmfF) finds the device's address.
+    <Fact>
+    Public Sub UdpMonitor_ShowsTheDevicesAlive()
+        StartEls5()
+        Dim m = els5.My.MyProject.Forms.udpListenerF
+        Dim ip = Split(m.Text, """")(1)
+        Dim alive(&HBE) As Byte
+        Array.Copy(New Byte() {&HFF, &HFF, &HFF, &HFF, &HFF, &H26, 0, &H95, &H22, 2}, alive, 10)
+        alive(13) = &H61
+        els5.ELS_5.DO_DEBUGMODE = True
+        Using u As New Net.Sockets.UdpClient
+            u.Send(alive, alive.Length, ip, 47138)
+        End Using
+        Dim until = Now.AddSeconds(5)
+        While Not m.rtb1.Text.Contains("ALIVE") AndAlso Now < until
+            Application.DoEvents()
+        End While
+        els5.ELS_5.DO_DEBUGMODE = False
+        Assert.Contains("Plain ALIVE received from: 2600952202", m.rtb1.Text)
+        Assert.Equal(ip, els5.ELS_5.SearchIniString(els5.ELS_5.AppDir & "UDPListener.log", "2600952202", "IPAddress", ""))
+    End Sub
+
+End Class
