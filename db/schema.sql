@@ -41,6 +41,8 @@ CREATE TABLE IF NOT EXISTS quadalin.els_varconfig (
 -- No code inserts this row, and no program starts without it (version check on I8).
 INSERT INTO quadalin.els_varconfig (S1, I8)
   SELECT 0, 50001 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM quadalin.els_varconfig);
+-- The four battery depassivation channels (C6, 6 bytes each as hex) start empty (no hour, no weekday).
+UPDATE quadalin.els_varconfig SET C6 = REPEAT('0', 48) WHERE C6 IS NULL;
 
 CREATE TABLE IF NOT EXISTS quadalin.evt_config (
   AnlagenNr INT

@@ -290,7 +290,7 @@ End Function
         tbl = "quadalin.ELS_VarConfig"
 
         stm = "update " & tbl & " set " & xfield & "=" & xvalue
-        If (SQL_ExecUpdateStatement(tbl, "", stm, 0, DbError, "", -1, DoCommit)) Then
+        If (SQL_ExecUpdateStatement(tbl, "", "", stm, 0, DbError, "", -1, DoCommit)) Then
             Write_VarConfig = True
         End If
 

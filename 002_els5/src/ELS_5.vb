@@ -462,7 +462,7 @@ End Function
     ''' The licence row (quadalin.VELS_Config) and what follows from it, read after the login as the
     ''' sibling programs do: limits, version and device flags from the option bits, then I3
     ''' (installation number), I4 (object password), S5 (extra device types), S3 (master cards),
-    ''' I7 (BUT id) and I6 (PTG) of ELS_VarConfig. Without a licence row the login is refused.
+    ''' I7 (BUT id), I6 (PTG) and C6 (battery depassivation) of ELS_VarConfig. Without a licence row the login is refused.
     ''' </summary>
     Public Function Get_ELS_Config() As Boolean
         Dim c(,) As String, recfound As Int32, DbError As Boolean, ci As Int32, lm As Int32
@@ -526,6 +526,8 @@ End Function
         If ButIdProgOk Then OBJECT_ID6 = str0(ci, 6) Else OBJECT_ID6 = StringS("-", 6)
         ci = valI(Read_VarConfig("I6", DbError)) : If DbError Then Exit Function
         XXX_PTG_DEVICES = (ci > 0) : XXX_PRO_DEISTER = XXX_PTG_DEVICES
+        ' The battery depassivation times that BatteryDepassivF writes and SPS1 sends to the devices.
+        BattDepassivParams4 = Read_VarConfig("C6", DbError) : If DbError Then Exit Function
         LINE1.MultiLine = SearchIniString(AppDir & "els5line.ini", "Settings", "MultiLine", "0") = "1"
         ' The lines, which every queued command (Send_OnlineCmd) and the remote API read.
         If Not LINE1.Read_Lines() Then Exit Function

@@ -18,6 +18,7 @@ Public Class DeviceIpTests
         els5.ELS_5.bediener = "ADMIN"
         els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
         els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
+        els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.UserIsDBA = True
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
@@ -124,6 +125,43 @@ Public Class DeviceIpTests
         els5.ELS_5.DO_DEBUGMODE = False
         Assert.Contains("Plain ALIVE received from: 2600952202", m.rtb1.Text)
         Assert.Equal(ip, els5.ELS_5.SearchIniString(els5.ELS_5.AppDir & "UDPListener.log", "2600952202", "IPAddress", ""))
+    End Sub
+
+    ' File > Properties > More > battery depassivation (propertiesF, properties1F,
+    ' BatteryDepassivF): the hour and weekday of the four channels and the service events of the
+    ' first are stored as the configuration C6, and shown again when the dialog opens.
+    <Fact>
+    Public Sub BatteryDepassivation_IsStored()
+        StartEls5()
+        Sql("update els_varconfig set C6=repeat('0', 48);")
+        els5.ELS_5.BattDepassivParams4 = els5.ELS_5.Read_VarConfig("C6", False)
+        Dim shown As Boolean
+        For Each save In {True, False}
+            Drive(New Dictionary(Of String, Action(Of Form)) From {
+                  {"propertiesF", Sub(f)
+                                      CType(f, els5.propertiesF).cmdMore.PerformClick()
+                                      CType(f, els5.propertiesF).cmdEsc.PerformClick()
+                                  End Sub},
+                  {"properties1F", Sub(f)
+                                       CType(f, els5.properties1F).cmdBattDepassiv.PerformClick()
+                                       CType(f, els5.properties1F).cmdEsc.PerformClick()
+                                   End Sub},
+                  {"BatteryDepassivF", Sub(f)
+                                           Dim b = CType(f, els5.BatteryDepassivF)
+                                           shown = b.cbHour1.Text = "05" AndAlso b.chkServiceEvents1.Checked
+                                           For Each c In {b.cbHour1, b.cbHour2, b.cbHour3, b.cbHour4}
+                                               c.SelectedIndex = 4
+                                           Next
+                                           For Each c In {b.cbWeekday1, b.cbWeekday2, b.cbWeekday3, b.cbWeekday4}
+                                               c.SelectedIndex = 2
+                                           Next
+                                           b.chkServiceEvents1.Checked = True
+                                           If save Then b.btnSave.PerformClick() Else b.btnBack.PerformClick()
+                                       End Sub}},
+                  Sub() els5.My.MyProject.Forms.els5F.mFile_Properties.PerformClick())
+        Next
+        Assert.Equal("1001051E0702" & "0001051E0702" & "0001051E0702" & "0001051E0702", Sql("select C6 from els_varconfig;"))
+        Assert.True(shown)
     End Sub
 
 End Class
