@@ -1,9 +1,10 @@
 Imports System.Windows.Forms
 Imports Xunit
 
-' The IP jobs of a device as els5's main window runs them, behind the licence (what a licensed
-' admin login sets), against the device stand-in on 127.0.0.1: the NetManager C0/00952001 on its
-' port 19000, a lock behind it (device 95201; numbers 95201-95299 are this file's own).
+' The IP configuration of a device, the UDP monitor, battery depassivation and the RF NetManagers
+' as els5's main window runs them, behind the licence (what a licensed admin login sets), against
+' the device stand-in on 127.0.0.1: the NetManager C0/00952001 on its port 19000, a lock behind it
+' (device 95201; numbers 95201-95299 are this file's own).
 <Collection("els5")>
 Public Class DeviceIpTests
 
@@ -162,6 +163,32 @@ Public Class DeviceIpTests
         Next
         Assert.Equal("1001051E0702" & "0001051E0702" & "0001051E0702" & "0001051E0702", Sql("select C6 from els_varconfig;"))
         Assert.True(shown)
+    End Sub
+
+    ' Config > RF NetManager V7/V8 (tree root tvlv-rfnm, AcmRFNM): the root lists its NetManagers
+    ' (type 2D, not the ENiQ 6D) with their address; Edit (Handle_RFNM_2D) opens the NetManager's
+    ' record in deviceF.
+    <Fact>
+    Public Sub RfnmRoots_ListAndEditTheNetManagers()
+        StartEls5()
+        Sql("delete from Devices where DeviceNr=95203;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, Beschreibung, LineNr, Status, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis) values " &
+            "(95203, '2D', '00952203', '127.0.0.3', 'RFNM 95203', 0, 1, 7, -256, 0, repeat('1', 16), repeat('1', 256));")
+        Dim e = els5.My.MyProject.Forms.els5F
+        Dim listed = Function() String.Join(",", e.lv2.ListItems.Cast(Of ListViewItem).Select(Function(i) i.Name & " " & i.SubItems(3).Text))
+        e.mConfig_RFNM.PerformClick()
+        Assert.Contains("RF2D-95203 127.0.0.3", listed())
+        Dim shown As String = ""
+        Drive(New Dictionary(Of String, Action(Of Form)) From {
+              {"deviceF", Sub(f)
+                              shown = CType(f, els5.deviceF).txtEdit(5).Text
+                              CType(f, els5.deviceF).cmdEsc.PerformClick()
+                          End Sub}},
+              Sub()
+                  els5.ELS_5.SelectedKey = "RF2D-95203"
+                  els5.AcmRFNM.Handle_RFNM_2D(e.tv1, e.lv1, e.lv2, 1)
+              End Sub)
+        Assert.Equal("127.0.0.3", shown)
     End Sub
 
 End Class
