@@ -1555,6 +1555,8 @@ Partial Friend Class deviceF
 
         ELS_5.device.IP_SubnetMask = txtEdit(DXS3_IDX).Text
         ELS_5.device.IP_Gateway = txtEdit(16).Text
+        ' The module data and Protector key that the IP configuration (conf_ipF) works on.
+        ELS_5.device.DallevexPara = ar(DXC3_IDX) : ELS_5.device.ProAESKey32 = ar(DXC1_IDX)
 
         xDevData = ar(DXC3_IDX)
 

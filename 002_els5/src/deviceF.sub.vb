@@ -395,9 +395,11 @@ L1:
     End Sub
 
     ' The IP configuration of the NetManager (conf_ipF) or of an MF device (conf_ipmfF); both read
-    ' this button's caption and the address field.
+    ' this button's caption and the address field, and the kind of IP device chosen (cbIPDevice's
+    ' item data) as ProgFlag.
     Private Sub cmdConfigIPDevice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdConfigIPDevice.Click
         If MousePointer <> 0 Then BeepZ() : Exit Sub
+        ELS_5.device.ProgFlag = cbIPDeviceItemData()
         If IsXxxMFDevice Then
             conf_ipmfF.Tag = ""
             conf_ipmfF.ShowDialog()

@@ -32,23 +32,24 @@ Public Class DeviceIpTests
         Application.DoEvents()
     End Sub
 
-    ' Runs run while a timer acts once on the first visible form of each name in acts (each act
+    ' Runs run while a timer acts on each visible form of a name in acts, once at a time (each act
     ' in a timer of its own, so that the dialog it opens gets its turn); message boxes are
-    ' answered Yes/OK.
+    ' answered Yes/OK, after 90 s No (so that a job that asks again and again ends).
     Private Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
+        Dim until = Now.AddSeconds(90), busy As New HashSet(Of Form)
         Using t As New Timer With {.Interval = 300}
             AddHandler t.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        Dim name = f.GetType().Name
                                        If name.Contains("MessageBox") Then
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
-                                       ElseIf acts.ContainsKey(name) Then
-                                           Dim act = acts(name), once As New Timer With {.Interval = 50}
-                                           acts.Remove(name)
+                                           f.DialogResult = If(Now > until, DialogResult.No, If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK))
+                                       ElseIf acts.ContainsKey(name) AndAlso busy.Add(f) Then
+                                           Dim once As New Timer With {.Interval = 50}
                                            AddHandler once.Tick, Sub()
                                                                      once.Stop()
-                                                                     act(f)
+                                                                     acts(name)(f)
+                                                                     busy.Remove(f)
                                                                  End Sub
                                            once.Start()
                                        End If
@@ -61,44 +62,48 @@ Public Class DeviceIpTests
 
     ' Device > Properties > IP configuration (deviceF.cmdConfigIPDevice, conf_ipF): the first
     ' configuration finds the NetManager by the search, picked in selectF, and gives it its
-    ' address, key and settings; the second reads them back; Change IP (ipdataF) refuses an
-    ' incomplete address, then sends the new gateway, which the NetManager holds and the third
-    ' run reads back, and stores it.
+    ' address, key and settings, stored with the device; after a new start the next one reads them
+    ' back; Change IP (ipdataF) refuses an incomplete address, then sends the new gateway, which
+    ' the NetManager holds and the third run reads back, and stores it.
     <Fact>
     Public Sub IpConfig_ChangesTheNetManagersGateway()
         StartEls5()
         Dim info As String = "", refused As Boolean
-        Drive(New Dictionary(Of String, Action(Of Form)) From {
-              {"deviceF", Sub(f)
-                              Dim d = CType(f, els5.deviceF)
-                              d.TabX.SelectedTab = d._TabX_IP
-                              d.cmdConfigIPDevice.PerformClick()
-                              d.cmdEsc.PerformClick()
-                          End Sub},
-              {"conf_ipF", Sub(f)
-                               Dim c = CType(f, els5.conf_ipF)
-                               c.cmdConfig.PerformClick()
-                               c.cmdConfig.PerformClick()
-                               c.cmdChangeIP.PerformClick()
-                               c.lstInfo.Items.Clear()
-                               c.cmdConfig.PerformClick()
-                               info = String.Join(vbLf, c.lstInfo.Items.Cast(Of Object))
-                               c.cmdEsc.PerformClick()
-                           End Sub},
-              {"selectF", Sub(f) CType(f, els5.selectF).cmdOK.PerformClick()},
-              {"ipdataF", Sub(f)
-                              Dim i = CType(f, els5.ipdataF)
-                              i.txtIPAddr.Text = "127.0.0"
-                              i.cmdOk.PerformClick()
-                              refused = i.Visible
-                              i.txtIPAddr.Text = "127.0.0.1"
-                              i.txtGateway.Text = "127.0.0.254"
-                              i.cmdOk.PerformClick()
-                          End Sub}},
-              Sub()
-                  els5.ELS_5.SelectedKey = "ge11_95201"
-                  els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
-              End Sub)
+        For Each first In {True, False}
+            Drive(New Dictionary(Of String, Action(Of Form)) From {
+                  {"deviceF", Sub(f)
+                                  Dim d = CType(f, els5.deviceF)
+                                  d.TabX.SelectedTab = d._TabX_IP
+                                  d.cmdConfigIPDevice.PerformClick()
+                                  d.cmdEsc.PerformClick()
+                              End Sub},
+                  {"conf_ipF", Sub(f)
+                                   Dim c = CType(f, els5.conf_ipF)
+                                   c.cmdConfig.PerformClick()
+                                   If Not first Then
+                                       c.cmdChangeIP.PerformClick()
+                                       c.lstInfo.Items.Clear()
+                                       c.cmdConfig.PerformClick()
+                                       info = String.Join(vbLf, c.lstInfo.Items.Cast(Of Object))
+                                   End If
+                                   c.cmdEsc.PerformClick()
+                               End Sub},
+                  {"selectF", Sub(f) CType(f, els5.selectF).cmdOK.PerformClick()},
+                  {"ipdataF", Sub(f)
+                                  Dim i = CType(f, els5.ipdataF)
+                                  i.txtIPAddr.Text = "127.0.0"
+                                  i.cmdOk.PerformClick()
+                                  refused = i.Visible
+                                  i.txtIPAddr.Text = "127.0.0.1"
+                                  i.txtGateway.Text = "127.0.0.254"
+                                  i.cmdOk.PerformClick()
+                              End Sub}},
+                  Sub()
+                      els5.ELS_5.SelectedKey = "ge11_95201"
+                      els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                  End Sub)
+            els5.ELS_5.device.DallevexPara = ""     ' what a new start of els5 holds
+        Next
         Assert.True(refused)
         Assert.Contains(">>>>: 127.0.0.1, 255.255.255.0, 127.0.0.254", info)
         Assert.Equal("2130706686 46", Sql("select concat(DX_I2, ' ', length(DX_C3)) from Devices where DeviceNr=95201;"))
