@@ -58,9 +58,10 @@ Partial Friend Class enumnetF
 	Private FormLoaded As Boolean
 	Private Sub enumnetF_Shown(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Shown
 		
-		' The Ok button's enabled state is copied from lineF's Ok button and restored after each
+		' The Ok button's enabled state is copied from lineF's Ok button, as the line state sets it
+		' (Mono reports lineF's controls disabled while this dialog is modal), and restored after each
 		' network load.
-		EnableCmd = My.Forms.lineF.cmdOk.Enabled
+		EnableCmd = CStr(My.Forms.lineF.Frame1.Tag) <> ELS_5.LG(1110)
 		
 		cmdEsc.Enabled = False
 		cmdOk.Enabled = False

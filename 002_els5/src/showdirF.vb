@@ -286,8 +286,9 @@ L1:     MsgBoxDbg("showdirF.cmdNew_Click()" & vbCrLf & Err.Description, vbExclam
 
         ScreenMousePointer = vbHourglass
 
-        ' The state of lineF's OK button is captured here and reused after each folder load.
-        EnableCmd = lineF.cmdOk.Enabled
+        ' The state of lineF's OK button is captured here and reused after each folder load: the line
+        ' state it follows (Mono reports lineF's controls disabled while this dialog is modal).
+        EnableCmd = CStr(lineF.Frame1.Tag) <> LG(1110)
 
         Dim node As System.Windows.Forms.TreeNode
         ' Me.Tag holds the start path. For example "C:\Data\Work" splits into "C:", "Data" and

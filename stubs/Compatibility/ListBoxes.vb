@@ -34,6 +34,8 @@ Public Class DirListBox
             ElseIf Not (Value.Contains(":") OrElse Value.StartsWith("\") OrElse Value.StartsWith("/")) Then
                 NewPath = m_Path.TrimEnd("\"c, "/"c) & Sep & Value
             End If
+            ' A drive path ("c:\x") is the root's folder ("/x") where the system has no drives.
+            If NewPath Like "[A-Za-z]:*" AndAlso IO.Path.DirectorySeparatorChar = "/"c Then NewPath = "/" & NewPath.Substring(2).Replace("\"c, "/"c).TrimStart("/"c)
             Dim Dirs() As String = IO.Directory.GetDirectories(NewPath)
             Array.Sort(Dirs, StringComparer.OrdinalIgnoreCase)
             Sep = If(NewPath.Contains("\"), "\", IO.Path.DirectorySeparatorChar)
@@ -62,7 +64,7 @@ Public Class DirListBox
 End Class
 
 ' The drives as "c:" and so on. Where the system has no drive letters (Mono on Linux), "c:" stands
-' for the root, as MONO_IOMAP maps it.
+' for the root, as DirListBox maps it.
 Public Class DriveListBox
     Inherits ComboBox
 
