@@ -781,6 +781,8 @@ If FileExists(lgz, False, F) = False Then
 End If
 If LoadTextFile(lgz, LGCODE, MAX_SZ) = False Then Exit Function
 If FileExists(ELS5_Inifile, True, F) = False Then Exit Function
+' Pass control (re-registration of a line's readers) as the alarm monitor reads it from els5.ini; default off.
+PassControlOk = (SearchIniString(ELS5_Inifile, "Settings", "EnablePassControl", "@") = "1")
 TBL_LESER = "Devices" : TBL_STAMMSATZ = "Stamms" : TBL_ZUTRITTSRECHT = "Zutrittsrechte"
 TBL_GRUPPENZUORDNUNG = "Gruppenzuordnung" : TBL_GRUPPE = "Gruppen" : TBL_ZEITZONE = "Zeitzonen"
 TBL_FEIERTAG = "Feiertage" : TBL_FERIEN = "Ferien" : TBL_FTAGKALENDER = "FTagKalender" : TBL_SOMMERZEIT = "Sommerzeit"
