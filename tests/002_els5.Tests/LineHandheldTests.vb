@@ -6,7 +6,6 @@ Imports Xunit
 <Collection("els5")>
 Public Class LineHandheldTests
 
-    Private Shared ReadOnly Messages As New List(Of String)
     Private Shared Started As Boolean
 
     Private Shared Sub StartEls5()
@@ -46,6 +45,8 @@ Public Class LineHandheldTests
                    End Sub)
     End Sub
 
+    ' Runs act on the first visible form of the given class while run's modal dialog is open;
+    ' message boxes are answered Yes or OK.
     Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
         Dim done As Boolean
         Using t As New Timer With {.Interval = 300}
@@ -53,7 +54,6 @@ Public Class LineHandheldTests
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
                                            f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
