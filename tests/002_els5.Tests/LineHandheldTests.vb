@@ -118,10 +118,11 @@ Public Class LineHandheldTests
     End Sub
 
     ' Re-registration (ummeldF, with pass control on, on a line with PTG readers): a reader picked
-    ' in the selection becomes the follow-on reader of the first reader.
+    ' in the selection becomes the follow-on reader of the first reader; re-registration switched
+    ' on is saved with OK (bit 2 of LX_I1) and queued for the line (UM).
     <Fact>
     Public Sub ReRegistration_AssignsAFollowOnReader()
-        Line7("insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, Status) values " &
+        Line7("delete from OnlineCmd where LineNr=7; insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, Status) values " &
               "(95401, '18', '00954001', 'R1', 'Reader 95401', 7, 1), (95402, '18', '00954002', 'R2', 'Reader 95402', 7, 1);")
         els5.ELS_5.PassControlOk = True
         Dim zuo As String = ""
@@ -145,6 +146,8 @@ Public Class LineHandheldTests
                                                                                         Loop
                                                                                     End Sub)
                                                                          zuo = String.Join(",", u.lvLeserZuo.ListItems.Cast(Of ListViewItem).Select(Function(x) x.SubItems(1).Text))
+                                                                         u.chkUM(0).CheckState = CheckState.Checked
+                                                                         u.cmdOk.PerformClick()
                                                                      Finally
                                                                          u.cmdEsc.PerformClick()
                                                                      End Try
@@ -153,6 +156,7 @@ Public Class LineHandheldTests
         els5.ELS_5.PassControlOk = False
         Assert.Equal("95402", zuo)
         Assert.Equal("95401 95402", Sql("select concat(I_DeviceNr, ' ', O_DeviceNr) from IO_Device_Zuordnung where I_DeviceNr between 95401 and 95499;"))
+        Assert.Equal("2 UM", Sql("select concat(LX_I1, ' ', (select Kommando from OnlineCmd where LineNr=7)) from quadalin.Lines where LineNr=7;"))
     End Sub
 
 End Class
