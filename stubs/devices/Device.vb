@@ -185,8 +185,8 @@ Public Class Device
                 Keys.Clear()
                 Return {}
             Case "T"c
-                Dim blk As Integer = Math.Max(1, d(0) + If(wide, d(1) * 256, 0))
-                Return Keys.Skip((blk - 1) * 10).Take(10).SelectMany(Function(x) x).ToArray()
+                Dim blk As Integer = d(0) + If(wide, d(1) * 256, 0)
+                Return Keys.Skip(blk * 10).Take(10).SelectMany(Function(x) x).ToArray()
             Case "K"c
                 Holidays = d
                 Return {}
