@@ -435,7 +435,8 @@ lblupg:
 		End Select
 	End Sub
 
-	' The customer serial is "Kundennr-Resp" with a numeric response part; anything else is refused.
+	' The customer serial is "Kundennr-Resp" with a numeric response part, split for the message.
+	' The maker's check of a serial is not in the code and no key is made for it: each is refused.
 	Private Function Split_KSNr(ByVal KSNr As String, ByRef Resp668 As Integer, ByRef Kundennr As String) As Boolean
 		Dim p As Integer = InStr(KSNr, "-")
 		Kundennr = KSNr
@@ -443,7 +444,7 @@ lblupg:
 		Kundennr = Microsoft.VisualBasic.Strings.Left(KSNr, p - 1)
 		If Not IsNumeric(Mid(KSNr, p + 1)) Then Return False
 		Resp668 = CInt(Val(Mid(KSNr, p + 1)))
-		Return True
+		Return False
 	End Function
 
 	' The upgrade goes on only with the licence file that Check_KundenSerienNr accepts.

@@ -1,15 +1,16 @@
 Imports System.Windows.Forms
 Imports Xunit
 
-' The card, connect and firmware jobs of els5's devices as its main window runs them, behind the
-' licence (what a licensed admin login sets, no licence row), against the device stand-in on
-' 127.0.0.1 (a lock, type 11, serial 00953001, device 95301 of line 0; numbers 95301-95399 are
-' this file's own).
+' The card, connect and upgrade jobs of els5 as its main window runs them, behind the licence
+' (what a licensed admin login sets, no licence row), against the device stand-in on 127.0.0.1
+' (a lock, type 11, serial 00953001, device 95301 of line 0; numbers 95301-95399 are this file's
+' own).
 <Collection("els5")>
 Public Class DeviceCardTests
 
     Private Shared Port As Integer
     Private Shared ReadOnly Messages As New List(Of String)
+    Private Shared Answer As DialogResult = DialogResult.Yes
 
     Private Shared Started As Boolean
     Private Shared Sub StartEls5()
@@ -33,7 +34,7 @@ Public Class DeviceCardTests
     End Sub
 
     ' Runs act on the first visible form of the given class while a modal dialog runs; message
-    ' boxes are answered Yes/OK and their texts kept.
+    ' boxes get Answer where they ask (OK where not) and their texts are kept.
     Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
         Dim done As Boolean
         Using t As New Timer With {.Interval = 300}
@@ -41,8 +42,8 @@ Public Class DeviceCardTests
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)) & " [" & String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)) & "]")
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+                                           Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                           f.DialogResult = If(f.Controls.Count > 1, Answer, DialogResult.OK)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
                                            act(f)
@@ -54,42 +55,66 @@ Public Class DeviceCardTests
         End Using
     End Sub
 
+    ' Picks device 95301 in the device choice (selectF) and confirms it.
+    Private Shared Sub PickDevice(f As Form)
+        Dim s = CType(f, els5.selectF)
+        For i = 0 To s.lvSelect.ListItems.Count - 1
+            s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name.EndsWith("-95301")
+        Next
+        f.BeginInvoke(Sub() s.cmdOK.PerformClick())
+    End Sub
+
+    ' DomCom > Read cards (selectF, carddevF; els5 reads the device itself when the licence has no
+    ' line online option): the key kept in the lock is read, stored as a person with its right
+    ' on the lock and listed in cardreadF; DomCom > Show cards (cardshowF) shows it with its zone.
     <Fact>
-    Public Sub ReadCards_TakesTheLocksKeyIntoTheList()
+    Public Sub ReadCards_TakesTheLocksKeyIntoTheDatabase()
         StartEls5()
-        Sql("delete from stamms where TransponderSNr='00953077';")
+        Sql("delete from device_rechte where DeviceNr=95301; delete from stamms where TransponderSNr='00953077';")
         devices.NetManager.Find(&H11, &H953001UI).Keys.Add({0, 0, &H95, &H30, &H77, 1})
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("selectF", Sub(f)
-                                  Dim s = CType(f, els5.selectF)
-                                  For i = 0 To s.lvSelect.ListItems.Count - 1
-                                      s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name.EndsWith("-95301")
-                                  Next
-                                  f.BeginInvoke(Sub() s.cmdOK.PerformClick())
-                              End Sub,
-                   Sub() els5.My.MyProject.Forms.els5F.mDomCom_ReadCards.PerformClick())
+        WithDialog("selectF", AddressOf PickDevice, Sub() els5.My.MyProject.Forms.els5F.mDomCom_ReadCards.PerformClick())
         els5.ELS_5.ELSLINE_ONLINE2 = True
-        Console.WriteLine("MSG: " & String.Join(" | ", Messages).Replace(vbCr, "").Replace(vbLf, " "))
-        Console.WriteLine("TAG: " & CStr(els5.My.MyProject.Forms.cardreadF.Tag) & " items " & els5.My.MyProject.Forms.cardreadF.lvCardread.ListItems.Count)
-        Dim lv = els5.My.MyProject.Forms.cardreadF.lvCardread
-        For i = 0 To lv.ListItems.Count - 1
-            Console.WriteLine("ITEM: " & lv.ListItems(i).Name & " / " & String.Join(" ; ", lv.ListItems(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(x) x.Text)))
-        Next
-        WithDialog("selectF", Sub(f)
-                                  Dim s = CType(f, els5.selectF)
-                                  For i = 0 To s.lvSelect.ListItems.Count - 1
-                                      s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name.EndsWith("-95301")
-                                  Next
-                                  f.BeginInvoke(Sub() s.cmdOK.PerformClick())
-                              End Sub,
-                   Sub() els5.My.MyProject.Forms.els5F.mDomCom_ShowCards.PerformClick())
-        For i = 1 To 20 : Application.DoEvents() : Threading.Thread.Sleep(50) : Next
-        Dim lv3 = els5.My.MyProject.Forms.cardshowF.lvCardShow
-        For i = 0 To lv3.ListItems.Count - 1
-            Console.WriteLine("SHOW: " & lv3.ListItems(i).Name & " / " & String.Join(" ; ", lv3.ListItems(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(x) x.Text)))
-        Next
-        Console.WriteLine("MSG2: " & String.Join(" | ", Messages).Replace(vbCr, "").Replace(vbLf, " "))
-        Console.WriteLine("DB: " & Sql("select s.StammNr, Name, TransponderSNr, r.DeviceNr, r.ZeitzonenNr from stamms s left join device_rechte r on r.StammNr=s.StammNr where TransponderSNr='00953077';"))
+        Assert.Equal("ok", CStr(els5.My.MyProject.Forms.cardreadF.Tag))
+        Assert.True(els5.My.MyProject.Forms.cardreadF.lvCardread.ItemExists("T-00.00953077.95301"))
+        Assert.Equal("1", Sql("select r.ZeitzonenNr from stamms s join device_rechte r on r.StammNr=s.StammNr and r.DeviceNr=95301 where TransponderSNr='00953077';"))
+        WithDialog("selectF", AddressOf PickDevice, Sub() els5.My.MyProject.Forms.els5F.mDomCom_ShowCards.PerformClick())
+        Application.DoEvents()
+        Dim shown = els5.My.MyProject.Forms.cardshowF.lvCardShow.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name.StartsWith("T-00.00953077-"))
+        Assert.Equal("1", shown.SubItems(3).Text.Trim())
+    End Sub
+
+    ' Config > Upgrade (a demo licence: licenseF first, then upgradeF with the serial typed in):
+    ' the terms are shown and accepted; a serial typed in is refused, since no key can be checked
+    ' here, and the dialog stays at its input.
+    <Fact>
+    Public Sub Upgrade_StopsAtTheLicenceCheck()
+        StartEls5()
+        Dim terms As Boolean, stays As Boolean
+        Dim maxLeser = els5.ELS_5.MAX_LESER
+        els5.ELS_5.DEMO_VERSION = True
+        Answer = DialogResult.No
+        Try
+            WithDialog("licenseF", Sub(f)
+                                       terms = True
+                                       f.BeginInvoke(Sub() CType(f, els5.licenseF).cmdOk.PerformClick())
+                                   End Sub,
+                       Sub() WithDialog("upgradeF", Sub(f)
+                                                        Dim u = CType(f, els5.upgradeF)
+                                                        u.txtUpg(0).Text = "95301-1234"
+                                                        u.txtUpg(1).Text = "Firma 95301"
+                                                        u.cmdOk.PerformClick()
+                                                        stays = u.txtUpg(0).Visible
+                                                        u.cmdEsc.PerformClick()
+                                                    End Sub,
+                                        Sub() els5.My.MyProject.Forms.els5F.mConfig_Upgrade.PerformClick()))
+        Finally
+            els5.ELS_5.DEMO_VERSION = False
+            Answer = DialogResult.Yes
+        End Try
+        Assert.True(terms)
+        Assert.True(stays)
+        Assert.Equal(maxLeser, els5.ELS_5.MAX_LESER)
     End Sub
 
 End Class
