@@ -34,8 +34,10 @@ Namespace Global.skwcomm4
         Private Declare Function read_serial Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer) As Integer
         Private Declare Function write_serial Lib "MonoPosixHelper" (ByVal fd As Integer, ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer, ByVal timeout As Integer) As Integer
 
+        ' A pty has no parity bits and at times refuses them (EINVAL): then it is set without.
         Private Function SetAttributes() As Boolean
-            Return set_attributes(Fd, Port.BaudRate, Port.Parity, Port.DataBits, Port.StopBits, Port.Handshake)
+            Return set_attributes(Fd, Port.BaudRate, Port.Parity, Port.DataBits, Port.StopBits, Port.Handshake) OrElse
+                set_attributes(Fd, Port.BaudRate, Parity.None, Port.DataBits, Port.StopBits, Port.Handshake)
         End Function
 
         Public Property CommPort() As Integer

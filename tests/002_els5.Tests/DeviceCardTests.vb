@@ -7,6 +7,20 @@ Imports Xunit
 ' own).
 <Collection("els5")>
 Public Class DeviceCardTests
+    Implements IClassFixture(Of SerialLine)
+
+    ' The serial line of direct connect: COM14 (/dev/ttyS13), one end of a pty pair whose other
+    ' end the stand-in serves.
+    Public Class SerialLine
+        Implements IDisposable
+        Private ReadOnly Socat As Process = Process.Start("socat", "pty,link=/dev/ttyS13,raw,echo=0 pty,link=/tmp/devcards-ttyS13,raw,echo=0")
+        Public Sub New()
+            Do Until IO.File.Exists("/tmp/devcards-ttyS13") : Threading.Thread.Sleep(50) : Loop
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Socat.Kill()
+        End Sub
+    End Class
 
     Private Shared Port As Integer
     Private Shared ReadOnly Messages As New List(Of String)
@@ -25,10 +39,12 @@ Public Class DeviceCardTests
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
-        Port = devices.NetManager.Start({"0", "11:00953001"})
+        Port = devices.NetManager.Start({"0", "11:00953001", "11:00953002", "/tmp/devcards-ttyS13"})
+        els5.LINE1.MultiLine = True
         Sql("delete from Devices where DeviceNr between 95301 and 95399;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
-            "(95301, '11', '00953001', '127.0.0.1', " & Port & ", 'Door 95301', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+            "(95301, '11', '00953001', '127.0.0.1', " & Port & ", 'Door 95301', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95302, '11', '00953002', null, null, 'Door 95302', 0, 0, 100, repeat('1', 16), repeat('1', 256));")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
@@ -115,6 +131,43 @@ Public Class DeviceCardTests
         Assert.True(terms)
         Assert.True(stays)
         Assert.Equal(maxLeser, els5.ELS_5.MAX_LESER)
+    End Sub
+
+    ' Lets the main window's Timer1 run the command that a menu item started.
+    Private Shared Sub Settle(Optional seconds As Double = 2)
+        Dim t = Now.AddSeconds(seconds)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ' Edit > address mode (directconnectF) on a lock that is on no line (a line on another PC,
+    ' els5line.ini MultiLine=1): the main window gives way to the dialog, which reads the lock's
+    ' events over the serial line COM14 into quadalin.Ereignisse; Esc brings the main window back.
+    <Fact>
+    Public Sub DirectConnect_ReadsTheEventsOverTheSerialLine()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95302;")
+        devices.NetManager.Find(&H11, &H953002UI).Present(1, &H953056UI)
+        Dim m = els5.My.MyProject.Forms.els5F
+        m.mConfig_Device.PerformClick()
+        Settle()
+        m.lv2.SelectedItems.Clear()
+        Dim li = m.lv2.ListItems("D-11-95302")
+        li.Selected = True : li.Focused = True
+        m.lv2.DoClick(True)
+        Assert.True(m.mEdit_HheldMode.Available)
+        m.mEdit_HheldMode.PerformClick()
+        Settle()
+        Dim d = els5.My.MyProject.Forms.directconnectF
+        Assert.True(d.Visible AndAlso Not m.Visible)
+        d.cbCOM.SelectedIndex = 13
+        WithDialog("-", Nothing, Sub() d.cmdAction(3).PerformClick())
+        d.cmdEsc.PerformClick()
+        Settle(1)
+        Assert.Equal("00953056", Sql("select TransponderSNr from Ereignisse where DeviceNr=95302;"))
+        Assert.True(m.Visible)
     End Sub
 
 End Class
