@@ -1523,8 +1523,13 @@ End Function
         StringToDez2x = r
     End Function
 
+    ' The text as SQL Anywhere's quoted hex string, "AB" as '\x41\x42' (as els5import's copy builds it).
     Public Function StringToDbHex(ByVal s As String) As String
-        StringToDbHex = StringToHex2x(s)
+        Dim i As Integer, sh As String = ""
+        For i = 1 To Len(s)
+            sh = sh & "\x" & hex0(Asc(Mid(s, i, 1)), 2)
+        Next i
+        StringToDbHex = AddHk(sh)
     End Function
 
     Public Function IntStringToHex8(ByVal s As String) As String

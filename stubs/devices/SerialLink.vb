@@ -2,7 +2,9 @@
 ' reaches its device on COM A. The line is a pty, the free end of a socat pair whose other end
 ' stands for the COM port. Standard frames read from it (41 | type | SNr | cmd | LEN | ..., LEN
 ' unscrambled in byte 8) are answered by Device.vb as on a TCP line; bytes before a frame start
-' are dropped. PRO frames are not served here.
+' are dropped. PRO frames are not served here. A modem on the line (els5's modem devices 0A/0B)
+' answers its Hayes commands: a printable line that starts with AT gets CONNECT when it dials (D),
+' else OK; "+++" gets OK. Frames pass between them as on a line with no modem.
 ' Start: an argument of NetManager.vb that is a path, e.g. mono devices.exe 0 3F:00000042 /tmp/pelsazo-ttyS6
 Option Strict On
 Imports System.IO
@@ -20,6 +22,23 @@ Public Module SerialLink
                                      If n <= 0 Then Exit Do
                                      buf.AddRange(b.Take(n))
                                      Do
+                                         While buf.Count > 0 AndAlso buf(0) <> &H41 AndAlso buf(0) <> &H61 AndAlso buf(0) <> &H2B
+                                             buf.RemoveAt(0)
+                                         End While
+                                         Dim t As String = Text.Encoding.ASCII.GetString(buf.ToArray())
+                                         Dim e As Integer = t.IndexOf(vbCr)
+                                         Dim l As String = If(e < 0, t, t.Substring(0, e))
+                                         If t.StartsWith("+") Then
+                                             If t.Length < 3 Then Exit Do
+                                             buf.RemoveRange(0, 3)
+                                             If t.StartsWith("+++") Then Modem(s, "OK")
+                                             Continue Do
+                                         ElseIf (l.StartsWith("AT", StringComparison.OrdinalIgnoreCase) OrElse l.ToUpper() = "A") AndAlso l.All(Function(c) c >= " "c And c < ChrW(127)) Then
+                                             If e < 0 Then Exit Do
+                                             buf.RemoveRange(0, e + 1)
+                                             Modem(s, If(l.Substring(2).ToUpper().Contains("D"), "CONNECT", "OK"))
+                                             Continue Do
+                                         End If
                                          While buf.Count > 0 AndAlso buf(0) <> &H41
                                              buf.RemoveAt(0)
                                          End While
@@ -36,6 +55,11 @@ Public Module SerialLink
                              End Sub)
         th.IsBackground = True
         th.Start()
+    End Sub
+
+    Private Sub Modem(ByVal s As Stream, ByVal answer As String)
+        Dim b() As Byte = Text.Encoding.ASCII.GetBytes(answer & vbCrLf)
+        s.Write(b, 0, b.Length) : s.Flush()
     End Sub
 
 End Module
