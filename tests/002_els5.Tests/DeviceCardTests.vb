@@ -2,15 +2,14 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' The card, connect and upgrade jobs of els5 as its main window runs them, behind the licence
-' (what a licensed admin login sets, no licence row), against the device stand-in on 127.0.0.1
-' (a lock, type 11, serial 00953001, device 95301 of line 0; numbers 95301-95399 are this file's
-' own).
+' (what a licensed admin login sets, no licence row), against the device stand-in: locks of type
+' 11 on 127.0.0.1 (device 95301) and on the serial line COM14 (95302 for direct connect, 95303
+' behind the modem 95310); numbers 95301-95399 are this file's own.
 <Collection("els5")>
 Public Class DeviceCardTests
     Implements IClassFixture(Of SerialLine)
 
-    ' The serial line of direct connect: COM14 (/dev/ttyS13), one end of a pty pair whose other
-    ' end the stand-in serves.
+    ' COM14 (/dev/ttyS13): one end of a pty pair whose other end the stand-in serves.
     Public Class SerialLine
         Implements IDisposable
         Private ReadOnly Socat As Process = Process.Start("socat", "pty,link=/dev/ttyS13,raw,echo=0 pty,link=/tmp/devcards-ttyS13,raw,echo=0")
@@ -22,13 +21,13 @@ Public Class DeviceCardTests
         End Sub
     End Class
 
-    Private Shared Port As Integer
     Private Shared ReadOnly Messages As New List(Of String)
     Private Shared Answer As DialogResult = DialogResult.Yes
 
     Private Shared Started As Boolean
-    Private Shared Sub StartEls5()
-        If Started Then Return
+    Private Shared Function StartEls5() As els5.els5F
+        Dim m = els5.My.MyProject.Forms.els5F
+        If Started Then Return m
         Started = True
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "C"
         Dim restricted As Boolean
@@ -39,15 +38,18 @@ Public Class DeviceCardTests
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
-        Port = devices.NetManager.Start({"0", "11:00953001", "11:00953002", "/tmp/devcards-ttyS13"})
-        els5.LINE1.MultiLine = True
-        Sql("delete from Devices where DeviceNr between 95301 and 95399;" &
+        Dim port = devices.NetManager.Start({"0", "11:00953001", "11:00953002", "11:00953003", "/tmp/devcards-ttyS13"})
+        Sql("delete from Devices where DeviceNr between 95301 and 95399; delete from Device_Zuordnung where HandheldNr=95310;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
-            "(95301, '11', '00953001', '127.0.0.1', " & Port & ", 'Door 95301', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
-            "(95302, '11', '00953002', null, null, 'Door 95302', 0, 0, 100, repeat('1', 16), repeat('1', 256));")
-        els5.My.MyProject.Forms.els5F.Show()
+            "(95301, '11', '00953001', '127.0.0.1', " & port & ", 'Door 95301', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95302, '11', '00953002', null, null, 'Door 95302', 0, 0, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95303, '11', '00953003', null, null, 'Door 95303', 0, 1, 100, repeat('1', 16), repeat('1', 256));" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (95310, '0A', '00953010', 'Modem 95310', 0, 1);" &
+            "insert into Device_Zuordnung (HandheldNr, DeviceNr) values (95310, 95303);")
+        m.Show()
         Application.DoEvents()
-    End Sub
+        Return m
+    End Function
 
     ' Runs act on the first visible form of the given class while a modal dialog runs; message
     ' boxes get Answer where they ask (OK where not) and their texts are kept.
@@ -71,6 +73,15 @@ Public Class DeviceCardTests
         End Using
     End Sub
 
+    ' Lets the main window run what a menu item started, until done holds (or 20 s pass).
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim t = Now.AddSeconds(20)
+        Do Until done() OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
     ' Picks device 95301 in the device choice (selectF) and confirms it.
     Private Shared Sub PickDevice(f As Form)
         Dim s = CType(f, els5.selectF)
@@ -80,24 +91,114 @@ Public Class DeviceCardTests
         f.BeginInvoke(Sub() s.cmdOK.PerformClick())
     End Sub
 
+    ' Selects the list item of the key in the list, as a click does.
+    Private Shared Sub Click(lv As cyvilor.ctrl_lv, key As String)
+        lv.SelectedItems.Clear()
+        Dim li = lv.ListItems(key)
+        li.Selected = True : li.Focused = True
+        lv.DoClick(True)
+        Application.DoEvents()
+    End Sub
+
     ' DomCom > Read cards (selectF, carddevF; els5 reads the device itself when the licence has no
     ' line online option): the key kept in the lock is read, stored as a person with its right
     ' on the lock and listed in cardreadF; DomCom > Show cards (cardshowF) shows it with its zone.
     <Fact>
     Public Sub ReadCards_TakesTheLocksKeyIntoTheDatabase()
-        StartEls5()
+        Dim m = StartEls5()
         Sql("delete from device_rechte where DeviceNr=95301; delete from stamms where TransponderSNr='00953077';")
         devices.NetManager.Find(&H11, &H953001UI).Keys.Add({0, 0, &H95, &H30, &H77, 1})
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("selectF", AddressOf PickDevice, Sub() els5.My.MyProject.Forms.els5F.mDomCom_ReadCards.PerformClick())
+        WithDialog("selectF", AddressOf PickDevice, Sub() m.mDomCom_ReadCards.PerformClick())
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Equal("ok", CStr(els5.My.MyProject.Forms.cardreadF.Tag))
         Assert.True(els5.My.MyProject.Forms.cardreadF.lvCardread.ItemExists("T-00.00953077.95301"))
         Assert.Equal("1", Sql("select r.ZeitzonenNr from stamms s join device_rechte r on r.StammNr=s.StammNr and r.DeviceNr=95301 where TransponderSNr='00953077';"))
-        WithDialog("selectF", AddressOf PickDevice, Sub() els5.My.MyProject.Forms.els5F.mDomCom_ShowCards.PerformClick())
+        WithDialog("selectF", AddressOf PickDevice, Sub() m.mDomCom_ShowCards.PerformClick())
         Application.DoEvents()
         Dim shown = els5.My.MyProject.Forms.cardshowF.lvCardShow.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name.StartsWith("T-00.00953077-"))
         Assert.Equal("1", shown.SubItems(3).Text.Trim())
+    End Sub
+
+    ' Edit > address mode (directconnectF) on a lock that is on no line (a line on another PC,
+    ' els5line.ini MultiLine=1): the main window gives way to the dialog, which reads the lock's
+    ' events over the serial line COM14 into quadalin.Ereignisse; Esc brings the main window back.
+    <Fact>
+    Public Sub DirectConnect_ReadsTheEventsOverTheSerialLine()
+        Dim m = StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95302;")
+        devices.NetManager.Find(&H11, &H953002UI).Present(1, &H953056UI)
+        els5.LINE1.MultiLine = True
+        Try
+            m.mConfig_Device.PerformClick()
+            WaitFor(Function() m.lv2.ListItems("D-11-95302") IsNot Nothing)
+            Click(m.lv2, "D-11-95302")
+            Assert.True(m.mEdit_HheldMode.Available)
+            m.mEdit_HheldMode.PerformClick()
+            Dim d = els5.My.MyProject.Forms.directconnectF
+            WaitFor(Function() d.Visible)
+            Assert.False(m.Visible)
+            d.cbCOM.SelectedIndex = 13
+            WithDialog("-", Nothing, Sub() d.cmdAction(3).PerformClick())
+            d.cmdEsc.PerformClick()
+            WaitFor(Function() m.Visible)
+        Finally
+            els5.LINE1.MultiLine = False
+        End Try
+        Assert.Equal("00953056", Sql("select TransponderSNr from Ereignisse where DeviceNr=95302;"))
+        Assert.True(m.Visible)
+    End Sub
+
+    ' Config > Remote stations (a licence with them) lists the modem; Edit > Edit, its parameters
+    ' (modemparaF) store the dial prefix and number; Edit > Connect (modemconnectF) dials over
+    ' COM14 (the modem port), lists the lock behind the modem and reads its events into
+    ' quadalin.Ereignisse; Disconnect hangs up and brings the main window back.
+    <Fact>
+    Public Sub ModemConnect_DialsAndReadsTheEventsBehindTheModem()
+        Dim m = StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95303; update Devices set DX_C1=null, DX_C2=null where DeviceNr=95310;")
+        devices.NetManager.Find(&H11, &H953003UI).Present(1, &H953057UI)
+        els5.DOMCOM1.xxCOM(3) = 14
+        els5.ELS_5.AUSSENSTELLEN = True : els5.LINE1.MultiLine = True
+        Dim connected As Boolean
+        Try
+            m.tv1.FindNode("tvlv-geraet").Collapse()
+            m.mConfig_Device.PerformClick()
+            WaitFor(Function() m.tv1.FindNode("tvlv-geraet_MX") IsNot Nothing)
+            m.mConfig_Device_AS.PerformClick()
+            WaitFor(Function() m.lv1.ListItems("tvlv-geraet_MX_0A_95310") IsNot Nothing)
+            Click(m.lv1, "tvlv-geraet_MX_0A_95310")
+            WithDialog("deviceF", Sub(f) f.BeginInvoke(Sub()
+                                                            Dim df = CType(f, els5.deviceF)
+                                                            WithDialog("modemparaF", Sub(p) p.BeginInvoke(Sub()
+                                                                                                              Dim mp = CType(p, els5.modemparaF)
+                                                                                                              mp.txtPara(1).Text = "0815 95310"
+                                                                                                              mp.cmdOK.PerformClick()
+                                                                                                              If mp.DialogResult = DialogResult.None Then mp.cmdEsc.PerformClick()
+                                                                                                          End Sub), Sub() df.cmdGetVersion.PerformClick())
+                                                            df.cmdEsc.PerformClick()
+                                                        End Sub),
+                       Sub()
+                           m.mEdit_EditMode_Edit.PerformClick()
+                           WaitFor(Function() Sql("select DX_C2 from Devices where DeviceNr=95310;") <> "NULL" AndAlso Not m.Timer1.Enabled AndAlso m.MousePointer = 0)
+                       End Sub)
+            Assert.Equal("at x3 dt 0,,,|0815 95310", Sql("select concat(DX_C1, '|', DX_C2) from Devices where DeviceNr=95310;"))
+            Assert.True(m.mEdit_Connect.Available)
+            m.mEdit_Connect.PerformClick()
+            Dim d = els5.My.MyProject.Forms.modemconnectF
+            WaitFor(Function() d.lvDevices.ListItems.Count > 0)
+            connected = d.Visible AndAlso Not m.Visible
+            d.lvDevices.ListItems(0).Selected = True
+            WithDialog("-", Nothing, Sub() d.cmdAction(2).PerformClick())
+            d.cmdAction(6).PerformClick()
+            WaitFor(Function() m.Visible)
+        Finally
+            els5.ELS_5.AUSSENSTELLEN = False : els5.LINE1.MultiLine = False
+            m.tv1.FindNode("tvlv-geraet")?.Collapse()
+        End Try
+        Assert.True(connected)
+        Assert.Equal("00953057", Sql("select TransponderSNr from Ereignisse where DeviceNr=95303;"))
+        Assert.True(m.Visible)
     End Sub
 
     ' Config > Upgrade (a demo licence: licenseF first, then upgradeF with the serial typed in):
@@ -105,7 +206,7 @@ Public Class DeviceCardTests
     ' here, and the dialog stays at its input.
     <Fact>
     Public Sub Upgrade_StopsAtTheLicenceCheck()
-        StartEls5()
+        Dim m = StartEls5()
         Dim terms As Boolean, stays As Boolean
         Dim maxLeser = els5.ELS_5.MAX_LESER
         els5.ELS_5.DEMO_VERSION = True
@@ -123,7 +224,7 @@ Public Class DeviceCardTests
                                                         stays = u.txtUpg(0).Visible
                                                         u.cmdEsc.PerformClick()
                                                     End Sub,
-                                        Sub() els5.My.MyProject.Forms.els5F.mConfig_Upgrade.PerformClick()))
+                                        Sub() m.mConfig_Upgrade.PerformClick()))
         Finally
             els5.ELS_5.DEMO_VERSION = False
             Answer = DialogResult.Yes
@@ -131,43 +232,6 @@ Public Class DeviceCardTests
         Assert.True(terms)
         Assert.True(stays)
         Assert.Equal(maxLeser, els5.ELS_5.MAX_LESER)
-    End Sub
-
-    ' Lets the main window's Timer1 run the command that a menu item started.
-    Private Shared Sub Settle(Optional seconds As Double = 2)
-        Dim t = Now.AddSeconds(seconds)
-        Do While Now < t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
-    ' Edit > address mode (directconnectF) on a lock that is on no line (a line on another PC,
-    ' els5line.ini MultiLine=1): the main window gives way to the dialog, which reads the lock's
-    ' events over the serial line COM14 into quadalin.Ereignisse; Esc brings the main window back.
-    <Fact>
-    Public Sub DirectConnect_ReadsTheEventsOverTheSerialLine()
-        StartEls5()
-        Sql("delete from Ereignisse where DeviceNr=95302;")
-        devices.NetManager.Find(&H11, &H953002UI).Present(1, &H953056UI)
-        Dim m = els5.My.MyProject.Forms.els5F
-        m.mConfig_Device.PerformClick()
-        Settle()
-        m.lv2.SelectedItems.Clear()
-        Dim li = m.lv2.ListItems("D-11-95302")
-        li.Selected = True : li.Focused = True
-        m.lv2.DoClick(True)
-        Assert.True(m.mEdit_HheldMode.Available)
-        m.mEdit_HheldMode.PerformClick()
-        Settle()
-        Dim d = els5.My.MyProject.Forms.directconnectF
-        Assert.True(d.Visible AndAlso Not m.Visible)
-        d.cbCOM.SelectedIndex = 13
-        WithDialog("-", Nothing, Sub() d.cmdAction(3).PerformClick())
-        d.cmdEsc.PerformClick()
-        Settle(1)
-        Assert.Equal("00953056", Sql("select TransponderSNr from Ereignisse where DeviceNr=95302;"))
-        Assert.True(m.Visible)
     End Sub
 
 End Class
