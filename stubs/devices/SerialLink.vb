@@ -25,12 +25,12 @@ Public Module SerialLink
                                          While buf.Count > 0 AndAlso buf(0) <> &H41 AndAlso buf(0) <> &H61 AndAlso buf(0) <> &H2B
                                              buf.RemoveAt(0)
                                          End While
-                                         Dim t As String = Text.Encoding.ASCII.GetString(buf.ToArray())
+                                         Dim t As String = Text.Encoding.GetEncoding(28591).GetString(buf.ToArray())
                                          Dim e As Integer = t.IndexOf(vbCr)
                                          Dim l As String = If(e < 0, t, t.Substring(0, e))
                                          If t.StartsWith("+") Then
-                                             If t.Length < 3 Then Exit Do
-                                             buf.RemoveRange(0, 3)
+                                             If t = "+" OrElse t = "++" Then Exit Do
+                                             buf.RemoveRange(0, If(t.StartsWith("+++"), 3, 1))
                                              If t.StartsWith("+++") Then Modem(s, "OK")
                                              Continue Do
                                          ElseIf (l.StartsWith("AT", StringComparison.OrdinalIgnoreCase) OrElse l.ToUpper() = "A") AndAlso l.All(Function(c) c >= " "c And c < ChrW(127)) Then
