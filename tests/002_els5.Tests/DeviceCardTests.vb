@@ -29,6 +29,7 @@ Public Class DeviceCardTests
         Dim m = els5.My.MyProject.Forms.els5F
         If Started Then Return m
         Started = True
+        els5.DATABASE.DisconnectUser() ' as loginF before a login: HLI has 8 connections
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "C"
         Dim restricted As Boolean
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
@@ -82,15 +83,6 @@ Public Class DeviceCardTests
         Loop
     End Sub
 
-    ' Picks device 95301 in the device choice (selectF) and confirms it.
-    Private Shared Sub PickDevice(f As Form)
-        Dim s = CType(f, els5.selectF)
-        For i = 0 To s.lvSelect.ListItems.Count - 1
-            s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name.EndsWith("-95301")
-        Next
-        f.BeginInvoke(Sub() s.cmdOK.PerformClick())
-    End Sub
-
     ' Selects the list item of the key in the list, as a click does.
     Private Shared Sub Click(lv As cyvilor.ctrl_lv, key As String)
         lv.SelectedItems.Clear()
@@ -102,22 +94,25 @@ Public Class DeviceCardTests
 
     ' DomCom > Read cards (selectF, carddevF; els5 reads the device itself when the licence has no
     ' line online option): the key kept in the lock is read, stored as a person with its right
-    ' on the lock and listed in cardreadF; DomCom > Show cards (cardshowF) shows it with its zone.
+    ' on the lock (which DomCom > Show cards then shows, as FileMenuTests tries) and listed in
+    ' cardreadF.
     <Fact>
     Public Sub ReadCards_TakesTheLocksKeyIntoTheDatabase()
         Dim m = StartEls5()
         Sql("delete from device_rechte where DeviceNr=95301; delete from stamms where TransponderSNr='00953077';")
         devices.NetManager.Find(&H11, &H953001UI).Keys.Add({0, 0, &H95, &H30, &H77, 1})
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("selectF", AddressOf PickDevice, Sub() m.mDomCom_ReadCards.PerformClick())
+        WithDialog("selectF", Sub(f)
+                                  Dim s = CType(f, els5.selectF)
+                                  For i = 0 To s.lvSelect.ListItems.Count - 1
+                                      s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name = "D-11-95301"
+                                  Next
+                                  f.BeginInvoke(Sub() s.cmdOK.PerformClick())
+                              End Sub, Sub() m.mDomCom_ReadCards.PerformClick())
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Equal("ok", CStr(els5.My.MyProject.Forms.cardreadF.Tag))
         Assert.True(els5.My.MyProject.Forms.cardreadF.lvCardread.ItemExists("T-00.00953077.95301"))
         Assert.Equal("1", Sql("select r.ZeitzonenNr from stamms s join device_rechte r on r.StammNr=s.StammNr and r.DeviceNr=95301 where TransponderSNr='00953077';"))
-        WithDialog("selectF", AddressOf PickDevice, Sub() m.mDomCom_ShowCards.PerformClick())
-        Application.DoEvents()
-        Dim shown = els5.My.MyProject.Forms.cardshowF.lvCardShow.ListItems.Cast(Of ListViewItem).Single(Function(i) i.Name.StartsWith("T-00.00953077-"))
-        Assert.Equal("1", shown.SubItems(3).Text.Trim())
     End Sub
 
     ' Edit > address mode (directconnectF) on a lock that is on no line (a line on another PC,
