@@ -33,6 +33,8 @@ Public Class Device
     Private ReadOnly Events As New List(Of Byte())
     Private Door As Byte = 0
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
+    Private Shown() As Byte = {}                         ' the key last presented (type, number)
+    Private ReadOnly Conf As New Dictionary(Of Byte, Byte())
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -59,6 +61,7 @@ Public Class Device
         SyncLock Me
             Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
             Dim n As Date = Now + ClockOffset
+            Shown = {keyTyp, CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)}
             Events.Add(New Byte() {CByte(If(known, 1, 2)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
                                    CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)})
         End SyncLock
@@ -143,7 +146,18 @@ Public Class Device
     Friend Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
         Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
         Dim n As Date = Now + ClockOffset
+        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data and D1 (Q8°) header are kept; D2 (R8°)
+        ' reads the header back, C5 (E8°) gives the event count (low byte first).
+        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1) Then Conf(cmd) = d : Return {}
+        If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
+        If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         Select Case Chr(cmd)
+            Case "Q"c
+                Return {1, 1, 20, &H30}                      ' firmware day, month, year, version 3.0
+            Case "S"c
+                ' ACM reader (31-3F): the card on the field as block | length | type | number.
+                If Typ < &H31 Or Not IsReader Then status = 2
+                Return If(status = 0, {d(0), CByte(Shown.Length)}.Concat(Shown).ToArray(), {})
             Case "R"c
                 Dim s() As Byte = {Door, CByte(If(Events.Count > 0, &HA0, 0))}
                 If IsReader Then s = s.Concat({CByte(Keys.Count And 255), CByte(Keys.Count >> 8), CByte(Events.Count And 255), CByte(Events.Count >> 8)}).ToArray()

@@ -1,0 +1,86 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' The reader and RF stick jobs of els5's main window against the device stand-in: an ACM reader
+' (type 31, device 95501) on TCP and a PRO lock (type 47, device 95547) reached through the RF
+' stick (no address in the database); numbers 95501-95599 are this file's own.
+<Collection("els5")>
+Public Class ReaderStickTests
+
+    Private Shared Port As Integer
+    Private Shared ReadOnly Messages As New List(Of String)
+
+    Private Shared Started As Boolean
+    Private Shared Sub StartEls5()
+        If Started Then Return
+        Started = True
+        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "P"
+        Dim restricted As Boolean
+        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        els5.ELS_5.bediener = "ADMIN"
+        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
+        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
+        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
+            els5.USER1.ZUGRIFFSRECHT(i) = 15
+        Next
+        ' The PRO lock keeps the key that els5 hands the stick for a lock without its own (DX_C1 empty).
+        Dim key As String = els5.DOMCOM1.DecryptELS2(New String("0"c, 32))
+        Port = devices.NetManager.Start({"0", "31:00955501", "47:00955547:" & key})
+        Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
+        Sql("delete from Devices where DeviceNr between 95501 and 95599;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
+            "(95501, '31', '00955501', '127.0.0.1', " & Port & ", 'Reader 95501', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95547, '47', '00955547', '', 0, 'Lock 95547', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+        els5.My.MyProject.Forms.els5F.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Runs run while a timer answers message boxes OK/Yes (their texts kept) and hands each
+    ' visible form to act, which returns True once it is done with it.
+    Private Shared Sub WithForms(act As Func(Of Form, Boolean), run As Action)
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Not f.Visible Then Continue For
+                                       If f.GetType().Name.Contains("MessageBox") Then
+                                           Messages.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+                                       Else
+                                           act(f)
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            run()
+        End Using
+    End Sub
+
+    Private Shared Function Texts(c As Control) As String
+        Return c.Text & " " & String.Join(" ", c.Controls.Cast(Of Control).Select(Function(x) Texts(x)))
+    End Function
+
+    ' Toolbar drop-down 22 (read transponder): the entry of the reader opens deviceF, which reads
+    ' the card presented at the reader and opens the key's record (stammF) for its person.
+    <Fact>
+    Public Sub ToolbarRead_OpensTheRecordOfThePresentedKey()
+        StartEls5()
+        Sql("delete from stamms where StammNr=95501;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95501, '00', '02', '00955502', 'Person 95501', 0, '2000-01-01', '2099-12-31', 0);")
+        devices.NetManager.Find(&H31, &H955501UI).Present(2, &H955502UI)
+        Dim main = els5.My.MyProject.Forms.els5F
+        main.Fill_HHeld_DropDownItems()
+        Dim item = main._tbToolBar_Button22.DropDownItems.Cast(Of ToolStripItem).First(Function(i) CStr(i.Tag) = "95501")
+        Dim shown As String = "", stammDone As Boolean, clock = Stopwatch.StartNew()
+        WithForms(Function(f)
+                      If f.GetType().Name = "stammF" AndAlso Not stammDone Then
+                          stammDone = True : shown = Texts(f) : f.Close()
+                      ElseIf f.GetType().Name = "deviceF" AndAlso (stammDone Or clock.ElapsedMilliseconds > 20000) Then
+                          CType(f, els5.deviceF).cmdEsc.PerformClick()
+                      End If
+                      Return True
+                  End Function,
+                  Sub() main._tbToolBar_Button22.DropDown.Items.Cast(Of ToolStripItem).First(Function(i) i Is item).PerformClick())
+        Assert.Contains("Person 95501", shown)
+    End Sub
+
+End Class
