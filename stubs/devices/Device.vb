@@ -146,9 +146,9 @@ Public Class Device
     Friend Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
         Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
         Dim n As Date = Now + ClockOffset
-        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data and D1 (Q8°) header are kept; D2 (R8°)
-        ' reads the header back, C5 (E8°) gives the event count (low byte first).
-        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1) Then Conf(cmd) = d : Return {}
+        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data, D1 (Q8°) header and B6 (V6) time zone
+        ' info are kept; D2 (R8°) reads the header back, C5 (E8°) gives the event count (low byte first).
+        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6) Then Conf(cmd) = d : Return {}
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         Select Case Chr(cmd)

@@ -1,9 +1,9 @@
 Imports System.Windows.Forms
 Imports Xunit
 
-' The reader and RF stick jobs of els5's main window against the device stand-in: an ACM reader
-' (type 31, device 95501) on TCP and a PRO lock (type 47, device 95547) reached through the RF
-' stick (no address in the database); numbers 95501-95599 are this file's own.
+' The reader and PRO lock jobs of els5's main window against the device stand-in: an ACM reader
+' (type 31, device 95501) and a PRO lock (type 47, device 95547, no key of its own: the zero
+' key), both on TCP; numbers 95501-95599 are this file's own.
 <Collection("els5")>
 Public Class ReaderStickTests
 
@@ -23,19 +23,17 @@ Public Class ReaderStickTests
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
         Next
-        ' The PRO lock keeps the key that els5 hands the stick for a lock without its own (DX_C1 empty).
-        Dim key As String = els5.DOMCOM1.DecryptELS2(New String("0"c, 32))
-        Port = devices.NetManager.Start({"0", "31:00955501", "47:00955547:" & key})
-        Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
+        Port = devices.NetManager.Start({"0", "31:00955501", "47:00955547"})
         Sql("delete from Devices where DeviceNr between 95501 and 95599;" &
-            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
-            "(95501, '31', '00955501', '127.0.0.1', " & Port & ", 'Reader 95501', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
-            "(95547, '47', '00955547', '', 0, 'Lock 95547', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_C1) values " &
+            "(95501, '31', '00955501', '127.0.0.1', " & Port & ", 'Reader 95501', 0, 1, 100, repeat('1', 16), repeat('1', 256), '')," &
+            "(95547, '47', '00955547', '127.0.0.1', " & Port & ", 'Lock 95547', 0, 1, 100, repeat('1', 16), repeat('1', 256), '');")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
 
-    ' Runs run while a timer answers message boxes OK/Yes (their texts kept) and hands each
+    ' Runs run while a timer answers message boxes OK/Yes (No when a text comes again, which
+    ' ends a retry; their texts kept) and hands each
     ' visible form to act, which returns True once it is done with it.
     Private Shared Sub WithForms(act As Func(Of Form, Boolean), run As Action)
         Using t As New Timer With {.Interval = 300}
@@ -43,8 +41,10 @@ Public Class ReaderStickTests
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
+                                           Dim text = String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text))
+                                           Dim again = Messages.Contains(text)
+                                           Messages.Add(text)
+                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), If(again, DialogResult.No, DialogResult.Yes), DialogResult.OK)
                                        Else
                                            act(f)
                                        End If
@@ -81,6 +81,23 @@ Public Class ReaderStickTests
                   End Function,
                   Sub() main._tbToolBar_Button22.DropDown.Items.Cast(Of ToolStripItem).First(Function(i) i Is item).PerformClick())
         Assert.Contains("Person 95501", shown)
+    End Sub
+
+    ' Device > Write data (progselF, progdevF) to the PRO lock: after the date and time zones it
+    ' sets the transponder mode and ID data, reads the lock's version, which els5 stores (DX_S3),
+    ' writes the header and last the time zone info, after which it stamps DX_T2.
+    <Fact>
+    Public Sub WriteData_ToTheProLock_Completes()
+        StartEls5()
+        Sql("update Devices set DX_S3=0, DX_T2=null where DeviceNr=95547;")
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithForms(Function(f)
+                      If f.GetType().Name = "progselF" Then f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick())
+                      Return True
+                  End Function,
+                  Sub() els5.DEVICE1.Execute_Progdev("95547", "47", "<Lock 95547>"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("30 1", Sql("select concat(DX_S3, ' ', DX_T2 is not null) from Devices where DeviceNr=95547;"))
     End Sub
 
 End Class
