@@ -151,6 +151,17 @@ Public Class Device
         If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6) Then Conf(cmd) = d : Return {}
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
+        If IsPro And cmd = Asc("I"c) Then
+            ' Up to 10 events as 14-byte PRO records: code, day*8+month\2, (month and 1)*128+
+            ' (year-2000)*2+hour\16, (hour and 15)*16+minute\4, (minute and 3)*64, key type, number, 0 0 0 0.
+            Dim ev As Byte()() = Events.Take(10).ToArray()
+            Events.RemoveRange(0, ev.Length)
+            Return ev.SelectMany(Function(e)
+                                     Dim h As Integer = (e(1) And 7) * 4 + e(2) \ 64, m As Integer = e(2) And 63, mo As Integer = e(3) \ 16
+                                     Return New Byte() {e(0), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
+                                                        CByte(e(3) And 15), e(4), e(5), e(6), e(7), 0, 0, 0, 0}
+                                 End Function).ToArray()
+        End If
         Select Case Chr(cmd)
             Case "Q"c
                 Return {1, 1, 20, &H30}                      ' firmware day, month, year, version 3.0

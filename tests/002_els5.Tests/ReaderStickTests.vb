@@ -100,4 +100,17 @@ Public Class ReaderStickTests
         Assert.Equal("30 1", Sql("select concat(DX_S3, ' ', DX_T2 is not null) from Devices where DeviceNr=95547;"))
     End Sub
 
+    ' Device > Read events (eventF) from the PRO lock: it tells its event count (E8°) and hands
+    ' out its records (I°); a key shown at the lock lands in quadalin.Ereignisse.
+    <Fact>
+    Public Sub ReadEvents_FromTheProLock_StoresTheEvent()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95547;")
+        devices.NetManager.Find(&H47, &H955547UI).Present(2, &H955555UI)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithForms(Function(f) True, Sub() els5.DEVICE1.Read_Events("95547"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("00955555", Sql("select TransponderSNr from Ereignisse where DeviceNr=95547;"))
+    End Sub
+
 End Class
