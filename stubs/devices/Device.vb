@@ -33,6 +33,8 @@ Public Class Device
     Private ReadOnly Events As New List(Of Byte())
     Private Door As Byte = 0
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
+    Private Shown() As Byte = {}                         ' the key last presented (type, number)
+    Private ReadOnly Conf As New Dictionary(Of Byte, Byte())
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -59,6 +61,7 @@ Public Class Device
         SyncLock Me
             Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
             Dim n As Date = Now + ClockOffset
+            Shown = {keyTyp, CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)}
             Events.Add(New Byte() {CByte(If(known, 1, 2)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
                                    CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)})
         End SyncLock
@@ -143,7 +146,29 @@ Public Class Device
     Friend Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
         Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
         Dim n As Date = Now + ClockOffset
+        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data, D1 (Q8°) header and B6 (V6) time zone
+        ' info are kept; D2 (R8°) reads the header back, C5 (E8°) gives the event count (low byte first).
+        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6) Then Conf(cmd) = d : Return {}
+        If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
+        If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
+        If IsPro And cmd = Asc("I"c) Then
+            ' Up to 10 events as 14-byte PRO records: code, day*8+month\2, (month and 1)*128+
+            ' (year-2000)*2+hour\16, (hour and 15)*16+minute\4, (minute and 3)*64, key type, number, 0 0 0 0.
+            Dim ev As Byte()() = Events.Take(10).ToArray()
+            Events.RemoveRange(0, ev.Length)
+            Return ev.SelectMany(Function(e)
+                                     Dim h As Integer = (e(1) And 7) * 4 + e(2) \ 64, m As Integer = e(2) And 63, mo As Integer = e(3) \ 16
+                                     Return New Byte() {e(0), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
+                                                        CByte(e(3) And 15), e(4), e(5), e(6), e(7), 0, 0, 0, 0}
+                                 End Function).ToArray()
+        End If
         Select Case Chr(cmd)
+            Case "Q"c
+                Return {1, 1, 20, &H30}                      ' firmware day, month, year, version 3.0
+            Case "S"c
+                ' ACM reader (31-3F): the card on the field as block | length | type | number.
+                If Typ < &H31 Or Not IsReader Then status = 2
+                Return If(status = 0, {d(0), CByte(Shown.Length)}.Concat(Shown).ToArray(), {})
             Case "R"c
                 Dim s() As Byte = {Door, CByte(If(Events.Count > 0, &HA0, 0))}
                 If IsReader Then s = s.Concat({CByte(Keys.Count And 255), CByte(Keys.Count >> 8), CByte(Events.Count And 255), CByte(Events.Count >> 8)}).ToArray()
