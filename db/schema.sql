@@ -211,6 +211,8 @@ CREATE TABLE IF NOT EXISTS quadalin.device_otherdata (
   Beschreibung        VARCHAR(60),
   KBez20              VARCHAR(20),
   ZE_Buchung          INT DEFAULT 0,
+  DXOD_S1             VARCHAR(20),
+  DXOD_S2             VARCHAR(20),
   LetzteAenderung_am  DATETIME,
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0,
