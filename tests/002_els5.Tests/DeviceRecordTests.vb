@@ -116,4 +116,23 @@ Public Class DeviceRecordTests
         Assert.DoesNotContain(m.lv2.Items.Cast(Of ListViewItem), Function(i) i.Text.StartsWith("Door 95101"))
     End Sub
 
+    ' Device > Properties (Handle_Devices 1) on an ACM terminal (type 2F, a PRO device): deviceF reads its IO settings from
+    ' Device_OtherData (DXOD_S1/DXOD_S2) and opens without a database error; Cancel closes it.
+    <Fact>
+    Public Sub EditProDevice_ReadsItsIOSettings()
+        Dim m = Main()
+        Sql("delete from Devices where DeviceNr=95102; delete from Device_OtherData where DeviceNr=95102;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values (95102, '2F', '00951002', 'Door 95102', 0, 1, 100, repeat('1', 16), repeat('1', 256));" &
+            "insert into Device_OtherData (DeviceNr, LeserIdx, DXOD_S1, DXOD_S2) values (95102, 200, '1', '12');")
+        Dim shown = False
+        els5.ELS_5.SelectedKey = "ge2F_95102"
+        Run(Sub() els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1),
+            Function(f) If(TypeOf f Is els5.deviceF, Sub()
+                                                        shown = True
+                                                        CType(f, els5.deviceF).cmdEsc.PerformClick()
+                                                    End Sub, Nothing))
+        Assert.True(shown)
+        Assert.Empty(Boxes)
+    End Sub
+
 End Class
