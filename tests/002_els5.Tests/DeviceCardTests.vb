@@ -24,8 +24,6 @@ Public Class DeviceCardTests
         End Sub
     End Class
 
-    Private Shared ReadOnly Messages As New List(Of String)
-    Private Shared Answer As DialogResult = DialogResult.Yes
 
     Private Shared Started As Boolean
     Private Shared Function StartEls5() As els5.els5F
@@ -33,15 +31,8 @@ Public Class DeviceCardTests
         If Started Then Return m
         Started = True
         els5.DATABASE.DisconnectUser() ' as loginF before a login: HLI has 8 connections
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "C"
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-        els5.ELS_5.bediener = "ADMIN"
-        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True : els5.ELS_5.MAX_PERSON = 1000
-        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
+        LoginAsAdmin("C")
+        els5.ELS_5.MAX_PERSON = 1000
         Dim port = devices.NetManager.Start({"0", "11:00953001", "11:00953002", "11:00953003", "/tmp/devcards-ttyS13"})
         Sql("delete from Devices where DeviceNr between 95301 and 95399; delete from Device_Zuordnung where HandheldNr=95310;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
@@ -54,28 +45,6 @@ Public Class DeviceCardTests
         Application.DoEvents()
         Return m
     End Function
-
-    ' Runs act on the first visible form of the given class while a modal dialog runs; message
-    ' boxes get Answer where they ask (OK where not) and their texts are kept.
-    Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
-        Dim done As Boolean
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not f.Visible Then Continue For
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = If(f.Controls.Count > 1, Answer, DialogResult.OK)
-                                       ElseIf f.GetType().Name = formName AndAlso Not done Then
-                                           done = True
-                                           act(f)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            run()
-        End Using
-    End Sub
 
     ' Lets the main window run what a menu item started, until done holds (or 20 s pass).
     Private Shared Sub WaitFor(done As Func(Of Boolean))
@@ -208,7 +177,6 @@ Public Class DeviceCardTests
         Dim terms As Boolean, stays As Boolean
         Dim maxLeser = els5.ELS_5.MAX_LESER
         els5.ELS_5.DEMO_VERSION = True
-        Answer = DialogResult.No
         Try
             WithDialog("licenseF", Sub(f)
                                        terms = True
@@ -222,10 +190,9 @@ Public Class DeviceCardTests
                                                         stays = u.txtUpg(0).Visible
                                                         u.cmdEsc.PerformClick()
                                                     End Sub,
-                                        Sub() m.mConfig_Upgrade.PerformClick()))
+                                        Sub() m.mConfig_Upgrade.PerformClick(), DialogResult.No), DialogResult.No)
         Finally
             els5.ELS_5.DEMO_VERSION = False
-            Answer = DialogResult.Yes
         End Try
         Assert.True(terms)
         Assert.True(stays)

@@ -13,16 +13,8 @@ Public Class DeviceIpTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "I"
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-        els5.ELS_5.bediener = "ADMIN"
-        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
-        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
+        LoginAsAdmin("I")
         els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.UserIsDBA = True
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
         devices.NetManager.Start({"19000", "C0:00952001"})
         els5.ELS_5.WriteIniString(els5.ELS_5.ELS5_Inifile, "Settings", "BroadcastIP", "127.0.0.1")
         Sql("delete from Devices where DeviceNr between 95201 and 95299;" &

@@ -9,49 +9,18 @@ Public Class DeviceJobTests
 
     Private Shared Port As Integer
     Private Shared St As String
-    Private Shared ReadOnly Messages As New List(Of String)
 
     Private Shared Started As Boolean
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "D"
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-        els5.ELS_5.bediener = "ADMIN"
-        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
-        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
+        LoginAsAdmin("D")
         Port = devices.NetManager.Start({"0", "11:00950001"})
         Sql("delete from Devices where DeviceNr between 95001 and 95099;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
             "(95001, '11', '00950001', '127.0.0.1', " & Port & ", 'Door 95001', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
-    End Sub
-
-    ' Runs act on the first visible form of the given class while a modal dialog runs; message
-    ' boxes are answered OK/Yes and their texts kept.
-    Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
-        Dim done As Boolean
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not f.Visible Then Continue For
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           Messages.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
-                                       ElseIf f.GetType().Name = formName AndAlso Not done Then
-                                           done = True
-                                           act(f)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            run()
-        End Using
     End Sub
 
     ' Device > Properties (Handle_Devices 1, deviceF): the dialog shows the stored address and

@@ -16,14 +16,7 @@ Public Class DeviceRecordTests
         If Not Started Then
             Started = True
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
-            els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "R"
-            Dim restricted As Boolean
-            Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-            els5.ELS_5.bediener = "ADMIN"
-            els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
-            For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-                els5.USER1.ZUGRIFFSRECHT(i) = 15
-            Next
+            LoginAsAdmin("R")
             els5.My.MyProject.Forms.els5F.Show()
             Application.DoEvents()
         End If

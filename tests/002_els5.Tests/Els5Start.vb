@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 
 ' One start of els5 for all test classes, as the program starts once: MainInit (els5.ini, els5.lg,
@@ -34,4 +35,38 @@ Public Module TestDb
             Return out.Trim()
         End Using
     End Function
+
+    ' Logs in as the README's ADMIN under the class's own connection name, with the rights and the
+    ' reader label a licensed admin login gives.
+    Public Sub LoginAsAdmin(suffix As String)
+        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & suffix
+        Dim restricted As Boolean
+        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
+        els5.ELS_5.bediener = "ADMIN"
+        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
+        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
+            els5.USER1.ZUGRIFFSRECHT(i) = 15
+        Next
+    End Sub
+
+    ' Runs act on the first visible form of the given class while run's modal dialog is open;
+    ' message boxes with a Yes button are answered answer (Yes unless given), the others OK.
+    Public Sub WithDialog(formName As String, act As Action(Of Form), run As Action, Optional answer As DialogResult = DialogResult.Yes)
+        Dim done As Boolean
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Not f.Visible Then Continue For
+                                       If f.GetType().Name.Contains("MessageBox") Then
+                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)
+                                       ElseIf f.GetType().Name = formName AndAlso Not done Then
+                                           done = True
+                                           act(f)
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            run()
+        End Using
+    End Sub
 End Module

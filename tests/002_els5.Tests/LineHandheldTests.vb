@@ -45,27 +45,6 @@ Public Class LineHandheldTests
                    End Sub)
     End Sub
 
-    ' Runs act on the first visible form of the given class while run's modal dialog is open;
-    ' message boxes are answered Yes or OK.
-    Private Shared Sub WithDialog(formName As String, act As Action(Of Form), run As Action)
-        Dim done As Boolean
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not f.Visible Then Continue For
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK)
-                                       ElseIf f.GetType().Name = formName AndAlso Not done Then
-                                           done = True
-                                           act(f)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            run()
-        End Using
-    End Sub
-
     ' Folder (showdirF): the drive's tree lists the folders on this machine; the folder picked
     ' there becomes the line's folder, which OK saves and fills with the line's settings files.
     <Fact>

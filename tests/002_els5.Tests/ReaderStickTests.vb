@@ -14,15 +14,7 @@ Public Class ReaderStickTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "P"
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-        els5.ELS_5.bediener = "ADMIN"
-        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
-        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
+        LoginAsAdmin("S")
         Port = devices.NetManager.Start({"0", "31:00955501", "47:00955547"})
         Sql("delete from Devices where DeviceNr between 95501 and 95599;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_C1) values " &
