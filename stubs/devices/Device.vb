@@ -9,7 +9,7 @@
 '   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
 ' them all), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
-' door state and whether events wait, W/V read out the events (up to 8 a reply). A key presented to the device
+' door state and whether events wait, W/V read out the events (up to 8 a reply); an MFS (12) keeps its IO config (F8°/G8°). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
@@ -34,7 +34,7 @@ Public Class Device
     Private Door As Byte = 0
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
     Private Shown() As Byte = {}                         ' the key last presented (type, number)
-    Private ReadOnly Conf As New Dictionary(Of Byte, Byte())
+    Public ReadOnly Conf As New Dictionary(Of Byte, Byte())
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -149,6 +149,9 @@ Public Class Device
         ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data, D1 (Q8°) header and B6 (V6) time zone
         ' info are kept; D2 (R8°) reads the header back, C5 (E8°) gives the event count (low byte first).
         If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6) Then Conf(cmd) = d : Return {}
+        ' MFS (12): F8° (C6) the IO config's zone block and G8° (C7) its logic tables (first
+        ' byte: table 0 or 1; the last one sent is kept) are kept.
+        If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then

@@ -8,10 +8,10 @@ Imports Xunit
 Public Class DeviceSpsTests
 
     Private Shared ReadOnly Errors As New List(Of String)
-    Private Shared ReadOnly Boxes As New List(Of String)
 
-    ' Config > devices, Edit > Edit, the IO config button: the record is saved and the data
-    ' written to the lock through progselF.
+    ' Config > devices, Edit > Edit, the IO config button on the Switch tab: the changed record is
+    ' saved, and progselF/progdevF write the lock's IO config (95601: zone block F8, logic tables
+    ' G8) to it. The stand-in listens below 32768, the highest port deviceF's OK takes.
     <Fact>
     Public Sub ConfigSps_SavesAndWritesTheLock()
         AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
@@ -27,7 +27,10 @@ Public Class DeviceSpsTests
         Dim port = devices.NetManager.Start({"29601", "12:00956001"})
         Sql("delete from Devices where DeviceNr between 95601 and 95699;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, FTagKalenderNr) values " &
-            "(95601, '12', '00956001', '127.0.0.1', " & port & ", 'Door 95601', 0, 1, 100, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender));")
+            "(95601, '12', '00956001', '127.0.0.1', " & port & ", 'Door 95601', 0, 1, 100, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender));" &
+            "delete from sps_config where SPS_ConfigNr=95601; delete from mfs_sps_zuordnung where DeviceNr=95601;" &
+            "insert into sps_config (SPS_ConfigNr, Beschreibung, TAB_VZ, TAB_UND, TAB_UNDINV, TAB_ODER, TAB_ODERINV) values (95601, 'IO 95601', repeat('A', 18), repeat('1', 83), repeat('2', 83), repeat('3', 83), repeat('4', 83));" &
+            "insert into mfs_sps_zuordnung (DeviceNr, SPS_ConfigNr, ZeitzonenNr, Z1, Z2, Z3, Z4) values (95601, 95601, 0, 0, 0, 0, 0);")
         Dim m = els5.My.MyProject.Forms.els5F
         m.Show()
         Application.DoEvents()
@@ -40,9 +43,7 @@ Public Class DeviceSpsTests
             AddHandler timer.Tick, Sub()
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                            If Not f.Visible OrElse done.Contains(f) Then Continue For
-                                           Console.WriteLine("FORM " & f.GetType().Name)
                                            If f.GetType().Name.Contains("MessageBox") Then
-                                               Boxes.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)))
                                                f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
                                            ElseIf TypeOf f Is els5.deviceF Then
                                                done.Add(f)
@@ -54,9 +55,7 @@ Public Class DeviceSpsTests
                                                                      page = page.Parent
                                                                  Loop
                                                                  CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-                                                                 Console.WriteLine("SPS " & d.cmdConfigSPS.Enabled & " " & d.cmdConfigSPS.Visible & " " & d.cbSPSConfig.Items.Count)
                                                                  d.cmdConfigSPS.PerformClick()
-                                                                 Console.WriteLine("SPS done")
                                                                  d.cmdEsc.PerformClick()
                                                              End Sub)
                                            ElseIf TypeOf f Is els5.progselF Then
@@ -69,9 +68,11 @@ Public Class DeviceSpsTests
             els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
         End Using
         els5.ELS_5.ELSLINE_ONLINE2 = True
-        Console.WriteLine("BOXES: " & String.Join(" | ", Boxes))
         Assert.Empty(Errors)
         Assert.Equal("Door 95601 IO", Sql("select Beschreibung from Devices where DeviceNr=95601;"))
+        Dim lock = devices.NetManager.Find(&H12, &H956001UI)
+        Assert.Equal({&HAA, &HAA, &HAA, &HAA, &HAA, &HAA, &HAA, &HAA, 0}, lock.Conf(&HC6).Select(Function(b) CInt(b)))
+        Assert.Equal({1, &H33, &H33}, lock.Conf(&HC7).Take(3).Select(Function(b) CInt(b)))
     End Sub
 
 End Class
