@@ -30,7 +30,6 @@ Public Class DeviceCardTests
         Dim m = els5.My.MyProject.Forms.els5F
         If Started Then Return m
         Started = True
-        els5.DATABASE.DisconnectUser() ' as loginF before a login: HLI has 8 connections
         LoginAsAdmin("C")
         els5.ELS_5.MAX_PERSON = 1000
         Dim port = devices.NetManager.Start({"0", "11:00953001", "11:00953002", "11:00953003", "/tmp/devcards-ttyS13"})

@@ -15,15 +15,7 @@ Public Class DeviceSpsTests
     <Fact>
     Public Sub ConfigSps_SavesAndWritesTheLock()
         AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
-        els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "S"
-        Dim restricted As Boolean
-        Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
-        els5.ELS_5.bediener = "ADMIN"
-        els5.ELS_5.ELS_VERSION = True : els5.ELS_5.XXX_ELS_DEVICES = True
-        els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
-        For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
-            els5.USER1.ZUGRIFFSRECHT(i) = 15
-        Next
+        LoginAsAdmin("S")
         Dim port = devices.NetManager.Start({"29601", "12:00956001"})
         Sql("delete from Devices where DeviceNr between 95601 and 95699;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, FTagKalenderNr) values " &

@@ -14,7 +14,7 @@ Public Class ReaderStickTests
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
-        LoginAsAdmin("S")
+        LoginAsAdmin("K")
         Port = devices.NetManager.Start({"0", "31:00955501", "47:00955547"})
         Sql("delete from Devices where DeviceNr between 95501 and 95599;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_C1) values " &
