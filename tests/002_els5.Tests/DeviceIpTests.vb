@@ -35,7 +35,7 @@ Public Class DeviceIpTests
                                        If Not f.Visible Then Continue For
                                        Dim name = f.GetType().Name
                                        If name.Contains("MessageBox") Then
-                                           f.DialogResult = If(Now > until, DialogResult.No, If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), DialogResult.Yes, DialogResult.OK))
+                                           f.DialogResult = If(Now > until, DialogResult.No, BoxAnswer(f))
                                        ElseIf acts.ContainsKey(name) AndAlso busy.Add(f) Then
                                            Dim once As New Timer With {.Interval = 50}
                                            AddHandler once.Tick, Sub()

@@ -34,7 +34,7 @@ Public Class DeviceRecordTests
                            If Not f.Visible OrElse TypeOf f Is els5.els5F OrElse done.Contains(f) Then Continue For
                            If f.GetType().Name.Contains("MessageBox") Then
                                Boxes.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                               f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
+                               f.DialogResult = BoxAnswer(f)
                                Continue For
                            End If
                            Dim act = answer(f)

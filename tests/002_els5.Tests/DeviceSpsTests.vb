@@ -36,7 +36,7 @@ Public Class DeviceSpsTests
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                            If Not f.Visible OrElse done.Contains(f) Then Continue For
                                            If f.GetType().Name.Contains("MessageBox") Then
-                                               f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
+                                               f.DialogResult = BoxAnswer(f)
                                            ElseIf TypeOf f Is els5.deviceF Then
                                                done.Add(f)
                                                Dim d = CType(f, els5.deviceF)

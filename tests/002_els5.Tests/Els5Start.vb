@@ -51,6 +51,11 @@ Public Module TestDb
         Next
     End Sub
 
+    ' A message box's answer: answer (Yes unless given) where it has a Yes button, OK where not.
+    Public Function BoxAnswer(box As Form, Optional answer As DialogResult = DialogResult.Yes) As DialogResult
+        Return If(box.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)
+    End Function
+
     ' Runs act on the first visible form of the given class while run's modal dialog is open;
     ' message boxes with a Yes button are answered answer (Yes unless given), the others OK.
     Public Sub WithDialog(formName As String, act As Action(Of Form), run As Action, Optional answer As DialogResult = DialogResult.Yes)
@@ -60,7 +65,7 @@ Public Module TestDb
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)
+                                           f.DialogResult = BoxAnswer(f, answer)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
                                            act(f)

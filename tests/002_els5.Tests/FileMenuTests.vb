@@ -51,7 +51,7 @@ Public Class FileMenuTests
                                f.BeginInvoke(act)
                            ElseIf f.GetType().Name.Contains("MessageBox") Then
                                Boxes += 1
-                               f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
+                               f.DialogResult = BoxAnswer(f)
                            End If
                        Next
                    End Sub

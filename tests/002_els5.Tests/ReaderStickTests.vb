@@ -36,7 +36,7 @@ Public Class ReaderStickTests
                                            Dim text = String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text))
                                            Dim again = Messages.Contains(text)
                                            Messages.Add(text)
-                                           f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), If(again, DialogResult.No, DialogResult.Yes), DialogResult.OK)
+                                           f.DialogResult = BoxAnswer(f, If(again, DialogResult.No, DialogResult.Yes))
                                        Else
                                            act(f)
                                        End If

@@ -33,7 +33,7 @@ Public Class ReportJobTests
                 CType(f, els5.search1F).cbAktion.SelectedIndex = 4
                 CType(f, els5.search1F).cmdOk.PerformClick()
             ElseIf f.GetType().Name.Contains("MessageBox") Then
-                f.DialogResult = If(f.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes")), DialogResult.Yes, DialogResult.OK)
+                f.DialogResult = BoxAnswer(f)
             End If
         Next
     End Sub
