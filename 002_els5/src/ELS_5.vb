@@ -487,6 +487,7 @@ End Function
             ANLAGEN_NR = valI(hex0(ci, 8))
             If ANLAGEN_NR = ANLAGEN_NR_ALT Then ANLAGEN_NR_ALT = 0
         End If
+        ELSDB_ONLINE1 = (OPTIONEN And &H1) = &H1
         ELSLINE_ONLINE2 = (OPTIONEN And &H2) = &H2
         KOMGEH = (OPTIONEN And &HC) > 0
         EXTERN_KOMGEH = (OPTIONEN And &H8) = &H8
