@@ -42,7 +42,8 @@ Public Class xsock
         skConnected = 0
         UDP = 1
         Protocol_UDP = 1
-        ' TCP link whose frames the caller encrypts (ELS devices).
+        ' The ELS devices' link (002's Send_DomCom for the MF devices): domcom5e's packets, sent
+        ' as datagrams like UDP.
         ELS = 2
     End Enum
 
@@ -559,7 +560,7 @@ Public Class xsock
 
 
         Try
-            If sckProtocol <> ProtocolEnum.sckUDPProtocol Then
+            If sckProtocol = ProtocolEnum.sckTCPProtocol Then
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             Else
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)

@@ -166,7 +166,7 @@ Public Class Device
                                  End Function).ToArray()
         End If
         Select Case Chr(cmd)
-            Case "Q"c
+            Case "Q"c, "U"c
                 Return {1, 1, 20, &H30}                      ' firmware day, month, year, version 3.0
             Case "S"c
                 ' ACM reader (31-3F): the card on the field as block | length | type | number.

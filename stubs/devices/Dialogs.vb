@@ -1,10 +1,14 @@
 ' Device stand-in: the UDP, RF and Mifare devices (domcom5e's types 26, 28, 2D-2F, 48, 50, ...) as
 ' domcom5e reaches them over UDP, on RadioLink.vb's port. Each device unpacks the DIALOGS packet and
 ' packs its answer with domcom5e's own device side. K2* (k) keeps the routing entry that the PC
-' writes (index, type, serial, the PC's public key) and agrees the shared key from it and the
-' device's own private key (X25519); B2* (b, the alive request) answers with the broadcast data:
-' type and serial, CPU id, the device's public key, routing number, packet counters, crypto,
-' signature and nonce (1 once a PC key is kept). An encrypted packet is decrypted with that key and
+' writes (index, then the 92-byte entry: type, serial, public key, ...) and L2* (l) reads it back
+' (zeros where none was written); the PC's own entry (index FE) agrees the shared key from its
+' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
+' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
+' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
+' that FA* reads (87 bytes, zeros at first), \6* the special card that ]6* reads, and J6* gives
+' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
+' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is decrypted with that key and
 ' answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
 ' device here, or one that does not decrypt, is not answered. Types 2E and 2F are addressed as 26.
 Option Strict On
@@ -15,6 +19,7 @@ Public Module Dialogs
         Public ReadOnly Lib5 As New domcom5e.domcom
         Public ReadOnly PrivateKey As String = Guid.NewGuid().ToString("N") & Guid.NewGuid().ToString("N")
         Public Coupled As Boolean
+        Public ReadOnly Routing As New Dictionary(Of Integer, String)
     End Class
 
     Private ReadOnly Sides As New Dictionary(Of Device, Side)
@@ -25,30 +30,36 @@ Public Module Dialogs
         Dim snr As UInteger = CUInt(p(1)) << 24 Or CUInt(p(2)) << 16 Or CUInt(p(3)) << 8 Or p(4)
         Dim d As Device = devs.FirstOrDefault(Function(x) x.SNr = snr AndAlso (x.Typ = p(0) OrElse (p(0) = &H26 AndAlso (x.Typ = &H2E OrElse x.Typ = &H2F))))
         If d Is Nothing Then Return Nothing
-        Dim s As Side = Nothing
-        SyncLock Sides
-            If Not Sides.TryGetValue(d, s) Then
-                s = New Side
-                s.Lib5.Set_SourceDevice(p(0), CInt(snr))
-                s.Lib5.DLL_Mode = 1
-                Sides(d) = s
-            End If
-        End SyncLock
+        Dim s As Side = SideOf(d, p(0))
         SyncLock s
             Dim peerSNr As Integer = CInt(p(6)) << 24 Or CInt(p(7)) << 16 Or CInt(p(8)) << 8 Or p(9)
             Dim cmd As Byte, status As Byte = &H80, data As String = ""
             If s.Lib5.Unpack_PacketData(p(5), peerSNr, BitConverter.ToString(p).Replace("-", ""), cmd, status, data) <> 0 Then Return Nothing
             s.Lib5.RTI_Crypto = CByte(p(10) And 1)
             status = 0
+            Dim ix As Integer = If(data.Length >= 2, Convert.ToInt32(data.Substring(0, 2), 16), 0)
             Select Case cmd
                 Case &H6B
-                    s.Lib5.RTI_SharedKey32 = s.Lib5.Create_SharedFromPublicAndPrivateKey(Mid(data, 13, 64), s.PrivateKey)
-                    s.Coupled = True
+                    s.Routing(ix) = data.Substring(2)
+                    If ix = &HFE Then
+                        s.Lib5.RTI_SharedKey32 = s.Lib5.Create_SharedFromPublicAndPrivateKey(Mid(data, 13, 64), s.PrivateKey)
+                        s.Coupled = True
+                    End If
                     data = ""
+                Case &H6C
+                    data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
+                Case &HE5, &HBC
+                    d.Conf(cmd) = Bytes(data)
+                    data = ""
+                Case &HE6
+                    data = If(d.Conf.ContainsKey(&HE5), BitConverter.ToString(d.Conf(&HE5)).Replace("-", ""), New String("0"c, 174))
+                Case &HBD
+                    data = If(d.Conf.ContainsKey(&HBC), BitConverter.ToString(d.Conf(&HBC)).Replace("-", ""), "")
+                Case &HAA
+                    If ix <> 0 Then d.Conf(cmd) = Bytes(data.Substring(2))
+                    data = If(d.Conf.ContainsKey(cmd), BitConverter.ToString(d.Conf(cmd)).Replace("-", ""), New String("0"c, 206))
                 Case &H62
-                    Dim flag As String = If(s.Coupled, "01", "00")
-                    data = p(0).ToString("X2") & snr.ToString("X8") & snr.ToString("X24") & s.Lib5.Create_PublicFromPrivateKey(s.PrivateKey) &
-                           "FE" & New String("0"c, 16) & flag & flag & flag
+                    data = BroadcastData(s, p(0), snr)
                 Case Else
                     Dim b(data.Length \ 2 - 1) As Byte
                     For i As Integer = 0 To b.Length - 1
@@ -59,8 +70,47 @@ Public Module Dialogs
                     End SyncLock
             End Select
             Dim r As String = s.Lib5.Pack_PacketData(p(5), peerSNr, cmd, status, data)
-            Return Enumerable.Range(0, r.Length \ 2).Select(Function(i) Convert.ToByte(r.Substring(2 * i, 2), 16)).ToArray()
+            Return Bytes(r)
         End SyncLock
+    End Function
+
+    Private Function SideOf(ByVal d As Device, ByVal typ As Byte) As Side
+        Dim s As Side = Nothing
+        SyncLock Sides
+            If Not Sides.TryGetValue(d, s) Then
+                s = New Side
+                s.Lib5.Set_SourceDevice(typ, CInt(d.SNr))
+                s.Lib5.DLL_Mode = 1
+                Sides(d) = s
+            End If
+        End SyncLock
+        Return s
+    End Function
+
+    ' Type and serial, CPU id, public key, routing number, counters, and the nonce flags (01 once
+    ' a PC key is kept).
+    Private Function BroadcastData(ByVal s As Side, ByVal typ As Byte, ByVal snr As UInteger) As String
+        Dim flag As String = If(s.Coupled, "01", "00")
+        Return typ.ToString("X2") & snr.ToString("X8") & snr.ToString("X24") & s.Lib5.Create_PublicFromPrivateKey(s.PrivateKey) &
+               "FE" & New String("0"c, 16) & flag & flag & flag
+    End Function
+
+    ' The alive (61) that a UDP access manager (26, 2E, 2F as 26; 62) sends to 01.FFFFFFFF while it
+    ' keeps no PC key: plain, its broadcast data in the alive's 191 bytes; else Nothing.
+    Public Function Alive(ByVal d As Device) As Byte()
+        Dim typ As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
+        If typ <> &H26 AndAlso typ <> &H62 Then Return Nothing
+        Dim s As Side = SideOf(d, typ)
+        SyncLock s
+            If s.Coupled Then Return Nothing
+            Dim l As New domcom5e.domcom
+            l.Set_SourceDevice(typ, CInt(d.SNr))
+            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, typ, d.SNr).PadRight(300, "0"c)))
+        End SyncLock
+    End Function
+
+    Private Function Bytes(ByVal hex As String) As Byte()
+        Return Enumerable.Range(0, hex.Length \ 2).Select(Function(i) Convert.ToByte(hex.Substring(2 * i, 2), 16)).ToArray()
     End Function
 
 End Module

@@ -6,7 +6,8 @@
 ' 1_ write is read back by H_, R_, J_ and G_; K_ sets the key it uses after the next logout; U_
 ' (no login needed, as A_ and V_) gives its version and label.
 ' A frame with a wrong CRC or for another type/serial number is not answered.
-' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed)
+' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed; address:port
+' serves on another loopback address, e.g. 127.0.0.2:29730)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
 ' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
 ' An argument that is a path serves a serial line there (SerialLink.vb); PSRV:... adds a UDP device
@@ -66,12 +67,14 @@ Public Module NetManager
         SyncLock Lock
             AllDevices.AddRange(devs)
         End SyncLock
-        Dim l As New TcpListener(IPAddress.Loopback, If(args.Length > 0, CInt(args(0)), 19000))
+        Dim at() As String = Split(If(args.Length > 0, args(0), "19000"), ":")
+        Dim addr As IPAddress = If(at.Length > 1, IPAddress.Parse(at(0)), IPAddress.Loopback)
+        Dim l As New TcpListener(addr, CInt(at(at.Length - 1)))
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
         If port = 19000 Then Discovery.Start(Typ, SNr, Lock, AddressOf Decode, AddressOf Frame, AddressOf Crc, Sub(p) IpPara = p)
-        Console.WriteLine("NetManager {0:X2}{1:X8}, {2} devices on 127.0.0.1:{3}", Typ, SNr, devs.Count, port)
-        RadioLink.Start(port, devs)
+        Console.WriteLine("NetManager {0:X2}{1:X8}, {2} devices on {4}:{3}", Typ, SNr, devs.Count, port, addr)
+        RadioLink.Start(addr, port, devs)
         Dim th As New Thread(Sub()
                                  Do
                                      Dim c As TcpClient = l.AcceptTcpClient()

@@ -16,8 +16,8 @@ Public Module RadioLink
 
     Private Air As UdpClient, Stick As IPEndPoint
 
-    Public Sub Start(ByVal port As Integer, ByVal devs As List(Of Device))
-        Dim u As New UdpClient(New IPEndPoint(IPAddress.Loopback, port))
+    Public Sub Start(ByVal addr As IPAddress, ByVal port As Integer, ByVal devs As List(Of Device))
+        Dim u As New UdpClient(New IPEndPoint(addr, port))
         Air = u
         Dim th As New Thread(Sub()
                                  Do
@@ -35,6 +35,22 @@ Public Module RadioLink
                              End Sub)
         th.IsBackground = True
         th.Start()
+        ' A UDP device's alive (Dialogs.Alive) goes out every 2 s to the broadcast on this port,
+        ' which reaches this machine's addresses.
+        Dim al As New Thread(Sub()
+                                 Do
+                                     For Each d As Device In devs
+                                         Dim a() As Byte = Dialogs.Alive(d)
+                                         If a Is Nothing Then Continue For
+                                         For Each ip As IPAddress In Dns.GetHostAddresses(Dns.GetHostName()).Where(Function(x) x.AddressFamily = AddressFamily.InterNetwork)
+                                             u.Send(a, a.Length, New IPEndPoint(ip, port))
+                                         Next
+                                     Next
+                                     Thread.Sleep(2000)
+                                 Loop
+                             End Sub)
+        al.IsBackground = True
+        al.Start()
     End Sub
 
     ' Frame: count | 80 | 00 | 00 | 00 | sync word (low byte first) | 00 | packet.
