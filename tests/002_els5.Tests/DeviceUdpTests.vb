@@ -16,6 +16,7 @@ Public Class DeviceUdpTests
         If Started Then Return m
         Started = True
         LoginAsAdmin("U")
+        Assert.True(els5.DOMCOM1.Create_DomCom())      ' the device objects as MainInit made them (a class before may have replaced them)
         els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.UserIsDBA = True
         devices.NetManager.Start({"127.0.0.2:29730", "26:00960001"})
         Sql("delete from Devices where DeviceNr between 96001 and 96099;" &
