@@ -9,7 +9,8 @@
 '   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
 ' them all), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
-' door state and whether events wait, W/V read out the events (up to 8 a reply); an MFS (12) keeps its IO config (F8°/G8°). A key presented to the device
+' door state and whether events wait, W/V read out the events (up to 8 a reply), Q (U on the UDP
+' devices) gives the version; an MFS (12) keeps its IO config (F8°/G8°). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start

@@ -8,8 +8,8 @@
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
 ' that FA* reads (87 bytes, zeros at first), \6* the special card that ]6* reads, and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
-' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is decrypted with that key and
-' answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
+' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
+' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
 ' device here, or one that does not decrypt, is not answered. Types 2E and 2F are addressed as 26.
 Option Strict On
 
@@ -51,13 +51,11 @@ Public Module Dialogs
                 Case &HE5, &HBC
                     d.Conf(cmd) = Bytes(data)
                     data = ""
-                Case &HE6
-                    data = If(d.Conf.ContainsKey(&HE5), BitConverter.ToString(d.Conf(&HE5)).Replace("-", ""), New String("0"c, 174))
-                Case &HBD
-                    data = If(d.Conf.ContainsKey(&HBC), BitConverter.ToString(d.Conf(&HBC)).Replace("-", ""), "")
+                Case &HE6, &HBD
+                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, 0))
                 Case &HAA
                     If ix <> 0 Then d.Conf(cmd) = Bytes(data.Substring(2))
-                    data = If(d.Conf.ContainsKey(cmd), BitConverter.ToString(d.Conf(cmd)).Replace("-", ""), New String("0"c, 206))
+                    data = Kept(d, cmd, 206)
                 Case &H62
                     data = BroadcastData(s, p(0), snr)
                 Case Else
@@ -96,7 +94,7 @@ Public Module Dialogs
     End Function
 
     ' The alive (61) that a UDP access manager (26, 2E, 2F as 26; 62) sends to 01.FFFFFFFF while it
-    ' keeps no PC key: plain, its broadcast data in the alive's 191 bytes; else Nothing.
+    ' keeps no PC key: plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
     Public Function Alive(ByVal d As Device) As Byte()
         Dim typ As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
         If typ <> &H26 AndAlso typ <> &H62 Then Return Nothing
@@ -107,6 +105,11 @@ Public Module Dialogs
             l.Set_SourceDevice(typ, CInt(d.SNr))
             Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, typ, d.SNr).PadRight(300, "0"c)))
         End SyncLock
+    End Function
+
+    ' What the device keeps under cmd (hex), else n zeros.
+    Private Function Kept(ByVal d As Device, ByVal cmd As Byte, ByVal n As Integer) As String
+        Return If(d.Conf.ContainsKey(cmd), BitConverter.ToString(d.Conf(cmd)).Replace("-", ""), New String("0"c, n))
     End Function
 
     Private Function Bytes(ByVal hex As String) As Byte()
