@@ -17,7 +17,6 @@ Public Class DeviceUdpTests
         Started = True
         LoginAsAdmin("U")
         Assert.True(els5.DOMCOM1.Create_DomCom())      ' the device objects as MainInit made them (a class before may have replaced them)
-        els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.UserIsDBA = True
         devices.NetManager.Start({"127.0.0.2:29730", "26:00960001"})
         Sql("delete from Devices where DeviceNr between 96001 and 96099;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, Beschreibung, LineNr, Status, Max_Transponder, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis) values " &
