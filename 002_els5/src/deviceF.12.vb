@@ -618,6 +618,8 @@ Partial Friend Class deviceF
                 lblEdit(5).Visible = Not (ELS_5.ELSLINE_ONLINE2 Or IsPtgDevice)
                 txtEdit(4).Visible = Not (ELS_5.ELSLINE_ONLINE2 Or IsPtgDevice)
         End Select
+        ' The RFIO button shows for the types that gave it a caption above.
+        cmdRFIO.Visible = cmdRFIO.Text <> ".........."
 
         If CStr(Me.Tag) = "update" Then
             '//// UPDATE

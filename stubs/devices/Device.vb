@@ -152,6 +152,21 @@ Public Class Device
         ' MFS (12): F8° (C6) the IO config's zone block and G8° (C7) its logic tables (first
         ' byte: table 0 or 1; the last one sent is kept) are kept.
         If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
+        ' ACM reader (31-3F): U8° (D5) programs extra reader n (n | type | serial; type FF: none),
+        ' S8° (D3) gives their count (byte 2) and those fitted (byte 8, bit n-1), V8° (D6) reader n's
+        ' type and serial; X takes the programmed readers on.
+        If Typ >= &H31 And Typ <= &H3F Then
+            Dim fitted As Byte() = Enumerable.Range(1, 3).Where(Function(i) Conf.ContainsKey(CByte(i)) AndAlso Conf(CByte(i))(1) <> 255).Select(Function(i) CByte(i)).ToArray()
+            If cmd = &HD5 Then Conf(d(0)) = d : Return {}
+            If cmd = &HD3 Then Return {0, CByte(fitted.Length), 0, 0, 0, 0, 0, CByte(fitted.Sum(Function(i) 1 << (i - 1))), 0, 0}
+            If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
+            If cmd = Asc("X"c) Then Return {}
+        End If
+        ' 3: the validity config (3E, 3F, 2F) is kept when sent and given back when asked for.
+        If cmd = Asc("3"c) Then
+            If d.Length > 0 Then Conf(cmd) = d
+            Return If(d.Length = 0 AndAlso Conf.ContainsKey(cmd), Conf(cmd), {})
+        End If
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then
