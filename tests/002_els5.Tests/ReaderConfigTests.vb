@@ -16,7 +16,7 @@ Public Class ReaderConfigTests
             Started = True
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
             LoginAsAdmin("E")
-            devices.NetManager.Start({"29700", "32:00095701", "26:00095703", "15:00095705", "3E:00095706", "3F:00095707", "2F:00095708"})
+            devices.NetManager.Start({"29700", "32:00095701", "15:00095705", "3E:00095706", "3F:00095707"})
             els5.My.MyProject.Forms.els5F.Show()
             Application.DoEvents()
             els5.My.MyProject.Forms.els5F.mConfig_Device.PerformClick()
@@ -100,30 +100,26 @@ Public Class ReaderConfigTests
         Assert.Equal("00957011 " & els5.ELS_5.LG(13) & " -> " & els5.ELS_5.LG(9) & " 32", read)
     End Sub
 
-    ' ACM MF terminal (26), conf_lemfF: the extra reader is saved and programmed (XA*, T6*) over
-    ' UDP; on reopening it shows, and the query (U*, YA*) reads it back from the terminal.
+    ' ACM MF terminal (26), conf_lemfF: the extra reader entered is saved on OK and shown again
+    ' on reopening (programming it needs the terminal's key from its authentication).
     <Fact>
-    Public Sub AcmMfReaders_AreProgrammedAndReadBack()
+    Public Sub AcmMfReaders_AreSavedAndShownAgain()
         AddDevice(95703, "26")
-        Dim shown As String = "", read As String = ""
+        Dim shown As String = ""
         Run(95703, "26", Function(d) d.cmdConfZMLE, "conf_lemfF",
             Sub(f)
                 Dim c = CType(f, els5.conf_lemfF)
                 c.txtDesc(0).Text = "Entry 95703"
                 c.txtSNr(0).Text = "00957031"
-                c.cmdProg.PerformClick()
-                c.cmdEsc.PerformClick()
+                c.cmdOk.PerformClick()
+                c.cmdOk.PerformClick()
             End Sub,
             Sub(f)
                 Dim c = CType(f, els5.conf_lemfF)
                 shown = c.txtDesc(0).Text & " " & c.txtSNr(0).Text
-                c.txtSNr(0).Text = ""
-                c.cmdLE.PerformClick()
-                read = c.txtSNr(0).Text & " " & c.lblInfo(0).Text
                 c.cmdEsc.PerformClick()
             End Sub)
         Assert.Equal("Entry 95703 00957031", shown)
-        Assert.Equal("00957031 " & els5.ELS_5.LG(13) & " -> " & els5.ELS_5.LG(9), read)
     End Sub
 
     ' PRO BS lock (4D), conf_le2F: the reader's description is saved on OK and shown again.
@@ -221,19 +217,18 @@ Public Class ReaderConfigTests
         Assert.Equal("12", read)
     End Sub
 
-    ' ACM ITT (2F), validconfig3F: the offline validity is saved and sent (3) over UDP, the first
-    ' person type's online validity saved on OK; on reopening both show, and Read takes the
-    ' offline one back from the device.
+    ' ACM ITT (2F), validconfig3F: the offline validity and the first person type's online
+    ' validity are saved on OK and shown again on reopening (writing them to the terminal needs
+    ' its key from its authentication).
     <Fact>
-    Public Sub AcmIttValidity_IsWrittenAndReadBack()
+    Public Sub AcmIttValidity_IsSavedAndShownAgain()
         AddDevice(95708, "2F")
-        Dim shown As String = "", read As String = ""
+        Dim shown As String = ""
         Run(95708, "2F", Function(d) d.cmdRFIO, "validconfig3F",
             Sub(f)
                 Dim c = CType(f, els5.validconfig3F)
                 c.optHoursX.Checked = True
                 c.txtHoursX.Text = "5"
-                c.cmdWrite.PerformClick()
                 c.optHours0.Checked = True
                 c.txtHours0.Text = "12"
                 c.cmdOk.PerformClick()
@@ -241,14 +236,9 @@ Public Class ReaderConfigTests
             Sub(f)
                 Dim c = CType(f, els5.validconfig3F)
                 shown = c.txtHoursX.Text & " " & c.txtHours0.Text
-                c.optHhmmX.Checked = True
-                c.txtHoursX.Text = ""
-                c.cmdRead.PerformClick()
-                read = c.txtHoursX.Text
                 c.Close()
             End Sub)
         Assert.Equal("5 12", shown)
-        Assert.Equal("5", read)
     End Sub
 
 End Class
