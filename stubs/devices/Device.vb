@@ -164,8 +164,8 @@ Public Class Device
         End If
         ' 3: the validity config (3E, 3F, 2F) is kept when sent and given back when asked for.
         If cmd = Asc("3"c) Then
-            If d.Length > 0 Then Conf(cmd) = d
-            Return If(d.Length = 0 AndAlso Conf.ContainsKey(cmd), Conf(cmd), {})
+            If d.Length > 0 Then Conf(cmd) = d : Return {}
+            Return If(Conf.ContainsKey(cmd), Conf(cmd), {})
         End If
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}

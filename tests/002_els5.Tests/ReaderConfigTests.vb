@@ -27,12 +27,13 @@ Public Class ReaderConfigTests
             "(" & nr & ", '" & typ & "', '000" & nr & "', '127.0.0.1', 29700, 'Reader " & nr & "', 0, 1, 100, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender)" & ");")
     End Sub
 
-    ' Opens device nr's record and, with the button on its tab, its dialog of the class named dialog once for each
-    ' of acts (acts(i) runs on the i-th showing), then closes the record; message boxes are
-    ' answered Yes/OK. An exception that reaches WinForms fails the test.
+    ' Opens device nr's record and, with the button on its tab, its dialog of the class named
+    ' dialog once for each of acts (acts(i) runs on the i-th showing, once it has shown a tick long
+    ' and is not busy loading), then closes the record; message boxes are answered Yes/OK. An
+    ' exception that reaches WinForms fails the test.
     Private Shared Sub Run(nr As Integer, typ As String, button As Func(Of els5.deviceF, Button), dialog As String, ParamArray acts() As Action(Of Form))
         Errors.Clear()
-        Dim n = 0, done As New HashSet(Of Form)
+        Dim n = 0, done As New HashSet(Of Form), seen As New HashSet(Of Form)
         Using t As New Timer With {.Interval = 300}
             AddHandler t.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -53,7 +54,7 @@ Public Class ReaderConfigTests
                                                              Next
                                                              d.cmdEsc.PerformClick()
                                                          End Sub)
-                                       ElseIf f.GetType().Name = dialog Then
+                                       ElseIf f.GetType().Name = dialog AndAlso Not seen.Add(f) AndAlso f.Cursor Is Cursors.Default Then
                                            done.Add(f)
                                            n += 1
                                            Dim act = acts(n - 1)
