@@ -11,7 +11,7 @@ Public Class ReaderConfigTests
     Private Shared ReadOnly Errors As New List(Of String)
 
     ' Device nr (type typ, serial 000957xx) in the database, els5 started once.
-    Private Shared Sub AddDevice(nr As Integer, typ As String, Optional more As String = "")
+    Private Shared Sub AddDevice(nr As Integer, typ As String)
         If Not Started Then
             Started = True
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
@@ -23,8 +23,8 @@ Public Class ReaderConfigTests
             Application.DoEvents()
         End If
         Sql("delete from Devices where DeviceNr=" & nr & "; delete from Device_OtherData where DeviceNr=" & nr & ";" &
-            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, FTagKalenderNr" & more & ") values " &
-            "(" & nr & ", '" & typ & "', '000" & nr & "', '127.0.0.1', 29700, 'Reader " & nr & "', 0, 1, 100, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender)" & ");")
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, FTagKalenderNr) values " &
+            "(" & nr & ", '" & typ & "', '000" & nr & "', '127.0.0.1', 29700, 'Reader " & nr & "', 0, 1, 100, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender));")
     End Sub
 
     ' Opens device nr's record and, with the button on its tab, its dialog of the class named
