@@ -224,6 +224,7 @@ Friend Class handheldF
             iitem = myItem.Index
             lv1.xSubItems(iitem, 1) = CStr(xdev.DeviceNr)
             lv1.xSubItems(iitem, 2) = xdev.LeserNr
+            lv1.xSubItems(iitem, 5 + mndtpos) = ""
         Else
             iitem = myItem.Index
         End If

@@ -14,6 +14,8 @@
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
 ' (32 hex digits, default all zero). Butler (0E, 16h), KDS (17h) and PTG (18h) frames are not served.
+' A handheld (04-07) answers at once; what is relayed through it for a device (F, G, H, S: the
+' device's type and serial number, then the data) it keeps for that device (Carried).
 Option Strict On
 
 Public Class Device
@@ -35,6 +37,7 @@ Public Class Device
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
     Private Shown() As Byte = {}                         ' the key last presented (type, number)
     Public ReadOnly Conf As New Dictionary(Of Byte, Byte())
+    Public ReadOnly Carried As New Dictionary(Of String, Byte())   ' "cmd type-SNr" -> data
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -92,7 +95,7 @@ Public Class Device
             End If
             Dim status As Byte = 0
             Dim r() As Byte = Execute(cmd, data, status)
-            If IsReader Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
+            If IsReader Or Typ < 8 Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
             Pending = Tuple.Create(cmd, status, r)
             Dim a() As Byte = {12, &H61, Typ, 0, 0, 0, 0, Asc("z"c), 2, b(L - 1), 0, 0, 13}
             WriteSNr(a, 3, SNr)
@@ -152,6 +155,7 @@ Public Class Device
         ' MFS (12): F8° (C6) the IO config's zone block and G8° (C7) its logic tables (first
         ' byte: table 0 or 1; the last one sent is kept) are kept.
         If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
+        If Typ < 8 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then

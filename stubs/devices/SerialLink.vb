@@ -2,7 +2,8 @@
 ' reaches its device on COM A. The line is a pty, the free end of a socat pair whose other end
 ' stands for the COM port. Standard frames read from it (41 | type | SNr | cmd | LEN | ..., LEN
 ' unscrambled in byte 8) are answered by Device.vb as on a TCP line; bytes before a frame start
-' are dropped. PRO frames are not served here. A modem on the line (els5's modem devices 0A/0B)
+' are dropped. PRO frames are not served here. A handheld (04, 05) on the line answers the "A"
+' that the PC sends alone before each frame with "a". A modem on the line (els5's modem devices 0A/0B)
 ' answers its Hayes commands: a printable line that starts with AT gets CONNECT when it dials (D),
 ' else OK; "+++" gets OK. Frames pass between them as on a line with no modem.
 ' Start: an argument of NetManager.vb that is a path, e.g. mono devices.exe 0 3F:00000042 /tmp/pelsazo-ttyS6
@@ -21,6 +22,10 @@ Public Module SerialLink
                                      Dim n As Integer = s.Read(b, 0, b.Length)
                                      If n <= 0 Then Exit Do
                                      buf.AddRange(b.Take(n))
+                                     If buf.Count = 1 AndAlso buf(0) = &H41 AndAlso devs.Any(Function(d) d.Typ = 4 Or d.Typ = 5) Then
+                                         buf.Clear()
+                                         s.WriteByte(&H61) : s.Flush()
+                                     End If
                                      Do
                                          While buf.Count > 0 AndAlso buf(0) <> &H41 AndAlso buf(0) <> &H61 AndAlso buf(0) <> &H2B
                                              buf.RemoveAt(0)

@@ -182,6 +182,9 @@ static char *rewrite(const char *sql)
         put(&b, sql, p + 6 - sql);
         puts_(&b, " ");
         p = q;
+    } else if (word_at(sql, p, "declare") && word_at(sql, q = skip_ws(p + 7), "local") && word_at(sql, q = skip_ws(q + 5), "temporary")) {
+        puts_(&b, "create ");                   /* declare local temporary table t (...) */
+        p = q;
     } else p = sql;
 
     while (*p) {
