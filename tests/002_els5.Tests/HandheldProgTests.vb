@@ -24,11 +24,8 @@ Public Class HandheldProgTests
         End Sub
     End Class
 
-    Private Shared Started As Boolean
     Private Shared Function StartEls5() As els5.els5F
         Dim m = els5.My.MyProject.Forms.els5F
-        If Started Then Return m
-        Started = True
         LoginAsAdmin("G")
         devices.NetManager.Start({"0", "04:00961000", "11:00961001", "/tmp/handheld-ttyS15"})
         Sql("delete from Devices where DeviceNr between 96100 and 96199; delete from Device_Zuordnung where HandheldNr between 96100 and 96199; delete from HandheldCmd where HandheldNr between 96100 and 96199;" &
@@ -68,7 +65,7 @@ Public Class HandheldProgTests
             WaitFor(Function() m.tv1.FindNode("tvlv-geraet_HX") IsNot Nothing)
             m.tv1.NodeSelect(m.tv1.FindNode("tvlv-geraet_HX"))
             m.tv1.DoClick()
-            WaitFor(Function() m.lv1.ListItems("tvlv-geraet_HX_04_96100") IsNot Nothing)
+            WaitFor(Function() m.lv1.ListItems("tvlv-geraet_HX_04_96100") IsNot Nothing AndAlso m.lv2.ListItems("D-04-96100") IsNot Nothing)
             Dim li = m.lv1.ListItems("tvlv-geraet_HX_04_96100")
             m.lv1.SelectedItems.Clear()
             li.Selected = True : li.Focused = True
