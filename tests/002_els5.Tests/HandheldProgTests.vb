@@ -67,10 +67,12 @@ Public Class HandheldProgTests
             m.tv1.DoClick()
             WaitFor(Function() m.lv1.ListItems("tvlv-geraet_HX_04_96100") IsNot Nothing AndAlso m.lv2.ListItems("D-04-96100") IsNot Nothing)
             Dim li = m.lv1.ListItems("tvlv-geraet_HX_04_96100")
-            m.lv1.SelectedItems.Clear()
-            li.Selected = True : li.Focused = True
-            m.lv1.DoClick(True)
-            WaitFor(Function() m.mEdit_WriteData.Available)
+            WaitFor(Function()
+                        m.lv1.SelectedItems.Clear()
+                        li.Selected = True : li.Focused = True
+                        m.lv1.DoClick(True)
+                        Return m.mEdit_WriteData.Available
+                    End Function)
             Using t As New Timer With {.Interval = 300}
                 AddHandler t.Tick, Sub()
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
