@@ -63,11 +63,13 @@ Public Class HandheldProgTests
         Try
             m.mConfig_Device.PerformClick()
             WaitFor(Function() m.tv1.FindNode("tvlv-geraet_HX") IsNot Nothing)
-            m.tv1.NodeSelect(m.tv1.FindNode("tvlv-geraet_HX"))
-            m.tv1.DoClick()
-            WaitFor(Function() m.lv1.ListItems("tvlv-geraet_HX_04_96100") IsNot Nothing AndAlso m.lv2.ListItems("D-04-96100") IsNot Nothing)
-            Dim li = m.lv1.ListItems("tvlv-geraet_HX_04_96100")
+            ' Programming devices, then the handheld: again while Edit does not offer Write data (a
+            ' Mono list-view paint error can leave the lists' selection behind).
             WaitFor(Function()
+                        m.tv1.NodeSelect(m.tv1.FindNode("tvlv-geraet_HX"))
+                        m.tv1.DoClick()
+                        Dim li = m.lv1.ListItems("tvlv-geraet_HX_04_96100")
+                        If li Is Nothing Then Return False
                         m.lv1.SelectedItems.Clear()
                         li.Selected = True : li.Focused = True
                         m.lv1.DoClick(True)
