@@ -893,6 +893,9 @@ Execute_HandheldCmd_Error:
             If lv1.Visible Then
                 els5F.mDomCom_Handheld.Visible = True
                 UnloadMode = CONSTS.UnloadModeEnum.ulCancel
+                ' The list is only hidden (DomCom > Handheld shows it again): Mono closes the form
+                ' on the button's own Cancel result before this handler, which started the unload.
+                UnloadTimer.Enabled = False
                 Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 Exit Sub
             Else

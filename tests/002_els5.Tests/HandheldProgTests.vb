@@ -52,7 +52,7 @@ Public Class HandheldProgTests
     ' Config > Devices > programming devices, the handheld picked, Edit > Write data (progselF,
     ' progdevF over COM16): the handheld's version is read and stored (DX_S3), the lock's and the
     ' person's descriptions and the lock's key go to the handheld, which keeps them for the lock,
-    ' and the result list (handheldF) shows the lock as assigned.
+    ' and the result list (handheldF) shows the lock as assigned; DomCom > Handheld shows it again.
     <Fact>
     Public Sub WriteData_ProgramsTheHandheldOverItsSerialPort()
         Dim m = StartEls5()
@@ -101,6 +101,10 @@ Public Class HandheldProgTests
                 Assert.True(m.mEdit_WriteData.Available)
                 m.mEdit_WriteData.PerformClick()
                 WaitFor(Function() Not m.Timer1.Enabled AndAlso m.MousePointer = 0)
+                Assert.Equal("Door 96101|96101||x", shown)
+                shown = ""
+                Assert.True(m.mDomCom_Handheld.Available)
+                m.mDomCom_Handheld.PerformClick()
             End Using
         Finally
             els5.ELS_5.ELSLINE_ONLINE2 = True
