@@ -224,6 +224,7 @@ Friend Class handheldF
             iitem = myItem.Index
             lv1.xSubItems(iitem, 1) = CStr(xdev.DeviceNr)
             lv1.xSubItems(iitem, 2) = xdev.LeserNr
+            lv1.xSubItems(iitem, 5 + mndtpos) = ""
         Else
             iitem = myItem.Index
         End If
@@ -892,6 +893,9 @@ Execute_HandheldCmd_Error:
             If lv1.Visible Then
                 els5F.mDomCom_Handheld.Visible = True
                 UnloadMode = CONSTS.UnloadModeEnum.ulCancel
+                ' The list is only hidden (DomCom > Handheld shows it again): Mono closes the form
+                ' on the button's own Cancel result before this handler, which started the unload.
+                UnloadTimer.Enabled = False
                 Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 Exit Sub
             Else
