@@ -42,8 +42,8 @@ Public Class xsock
         skConnected = 0
         UDP = 1
         Protocol_UDP = 1
-        ' TCP link whose frames the caller encrypts (ELS devices).
-        ELS = 2
+        ' Link of the online devices (UDP), whose frames the caller encrypts with their keys.
+        ELS = 1
     End Enum
 
     ''' <summary>Local port the socket is bound to (0: the system picks one).</summary>

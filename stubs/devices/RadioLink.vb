@@ -6,7 +6,8 @@
 ' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
 ' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
 ' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard.
-' DIALOGS packets that domcom5e sends over UDP to a device here are answered by Dialogs.vb.
+' DIALOGS packets that domcom5e sends over UDP to a device here are answered by Dialogs.vb, a
+' device's own frame (an online device, as els5 reaches it over UDP) by the device.
 Option Strict On
 Imports System.Net
 Imports System.Net.Sockets
@@ -24,6 +25,8 @@ Public Module RadioLink
                                      Dim from As New IPEndPoint(IPAddress.Any, 0)
                                      Dim q() As Byte = u.Receive(from)
                                      Dim a() As Byte = Dialogs.Answer(q, devs)
+                                     If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
+                                     If q.Length > 8 Then a = devs.Select(Function(d) d.Answer(q)).FirstOrDefault(Function(x) x IsNot Nothing)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
                                      a = Answer(q, devs)
                                      Stick = from

@@ -1,0 +1,42 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' Device jobs of els5's main window at devices with keys of their own, against the device stand-in:
+' a PRO lock (type 47, device 95947) whose record holds its key as els5 stores it (DX_C1, encrypted
+' with the ELS2 key), the lock holding the plain key; numbers 95900-95999 are this file's own.
+<Collection("els5")>
+Public Class DeviceKeyTests
+
+    Private Const LockKey As String = "00112233445566778899AABBCCDDEEFF"
+    Private Shared Port As Integer
+    Private Shared Started As Boolean
+
+    Private Shared Sub StartEls5()
+        If Started Then Return
+        Started = True
+        LoginAsAdmin("Q")
+        Port = devices.NetManager.Start({"0", "47:00959547:" & LockKey})
+        Dim aes As New AES128
+        Sql("delete from Devices where DeviceNr between 95900 and 95999;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_S0, DX_C1) values " &
+            "(95947, '47', '00959547', '127.0.0.1', " & Port & ", 'Lock 95947', 0, 1, 100, repeat('1', 16), repeat('1', 256), 4, '" & aes.Encrypt4_32(LockKey, aes.ELS2Key) & "');")
+        els5.My.MyProject.Forms.els5F.Show()
+        Application.DoEvents()
+    End Sub
+
+    ' Device > Write data and Read events at the PRO lock with its stored key: every frame gets
+    ' through (the version lands in DX_S3, the event shown at the lock in Ereignisse).
+    <Fact>
+    Public Sub WriteDataAndReadEvents_AtAProLockWithItsKey()
+        StartEls5()
+        Sql("update Devices set DX_S3=0, DX_T2=null where DeviceNr=95947; delete from Ereignisse where DeviceNr=95947;")
+        devices.NetManager.Find(&H47, &H959547UI).Present(2, &H959555UI)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+                   Sub() els5.DEVICE1.Execute_Progdev("95947", "47", "<Lock 95947>"))
+        WithDialog("none", Sub(f) Return, Sub() els5.DEVICE1.Read_Events("95947"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("30 00959555", Sql("select concat(DX_S3, ' ', (select TransponderSNr from Ereignisse where DeviceNr=95947)) from Devices where DeviceNr=95947;"))
+    End Sub
+
+End Class
