@@ -3,7 +3,8 @@ Imports Xunit
 
 ' Device jobs of els5's main window at devices with keys of their own, against the device stand-in:
 ' a PRO lock (type 47, device 95947) whose record holds its key as els5 stores it (DX_C1, encrypted
-' with the ELS2 key), the lock holding the plain key; numbers 95900-95999 are this file's own.
+' with the ELS2 key), the lock holding the plain key, and a lock (type 11, device 95911) behind its
+' NetManager's address; numbers 95900-95999 are this file's own.
 <Collection("els5")>
 Public Class DeviceKeyTests
 
@@ -15,11 +16,13 @@ Public Class DeviceKeyTests
         If Started Then Return
         Started = True
         LoginAsAdmin("Q")
-        Port = devices.NetManager.Start({"0", "47:00959547:" & LockKey})
+        Port = devices.NetManager.Start({"0", "47:00959547:" & LockKey, "11:00959511"})
         Dim aes As New AES128
         Sql("delete from Devices where DeviceNr between 95900 and 95999;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_S0, DX_C1) values " &
-            "(95947, '47', '00959547', '127.0.0.1', " & Port & ", 'Lock 95947', 0, 1, 100, repeat('1', 16), repeat('1', 256), 4, '" & aes.Encrypt4_32(LockKey, aes.ELS2Key) & "');")
+            "(95947, '47', '00959547', '127.0.0.1', " & Port & ", 'Lock 95947', 0, 1, 100, repeat('1', 16), repeat('1', 256), 4, '" & aes.Encrypt4_32(LockKey, aes.ELS2Key) & "')," &
+            "(95911, '11', '00959511', '127.0.0.1', " & Port & ", 'Door 95911', 0, 1, 100, repeat('1', 16), repeat('1', 256), null, null);" &
+            "update Devices set DX_C3='C000959500' where DeviceNr=95911;")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
@@ -37,6 +40,44 @@ Public Class DeviceKeyTests
         WithDialog("none", Sub(f) Return, Sub() els5.DEVICE1.Read_Events("95947"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Equal("30 00959555", Sql("select concat(DX_S3, ' ', (select TransponderSNr from Ereignisse where DeviceNr=95947)) from Devices where DeviceNr=95947;"))
+    End Sub
+
+    ' Edit > address mode (directconnectF) on a lock on no line behind its NetManager (DX_C3): the
+    ' dialog shows the lock's address and reads its events over IP into quadalin.Ereignisse.
+    <Fact>
+    Public Sub DirectConnect_ReadsTheEventsOverIP()
+        StartEls5()
+        Dim m = els5.My.MyProject.Forms.els5F
+        Sql("delete from Ereignisse where DeviceNr=95911;")
+        devices.NetManager.Find(&H11, &H959511UI).Present(1, &H959556UI)
+        els5.LINE1.MultiLine = True
+        Dim shown As String = ""
+        Try
+            m.mConfig_Device.PerformClick()
+            WaitFor(Function() m.lv2.ListItems("D-11-95911") IsNot Nothing)
+            m.lv2.SelectedItems.Clear()
+            m.lv2.ListItems("D-11-95911").Selected = True
+            m.lv2.DoClick(True)
+            m.mEdit_HheldMode.PerformClick()
+            Dim d = els5.My.MyProject.Forms.directconnectF
+            WaitFor(Function() d.Visible)
+            shown = d.lblIP(1).Text & ":" & d.lblPort(1).Text
+            WithDialog("-", Nothing, Sub() d.cmdAction(3).PerformClick())
+            d.cmdEsc.PerformClick()
+            WaitFor(Function() m.Visible)
+        Finally
+            els5.LINE1.MultiLine = False
+        End Try
+        Assert.Equal("127.0.0.1:" & Port, shown)
+        Assert.Equal("00959556", Sql("select TransponderSNr from Ereignisse where DeviceNr=95911;"))
+    End Sub
+
+    Private Shared Sub WaitFor(done As Func(Of Boolean))
+        Dim t = Now.AddSeconds(20)
+        Do Until done() OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
     End Sub
 
 End Class
