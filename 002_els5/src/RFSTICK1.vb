@@ -176,11 +176,11 @@ Module RFSTICK1
                 devtyp = "26"
         End Select
 
-        ' il 3: the CPU id (24 zeros) is not sent as a filter.
+        ' il 3: the CPU id (24 zeros) is not sent as a filter. Types 24 and 63 answer over USB.
         DOMCOM1.domcom5e.Set_DataAddr(18, -1)
         DOMCOM1.domcom5e.Set_DataHexBuf(hex0(3, 2) & devtyp & DeviceSNr & StringS("0", 24))
         rc2 = DOMCOM1.domcom5e.Send_Command(valHexStrB(devtyp), valHexStrI(DeviceSNr), &H62, "B2*",
-                                            If(DOMCOM1.domcom5e.RF_SendWithoutWOR, 2400, 800), False, SendViaIP, False, False, retinfo)
+                                            If(DOMCOM1.domcom5e.RF_SendWithoutWOR, 2400, 800), False, SendViaIP, devtyp = "24" OrElse devtyp = "63", False, retinfo)
 
         If DC_ExecDirect Then
             DOMCOM1.domcom5e.Set_DataAddr(bDLen, -1)

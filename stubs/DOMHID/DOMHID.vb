@@ -57,18 +57,18 @@ Public Class DeviceComm
         End Get
     End Property
 
-    ' One character a byte, as the serial objects hand them.
+    ' One character a byte (the ANSI code, Chr/Asc), as the serial objects hand them.
     Public ReadOnly Property Input As String
         Get
             Dim b(Client.Available - 1) As Byte
             Dim n As Integer = Client.GetStream().Read(b, 0, b.Length)
-            Return New String(b.Take(n).Select(Function(x) ChrW(x)).ToArray())
+            Return New String(b.Take(n).Select(Function(x) Chr(x)).ToArray())
         End Get
     End Property
 
     Public WriteOnly Property Output As String
         Set(ByVal value As String)
-            Dim b() As Byte = value.Select(Function(c) CByte(AscW(c) And 255)).ToArray()
+            Dim b() As Byte = value.Select(Function(c) CByte(Asc(c) And 255)).ToArray()
             Client.GetStream().Write(b, 0, b.Length)
         End Set
     End Property

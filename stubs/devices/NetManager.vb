@@ -104,6 +104,9 @@ Public Module NetManager
                 If d.ProLength(buf) > 0 Then n = d.ProLength(buf)
             Next
         End If
+        ' A DIALOGS packet (a USB device's, which DOMHID carries here): type | SNr | ... | LEN at 12 |
+        ' data padded to 16 | nonce (24) | CRC.
+        If n < 0 AndAlso devs.Any(Function(d) d.Typ = buf(0)) Then n = If(buf.Count < 13, 0, ((buf(12) + 15) \ 16) * 16 + 39)
         If n > 0 AndAlso buf.Count < n Then Return 0
         Return n
     End Function
@@ -128,6 +131,8 @@ Public Module NetManager
                         SyncLock Lock
                             reply = Answer(frame, c)
                         End SyncLock
+                    ElseIf frame(0) <> &H41 Then
+                        reply = Dialogs.Answer(frame, devs)
                     Else
                         For Each d As Device In devs
                             If reply Is Nothing Then reply = d.Answer(frame)

@@ -4,7 +4,8 @@ Imports Xunit
 ' Device jobs of els5's main window at devices with keys of their own, against the device stand-in:
 ' a PRO lock (type 47, device 95947) whose record holds its key as els5 stores it (DX_C1, encrypted
 ' with the ELS2 key), the lock holding the plain key, and a lock (type 11, device 95911) behind its
-' NetManager's address; numbers 95900-95999 are this file's own.
+' NetManager's address, and a USB reader (type 24, device 95924); numbers 95900-95999 are this
+' file's own.
 <Collection("els5")>
 Public Class DeviceKeyTests
 
@@ -16,13 +17,15 @@ Public Class DeviceKeyTests
         If Started Then Return
         Started = True
         LoginAsAdmin("Q")
-        Port = devices.NetManager.Start({"0", "47:00959547:" & LockKey, "11:00959511"})
+        Port = devices.NetManager.Start({"0", "47:00959547:" & LockKey, "11:00959511", "24:00959524"})
+        Environment.SetEnvironmentVariable("ELS5_USB_HID", "127.0.0.1:" & Port)
         Dim aes As New AES128
         Sql("delete from Devices where DeviceNr between 95900 and 95999;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, DX_S0, DX_C1) values " &
             "(95947, '47', '00959547', '127.0.0.1', " & Port & ", 'Lock 95947', 0, 1, 100, repeat('1', 16), repeat('1', 256), 4, '" & aes.Encrypt4_32(LockKey, aes.ELS2Key) & "')," &
             "(95911, '11', '00959511', '127.0.0.1', " & Port & ", 'Door 95911', 0, 1, 100, repeat('1', 16), repeat('1', 256), null, null);" &
-            "update Devices set DX_C3='C000959500' where DeviceNr=95911;")
+            "update Devices set DX_C3='C000959500' where DeviceNr=95911;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (95924, '24', '00959524', 'Reader 95924', 0, 1);")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
@@ -70,6 +73,17 @@ Public Class DeviceKeyTests
         End Try
         Assert.Equal("127.0.0.1:" & Port, shown)
         Assert.Equal("00959556", Sql("select TransponderSNr from Ereignisse where DeviceNr=95911;"))
+    End Sub
+
+    ' The USB reader's authentication (RFSTICK1, deviceF's terminal button for types 24/63) through
+    ' DOMHID: the alive request B2* over USB gives the reader's CPU id and public key, from which
+    ' els5 stores the reader's key (DX_C1: CPU id and shared key).
+    <Fact>
+    Public Sub UsbReaderAuthentication_StoresItsKey()
+        StartEls5()
+        Sql("update Devices set DX_C1=null where DeviceNr=95924;")
+        Assert.True(els5.RFSTICK1.Handle_USB_DeviceAuthentication("24", "00959524", "Reader 95924", False))
+        Assert.Equal("88 000000000000000000959524", Sql("select concat(length(DX_C1), ' ', left(DX_C1, 24)) from Devices where DeviceNr=95924;"))
     End Sub
 
     Private Shared Sub WaitFor(done As Func(Of Boolean))
