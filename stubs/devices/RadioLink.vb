@@ -26,7 +26,7 @@ Public Module RadioLink
                                      Dim q() As Byte = u.Receive(from)
                                      Dim a() As Byte = Dialogs.Answer(q, devs)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
-                                     If q.Length > 8 Then a = devs.Select(Function(d) d.Answer(q)).FirstOrDefault(Function(x) x IsNot Nothing)
+                                     If q.Length > 8 And q.Length < 256 Then a = devs.Select(Function(d) d.Answer(q)).FirstOrDefault(Function(x) x IsNot Nothing)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
                                      a = Answer(q, devs)
                                      Stick = from

@@ -59,7 +59,7 @@ Public Class DeviceKeyTests
             m.mConfig_Device.PerformClick()
             WaitFor(Function() m.lv2.ListItems("D-11-95911") IsNot Nothing)
             m.lv2.SelectedItems.Clear()
-            m.lv2.ListItems("D-11-95911").Selected = True
+            m.lv2.ListItems("D-11-95911").Selected = True : m.lv2.ListItems("D-11-95911").Focused = True
             m.lv2.DoClick(True)
             m.mEdit_HheldMode.PerformClick()
             Dim d = els5.My.MyProject.Forms.directconnectF
