@@ -2,10 +2,10 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' Device jobs of els5's main window at devices with keys of their own, against the device stand-in:
-' a PRO lock (type 47, device 95947) whose record holds its key as els5 stores it (DX_C1, encrypted
-' with the ELS2 key), the lock holding the plain key, and a lock (type 11, device 95911) behind its
-' NetManager's address, and a USB reader (type 24, device 95924); numbers 95900-95999 are this
-' file's own.
+' an online PRO lock (type 47, device 95947, DX_S0 4: reached over UDP) whose record holds its key
+' as els5 stores it (DX_C1, encrypted with the ELS2 key), the lock holding the plain key; a lock
+' (type 11, device 95911) behind its NetManager's address; a USB reader (type 24, device 95924);
+' numbers 95900-95999 are this file's own.
 <Collection("els5")>
 Public Class DeviceKeyTests
 
