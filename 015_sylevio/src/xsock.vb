@@ -42,9 +42,8 @@ Public Class xsock
         skConnected = 0
         UDP = 1
         Protocol_UDP = 1
-        ' The ELS devices' link (002's Send_DomCom for the MF devices): domcom5e's packets, sent
-        ' as datagrams like UDP.
-        ELS = 2
+        ' Link of the online devices (UDP), whose frames the caller encrypts with their keys.
+        ELS = 1
     End Enum
 
     ''' <summary>Local port the socket is bound to (0: the system picks one).</summary>
@@ -560,7 +559,7 @@ Public Class xsock
 
 
         Try
-            If sckProtocol = ProtocolEnum.sckTCPProtocol Then
+            If sckProtocol <> ProtocolEnum.sckUDPProtocol Then
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             Else
                 IPsock = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
