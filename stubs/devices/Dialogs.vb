@@ -6,7 +6,9 @@
 ' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
 ' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
-' that FA* reads (87 bytes, zeros at first), \6* the special card that ]6* reads, and J6* gives
+' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
+' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
+' \6* the special card that ]6* reads, and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
@@ -48,11 +50,13 @@ Public Module Dialogs
                     data = ""
                 Case &H6C
                     data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
-                Case &HE5, &HBC
+                Case &HE5, &HBC, &HF8, &HE3
                     d.Conf(cmd) = Bytes(data)
                     data = ""
-                Case &HE6, &HBD
-                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, 0))
+                Case &HE6, &HBD, &HF9, &HE4
+                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, If(cmd = &HF9, 32, If(cmd = &HE4, 200, 0))))
+                Case &HB4
+                    data = ""
                 Case &HAA
                     If ix <> 0 Then d.Conf(cmd) = Bytes(data.Substring(2))
                     data = Kept(d, cmd, 206)
