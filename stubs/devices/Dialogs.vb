@@ -98,15 +98,16 @@ Public Module Dialogs
     End Function
 
     ' The alive (61) that a UDP access manager (26, 62) sends to 01.FFFFFFFF while it keeps no PC
-    ' key: plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
+    ' key (2E and 2F as 26): plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
     Public Function Alive(ByVal d As Device) As Byte()
-        If d.Typ <> &H26 AndAlso d.Typ <> &H62 Then Return Nothing
-        Dim s As Side = SideOf(d, d.Typ)
+        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
+        If t <> &H26 AndAlso t <> &H62 Then Return Nothing
+        Dim s As Side = SideOf(d, t)
         SyncLock s
             If s.Coupled Then Return Nothing
             Dim l As New domcom5e.domcom
-            l.Set_SourceDevice(d.Typ, CInt(d.SNr))
-            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, d.Typ, d.SNr).PadRight(300, "0"c)))
+            l.Set_SourceDevice(t, CInt(d.SNr))
+            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(300, "0"c)))
         End SyncLock
     End Function
 
