@@ -23,13 +23,13 @@ Public Class DeviceMfKeyTests
         Sql("delete from Devices where DeviceNr=" & nr & "; delete from Device_OtherData where DeviceNr=" & nr & ";" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis, FTagKalenderNr) values " &
             "(" & nr & ", '" & typ & "', '000" & nr & "', '127.0.0.3', 29750, 'Terminal " & nr & "', 0, 1, 100, 7, -256, 0, repeat('1', 16), repeat('1', 256), (select min(FTagKalenderNr) from ftagkalender));")
-        Run(nr, typ, Function(d) d.cmdConfigIPDevice, "conf_ipmfF", Sub(f)
-                                                     Dim c = CType(f, els5.conf_ipmfF)
-                                                     c.cmdConfig.PerformClick()
-                                                     Console.WriteLine("DBG " & String.Join(vbLf, c.lstInfo.Items.Cast(Of Object)))
-                                                     c.cmdEsc.PerformClick()
-                                                 End Sub)
-        Assert.Equal(88, CInt(Sql("select length(DX_C1) from Devices where DeviceNr=" & nr & ";")))
+        Run(nr, typ, Function(d) d.cmdConfigIPDevice, "conf_ipmfF",
+            Sub(f)
+                Dim c = CType(f, els5.conf_ipmfF)
+                c.cmdConfig.PerformClick()
+                c.cmdEsc.PerformClick()
+            End Sub)
+        Assert.Equal("88", Sql("select length(DX_C1) from Devices where DeviceNr=" & nr & ";"))
     End Sub
 
     ' Opens device nr's record, and with the button that button picks, the dialog of the class
@@ -43,7 +43,6 @@ Public Class DeviceMfKeyTests
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible OrElse done.Contains(f) Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           Console.WriteLine("BOX " & String.Join("|", f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f)))))
                                            f.DialogResult = BoxAnswer(f)
                                        ElseIf TypeOf f Is els5.deviceF Then
                                            done.Add(f)
