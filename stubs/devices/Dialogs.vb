@@ -6,7 +6,9 @@
 ' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
 ' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
-' that FA* reads (87 bytes, zeros at first), \6* the special card that ]6* reads, and J6* gives
+' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
+' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
+' \6* the special card that ]6* reads, and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
@@ -48,11 +50,13 @@ Public Module Dialogs
                     data = ""
                 Case &H6C
                     data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
-                Case &HE5, &HBC
+                Case &HE5, &HBC, &HF8, &HE3
                     d.Conf(cmd) = Bytes(data)
                     data = ""
-                Case &HE6, &HBD
-                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, 0))
+                Case &HE6, &HBD, &HF9, &HE4
+                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, If(cmd = &HF9, 32, If(cmd = &HE4, 200, 0))))
+                Case &HB4
+                    data = ""
                 Case &HAA
                     If ix <> 0 Then d.Conf(cmd) = Bytes(data.Substring(2))
                     data = Kept(d, cmd, 206)
@@ -94,15 +98,16 @@ Public Module Dialogs
     End Function
 
     ' The alive (61) that a UDP access manager (26, 62) sends to 01.FFFFFFFF while it keeps no PC
-    ' key: plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
+    ' key (2E and 2F as 26): plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
     Public Function Alive(ByVal d As Device) As Byte()
-        If d.Typ <> &H26 AndAlso d.Typ <> &H62 Then Return Nothing
-        Dim s As Side = SideOf(d, d.Typ)
+        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
+        If t <> &H26 AndAlso t <> &H62 Then Return Nothing
+        Dim s As Side = SideOf(d, t)
         SyncLock s
             If s.Coupled Then Return Nothing
             Dim l As New domcom5e.domcom
-            l.Set_SourceDevice(d.Typ, CInt(d.SNr))
-            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, d.Typ, d.SNr).PadRight(300, "0"c)))
+            l.Set_SourceDevice(t, CInt(d.SNr))
+            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(300, "0"c)))
         End SyncLock
     End Function
 
