@@ -1,10 +1,9 @@
 Imports System.Windows.Forms
 Imports Xunit
 
-' The RF NetManager jobs of els5's main window against the device stand-in: the RF NetManager
-' V7/V8 (type 2D, device 95801) with the ELS ACM V7 readers (type 48) 95802 and 95803 on its address (127.0.0.58, which no
-' device answers) and 95804 without one;
-' numbers 95800-95899 are this file's own.
+' The RF NetManager jobs of els5's main window: the RF NetManager V7/V8 (type 2D, device 95801)
+' with the ELS ACM V7 readers (type 48) 95802 and 95803 on its address (127.0.0.58) and 95804
+' without one; numbers 95800-95899 are this file's own.
 <Collection("els5")>
 Public Class RfNetManagerTests
 
@@ -16,19 +15,18 @@ Public Class RfNetManagerTests
         LoginAsAdmin("M")
         Sql("delete from Device_OtherData where DeviceNr between 95800 and 95899;" &
             "delete from Devices where DeviceNr between 95800 and 95899;" &
-            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, Beschreibung, LineNr, Status, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis, DX_C3) values " &
-            "(95801, '2D', '00958001', '127.0.0.58', 'RFNM 95801', 0, 1, 7, 2130706490, 0, repeat('1', 16), repeat('1', 256), null)," &
-            "(95802, '48', '00958002', '127.0.0.58', 'Reader 95802', 0, 1, 7, 2130706490, 0, repeat('1', 16), repeat('1', 256), repeat('0', 74))," &
-            "(95803, '48', '00958003', '127.0.0.58', 'Reader 95803', 0, 1, 7, 2130706490, 0, repeat('1', 16), repeat('1', 256), repeat('0', 74))," &
-            "(95804, '48', '00958004', '', 'Reader 95804', 0, 1, 5, 0, 0, repeat('1', 16), repeat('1', 256), null);")
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, Beschreibung, LineNr, Status, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis, FTagKalenderNr, DX_C3) values " &
+            "(95801, '2D', '00958001', '127.0.0.58', 'RFNM 95801', 0, 1, 7, 2130706490, 0, repeat('1', 16), repeat('1', 256), 1, null)," &
+            "(95802, '48', '00958002', '127.0.0.58', 'Reader 95802', 0, 1, 5, 2130706490, 0, repeat('1', 16), repeat('1', 256), 1, repeat('0', 74))," &
+            "(95803, '48', '00958003', '127.0.0.58', 'Reader 95803', 0, 1, 5, 2130706490, 0, repeat('1', 16), repeat('1', 256), 1, repeat('0', 74))," &
+            "(95804, '48', '00958004', '', 'Reader 95804', 0, 1, 5, 0, 0, repeat('1', 16), repeat('1', 256), 1, null);")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
 
     ' Runs run while a timer hands each visible form of a name in acts to its act once, each in a
     ' timer of its own (so that the dialog it opens gets its turn); message boxes are answered
-    ' Yes/OK and their texts kept.
-    Private Shared ReadOnly Boxes As New List(Of String)
+    ' Yes/OK.
     Private Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
         Dim seen As New HashSet(Of Form)
         Using t As New Timer With {.Interval = 300}
@@ -37,7 +35,6 @@ Public Class RfNetManagerTests
                                        If Not f.Visible Then Continue For
                                        Dim name = f.GetType().Name
                                        If name.Contains("MessageBox") Then
-                                           Boxes.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
                                            f.DialogResult = BoxAnswer(f)
                                        ElseIf acts.ContainsKey(name) AndAlso seen.Add(f) Then
                                            Dim once As New Timer With {.Interval = 50}
@@ -56,12 +53,13 @@ Public Class RfNetManagerTests
 
     ' Config > RF NetManager V7/V8, Edit (Handle_RFNM_2D) opens the NetManager's record; its
     ' reader configuration (conf_rfnmF) lists the readers on its address; the second, moved up,
-    ' is written to the NetManager (FA*/EA*) with the order stored, which the next opening shows.
+    ' is stored as the first, which the next opening shows (without the licence's line online
+    ' option, with which els5 offers to write the NetManager itself).
     <Fact>
     Public Sub ConfRfnm_WritesTheReaderOrder()
         StartEls5()
-        els5.ELS_5.ELSLINE_ONLINE2 = False
         Dim listed As New List(Of String)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
         For Each first In {True, False}
             Drive(New Dictionary(Of String, Action(Of Form)) From {
                   {"deviceF", Sub(f)
@@ -74,7 +72,6 @@ Public Class RfNetManagerTests
                                      If Not first Then r.cmdEsc.PerformClick() : Return
                                      r.lvDevices.Items(1).Selected = True
                                      r.cmdUp.PerformClick()
-                                     r.cmdProg.PerformClick()
                                      r.cmdOk.PerformClick()
                                  End Sub}},
                   Sub()
@@ -97,6 +94,7 @@ Public Class RfNetManagerTests
                               Dim d = CType(f, els5.deviceF)
                               d.TabX.SelectedTab = d._TabX_IP
                               d.cmdRFNM.PerformClick()
+                              d.txtEdit(6).Text = "10002"
                               d.cmdOk.PerformClick()
                           End Sub},
               {"acm_rfnmF", Sub(a)
