@@ -8,7 +8,7 @@
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
 '   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
-' them all), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
+' them all; X, the closing command of a write, is taken), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
 ' door state and whether events wait, W/V read out the events (up to 8 a reply); an MFS (12) keeps its IO config (F8°/G8°). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
@@ -211,6 +211,8 @@ Public Class Device
                 Return {}
             Case "H"c
                 Keys.Clear()
+                Return {}
+            Case "X"c
                 Return {}
             Case "T"c
                 Dim blk As Integer = d(0) + If(wide, d(1) * 256, 0)

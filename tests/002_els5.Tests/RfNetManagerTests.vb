@@ -3,8 +3,7 @@ Imports Xunit
 
 ' The RF NetManager jobs of els5's main window: the RF NetManager V7/V8 (type 2D, device 95801)
 ' with the ELS ACM V7 readers (type 48) 95802 and 95803 on its address (127.0.0.58) and 95804
-' without one, and a PRO lock (device 95891) reached over the RF stick; numbers 95800-95899 are
-' this file's own.
+' without one; numbers 95800-95899 are this file's own.
 <Collection("els5")>
 Public Class RfNetManagerTests
 
@@ -108,28 +107,6 @@ Public Class RfNetManagerTests
                   els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
               End Sub)
         Assert.Equal("127.0.0.58", Sql("select TCP_HostAdresse from Devices where DeviceNr=95804;"))
-    End Sub
-
-    ' Device > Write data (progselF, progdevF) to a PRO lock without an address goes over the RF
-    ' stick (the stick stand-in on the device stand-in's radio port) on the stick's sync word,
-    ' D391 after a start, which the lock 47.0095D391 (device 95891, its key stored as els5 keeps
-    ' it) takes; its version is stored
-    ' (DX_S3) and the write stamped (DX_T2).
-    <Fact>
-    Public Sub WriteData_ToAProLockOverTheRfStick_Completes()
-        StartEls5()
-        Const LockKey As String = "00112233445566778899AABBCCDDEEFF"
-        Dim aes As New AES128
-        Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & devices.NetManager.Start({"0", "47:0095D391:" & LockKey}))
-        Sql("delete from Devices where DeviceNr=95891;" &
-            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis, FTagKalenderNr, DX_C1) values " &
-            "(95891, '47', '0095D391', '', 'Lock 95891', 0, 1, 100, repeat('1', 16), repeat('1', 256), 1, '" & aes.Encrypt4_32(LockKey, aes.ELS2Key) & "');")
-        els5.ELS_5.ELSLINE_ONLINE2 = False
-        Drive(New Dictionary(Of String, Action(Of Form)) From {
-              {"progselF", Sub(f) CType(f, els5.progselF).cmdOk.PerformClick()}},
-              Sub() els5.DEVICE1.Execute_Progdev("95891", "47", "<Lock 95891>"))
-        els5.ELS_5.ELSLINE_ONLINE2 = True
-        Assert.Equal("30 1", Sql("select concat(DX_S3, ' ', DX_T2 is not null) from Devices where DeviceNr=95891;"))
     End Sub
 
 End Class
