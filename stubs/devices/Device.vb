@@ -8,9 +8,10 @@
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
 '   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
-' them all), the clock set with D is read with E, holidays (K) and time zones (L) are kept, R gives
-' door state and whether events wait, W/V read out the events (up to 8 a reply), Q (U on the UDP
-' devices) gives the version; an MFS (12) keeps its IO config (F8°/G8°). A key presented to the device
+' them all; X, the closing command of a write, is taken), the clock set with D is read with E,
+' holidays (K) and time zones (L) are kept, R gives door state and whether events wait, W/V read out
+' the events (up to 8 a reply), Q (U on the UDP devices) gives the version; an MFS (12) keeps its IO
+' config (F8°/G8°). A key presented to the device
 ' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
@@ -158,13 +159,12 @@ Public Class Device
         If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
         ' ACM reader (31-3F): U8° (D5) programs extra reader n (n | type | serial; type FF: none),
         ' S8° (D3) gives their count (byte 2) and those fitted (byte 8, bit n-1), V8° (D6) reader n's
-        ' type and serial; X takes the programmed readers on.
+        ' type and serial (X, which takes them on, every device takes).
         If Typ >= &H31 And Typ <= &H3F Then
             Dim fitted As Byte() = Enumerable.Range(1, 3).Where(Function(i) Conf.ContainsKey(CByte(i)) AndAlso Conf(CByte(i))(1) <> 255).Select(Function(i) CByte(i)).ToArray()
             If cmd = &HD5 Then Conf(d(0)) = d : Return {}
             If cmd = &HD3 Then Return {0, CByte(fitted.Length), 0, 0, 0, 0, 0, CByte(fitted.Sum(Function(i) 1 << (i - 1))), 0, 0}
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
-            If cmd = Asc("X"c) Then Return {}
         End If
         ' 3: the validity config (3E, 3F, 2F) is kept when sent and given back when asked for.
         If cmd = Asc("3"c) Then
@@ -231,6 +231,8 @@ Public Class Device
                 Return {}
             Case "H"c
                 Keys.Clear()
+                Return {}
+            Case "X"c
                 Return {}
             Case "T"c
                 Dim blk As Integer = d(0) + If(wide, d(1) * 256, 0)
