@@ -211,7 +211,8 @@ Module DEVICE2
 
     ''' <summary>
     ''' Returns True without writing when the stored version already matches. Returns False on a
-    ''' read error without touching the connection. DisconnectQuadalin runs whether or not the
+    ''' read error without touching the connection. A quadalin connection the caller holds (the
+    ''' event readout's) is shared and left open; one opened here is closed, whether or not the
     ''' connect succeeded.
     ''' </summary>
     Function UpdateDxVersion(ByVal DeviceNr As Integer, ByVal v2 As Integer) As Boolean
@@ -224,10 +225,11 @@ Module DEVICE2
             Exit Function
         End If
 
-        If ConnectAsQuadalin() Then
+        Dim WasConnected As Boolean = QuadalinConnected
+        If WasConnected OrElse ConnectAsQuadalin() Then
             UpdateDxVersion = UpdateX_DeviceFeldX(DeviceNr, "DX_S3", v2, True)
         End If
-        DisconnectQuadalin()
+        If Not WasConnected Then DisconnectQuadalin()
     End Function
 
     Function UpdateDxSPEreigLog(ByVal DeviceNr As Integer, ByVal SpEreigLog16 As String) As Boolean
