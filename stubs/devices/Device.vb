@@ -16,7 +16,8 @@
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
 ' (32 hex digits, default all zero). Butler (0E, 16h), KDS (17h) and PTG (18h) frames are not served.
 ' A handheld (04-07) answers at once; what is relayed through it for a device (F, G, H, S: the
-' device's type and serial number, then the data) it keeps for that device (Carried).
+' device's type and serial number, then the data) it keeps for that device (Carried); it takes the
+' events of those devices and hands them to els5's event readout (O8°, J, I, C8°).
 Option Strict On
 
 Public Class Device
@@ -39,6 +40,8 @@ Public Class Device
     Private Shown() As Byte = {}                         ' the key last presented (type, number)
     Public ReadOnly Conf As New Dictionary(Of Byte, Byte())
     Public ReadOnly Carried As New Dictionary(Of String, Byte())   ' "cmd type-SNr" -> data
+    Public ReadOnly Logged As New Dictionary(Of String, List(Of Byte()))   ' a handheld's: "type-SNr" -> events taken there
+    Private ReadOnly Handed As New Dictionary(Of String, Integer)           ' and how many of them J gave
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -172,6 +175,39 @@ Public Class Device
             Return If(Conf.ContainsKey(cmd), Conf(cmd), {})
         End If
         If Typ < 8 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
+        ' A handheld's event side: O8° (CF) takes the events of the devices it was carried to and
+        ' lists those that gave some (type, serial); J gives one's events as the handheld keeps them,
+        ' I those not yet given with J, in 64-byte blocks (16-byte header with the write pointer,
+        ' record count * 8, low byte first at bytes 2-3, then 173 8-byte records, FF where
+        ' unwritten); C8° (C3: 04, then type and serial per device) starts their logs afresh once
+        ' els5 has stored them.
+        If Typ < 8 And cmd = &HCF Then
+            For Each a As String In Carried.Keys.Select(Function(k) k.Substring(2)).Distinct()
+                Dim b() As Byte = a.Split("-"c).Select(Function(x) Convert.ToByte(x, 16)).ToArray()
+                Dim dev As Device = NetManager.Find(b(0), ReadSNr(b, 1))
+                If dev Is Nothing Then Continue For
+                If Not Logged.ContainsKey(a) Then Logged(a) = New List(Of Byte())
+                SyncLock dev
+                    Logged(a).AddRange(dev.Events) : dev.Events.Clear()
+                End SyncLock
+            Next
+            Return If(d(0) > 0, {}, Logged.Where(Function(l) l.Value.Count > 0).SelectMany(Function(l) l.Key.Split("-"c).Select(Function(x) Convert.ToByte(x, 16))).ToArray())
+        End If
+        If Typ < 8 And (cmd = Asc("J"c) Or cmd = Asc("I"c)) Then
+            Dim a As String = BitConverter.ToString(d, 0, 5)
+            If Not Logged.ContainsKey(a) Then status = 2 : Return {}
+            If cmd = Asc("J"c) Then Handed(a) = Logged(a).Count
+            Dim ev As List(Of Byte()) = Logged(a).Skip(If(cmd = Asc("I"c) And Handed.ContainsKey(a), Handed(a), 0)).ToList()
+            ev = ev.Skip(Math.Max(0, ev.Count - 173)).ToList()
+            Return New Byte() {0, 0, CByte((ev.Count * 8) And 255), CByte((ev.Count * 8) >> 8)}.Concat(Enumerable.Repeat(CByte(0), 12)).Concat(ev.SelectMany(Function(x) x)).
+                Concat(Enumerable.Repeat(CByte(255), (173 - ev.Count) * 8)).Skip(d(5) * 64).Take(64).ToArray()
+        End If
+        If Typ < 8 And cmd = &HC3 Then
+            For i As Integer = 1 To d.Length - 5 Step 5
+                Logged.Remove(BitConverter.ToString(d, i, 5)) : Handed.Remove(BitConverter.ToString(d, i, 5))
+            Next
+            Return {}
+        End If
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then
