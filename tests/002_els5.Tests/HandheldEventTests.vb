@@ -85,7 +85,7 @@ Public Class HandheldEventTests
                                        Next
                                    End Sub
                 t.Start()
-                Assert.True(m.mEdit_ReadEvents.Available, m.tv1.SelectedNode?.Name & " " & String.Join(",", m.lv1.ListItems.Cast(Of ListViewItem).Select(Function(x) x.Name & "/" & x.Selected)) & " " & m.MousePointer)
+                Assert.True(m.mEdit_ReadEvents.Available)
                 Sql("update Devices set DX_S3=null where DeviceNr=96300;")
                 m.mEdit_ReadEvents.PerformClick()
                 WaitFor(Function() shown <> "" AndAlso m.MousePointer = 0)
