@@ -65,6 +65,7 @@ Public Class HandheldEventTests
                         m.lv1.DoClick(True)
                         Return m.mEdit_ReadEvents.Available
                     End Function)
+            Dim earlier = Application.OpenForms.OfType(Of els5.historyF).ToList()     ' an earlier class's history
             Using t As New Timer With {.Interval = 300}
                 AddHandler t.Tick, Sub()
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -78,7 +79,7 @@ Public Class HandheldEventTests
                                                                  l.cmdSetAll.PerformClick()
                                                                  l.cmdOk.PerformClick()
                                                              End Sub)
-                                           ElseIf TypeOf f Is els5.historyF AndAlso shown = "" Then
+                                           ElseIf TypeOf f Is els5.historyF AndAlso shown = "" AndAlso Not earlier.Contains(f) Then
                                                shown = String.Join("|", CType(f, els5.historyF).lvHistory.Items.Cast(Of ListViewItem).SelectMany(Function(x) x.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(x) x.Text))
                                                If shown <> "" Then f.Close()
                                            End If
