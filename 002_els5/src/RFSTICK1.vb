@@ -493,14 +493,19 @@ Module RFSTICK1
     End Function
 
     ''' <summary>
-    ''' A USB device (24, 63): the alive request B2* (as Get_AliveRequest sends it) over USB gives
-    ''' CPU ID and public key.
+    ''' A USB device (24, 63): the PC's routing entry FE (K2*, as conf_ipmfF writes it: this
+    ''' system's number and the master card's public key, the rest zeros) couples the device;
+    ''' then the alive request B2* (as Get_AliveRequest sends it) over USB gives CPU ID and
+    ''' public key.
     ''' </summary>
     Public Function Handle_USB_DeviceAuthentication(ByVal DeviceTyp As String, ByVal DeviceSNr As String, ByVal DeviceDesc As String,
                                                     ByVal IsHandheld As Boolean) As Boolean
         Dim retinfo As String = ""
         DOMCOM1.Set_SM_PrivateKey_X(DeviceTyp, DeviceSNr)
         Set_DefaultService5e(DeviceTyp, DeviceSNr)
+        DOMCOM1.domcom5e.Set_DataAddr(93, -1)
+        DOMCOM1.domcom5e.Set_DataHexBuf("FE01" & str0(ANLAGEN_NR, 8) & DOMCOM1.domcom5e.Create_PublicFromPrivateKey(MIFARE1.SM_PrivateKey) & StringS("0", 110))
+        If Not DOMCOM1.Send_DomCom("", "", DeviceTyp, DeviceSNr, DeviceDesc, "K2*", -2, 2, IsHandheld, retinfo) Then Return False
         DOMCOM1.domcom5e.Set_DataAddr(18, -1)
         DOMCOM1.domcom5e.Set_DataHexBuf(hex0(3, 2) & DeviceTyp & DeviceSNr & StringS("0", 24))
         If Not DOMCOM1.Send_DomCom("", "", DeviceTyp, DeviceSNr, DeviceDesc, "B2*", -2, 2, IsHandheld, retinfo) Then Return False

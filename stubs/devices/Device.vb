@@ -166,6 +166,8 @@ Public Class Device
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
             If cmd = Asc("X"c) Then Return {}
         End If
+        ' USB reader (24, 63): IA* (E9) gives the key last presented at it (type, number).
+        If (Typ = &H24 Or Typ = &H63) And cmd = &HE9 Then Return Shown
         ' 3: the validity config (3E, 3F, 2F) is kept when sent and given back when asked for.
         If cmd = Asc("3"c) Then
             If d.Length > 0 Then Conf(cmd) = d : Return {}

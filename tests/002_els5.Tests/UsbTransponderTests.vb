@@ -1,0 +1,67 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' Toolbar drop-downs 22/23 (read / write transponder) at a USB reader (type 24, device 96424)
+' through DOMHID and the device stand-in on port 29760; numbers 96400-96499 are this file's own.
+<Collection("els5")>
+Public Class UsbTransponderTests
+
+    Private Shared Started As Boolean
+
+    Private Shared Sub StartEls5()
+        If Started Then Return
+        Started = True
+        LoginAsAdmin("T")
+        devices.NetManager.Start({"29760", "24:00964024"})
+        Environment.SetEnvironmentVariable("ELS5_USB_HID", "127.0.0.1:29760")
+        els5.DOMCOM1.CloseUSB()
+        Sql("delete from Devices where DeviceNr between 96400 and 96499;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (96424, '24', '00964024', 'Reader 96424', 0, 1);")
+        els5.My.MyProject.Forms.els5F.Show()
+        Application.DoEvents()
+        Assert.True(els5.RFSTICK1.Handle_USB_DeviceAuthentication("24", "00964024", "Reader 96424", False))
+    End Sub
+
+    Private Shared Function Texts(c As Control) As String
+        Return c.Text & " " & String.Join(" ", c.Controls.Cast(Of Control).Select(Function(x) Texts(x)))
+    End Function
+
+    ' Runs the toolbar entry of the reader in drop-down button b while a timer confirms message
+    ' boxes (their texts kept in boxes), hands stammF's texts to shown and closes deviceF.
+    Private Shared Function Click(b As ToolStripDropDownButton, boxes As List(Of String)) As String
+        Dim main = els5.My.MyProject.Forms.els5F
+        main.Fill_HHeld_DropDownItems()
+        Dim item = b.DropDownItems.Cast(Of ToolStripItem).First(Function(i) CStr(i.Tag) = "96424")
+        Dim shown As String = "", clock = Stopwatch.StartNew()
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If Not f.Visible Then Continue For
+                                       If f.GetType().Name.Contains("MessageBox") Then
+                                           boxes.Add(Texts(f)) : f.DialogResult = BoxAnswer(f)
+                                       ElseIf f.GetType().Name = "stammF" AndAlso shown = "" Then
+                                           shown = Texts(f) : f.Close()
+                                       ElseIf f.GetType().Name = "deviceF" AndAlso (shown <> "" Or clock.ElapsedMilliseconds > 15000) Then
+                                           CType(f, els5.deviceF).cmdEsc.PerformClick()
+                                       End If
+                                   Next
+                               End Sub
+            t.Start()
+            item.PerformClick()
+        End Using
+        Return shown
+    End Function
+
+    ' Toolbar drop-down 22 (read transponder) at the coupled USB reader: deviceF reads the card
+    ' presented at it (IA*, in the crypted service with the reader's key) and opens its person.
+    <Fact>
+    Public Sub ToolbarRead_AtTheUsbReader_OpensThePresentedKeysRecord()
+        StartEls5()
+        Sql("delete from stamms where StammNr=96401;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (96401, '00', '01', '00964055', 'Person 96401', 0, '2000-01-01', '2099-12-31', 0);")
+        devices.NetManager.Find(&H24, &H964024UI).Present(1, &H964055UI)
+        Dim boxes As New List(Of String)
+        Assert.Contains("Person 96401", Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button22, boxes))
+    End Sub
+
+End Class
