@@ -124,6 +124,7 @@ Module DATABASE
     End Function
     Public Function Convert_DateTime(ByVal xdt As String) As String
         Dim s As String
+        If xdt = "now(*)" Then Return xdt
         If USE_MSSQL Then
             s = USINGX.using1S("convert(datetime,'#',120)", Mid(xdt, 1, 23))
         ElseIf USE_FBSQL Then

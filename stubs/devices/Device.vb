@@ -166,8 +166,12 @@ Public Class Device
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
             If cmd = Asc("X"c) Then Return {}
         End If
-        ' USB reader (24, 63): IA* (E9) gives the key last presented at it (type, number).
-        If (Typ = &H24 Or Typ = &H63) And cmd = &HE9 Then Return Shown
+        ' USB reader (24, 63): IA* (E9) gives the key last presented at it (type, number); asked
+        ' for a block (data), its 62 bytes: type, number, config (in authentication mode, A0).
+        ' LA (EC) writes are kept, PA (F0) reads the last one back.
+        If (Typ = &H24 Or Typ = &H63) And cmd = &HE9 Then Return If(d.Length = 0, Shown, Shown.Concat({0, 0, 0, &HA0}).Concat(New Byte(52) {}).ToArray())
+        If (Typ = &H24 Or Typ = &H63) And cmd = &HEC Then Conf(cmd) = d : Return {}
+        If (Typ = &H24 Or Typ = &H63) And cmd = &HF0 Then Return If(Conf.ContainsKey(&HEC), Conf(&HEC), {0})
         ' 3: the validity config (3E, 3F, 2F) is kept when sent and given back when asked for.
         If cmd = Asc("3"c) Then
             If d.Length > 0 Then Conf(cmd) = d : Return {}

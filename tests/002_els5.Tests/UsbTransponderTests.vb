@@ -39,6 +39,8 @@ Public Class UsbTransponderTests
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
                                            boxes.Add(Texts(f)) : f.DialogResult = BoxAnswer(f)
+                                       ElseIf f.GetType().Name = "gueltigx4F" Then
+                                           CType(f.Controls.Find("cmdOk", True).First(), Button).PerformClick()
                                        ElseIf f.GetType().Name = "stammF" AndAlso shown = "" Then
                                            shown = Texts(f) : f.Close()
                                        ElseIf f.GetType().Name = "deviceF" AndAlso (shown <> "" Or clock.ElapsedMilliseconds > 15000) Then
@@ -62,6 +64,25 @@ Public Class UsbTransponderTests
         devices.NetManager.Find(&H24, &H964024UI).Present(1, &H964055UI)
         Dim boxes As New List(Of String)
         Assert.Contains("Person 96401", Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button22, boxes))
+    End Sub
+
+    ' Toolbar drop-down 23 (write transponder) at the USB reader, intelligent transponder mode:
+    ' the Hitag-S card presented (type 0C) of a known person is programmed.
+    <Fact>
+    Public Sub ToolbarWrite_AtTheUsbReader_ProgramsThePresentedCard()
+        StartEls5()
+        Sql("delete from stamms where StammNr=96402; delete from Stamm_Blacklist where TransponderTypSNr='0C00964056';" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (96402, '00', '0C', '00964056', 'Person 96402', 0, '2000-01-01', '2099-12-31', 0);")
+        devices.NetManager.Find(&H24, &H964024UI).Present(&HC, &H964056UI)
+        els5.ELS_5.PRO_TRSMODE_INTELLIGENT = True : els5.ELS_5.ELSLINE_ONLINE2 = False
+        Dim boxes As New List(Of String)
+        Try
+            Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button23, boxes)
+        Finally
+            els5.ELS_5.PRO_TRSMODE_INTELLIGENT = False : els5.ELS_5.ELSLINE_ONLINE2 = True
+        End Try
+        Assert.Equal("1 2099-12-31 00:00:00", Sql("select concat(ST_T1 > now() - interval 1 minute, ' ', ST_T2) from stamms where StammNr=96402;"))
+        Assert.True(devices.NetManager.Find(&H24, &H964024UI).Conf.ContainsKey(&HEC))
     End Sub
 
 End Class
