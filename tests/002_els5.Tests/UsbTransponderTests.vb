@@ -5,16 +5,27 @@ Imports Xunit
 ' through DOMHID and the device stand-in on port 29760; numbers 96400-96499 are this file's own.
 <Collection("els5")>
 Public Class UsbTransponderTests
+    Implements IDisposable
 
     Private Shared Started As Boolean
+    Private ReadOnly OtherHid As String = Environment.GetEnvironmentVariable("ELS5_USB_HID")
+
+    ' Each test finds the reader on this file's stand-in; after it the one found before is found again.
+    Public Sub New()
+        Environment.SetEnvironmentVariable("ELS5_USB_HID", "127.0.0.1:29760")
+        els5.DOMCOM1.CloseUSB()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("ELS5_USB_HID", OtherHid)
+        els5.DOMCOM1.CloseUSB()
+    End Sub
 
     Private Shared Sub StartEls5()
         If Started Then Return
         Started = True
         LoginAsAdmin("T")
         devices.NetManager.Start({"29760", "24:00964024"})
-        Environment.SetEnvironmentVariable("ELS5_USB_HID", "127.0.0.1:29760")
-        els5.DOMCOM1.CloseUSB()
         Sql("delete from Devices where DeviceNr between 96400 and 96499;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (96424, '24', '00964024', 'Reader 96424', 0, 1);")
         els5.My.MyProject.Forms.els5F.Show()
@@ -27,8 +38,8 @@ Public Class UsbTransponderTests
     End Function
 
     ' Runs the toolbar entry of the reader in drop-down button b while a timer confirms message
-    ' boxes (their texts kept in boxes), hands stammF's texts to shown and closes deviceF.
-    Private Shared Function Click(b As ToolStripDropDownButton, boxes As List(Of String)) As String
+    ' boxes and gueltigx4F, returns stammF's texts and closes deviceF.
+    Private Shared Function Click(b As ToolStripDropDownButton) As String
         Dim main = els5.My.MyProject.Forms.els5F
         main.Fill_HHeld_DropDownItems()
         Dim item = b.DropDownItems.Cast(Of ToolStripItem).First(Function(i) CStr(i.Tag) = "96424")
@@ -38,7 +49,7 @@ Public Class UsbTransponderTests
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If Not f.Visible Then Continue For
                                        If f.GetType().Name.Contains("MessageBox") Then
-                                           boxes.Add(Texts(f)) : f.DialogResult = BoxAnswer(f)
+                                           f.DialogResult = BoxAnswer(f)
                                        ElseIf f.GetType().Name = "gueltigx4F" Then
                                            CType(f.Controls.Find("cmdOk", True).First(), Button).PerformClick()
                                        ElseIf f.GetType().Name = "stammF" AndAlso shown = "" Then
@@ -62,8 +73,7 @@ Public Class UsbTransponderTests
         Sql("delete from stamms where StammNr=96401;" &
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (96401, '00', '01', '00964055', 'Person 96401', 0, '2000-01-01', '2099-12-31', 0);")
         devices.NetManager.Find(&H24, &H964024UI).Present(1, &H964055UI)
-        Dim boxes As New List(Of String)
-        Assert.Contains("Person 96401", Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button22, boxes))
+        Assert.Contains("Person 96401", Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button22))
     End Sub
 
     ' Toolbar drop-down 23 (write transponder) at the USB reader, intelligent transponder mode:
@@ -75,9 +85,8 @@ Public Class UsbTransponderTests
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (96402, '00', '0C', '00964056', 'Person 96402', 0, '2000-01-01', '2099-12-31', 0);")
         devices.NetManager.Find(&H24, &H964024UI).Present(&HC, &H964056UI)
         els5.ELS_5.PRO_TRSMODE_INTELLIGENT = True : els5.ELS_5.ELSLINE_ONLINE2 = False
-        Dim boxes As New List(Of String)
         Try
-            Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button23, boxes)
+            Click(els5.My.MyProject.Forms.els5F._tbToolBar_Button23)
         Finally
             els5.ELS_5.PRO_TRSMODE_INTELLIGENT = False : els5.ELS_5.ELSLINE_ONLINE2 = True
         End Try
