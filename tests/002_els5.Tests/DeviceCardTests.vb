@@ -45,15 +45,6 @@ Public Class DeviceCardTests
         Return m
     End Function
 
-    ' Lets the main window run what a menu item started, until done holds (or 20 s pass).
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim t = Now.AddSeconds(20)
-        Do Until done() OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ' Selects the list item of the key in the list, as a click does.
     Private Shared Sub Click(lv As cyvilor.ctrl_lv, key As String)
         lv.SelectedItems.Clear()

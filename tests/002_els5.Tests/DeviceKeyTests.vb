@@ -86,12 +86,4 @@ Public Class DeviceKeyTests
         Assert.Equal("88 000000000000000000959524", Sql("select concat(length(DX_C1), ' ', left(DX_C1, 24)) from Devices where DeviceNr=95924;"))
     End Sub
 
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim t = Now.AddSeconds(20)
-        Do Until done() OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
 End Class

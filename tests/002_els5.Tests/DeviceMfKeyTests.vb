@@ -32,48 +32,15 @@ Public Class DeviceMfKeyTests
         Assert.Equal("88", Sql("select length(DX_C1) from Devices where DeviceNr=" & nr & ";"))
     End Sub
 
-    ' Opens device nr's record, and with the button that button picks, the dialog of the class
-    ' named dialog, on which act runs once it has loaded; message boxes are answered Yes/OK.
+    ' ReaderConfigTests' driver, with els5.ini [UDP_Settings] UDP_DevicePort at the stand-in's port meanwhile.
     Private Shared Sub Run(nr As Integer, typ As String, button As Func(Of els5.deviceF, Button), dialog As String, act As Action(Of Form))
-        Dim n = 0, seen As New HashSet(Of Form), done As New HashSet(Of Form)
         Dim ini = els5.ELS_5.ELS5_Inifile
         els5.ELS_5.WriteIniString(ini, "UDP_Settings", "UDP_DevicePort", "29750")
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not f.Visible OrElse done.Contains(f) Then Continue For
-                                       If f.GetType().Name.Contains("MessageBox") Then
-                                           f.DialogResult = BoxAnswer(f)
-                                       ElseIf TypeOf f Is els5.deviceF Then
-                                           done.Add(f)
-                                           Dim d = CType(f, els5.deviceF)
-                                           f.BeginInvoke(Sub()
-                                                             Dim b = button(d), page = b.Parent
-                                                             Do Until TypeOf page Is TabPage
-                                                                 page = page.Parent
-                                                             Loop
-                                                             CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
-                                                             b.PerformClick()
-                                                             d.cmdEsc.PerformClick()
-                                                         End Sub)
-                                       ElseIf f.GetType().Name = dialog AndAlso Not seen.Add(f) AndAlso f.Cursor Is Cursors.Default Then
-                                           done.Add(f)
-                                           n += 1
-                                           f.BeginInvoke(Sub() act(f))
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            els5.ELS_5.ELSLINE_ONLINE2 = False
-            els5.ELS_5.SelectedKey = "ge" & typ & "_" & nr
-            Try
-                els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
-            Finally
-                els5.ELS_5.ELSLINE_ONLINE2 = True
-                els5.ELS_5.WriteIniString(ini, "UDP_Settings", "UDP_DevicePort", "47138")
-            End Try
-        End Using
-        Assert.Equal(1, n)
+        Try
+            ReaderConfigTests.Run(nr, typ, button, dialog, act)
+        Finally
+            els5.ELS_5.WriteIniString(ini, "UDP_Settings", "UDP_DevicePort", "47138")
+        End Try
     End Sub
 
     ' ACM MF terminal (26), conf_lemfF: Program sends the extra reader (XA*, T6*) to the coupled

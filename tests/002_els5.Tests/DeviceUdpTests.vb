@@ -65,15 +65,6 @@ Public Class DeviceUdpTests
         Assert.Equal("2600960001 88", Sql("select concat(DX_C3, ' ', length(DX_C1)) from Devices where DeviceNr=96001;"))
     End Sub
 
-    ' Lets the main window run what a menu item started, until done holds (or 20 s pass).
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim t = Now.AddSeconds(20)
-        Do Until done() OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ' Config > Devices, two locks selected, Edit (with the licence's database online option): the
     ' device options (optiondeviceF) take both out of operation (Status 0), which the database
     ' holds and the refreshed list shows as changed by ADMIN.

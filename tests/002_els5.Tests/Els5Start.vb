@@ -51,6 +51,15 @@ Public Module TestDb
         Next
     End Sub
 
+    ' Lets the main window run what a menu item started, until done holds (or 30 s pass).
+    Public Sub WaitFor(done As Func(Of Boolean))
+        Dim t = Now.AddSeconds(30)
+        Do Until done() OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
     ' A message box's answer: answer (Yes unless given) where it has a Yes button, OK where not.
     Public Function BoxAnswer(box As Form, Optional answer As DialogResult = DialogResult.Yes) As DialogResult
         Return If(box.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)

@@ -23,14 +23,6 @@ Public Class HandheldEventTests
         End Sub
     End Class
 
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim t = Now.AddSeconds(30)
-        Do Until done() OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ' Config > Devices > programming devices, the handheld picked, Edit > Read events (eventF over
     ' COM17): the handheld's new version is stored (DX_S3) on the connection the readout holds,
     ' it names the lock with events, the lock picked, its event record is stored in Ereignisse and

@@ -41,14 +41,6 @@ Public Class HandheldProgTests
         Return m
     End Function
 
-    Private Shared Sub WaitFor(done As Func(Of Boolean))
-        Dim t = Now.AddSeconds(20)
-        Do Until done() OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ' Config > Devices > programming devices, the handheld picked, Edit > Write data (progselF,
     ' progdevF over COM16): the handheld's version is read and stored (DX_S3), the lock's and the
     ' person's descriptions and the lock's key go to the handheld, which keeps them for the lock,

@@ -31,7 +31,7 @@ Public Class ReaderConfigTests
     ' dialog once for each of acts (acts(i) runs on the i-th showing, once it has shown a tick long
     ' and is not busy loading), then closes the record; message boxes are answered Yes/OK. An
     ' exception that reaches WinForms fails the test.
-    Private Shared Sub Run(nr As Integer, typ As String, button As Func(Of els5.deviceF, Button), dialog As String, ParamArray acts() As Action(Of Form))
+    Friend Shared Sub Run(nr As Integer, typ As String, button As Func(Of els5.deviceF, Button), dialog As String, ParamArray acts() As Action(Of Form))
         Errors.Clear()
         Dim n = 0, done As New HashSet(Of Form), seen As New HashSet(Of Form)
         Using t As New Timer With {.Interval = 300}

@@ -99,7 +99,8 @@ Public Class RfNetManagerTests
                           End Sub},
               {"acm_rfnmF", Sub(a)
                                 Dim r = CType(a, els5.acm_rfnmF)
-                                r.lvDevices.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "RFNM 95801").Selected = True
+                                Dim li = r.lvDevices.Items.Cast(Of ListViewItem).First(Function(i) i.SubItems(1).Text = "RFNM 95801")
+                                li.Selected = True : li.Focused = True      ' as a click does
                                 r.cmdOk.PerformClick()
                             End Sub}},
               Sub()
