@@ -117,12 +117,13 @@ Public Class DeviceIpTests
             u.Send(alive, alive.Length, ip, 47138)
         End Using
         Dim until = Now.AddSeconds(5)
-        While Not m.rtb1.Text.Contains("ALIVE") AndAlso Now < until
+        Dim logged = Function() els5.ELS_5.SearchIniString(els5.ELS_5.AppDir & "UDPListener.log", "2600952202", "IPAddress", "")
+        While Not (m.rtb1.Text.Contains("ALIVE") AndAlso logged() = ip) AndAlso Now < until   ' its thread logs after the line
             Application.DoEvents()
         End While
         els5.ELS_5.DO_DEBUGMODE = False
         Assert.Contains("Plain ALIVE received from: 2600952202", m.rtb1.Text)
-        Assert.Equal(ip, els5.ELS_5.SearchIniString(els5.ELS_5.AppDir & "UDPListener.log", "2600952202", "IPAddress", ""))
+        Assert.Equal(ip, logged())
     End Sub
 
     ' File > Properties > More > battery depassivation (propertiesF, properties1F,
