@@ -117,7 +117,7 @@ Public Class DeviceIpTests
             u.Send(alive, alive.Length, ip, 47138)
         End Using
         Dim until = Now.AddSeconds(5)
-        Dim logged = Function() els5.ELS_5.SearchIniString(els5.ELS_5.AppDir & "UDPListener.log", "2600952202", "IPAddress", "")
+        Dim logged = Function() els5.ELS_5.SearchIniString(m.tssl2.Text, "2600952202", "IPAddress", "")     ' the log the window names
         While Not (m.rtb1.Text.Contains("ALIVE") AndAlso logged() = ip) AndAlso Now < until   ' its thread logs after the line
             Application.DoEvents()
         End While
