@@ -11,16 +11,9 @@ Public Class DeviceCardTests
 
     ' COM14 (/dev/ttyS13): one end of a pty pair whose other end the stand-in serves.
     Public Class SerialLine
-        Implements IDisposable
-        Private ReadOnly Socat As Process
+        Inherits PtyPair
         Public Sub New()
-            Dispose()
-            Socat = Process.Start("socat", "pty,link=/dev/ttyS13,raw,echo=0 pty,link=/tmp/devcards-ttyS13,raw,echo=0")
-            Do Until IO.File.Exists("/tmp/devcards-ttyS13") : Threading.Thread.Sleep(50) : Loop
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Socat?.Kill()
-            IO.File.Delete("/dev/ttyS13") : IO.File.Delete("/tmp/devcards-ttyS13")
+            MyBase.New("/dev/ttyS13", "/tmp/devcards-ttyS13")
         End Sub
     End Class
 

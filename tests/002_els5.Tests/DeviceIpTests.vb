@@ -27,7 +27,7 @@ Public Class DeviceIpTests
     ' Runs run while a timer acts on each visible form of a name in acts, once at a time (each act
     ' in a timer of its own, so that the dialog it opens gets its turn); message boxes are
     ' answered Yes/OK, after 90 s No (so that a job that asks again and again ends).
-    Private Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
+    Friend Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
         Dim until = Now.AddSeconds(90), busy As New HashSet(Of Form)
         Using t As New Timer With {.Interval = 300}
             AddHandler t.Tick, Sub()

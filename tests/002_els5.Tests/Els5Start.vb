@@ -86,3 +86,20 @@ Public Module TestDb
         End Using
     End Sub
 End Module
+
+' A socat pty pair for a COM port's test: link (/dev/ttySn, the port els5 opens) and other, the
+' free end the device stand-in serves; both go when the class is done.
+Public Class PtyPair
+    Implements IDisposable
+    Private ReadOnly Link, Other As String, Socat As Process
+    Public Sub New(link As String, other As String)
+        Me.Link = link : Me.Other = other
+        Dispose()
+        Socat = Process.Start("socat", "pty,link=" & link & ",raw,echo=0 pty,link=" & other & ",raw,echo=0")
+        Do Until IO.File.Exists(other) : Threading.Thread.Sleep(50) : Loop
+    End Sub
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Socat?.Kill()
+        IO.File.Delete(Link) : IO.File.Delete(Other)
+    End Sub
+End Class

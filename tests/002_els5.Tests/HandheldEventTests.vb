@@ -10,16 +10,9 @@ Public Class HandheldEventTests
 
     ' COM17 (/dev/ttyS16): one end of a pty pair whose other end the stand-in serves.
     Public Class SerialLine
-        Implements IDisposable
-        Private ReadOnly Socat As Process
+        Inherits PtyPair
         Public Sub New()
-            Dispose()
-            Socat = Process.Start("socat", "pty,link=/dev/ttyS16,raw,echo=0 pty,link=/tmp/hhevents-ttyS16,raw,echo=0")
-            Do Until IO.File.Exists("/tmp/hhevents-ttyS16") : Threading.Thread.Sleep(50) : Loop
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Socat?.Kill()
-            IO.File.Delete("/dev/ttyS16") : IO.File.Delete("/tmp/hhevents-ttyS16")
+            MyBase.New("/dev/ttyS16", "/tmp/hhevents-ttyS16")
         End Sub
     End Class
 

@@ -11,16 +11,9 @@ Public Class HandheldProgTests
 
     ' COM16 (/dev/ttyS15): one end of a pty pair whose other end the stand-in serves.
     Public Class SerialLine
-        Implements IDisposable
-        Private ReadOnly Socat As Process
+        Inherits PtyPair
         Public Sub New()
-            Dispose()
-            Socat = Process.Start("socat", "pty,link=/dev/ttyS15,raw,echo=0 pty,link=/tmp/handheld-ttyS15,raw,echo=0")
-            Do Until IO.File.Exists("/tmp/handheld-ttyS15") : Threading.Thread.Sleep(50) : Loop
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Socat?.Kill()
-            IO.File.Delete("/dev/ttyS15") : IO.File.Delete("/tmp/handheld-ttyS15")
+            MyBase.New("/dev/ttyS15", "/tmp/handheld-ttyS15")
         End Sub
     End Class
 

@@ -24,33 +24,6 @@ Public Class RfNetManagerTests
         Application.DoEvents()
     End Sub
 
-    ' Runs run while a timer hands each visible form of a name in acts to its act once, each in a
-    ' timer of its own (so that the dialog it opens gets its turn); message boxes are answered
-    ' Yes/OK, after 30 s No (so that a job that asks again and again ends).
-    Private Shared Sub Drive(acts As Dictionary(Of String, Action(Of Form)), run As Action)
-        Dim seen As New HashSet(Of Form), until = Now.AddSeconds(30)
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not f.Visible Then Continue For
-                                       Dim name = f.GetType().Name
-                                       If name.Contains("MessageBox") Then
-                                           f.DialogResult = If(Now > until, DialogResult.No, BoxAnswer(f))
-                                       ElseIf acts.ContainsKey(name) AndAlso seen.Add(f) Then
-                                           Dim once As New Timer With {.Interval = 50}
-                                           AddHandler once.Tick, Sub()
-                                                                     once.Stop()
-                                                                     acts(name)(f)
-                                                                 End Sub
-                                           once.Start()
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            run()
-        End Using
-    End Sub
-
     ' Config > RF NetManager V7/V8, Edit (Handle_RFNM_2D) opens the NetManager's record; its
     ' reader configuration (conf_rfnmF) lists the readers on its address; the second, moved up,
     ' is stored as the first, which the next opening shows (without the licence's line online
@@ -61,7 +34,7 @@ Public Class RfNetManagerTests
         Dim listed As New List(Of String)
         els5.ELS_5.ELSLINE_ONLINE2 = False
         For Each first In {True, False}
-            Drive(New Dictionary(Of String, Action(Of Form)) From {
+            DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
                   {"deviceF", Sub(f)
                                   CType(f, els5.deviceF).cmdConfZMLE.PerformClick()
                                   CType(f, els5.deviceF).cmdEsc.PerformClick()
@@ -89,7 +62,7 @@ Public Class RfNetManagerTests
     <Fact>
     Public Sub AcmRfnm_GivesTheReaderTheNetManagersAddress()
         StartEls5()
-        Drive(New Dictionary(Of String, Action(Of Form)) From {
+        DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
               {"deviceF", Sub(f)
                               Dim d = CType(f, els5.deviceF)
                               d.TabX.SelectedTab = d._TabX_IP
