@@ -493,6 +493,8 @@ Partial Module DOMCOM1
 						End If
 					Else
 						If er_underline = False Then dalvobex.THK_AESCount = 0
+						' A PRO device on TCP gets its own key (the zero key without one), not the last device's.
+						If WriteTrsReq Or Start_Ampel Then PRO_SetAES128Key(DeviceTyp, DeviceSNr, False)
 					End If
 				End If
 				LastIP = xIP
