@@ -40,6 +40,7 @@ Public Class Device
     Private Pending As Tuple(Of Byte, Byte, Byte()) = Nothing
     Private Shown() As Byte = {}                         ' the key last presented (type, number)
     Public ReadOnly Conf As New Dictionary(Of Byte, Byte())
+    Public Modules As String = ""                        ' an OEM reader's add-on modules (fitted by hand)
     Public ReadOnly Carried As New Dictionary(Of String, Byte())   ' "cmd type-SNr" -> data
     Public ReadOnly Logged As New Dictionary(Of String, List(Of Byte()))   ' a handheld's: "type-SNr" -> events taken there
     Private ReadOnly Handed As New Dictionary(Of String, Integer)           ' and how many of them J gave
@@ -169,6 +170,9 @@ Public Class Device
             If cmd = &HD3 Then Return {0, CByte(fitted.Length), 0, 0, 0, 0, 0, CByte(fitted.Sum(Function(i) 1 << (i - 1))), 0, 0}
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
         End If
+        ' OEM reader (15): S8° (D3) gives the add-on modules fitted (Modules, one digit a slot: 3 a
+        ' module with 2 outputs, 1 one with 4) in bytes 3-4, one hex digit a slot.
+        If Typ = &H15 And cmd = &HD3 Then Return {0, 0, Convert.ToByte(Mid(Modules & "0000", 1, 2), 16), Convert.ToByte(Mid(Modules & "0000", 3, 2), 16), 0, 0, 0, 0, 0, 0}
         ' USB reader (24, 63): IA* (E9) gives the key last presented at it (type, number); asked
         ' for a block (data), its 62 bytes: type, number, config (in authentication mode, A0).
         ' LA (EC) writes are kept, PA (F0) reads the last one back.

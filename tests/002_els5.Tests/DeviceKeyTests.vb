@@ -75,14 +75,43 @@ Public Class DeviceKeyTests
         Assert.Equal("00959556", Sql("select TransponderSNr from Ereignisse where DeviceNr=95911;"))
     End Sub
 
-    ' The USB reader's authentication (RFSTICK1, deviceF's terminal button for types 24/63) through
-    ' DOMHID: the alive request B2* over USB gives the reader's CPU id and public key, from which
-    ' els5 stores the reader's key (DX_C1: CPU id and shared key).
+    ' deviceF's terminal button (cmdConfigTTyp2 on the tab Other, which the licence's database
+    ' online option shows) on USB reader nr's record, once the record has shown a tick long and is
+    ' not busy loading, as a user couples the reader (RFSTICK1.Handle_USB_DeviceAuthentication for
+    ' types 24/63); then Esc, and the main window's loop unloads the record (its UnloadTimer).
+    Friend Shared Sub PressTerminalButton(nr As Integer)
+        Dim seen As New HashSet(Of Form)
+        els5.ELS_5.ELSDB_ONLINE1 = True
+        Try
+            WithDialog("-", Nothing,
+                       Sub()
+                           Using t As New Timer With {.Interval = 300}
+                               AddHandler t.Tick, Sub()
+                                                      Dim d = Application.OpenForms.OfType(Of els5.deviceF).FirstOrDefault(Function(f) f.Visible)
+                                                      If d Is Nothing OrElse d.Cursor IsNot Cursors.Default OrElse seen.Add(d) Then Return
+                                                      t.Stop()
+                                                      d.TabX.SelectedTab = d._TabX_Other
+                                                      d.cmdConfigTTyp2.PerformClick()
+                                                      d.cmdEsc.PerformClick()
+                                                  End Sub
+                               t.Start()
+                               els5.DEVICE1.Edit_Device(nr)
+                           End Using
+                       End Sub)
+            WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
+        Finally
+            els5.ELS_5.ELSDB_ONLINE1 = False
+        End Try
+    End Sub
+
+    ' The USB reader's authentication (deviceF's terminal button) through DOMHID: the alive
+    ' request B2* over USB gives the reader's CPU id and public key, from which els5 stores the
+    ' reader's key (DX_C1: CPU id and shared key).
     <Fact>
     Public Sub UsbReaderAuthentication_StoresItsKey()
         StartEls5()
         Sql("update Devices set DX_C1=null where DeviceNr=95924;")
-        Assert.True(els5.RFSTICK1.Handle_USB_DeviceAuthentication("24", "00959524", "Reader 95924", False))
+        PressTerminalButton(95924)
         Assert.Equal("88 000000000000000000959524", Sql("select concat(length(DX_C1), ' ', left(DX_C1, 24)) from Devices where DeviceNr=95924;"))
     End Sub
 

@@ -30,7 +30,7 @@ Public Class UsbTransponderTests
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (96424, '24', '00964024', 'Reader 96424', 0, 1);")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
-        Assert.True(els5.RFSTICK1.Handle_USB_DeviceAuthentication("24", "00964024", "Reader 96424", False))
+        DeviceKeyTests.PressTerminalButton(96424)
     End Sub
 
     Private Shared Function Texts(c As Control) As String
@@ -38,7 +38,8 @@ Public Class UsbTransponderTests
     End Function
 
     ' Runs the toolbar entry of the reader in drop-down button b while a timer confirms message
-    ' boxes and gueltigx4F, returns stammF's texts and closes deviceF.
+    ' boxes and gueltigx4F, returns stammF's texts and closes deviceF (which the main window's loop
+    ' then unloads).
     Private Shared Function Click(b As ToolStripDropDownButton) As String
         Dim main = els5.My.MyProject.Forms.els5F
         main.Fill_HHeld_DropDownItems()
@@ -62,6 +63,7 @@ Public Class UsbTransponderTests
             t.Start()
             item.PerformClick()
         End Using
+        WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
         Return shown
     End Function
 
