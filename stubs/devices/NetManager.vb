@@ -9,7 +9,8 @@
 ' Start: mono devices.exe port TT:SSSSSSSS[:PROKEY32] ...   (port 0: a free one, printed; address:port
 ' serves on another loopback address, e.g. 127.0.0.2:29730)
 '   e.g. mono devices.exe 19000 C0:00000001 11:00001234 35:00000042 47:00000007
-' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device.
+' Input lines "key TT SSSSSSSS KT KKKKKKKK" present a key (type KT, number K) at a device;
+' "modules 15 SSSSSSSS 31" fits an OEM reader with add-on modules (one digit a slot: 3 or 1).
 ' An argument that is a path serves a serial line there (SerialLink.vb); PSRV:... adds a UDP device
 ' that reports its events to els5psrv (PsrvReader.vb).
 Option Strict On
@@ -42,6 +43,9 @@ Public Module NetManager
             If p.Length = 5 AndAlso p(0) = "key" Then
                 Dim d As Device = Find(Convert.ToByte(p(1), 16), Convert.ToUInt32(p(2), 16))
                 If d IsNot Nothing Then d.Present(Convert.ToByte(p(3), 16), Convert.ToUInt32(p(4), 16))
+            ElseIf p.Length = 4 AndAlso p(0) = "modules" Then
+                Dim d As Device = Find(Convert.ToByte(p(1), 16), Convert.ToUInt32(p(2), 16))
+                If d IsNot Nothing Then d.Modules = p(3)
             ElseIf p(0) = "" Then
                 Thread.Sleep(200)
             End If
