@@ -162,6 +162,9 @@ CREATE TABLE IF NOT EXISTS quadalin.device_typen (
   DeviceTyp    VARCHAR(2) NOT NULL PRIMARY KEY,
   Beschreibung VARCHAR(60)
 );
+-- The RF NetManager's type, the only one els5's Config > RF NetManager > New offers (Insert_Device
+-- picks from this table); els5import copies the product's whole catalogue.
+INSERT IGNORE INTO quadalin.device_typen (DeviceTyp, Beschreibung) VALUES ('2D', 'ELS ACM RF NetManager V7/V8');
 
 CREATE TABLE IF NOT EXISTS quadalin.devices (
   DeviceNr            INT NOT NULL PRIMARY KEY,

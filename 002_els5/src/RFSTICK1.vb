@@ -483,11 +483,13 @@ Module RFSTICK1
 
     ''' <summary>
     ''' A radio device: its broadcast (see Handle_DeviceBroadcast2) gives CPU ID and public key;
-    ''' the private key is the one of the device's master card.
+    ''' the private key is the one of the device's master card. An RF NetManager broadcasts as
+    ''' the device it is built on (2D as 26, 6D as 62), as geraetenrF waits for it.
     ''' </summary>
     Public Function Handle_RF_DeviceAuthentication(ByVal DeviceTyp As String, ByVal DeviceTyp2 As String, ByVal DeviceSNr As String,
                                                    ByVal DeviceDesc As String, ByVal IgnoreAuthentication As Boolean) As Boolean
         DOMCOM1.Set_SM_PrivateKey_X(DeviceTyp, DeviceSNr)
+        If DeviceTyp2 = "2D" Or DeviceTyp2 = "6D" Then DeviceTyp2 = If(DeviceTyp2 = "2D", "26", "62")
         If Not Handle_DeviceBroadcast2(DeviceTyp2, DeviceSNr, "", IgnoreAuthentication) Then Return False
         Return Store_DeviceKey(DeviceTyp, DeviceSNr, DOMCOM1.xBroadcastData)
     End Function

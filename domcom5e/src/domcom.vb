@@ -67,6 +67,7 @@ Public Class domcom
     Private RfnmSNr(0) As String
     Private RfnmKey(0) As String
     Private RfnmIndex As Integer
+    Private RfSeq As Integer
 
     ' 001's class, for the code both libraries share.
     Private ReadOnly dalvobex1 As New Global.dalvobex.domcom
@@ -420,17 +421,23 @@ p_err:
         Return link.Input
     End Function
 
-    ''' <summary>The RF stick sends the packet and waits for the answer itself.</summary>
+    ''' <summary>
+    ''' The RF stick sends the packet in a radio frame (10 | PhyCtrl 00 | seq | 20 | packet) and
+    ''' waits for the answer itself (count | 20 | PhyCtrl | seq | 10 | packet). The stick's
+    ''' RF_Output sends only in its test mode (RFStickTest).
+    ''' </summary>
     Private Function SendViaRF(ByVal pkt As String, ByVal timeout As Integer, ByRef reply As String, ByRef retinfo As String) As Integer
+        RF_Object.RFStickTest = True
         RF_Object.RF_WaitTimeout = timeout
         RF_Object.RF_SendWithWOR = Not RF_SendWithoutWOR
-        RF_Object.RF_Output = pkt
+        RfSeq = (RfSeq + 1) And 127
+        RF_Object.RF_Output = Chr(&H10) & Chr(0) & Chr(RfSeq) & Chr(&H20) & pkt
         Dim errNr As String = RF_Object.RF_ResultHexErrNr8
         If errNr <> "" Then
             retinfo = errNr
             Return rcStickError
         End If
-        reply = RF_Object.RF_Input
+        reply = Mid(RF_Object.RF_Input, 6)
         If reply = "" Then Return rcTimeout
         Return 0
     End Function

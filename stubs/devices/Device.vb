@@ -55,6 +55,8 @@ Public Class Device
         For i As Integer = 0 To Eprom.Length - 1
             Eprom(i) = &HFF
         Next
+        ' An RF NetManager (2D) gives its role in the device config that P6* reads (byte 4: 12).
+        If t = &H2D Then Conf(&HAF) = {0, 0, 0, 0, &H12, 0, 0, 0, 0, 0, 0, 0}
     End Sub
 
     ' Frame length from its first 8 bytes (LEN in byte 7), Nothing while the address is not this

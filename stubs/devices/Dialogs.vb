@@ -8,7 +8,8 @@
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
 ' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
 ' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
-' \6* the special card that ]6* reads, and J6* gives
+' \6* the special card that ]6* reads, O6* the device config that P6* reads (12 bytes, byte 4 the
+' role: 12 an RF NetManager, see Device.New), and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
@@ -30,7 +31,7 @@ Public Module Dialogs
     Public Function Answer(ByVal p() As Byte, ByVal devs As List(Of Device)) As Byte()
         If p.Length < 31 Then Return Nothing
         Dim snr As UInteger = CUInt(p(1)) << 24 Or CUInt(p(2)) << 16 Or CUInt(p(3)) << 8 Or p(4)
-        Dim d As Device = devs.FirstOrDefault(Function(x) x.SNr = snr AndAlso (x.Typ = p(0) OrElse (p(0) = &H26 AndAlso (x.Typ = &H2E OrElse x.Typ = &H2F))))
+        Dim d As Device = devs.FirstOrDefault(Function(x) x.SNr = snr AndAlso (x.Typ = p(0) OrElse (p(0) = &H26 AndAlso (x.Typ = &H2D OrElse x.Typ = &H2E OrElse x.Typ = &H2F))))
         If d Is Nothing Then Return Nothing
         Dim s As Side = SideOf(d, p(0))
         SyncLock s
@@ -50,11 +51,11 @@ Public Module Dialogs
                     data = ""
                 Case &H6C
                     data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
-                Case &HE5, &HBC, &HF8, &HE3
+                Case &HE5, &HBC, &HF8, &HE3, &HAF
                     d.Conf(cmd) = Bytes(data)
                     data = ""
-                Case &HE6, &HBD, &HF9, &HE4
-                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, If(cmd = &HF9, 32, If(cmd = &HE4, 200, 0))))
+                Case &HE6, &HBD, &HF9, &HE4, &HB0
+                    data = Kept(d, CByte(cmd - 1), If(cmd = &HE6, 174, If(cmd = &HF9, 32, If(cmd = &HE4, 200, If(cmd = &HB0, 24, 0)))))
                 Case &HB4
                     data = ""
                 Case &HAA
@@ -99,15 +100,16 @@ Public Module Dialogs
 
     ' The alive (61) that a UDP access manager (26, 62) sends to 01.FFFFFFFF while it keeps no PC
     ' key (2E and 2F as 26): plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
-    Public Function Alive(ByVal d As Device) As Byte()
-        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
+    ' On the air (RadioLink.Broadcast) the broadcast data alone, and the RF NetManager (2D) too, as 26.
+    Public Function Alive(ByVal d As Device, Optional ByVal air As Boolean = False) As Byte()
+        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F OrElse (air AndAlso d.Typ = &H2D), CByte(&H26), d.Typ)
         If t <> &H26 AndAlso t <> &H62 Then Return Nothing
         Dim s As Side = SideOf(d, t)
         SyncLock s
             If s.Coupled Then Return Nothing
             Dim l As New domcom5e.domcom
             l.Set_SourceDevice(t, CInt(d.SNr))
-            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(300, "0"c)))
+            Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(If(air, 0, 300), "0"c)))
         End SyncLock
     End Function
 

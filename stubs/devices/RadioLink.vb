@@ -5,7 +5,9 @@
 ' sync word (as 002's STKCOM_4 derives it); the lock's answer (61 | type | SNr | status | LEN |
 ' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
 ' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
-' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard.
+' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard. A
+' DIALOGS packet that domcom5e sends through the stick (count | 10 | PhyCtrl | seq | 20 | packet)
+' is answered by Dialogs.vb after a Phy-ACK, as count | 20 | 00 | seq | 10 | answer.
 ' DIALOGS packets that domcom5e sends over UDP to a device here are answered by Dialogs.vb, a
 ' device's own frame (an online device, as els5 reaches it over UDP) by the device.
 Option Strict On
@@ -26,6 +28,13 @@ Public Module RadioLink
                                      Dim q() As Byte = u.Receive(from)
                                      Dim a() As Byte = Dialogs.Answer(q, devs)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
+                                     If q.Length > 36 AndAlso q(0) = q.Length - 1 AndAlso q(1) = &H10 AndAlso q(4) = &H20 Then a = Dialogs.Answer(q.Skip(5).ToArray(), devs)
+                                     If a IsNot Nothing Then
+                                         Stick = from
+                                         u.Send({2, &H10, 1}, 3, from)
+                                         a = New Byte() {CByte(a.Length + 4), &H20, 0, q(3), &H10}.Concat(a).ToArray()
+                                         u.Send(a, a.Length, from) : Continue Do
+                                     End If
                                      If q.Length > 8 And q.Length < 256 Then a = devs.Select(Function(d) d.Answer(q)).FirstOrDefault(Function(x) x IsNot Nothing)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
                                      a = Answer(q, devs)
