@@ -16,9 +16,10 @@
 ' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
 ' (32 hex digits, default all zero). Butler (0E, 16h), KDS (17h) and PTG (18h) frames are not served.
-' A handheld (04-07) answers at once; what is relayed through it for a device (F, G, H, S: the
+' A handheld (04-09) answers at once; what is relayed through it for a device (F, G, H, S: the
 ' device's type and serial number, then the data) it keeps for that device (Carried); it takes the
-' events of those devices and hands them to els5's event readout (O8°, J, I, C8°).
+' events of those devices and hands them to els5's event readout (B8 and O8° list them, J, I,
+' C8°). Q gives a handheld's firmware version (Version, 3.0 unless a test sets another).
 Option Strict On
 
 Public Class Device
@@ -43,6 +44,7 @@ Public Class Device
     Public ReadOnly Carried As New Dictionary(Of String, Byte())   ' "cmd type-SNr" -> data
     Public ReadOnly Logged As New Dictionary(Of String, List(Of Byte()))   ' a handheld's: "type-SNr" -> events taken there
     Private ReadOnly Handed As New Dictionary(Of String, Integer)           ' and how many of them J gave
+    Public Version As Byte = &H30                                          ' Q: two digits as nibbles
 
     Public Sub New(ByVal t As Byte, ByVal s As UInteger, ByVal key32 As String)
         Typ = t : SNr = s
@@ -180,14 +182,19 @@ Public Class Device
             If d.Length > 0 Then Conf(cmd) = d : Return {}
             Return If(Conf.ContainsKey(cmd), Conf(cmd), {})
         End If
-        If Typ < 8 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
+        If Typ < 10 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
         ' A handheld's event side: O8° (CF) takes the events of the devices it was carried to and
         ' lists those that gave some (type, serial); J gives one's events as the handheld keeps them,
         ' I those not yet given with J, in 64-byte blocks (16-byte header with the write pointer,
         ' record count * 8, low byte first at bytes 2-3, then 173 8-byte records, FF where
         ' unwritten); C8° (C3: 04, then type and serial per device) starts their logs afresh once
         ' els5 has stored them.
-        If Typ < 8 And cmd = &HCF Then
+        ' B8 (C2) lists all of them. A P700/P800 (06, 07) gives I of a type 14 device as a 10-byte
+        ' header (write pointer, record count * 10, at bytes 2-3) and 500 10-byte records (code,
+        ' date and time as PRO records give them, key type, number), 80 bytes a block; a P900 (08, 09)
+        ' gives no header and 8 10-byte records a block (a lock's 8-byte record, two zero bytes, or
+        ' as the P700), to the last one.
+        If Typ < 10 And (cmd = &HCF Or cmd = &HC2) Then
             For Each a As String In Carried.Keys.Select(Function(k) k.Substring(2)).Distinct()
                 Dim b() As Byte = a.Split("-"c).Select(Function(x) Convert.ToByte(x, 16)).ToArray()
                 Dim dev As Device = NetManager.Find(b(0), ReadSNr(b, 1))
@@ -197,18 +204,25 @@ Public Class Device
                     Logged(a).AddRange(dev.Events) : dev.Events.Clear()
                 End SyncLock
             Next
-            Return If(d(0) > 0, {}, Logged.Where(Function(l) l.Value.Count > 0).SelectMany(Function(l) l.Key.Split("-"c).Select(Function(x) Convert.ToByte(x, 16))).ToArray())
+            Return If(d(0) > 0, {}, Logged.Where(Function(l) l.Value.Count > 0 Or cmd = &HC2).SelectMany(Function(l) l.Key.Split("-"c).Select(Function(x) Convert.ToByte(x, 16))).ToArray())
         End If
-        If Typ < 8 And (cmd = Asc("J"c) Or cmd = Asc("I"c)) Then
+        If Typ < 10 And (cmd = Asc("J"c) Or cmd = Asc("I"c)) Then
             Dim a As String = BitConverter.ToString(d, 0, 5)
             If Not Logged.ContainsKey(a) Then status = 2 : Return {}
             If cmd = Asc("J"c) Then Handed(a) = Logged(a).Count
             Dim ev As List(Of Byte()) = Logged(a).Skip(If(cmd = Asc("I"c) And Handed.ContainsKey(a), Handed(a), 0)).ToList()
+            If Typ >= 6 Then
+                Dim r As List(Of Byte()) = ev.Select(Function(e) If(d(0) < &H14, e.Concat({CByte(0), CByte(0)}).ToArray(), ProRecord(e, n).Take(10).ToArray())).ToList()
+                If Typ >= 8 Then Return r.Skip((d(5) + d(6) * 256) * 8).Take(8).SelectMany(Function(x) x).ToArray()
+                r = r.Skip(Math.Max(0, r.Count - 500)).ToList()
+                Return New Byte() {0, 0, CByte((r.Count * 10) And 255), CByte((r.Count * 10) >> 8)}.Concat(Enumerable.Repeat(CByte(0), 6)).Concat(r.SelectMany(Function(x) x)).
+                    Concat(Enumerable.Repeat(CByte(255), (500 - r.Count) * 10)).Skip(d(5) * 80).Take(80).ToArray()
+            End If
             ev = ev.Skip(Math.Max(0, ev.Count - 173)).ToList()
             Return New Byte() {0, 0, CByte((ev.Count * 8) And 255), CByte((ev.Count * 8) >> 8)}.Concat(Enumerable.Repeat(CByte(0), 12)).Concat(ev.SelectMany(Function(x) x)).
                 Concat(Enumerable.Repeat(CByte(255), (173 - ev.Count) * 8)).Skip(d(5) * 64).Take(64).ToArray()
         End If
-        If Typ < 8 And cmd = &HC3 Then
+        If Typ < 10 And cmd = &HC3 Then
             For i As Integer = 1 To d.Length - 5 Step 5
                 Logged.Remove(BitConverter.ToString(d, i, 5)) : Handed.Remove(BitConverter.ToString(d, i, 5))
             Next
@@ -221,15 +235,11 @@ Public Class Device
             ' (year-2000)*2+hour\16, (hour and 15)*16+minute\4, (minute and 3)*64, key type, number, 0 0 0 0.
             Dim ev As Byte()() = Events.Take(10).ToArray()
             Events.RemoveRange(0, ev.Length)
-            Return ev.SelectMany(Function(e)
-                                     Dim h As Integer = (e(1) And 7) * 4 + e(2) \ 64, m As Integer = e(2) And 63, mo As Integer = e(3) \ 16
-                                     Return New Byte() {e(0), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
-                                                        CByte(e(3) And 15), e(4), e(5), e(6), e(7), 0, 0, 0, 0}
-                                 End Function).ToArray()
+            Return ev.SelectMany(Function(e) ProRecord(e, n)).ToArray()
         End If
         Select Case Chr(cmd)
             Case "Q"c, "U"c
-                Return {1, 1, 20, &H30}                      ' firmware day, month, year, version 3.0
+                Return {1, 1, 20, Version}                   ' firmware day, month, year, version
             Case "S"c
                 ' ACM reader (31-3F): the card on the field as block | length | type | number.
                 If Typ < &H31 Or Not IsReader Then status = 2
@@ -293,6 +303,13 @@ Public Class Device
                 status = 2
                 Return {}
         End Select
+    End Function
+
+    ' An event (8-byte record) as a PRO record of the year of n.
+    Private Shared Function ProRecord(ByVal e() As Byte, ByVal n As Date) As Byte()
+        Dim h As Integer = (e(1) And 7) * 4 + e(2) \ 64, m As Integer = e(2) And 63, mo As Integer = e(3) \ 16
+        Return New Byte() {e(0), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
+                           CByte(e(3) And 15), e(4), e(5), e(6), e(7), 0, 0, 0, 0}
     End Function
 
     ' XOR scrambling of the standard frame (b(0) = length, frame from b(1)); its own inverse.
