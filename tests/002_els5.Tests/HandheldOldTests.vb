@@ -36,7 +36,7 @@ Public Class HandheldOldTests
         m.Show()
         els5.DOMCOM1.xxCOM(1) = 19
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        Dim shown As String = ""
+        Dim shown As String = "", picked As Boolean
         Try
             m.mConfig_Device.PerformClick()
             WaitFor(Function() m.tv1.FindNode("tvlv-geraet_HX") IsNot Nothing)
@@ -44,7 +44,8 @@ Public Class HandheldOldTests
                         m.tv1.NodeSelect(m.tv1.FindNode("tvlv-geraet_HX"))
                         m.tv1.DoClick()
                         Dim li = m.lv1.ListItems($"tvlv-geraet_HX_{t}_{nr}")
-                        If li Is Nothing Then Return False
+                        ' View > Refresh, once the lists hold another test's devices
+                        If li Is Nothing OrElse m.lv2.ListItems($"D-{t}-{nr}") Is Nothing Then m.mView_Refresh.PerformClick() : Return False
                         m.lv1.SelectedItems.Clear()
                         li.Selected = True : li.Focused = True
                         m.lv1.DoClick(True)
@@ -57,9 +58,9 @@ Public Class HandheldOldTests
                                             If Not f.Visible Then Continue For
                                             If f.GetType().Name.Contains("MessageBox") Then
                                                 f.DialogResult = BoxAnswer(f)
-                                            ElseIf TypeOf f Is els5.lvselF AndAlso f.Tag Is Nothing Then
+                                            ElseIf TypeOf f Is els5.lvselF AndAlso Not picked Then
                                                 Dim l = CType(f, els5.lvselF)
-                                                f.Tag = "x"
+                                                picked = True
                                                 f.BeginInvoke(Sub()
                                                                   l.cmdSetAll.PerformClick()
                                                                   l.cmdOk.PerformClick()
@@ -87,6 +88,21 @@ Public Class HandheldOldTests
     Public Sub ReadEvents_P400Before28_ListsItsDevicesWithB8()
         Assert.Contains("11.00968101", ReadEvents(96810, "04", "11", &H27))
         Assert.Equal("27", Sql("select DX_S3 from Devices where DeviceNr=96810;"))
+    End Sub
+
+    ' A P700 (06) lists its type 14 devices with B8 and hands their events over with I (a 10-byte
+    ' header, 10-byte records), without asking its version.
+    <Fact>
+    Public Sub ReadEvents_P700_ListsItsType14DevicesWithB8()
+        Assert.Contains("14.00968201", ReadEvents(96820, "06", "14", &H30))
+    End Sub
+
+    ' A P900 (08) lists its devices with O8 in blocks and hands their events over with I in blocks
+    ' of 10-byte records.
+    <Fact>
+    Public Sub ReadEvents_P900_ReadsEventBlocks()
+        Assert.Contains("11.00968301", ReadEvents(96830, "08", "11", &H53))
+        Assert.Equal("53", Sql("select DX_S3 from Devices where DeviceNr=96830;"))
     End Sub
 
 End Class
