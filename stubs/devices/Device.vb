@@ -189,12 +189,14 @@ Public Class Device
         ' record count * 8, low byte first at bytes 2-3, then 173 8-byte records, FF where
         ' unwritten); C8° (C3: 04, then type and serial per device) starts their logs afresh once
         ' els5 has stored them.
-        ' B8 (C2) lists all of them. A P700/P800 (06, 07) gives I of a type 14 device as a 10-byte
+        ' B8 (C2), P8X (D0), A8 (C1) and 7 list all of them, in records of 5, 6, 65 and 75 bytes: type
+        ' and serial, then (6) the key memory size or (65, 75) the description relayed with S (40
+        ' bytes) and the key memory size, which this stand-in does not know (0), zeros after. A P700/P800 (06, 07) gives I of a type 14 device as a 10-byte
         ' header (write pointer, record count * 10, at bytes 2-3) and 500 10-byte records (code,
         ' date and time as PRO records give them, key type, number), 80 bytes a block; a P900 (08, 09)
         ' gives no header and 8 10-byte records a block (a lock's 8-byte record, two zero bytes, or
         ' as the P700), to the last one.
-        If Typ < 10 And (cmd = &HCF Or cmd = &HC2) Then
+        If Typ < 10 And (cmd = &HCF Or cmd = &HC2 Or cmd = &HD0 Or cmd = &HC1 Or cmd = &H37) Then
             For Each a As String In Carried.Keys.Select(Function(k) k.Substring(2)).Distinct()
                 Dim b() As Byte = a.Split("-"c).Select(Function(x) Convert.ToByte(x, 16)).ToArray()
                 Dim dev As Device = NetManager.Find(b(0), ReadSNr(b, 1))
@@ -204,7 +206,10 @@ Public Class Device
                     Logged(a).AddRange(dev.Events) : dev.Events.Clear()
                 End SyncLock
             Next
-            Return If(d(0) > 0, {}, Logged.Where(Function(l) l.Value.Count > 0 Or cmd = &HC2).SelectMany(Function(l) l.Key.Split("-"c).Select(Function(x) Convert.ToByte(x, 16))).ToArray())
+            Dim size As Integer = If(cmd = &HD0, 6, If(cmd = &HC1, 65, If(cmd = &H37, 75, 5)))
+            Return Logged.Where(Function(l) l.Value.Count > 0 Or cmd <> &HCF).Select(Function(l) l.Key.Split("-"c).Select(Function(x) Convert.ToByte(x, 16)).
+                Concat(If(size < 65, {}, If(Carried.ContainsKey("S " & l.Key), Carried("S " & l.Key), {}).Concat(Enumerable.Repeat(CByte(32), 40)).Take(40))).
+                Concat(New Byte(size - 1) {}).Take(size)).Skip(d(0) * (240 \ size)).Take(240 \ size).SelectMany(Function(x) x).ToArray()
         End If
         If Typ < 10 And (cmd = Asc("J"c) Or cmd = Asc("I"c)) Then
             Dim a As String = BitConverter.ToString(d, 0, 5)

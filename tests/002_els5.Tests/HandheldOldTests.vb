@@ -13,7 +13,8 @@ Public Class HandheldOldTests
         Inherits PtyPair
         Public Sub New()
             MyBase.New("/dev/ttyS18", "/tmp/hhold-ttyS18")
-            devices.NetManager.Start({"0", "04:00968100", "11:00968101", "06:00968200", "14:00968201", "08:00968300", "11:00968301", "/tmp/hhold-ttyS18"})
+            devices.NetManager.Start({"0", "04:00968100", "11:00968101", "06:00968200", "14:00968201", "08:00968300", "11:00968301",
+                                      "04:00968400", "11:00968401", "04:00968500", "11:00968501", "08:00968600", "11:00968601", "08:00968700", "11:00968701", "/tmp/hhold-ttyS18"})
         End Sub
     End Class
 
@@ -103,6 +104,77 @@ Public Class HandheldOldTests
     Public Sub ReadEvents_P900_ReadsEventBlocks()
         Assert.Contains("11.00968301", ReadEvents(96830, "08", "11", &H53))
         Assert.Equal("53", Sql("select DX_S3 from Devices where DeviceNr=96830;"))
+    End Sub
+
+    ' Handheld nr (type t, firmware version) keeps lock nr + 1, which the database does not know;
+    ' Edit on the handheld (deviceF), its handheld tab, Get devices (cmdGetDevices), the lock taken
+    ' on (msgbox4F: Yes): what the tab lists, and the lock's type and description in the database.
+    Private Shared Function GetDevices(nr As Integer, t As String, version As Byte) As String
+        LoginAsAdmin("X")
+        Dim hhSNr As String = "00" & CStr(nr) & "0", devSNr As String = "00" & CStr(nr) & "1"
+        Sql($"delete from Devices where DeviceNr between {nr} and {nr + 99} or DeviceSerienNr='{devSNr}'; delete from Device_Zuordnung where HandheldNr={nr};" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
+            $"({nr}, '{t}', '{hhSNr}', 'Handheld {nr}', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+        Dim hh = devices.NetManager.Find(Convert.ToByte(t, 16), Convert.ToUInt32(hhSNr, 16))
+        hh.Version = version
+        hh.Carried("S 11-" & String.Join("-", Enumerable.Range(0, 4).Select(Function(i) devSNr.Substring(2 * i, 2)))) = Text.Encoding.ASCII.GetBytes("DOOR " & CStr(nr + 1))
+        els5.DOMCOM1.xxCOM(1) = 19
+        Dim shown As String = "", opened As Boolean
+        Using tm As New Timer With {.Interval = 300}
+            AddHandler tm.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If Not f.Visible Then Continue For
+                                        If f.GetType().Name.Contains("MessageBox") Then
+                                            f.DialogResult = BoxAnswer(f)
+                                        ElseIf TypeOf f Is els5.msgbox4F Then
+                                            CType(f, els5.msgbox4F).cmdYes.PerformClick()
+                                        ElseIf TypeOf f Is els5.deviceF AndAlso Not opened Then
+                                            Dim d = CType(f, els5.deviceF)
+                                            opened = True
+                                            f.BeginInvoke(Sub()
+                                                              d.TabX.SelectedTab = d._TabX_Hheld
+                                                              d.cmdGetDevices.PerformClick()
+                                                              shown = String.Join("|", d.lstDevice.Items.Cast(Of Object).Select(Function(x) x.ToString()))
+                                                              d.cmdEsc.PerformClick()
+                                                          End Sub)
+                                        End If
+                                    Next
+                                End Sub
+            tm.Start()
+            els5.ELS_5.ELSLINE_ONLINE2 = False
+            els5.ELS_5.SelectedKey = "ge" & t & "_" & nr
+            Try
+                els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+            Finally
+                els5.ELS_5.ELSLINE_ONLINE2 = True
+            End Try
+        End Using
+        shown &= " / " & Sql($"select concat(DeviceTyp, ' ', Beschreibung) from Devices where DeviceSerienNr='{devSNr}'; delete from Devices where DeviceSerienNr='{devSNr}';")
+        Return shown
+    End Function
+
+    ' A P400 before firmware 3.0 lists the devices it keeps with B8 (5-byte records).
+    <Fact>
+    Public Sub GetDevices_P400Before30_ListsWithB8()
+        Assert.Matches("^11\.00968401 \(.+\) / 11 11\.00968401$", GetDevices(96840, "04", &H29))
+    End Sub
+
+    ' From firmware 3.0 on, a P400 lists them with P8X (6-byte records).
+    <Fact>
+    Public Sub GetDevices_P400_ListsWithP8X()
+        Assert.Matches("^11\.00968501 \(.+\) / 11 11\.00968501$", GetDevices(96850, "04", &H30))
+    End Sub
+
+    ' A P900 before firmware 4.4 lists them with A8 (65-byte records with the description).
+    <Fact>
+    Public Sub GetDevices_P900Before44_ListsWithA8()
+        Assert.Matches("^DOOR 96861 \(.+\) / 11 DOOR 96861$", GetDevices(96860, "08", &H43))
+    End Sub
+
+    ' From firmware 4.4 on, a P900 lists them with 7 (75-byte records).
+    <Fact>
+    Public Sub GetDevices_P900_ListsWith7()
+        Assert.Matches("^DOOR 96871 \(.+\) / 11 DOOR 96871$", GetDevices(96870, "08", &H53))
     End Sub
 
 End Class
