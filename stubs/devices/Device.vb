@@ -182,6 +182,11 @@ Public Class Device
             If d.Length > 0 Then Conf(cmd) = d : Return {}
             Return If(Conf.ContainsKey(cmd), Conf(cmd), {})
         End If
+        ' O: a P900 (08, 09) keeps its system data (plant number, object password, mode, ...); P8
+        ' (D0) its holidays, as K.
+        If (Typ = 8 Or Typ = 9) And cmd = Asc("O"c) Then Conf(cmd) = d : Return {}
+        If (Typ = 8 Or Typ = 9) And cmd = &HD0 Then cmd = Asc("K"c)
+        If Typ < 10 And cmd = &HC4 Then cmd = Asc("F"c)          ' D8: the keys for a device, as F
         If Typ < 10 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
         ' A handheld's event side: O8° (CF) takes the events of the devices it was carried to and
         ' lists those that gave some (type, serial); J gives one's events as the handheld keeps them,
