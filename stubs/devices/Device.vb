@@ -189,18 +189,18 @@ Public Class Device
         If Typ < 10 And cmd = &HC4 Then cmd = Asc("F"c)          ' D8: the keys for a device, as F
         If Typ < 10 And "FGHS".Contains(Chr(cmd)) Then Carried(Chr(cmd) & " " & BitConverter.ToString(d, 0, 5)) = d.Skip(5).ToArray() : Return {}
         ' A handheld's event side: O8° (CF) takes the events of the devices it was carried to and
-        ' lists those that gave some (type, serial); J gives one's events as the handheld keeps them,
+        ' lists those that gave some (type, serial); B8 (C2), P8X (D0), A8 (C1) and 7 list all of
+        ' them, in records of 5, 6, 65 and 75 bytes: type and serial, then (6) the key memory size
+        ' or (65, 75) the description relayed with S (40 bytes) and the key memory size, which this
+        ' stand-in does not know (0), zeros after. J gives one's events as the handheld keeps them,
         ' I those not yet given with J, in 64-byte blocks (16-byte header with the write pointer,
         ' record count * 8, low byte first at bytes 2-3, then 173 8-byte records, FF where
-        ' unwritten); C8° (C3: 04, then type and serial per device) starts their logs afresh once
-        ' els5 has stored them.
-        ' B8 (C2), P8X (D0), A8 (C1) and 7 list all of them, in records of 5, 6, 65 and 75 bytes: type
-        ' and serial, then (6) the key memory size or (65, 75) the description relayed with S (40
-        ' bytes) and the key memory size, which this stand-in does not know (0), zeros after. A P700/P800 (06, 07) gives I of a type 14 device as a 10-byte
-        ' header (write pointer, record count * 10, at bytes 2-3) and 500 10-byte records (code,
-        ' date and time as PRO records give them, key type, number), 80 bytes a block; a P900 (08, 09)
-        ' gives no header and 8 10-byte records a block (a lock's 8-byte record, two zero bytes, or
-        ' as the P700), to the last one.
+        ' unwritten). A P700/P800 (06, 07) gives I of a type 14 device as a 10-byte header (record
+        ' count * 10 at bytes 2-3) and 500 10-byte records (code, date and time as PRO records give
+        ' them, key type, number), 80 bytes a block; a P900 (08, 09) gives no header and 8 10-byte
+        ' records a block (a lock's 8-byte record and two zero bytes, or as the P700), to the last
+        ' one. C8° (C3: 04, then type and serial per device) starts their logs afresh once els5 has
+        ' stored them.
         If Typ < 10 And (cmd = &HCF Or cmd = &HC2 Or cmd = &HD0 Or cmd = &HC1 Or cmd = &H37) Then
             For Each a As String In Carried.Keys.Select(Function(k) k.Substring(2)).Distinct()
                 Dim b() As Byte = a.Split("-"c).Select(Function(x) Convert.ToByte(x, 16)).ToArray()

@@ -140,65 +140,41 @@ Public Class HandheldOldTests
 
     ' Handheld nr (type t, firmware version) keeps lock nr + 1, which the database does not know;
     ' Edit on the handheld (deviceF), its handheld tab, Get devices (cmdGetDevices), the lock taken
-    ' on (msgbox4F: Yes): what the tab lists, and the lock's type and description in the database.
+    ' on (msgbox4F: Yes): the lock as the question names it, and its type and description in the
+    ' database.
     Private Shared Function GetDevices(nr As Integer, t As String, version As Byte) As String
         Dim hh = Handheld(nr, t, "11", version, False)
         hh.Carried("S " & Key(nr, "11")) = Text.Encoding.ASCII.GetBytes("DOOR " & CStr(nr + 1))
-        Dim shown As String = "", opened As Boolean
-        Using tm As New Timer With {.Interval = 300}
-            AddHandler tm.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If Not f.Visible Then Continue For
-                                        If f.GetType().Name.Contains("MessageBox") Then
-                                            f.DialogResult = BoxAnswer(f)
-                                        ElseIf TypeOf f Is els5.msgbox4F Then
-                                            CType(f, els5.msgbox4F).cmdYes.PerformClick()
-                                        ElseIf TypeOf f Is els5.deviceF AndAlso Not opened Then
-                                            Dim d = CType(f, els5.deviceF)
-                                            opened = True
-                                            f.BeginInvoke(Sub()
-                                                              d.TabX.SelectedTab = d._TabX_Hheld
-                                                              d.cmdGetDevices.PerformClick()
-                                                              shown = String.Join("|", d.lstDevice.Items.Cast(Of Object).Select(Function(x) x.ToString()))
-                                                              d.cmdEsc.PerformClick()
-                                                          End Sub)
-                                        End If
-                                    Next
-                                End Sub
-            tm.Start()
-            els5.ELS_5.ELSLINE_ONLINE2 = False
-            els5.ELS_5.SelectedKey = "ge" & t & "_" & nr
-            Try
-                els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
-            Finally
-                els5.ELS_5.ELSLINE_ONLINE2 = True
-            End Try
-        End Using
-        Return shown & " / " & Sql($"select concat(DeviceTyp, ' ', Beschreibung) from Devices where DeviceSerienNr='00{nr}1'; delete from Devices where DeviceSerienNr='00{nr}1';")
+        Dim asked As String = ""
+        ReaderConfigTests.Run(nr, t, Function(d) d.cmdGetDevices, "msgbox4F", Sub(f)
+                                                                                  asked = els5.ELS5_FCT.MsgInfo.txt
+                                                                                  CType(f, els5.msgbox4F).cmdYes.PerformClick()
+                                                                              End Sub)
+        Return asked & " / " & Sql($"select concat(DeviceTyp, ' ', Beschreibung) from Devices where DeviceSerienNr='00{nr}1'; delete from Devices where DeviceSerienNr='00{nr}1';")
     End Function
 
     ' A P400 before firmware 3.0 lists the devices it keeps with B8 (5-byte records).
     <Fact>
     Public Sub GetDevices_P400Before30_ListsWithB8()
-        Assert.Matches("^11\.00968401 \(.+\) / 11 11\.00968401$", GetDevices(96840, "04", &H29))
+        Assert.Matches("(?s)11\.00968401\s.* / 11 11\.00968401$", GetDevices(96840, "04", &H29))
     End Sub
 
     ' From firmware 3.0 on, a P400 lists them with P8X (6-byte records).
     <Fact>
     Public Sub GetDevices_P400_ListsWithP8X()
-        Assert.Matches("^11\.00968501 \(.+\) / 11 11\.00968501$", GetDevices(96850, "04", &H30))
+        Assert.Matches("(?s)11\.00968501\s.* / 11 11\.00968501$", GetDevices(96850, "04", &H30))
     End Sub
 
     ' A P900 before firmware 4.4 lists them with A8 (65-byte records with the description).
     <Fact>
     Public Sub GetDevices_P900Before44_ListsWithA8()
-        Assert.Matches("^DOOR 96861 \(.+\) / 11 DOOR 96861$", GetDevices(96860, "08", &H43))
+        Assert.Matches("(?s)11\.00968601 <DOOR 96861>.* / 11 DOOR 96861$", GetDevices(96860, "08", &H43))
     End Sub
 
     ' From firmware 4.4 on, a P900 lists them with 7 (75-byte records).
     <Fact>
     Public Sub GetDevices_P900_ListsWith7()
-        Assert.Matches("^DOOR 96871 \(.+\) / 11 DOOR 96871$", GetDevices(96870, "08", &H53))
+        Assert.Matches("(?s)11\.00968701 <DOOR 96871>.* / 11 DOOR 96871$", GetDevices(96870, "08", &H53))
     End Sub
 
     ' A P700 (06), whose version is not asked: Write data relays the person's key to the handheld
