@@ -5,7 +5,7 @@ Imports Xunit
 ' (04) of older firmware, the P700 (06) and the P900 (08), from els5's main window behind the
 ' licence, against the device stand-in on COM19 (/dev/ttyS18). Handheld nr (e.g. 96810), its
 ' serial 00<nr>0, device nr + 1 (serial 00<nr>1), person nr + 5 (key 00<nr>5): numbers
-' 96810-96899 are this file's own.
+' 96800-96899 are this file's own.
 <Collection("els5")>
 Public Class HandheldOldTests
     Implements IClassFixture(Of SerialLine)
@@ -17,7 +17,7 @@ Public Class HandheldOldTests
             MyBase.New("/dev/ttyS18", "/tmp/hhold-ttyS18")
             devices.NetManager.Start({"0", "04:00968100", "11:00968101", "06:00968200", "14:00968201", "08:00968300", "11:00968301",
                                       "04:00968400", "11:00968401", "04:00968500", "11:00968501", "08:00968600", "11:00968601", "08:00968700", "11:00968701",
-                                      "06:00968800", "14:00968801", "08:00968900", "11:00968901", "/tmp/hhold-ttyS18"})
+                                      "06:00968800", "14:00968801", "08:00968900", "11:00968901", "04:00968000", "11:00968001", "/tmp/hhold-ttyS18"})
         End Sub
     End Class
 
@@ -63,7 +63,7 @@ Public Class HandheldOldTests
                         ' View > Refresh, once the lists hold another test's devices
                         If li Is Nothing OrElse m.lv2.ListItems($"D-{t}-{nr}") Is Nothing Then m.mView_Refresh.PerformClick() : Return False
                         m.lv1.SelectedItems.Clear() : m.lv2.SelectedItems.Clear()
-                        m.lv2.ListItems($"D-{t}-{nr}").Focused = True       ' the first window's detail list focuses its first item
+                        m.lv2.ListItems($"D-{t}-{nr}").Focused = True
                         li.Selected = True : li.Focused = True
                         m.lv1.DoClick(True)
                         Return item(m).Available AndAlso m.lv2.SelectedItem?.Name = $"D-{t}-{nr}"
@@ -175,6 +175,14 @@ Public Class HandheldOldTests
     <Fact>
     Public Sub GetDevices_P900_ListsWith7()
         Assert.Matches("(?s)11\.00968701 <DOOR 96871>.* / 11 DOOR 96871$", GetDevices(96870, "08", &H53))
+    End Sub
+
+    ' A P400 before firmware 2.8 takes all devices assigned to it, without the choice of them.
+    <Fact>
+    Public Sub WriteData_P400Before28_TakesAllItsDevices()
+        Dim hh = Handheld(96800, "04", "11", &H27, True)
+        Assert.Equal("Door 96801|96801||x", Run(96800, "04", Function(m) m.mEdit_WriteData))
+        Assert.Equal({0, 0, &H96, &H80, &H5, 1}, hh.Carried("F " & Key(96800, "11")).Take(6).Select(Function(b) CInt(b)))
     End Sub
 
     ' A P700 (06), whose version is not asked: Write data relays the person's key to the handheld
