@@ -420,17 +420,23 @@ p_err:
         Return link.Input
     End Function
 
-    ''' <summary>The RF stick sends the packet and waits for the answer itself.</summary>
+    ''' <summary>
+    ''' The RF stick sends the packet and waits for the answer itself (STKCom2Dll sends RF_Output
+    ''' in its RFStickTest mode only, which this caller sets). Over the air the packet follows the
+    ''' radio header that the device's broadcast frame has (address 10, PhyCtrl, sequence, 0, sync
+    ''' word, 0); the answer comes with the stick's count byte and such a header.
+    ''' </summary>
     Private Function SendViaRF(ByVal pkt As String, ByVal timeout As Integer, ByRef reply As String, ByRef retinfo As String) As Integer
+        RF_Object.RFStickTest = True
         RF_Object.RF_WaitTimeout = timeout
         RF_Object.RF_SendWithWOR = Not RF_SendWithoutWOR
-        RF_Object.RF_Output = pkt
+        RF_Object.RF_Output = Chr(&H10) & New String(Chr(0), 6) & pkt
         Dim errNr As String = RF_Object.RF_ResultHexErrNr8
         If errNr <> "" Then
             retinfo = errNr
             Return rcStickError
         End If
-        reply = RF_Object.RF_Input
+        reply = Mid(RF_Object.RF_Input, 9)
         If reply = "" Then Return rcTimeout
         Return 0
     End Function

@@ -6,7 +6,7 @@
 '   hands its answer on the data request "Z"; a reader (ACM 31-3F, OEM 08, 09, 15h) and "R"
 '   answer at once;
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
-'   for N, O, R, CA, DA, with AES128.ProKey): answered at once.
+'   for N, O, R, CA, DA, R6, U6, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
 ' them all; X, the closing command of a write, is taken), the clock set with D is read with E,
 ' holidays (K) and time zones (L) are kept, R gives door state and whether events wait, W/V read out
@@ -126,7 +126,7 @@ Public Class Device
     Private Function AnswerPro(ByVal f() As Byte) As Byte()
         Dim L As Integer = f.Length
         Dim cmd As Byte = f(6)
-        Dim k As String = If(cmd = Asc("N"c) Or cmd = Asc("O"c) Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HDA, AES.ProKey(False), ProKey)
+        Dim k As String = If(cmd = Asc("N"c) Or cmd = Asc("O"c) Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HDA Or cmd = &HB2 Or cmd = &HB5, AES.ProKey(False), ProKey)
         Dim body() As Byte = f.Skip(8).Take(L - 9).ToArray()
         AES.Decrypt4(body, k, 10)
         If f(L - 1) <> 13 OrElse NetManager.Crc(body, 0, body.Length) <> 0 Then
@@ -215,6 +215,9 @@ Public Class Device
             Return {}
         End If
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
+        ' PRO: R6 (B2) and U6 (B5) give the production data (hardware, date, serial, variant, lengths).
+        If IsPro And cmd = &HB2 Then Return Text.Encoding.ASCII.GetBytes("0102261234704500001050030000")
+        If IsPro And cmd = &HB5 Then Return Text.Encoding.ASCII.GetBytes("0102261234704500010500301234567800")
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then
             ' Up to 10 events as 14-byte PRO records: code, day*8+month\2, (month and 1)*128+

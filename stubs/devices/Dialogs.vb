@@ -8,7 +8,8 @@
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
 ' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
 ' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
-' \6* the special card that ]6* reads, and J6* gives
+' \6* the special card that ]6* reads, Q* gives the production data (hardware, date, serial,
+' variant, lengths), and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
@@ -62,6 +63,8 @@ Public Module Dialogs
                     data = Kept(d, cmd, 206)
                 Case &H62
                     data = BroadcastData(s, p(0), snr)
+                Case &H51
+                    data = BitConverter.ToString(Text.Encoding.ASCII.GetBytes("0102261235804600001050030000")).Replace("-", "")
                 Case Else
                     Dim b(data.Length \ 2 - 1) As Byte
                     For i As Integer = 0 To b.Length - 1

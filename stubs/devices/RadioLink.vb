@@ -4,8 +4,10 @@
 ' sync word hi lo | cmd | LEN | AES blocks) goes to the PRO lock whose serial number ends in the
 ' sync word (as 002's STKCOM_4 derives it); the lock's answer (61 | type | SNr | status | LEN |
 ' AES blocks | 0D) comes back after a Phy-ACK (02 | 10 | 01) as count | 20 | 00 | seq | 10 | 06 |
-' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks. Other packets are not answered.
-' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) to the stick last heard.
+' L | 01 | 11 | 00 | sync word | status | LEN | AES blocks; a V2/5e device's command (Answer5e) after
+' one too. Other packets are not answered.
+' Broadcast sends a V2/5e device's broadcast (its DIALOGS packet) or a PRO lock's (ProBroadcast)
+' to the stick last heard.
 ' DIALOGS packets that domcom5e sends over UDP to a device here are answered by Dialogs.vb, a
 ' device's own frame (an online device, as els5 reaches it over UDP) by the device.
 Option Strict On
@@ -28,7 +30,7 @@ Public Module RadioLink
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
                                      If q.Length > 8 And q.Length < 256 Then a = devs.Select(Function(d) d.Answer(q)).FirstOrDefault(Function(x) x IsNot Nothing)
                                      If a IsNot Nothing Then u.Send(a, a.Length, from) : Continue Do
-                                     a = Answer(q, devs)
+                                     a = If(Answer(q, devs), Answer5e(q, devs))
                                      Stick = from
                                      If a IsNot Nothing Then
                                          u.Send({2, &H10, 1}, 3, from)
@@ -61,6 +63,29 @@ Public Module RadioLink
         Dim f() As Byte = New Byte() {CByte(pkt.Length + 7), &H80, 0, 0, 0, CByte(sync And 255), CByte(sync >> 8), 0}.Concat(pkt).ToArray()
         Air.Send(f, f.Length, Stick)
     End Sub
+
+    ' A V2/5e device's command over the air: count | 10 | PhyCtrl | seq | 0 | sync word | 0 | its
+    ' DIALOGS packet, answered (Dialogs.vb) as count | 20 | 0 | seq | 0 | sync word | 0 | answer.
+    Private Function Answer5e(ByVal p() As Byte, ByVal devs As List(Of Device)) As Byte()
+        If p.Length < 39 OrElse p(0) <> p.Length - 1 OrElse p(1) <> &H10 OrElse p(4) <> 0 Then Return Nothing
+        Dim a() As Byte = Dialogs.Answer(p.Skip(8).ToArray(), devs)
+        If a Is Nothing Then Return Nothing
+        Return New Byte() {CByte(a.Length + 7), &H20, 0, p(3), 0, p(5), p(6), 0}.Concat(a).ToArray()
+    End Function
+
+    ' A PRO lock's broadcast (DIALOGS packet 3 in its plain form: to 01FFFFFFFF from the lock, type 0,
+    ' timeout 0, LEN 63, cmd 61, 0, its type and SNr, CPU id and public key (zeros), routing 0,
+    ' counters 0, crypto, signature and nonce 0, then 2 zero bytes and the CRC-16, low byte first).
+    Public Function ProBroadcast(ByVal typ As Byte, ByVal snr As UInteger) As Byte()
+        Dim p(79) As Byte
+        Dim a() As Byte = {typ, CByte(snr >> 24), CByte((snr >> 16) And 255UI), CByte((snr >> 8) And 255UI), CByte(snr And 255UI)}
+        p(0) = 1 : p(1) = 255 : p(2) = 255 : p(3) = 255 : p(4) = 255
+        a.CopyTo(p, 5) : a.CopyTo(p, 15)
+        p(12) = 63 : p(13) = &H61
+        Dim c As Integer = NetManager.Crc(p, 0, 78)
+        p(78) = CByte(c And 255) : p(79) = CByte(c >> 8)
+        Return p
+    End Function
 
     Private Function SyncWord(ByVal snr As UInteger) As Integer
         Select Case snr And &HFFFFUI

@@ -537,10 +537,11 @@ static int unpack(uint8_t *out, int size, const uint8_t *pkt, int plen, int nonc
     int len = pkt[12], area = nonce == 24 ? (len + 15) / 16 * 16 : len;
     /* packet 4 as the IP devices send it to 030: the data unpadded, then for an encrypted one
        (routing info byte 43) the nonce and 14 zero bytes, else 2 zero bytes: an event of 30
-       bytes makes 83 or 47 */
+       bytes makes 83 or 47; packet 3 as a PRO lock broadcasts it over the air (002's STKCOM_4:
+       80 bytes for its 63) has that plain form too */
     int enc = route && route[43];
     if (13 + area + nonce + 2 != plen) {
-        if (nonce != 24 || 13 + len + (enc ? 40 : 4) != plen) return -1;
+        if (13 + len + (enc ? 40 : 4) != plen) return -1;
         area = len, nonce = enc ? 24 : 0;
     }
     if (len > size) return -2;

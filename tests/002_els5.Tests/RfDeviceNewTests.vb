@@ -1,0 +1,95 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' Config > devices, Edit > New of a radio device with the device number query over the RF stick
+' (geraetenrF, behind the licence: what a licensed admin login sets): the device's broadcast
+' reaches the stick stand-in, its type and serial number fill the dialog, its production data come
+' over the air; the new device shows in the list and the database (serials 0097xxxx are this
+' file's own; New takes the next free device number).
+<Collection("els5")>
+Public Class RfDeviceNewTests
+
+    Private Shared Port As Integer
+
+    Private Shared Function Main() As els5.els5F
+        If Port = 0 Then
+            LoginAsAdmin("Z")
+            els5.ELS_5.XXX_PRO_DEVICES = True
+            Sql("insert ignore into Device_Typen (DeviceTyp, Beschreibung) values ('47', 'PRO lock'), ('58', 'Cylinder');")
+            Port = devices.NetManager.Start({"0", "47:00970047", "58:00970058"})
+            Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
+            els5.My.MyProject.Forms.els5F.Show()
+            Application.DoEvents()
+        End If
+        Return els5.My.MyProject.Forms.els5F
+    End Function
+
+    Private Shared Function Stored(typ As String, snr As String) As String
+        Return Sql("select Beschreibung from Devices where DeviceTyp='" & typ & "' and DeviceSerienNr='" & snr & "';")
+    End Function
+
+    ' Edit > New of type typ: selectF picks it; while the wait dialog (wait) listens, the stick
+    ' sends (send, so that the stand-in knows where it is) and the device broadcasts packet once;
+    ' geraetenrF's OK once the production data are read, deviceF's OK with a name.
+    Private Shared Sub NewByBroadcast(typ As String, snr As String, wait As String, send As Action, packet As Byte())
+        Dim m = Main()
+        Sql("delete from Devices where DeviceSerienNr='" & snr & "';")
+        m.mConfig_Device.PerformClick()
+        Application.DoEvents()
+        Dim heard As New HashSet(Of Form), info = "", shown = ""
+        DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
+            {"selectF", Sub(f)
+                            Dim s = CType(f, els5.selectF)
+                            For Each it As ListViewItem In s.lvSelect.Items
+                                it.Selected = it.Name = "gtyp-" & typ
+                            Next
+                            s.cmdOK.PerformClick()
+                        End Sub},
+            {wait, Sub(f)
+                       If Not heard.Add(f) Then Return
+                       send()
+                       Threading.Thread.Sleep(200)
+                       devices.RadioLink.Broadcast(packet, &HFFFF)
+                   End Sub},
+            {"geraetenrF", Sub(f)
+                               Dim g = CType(f, els5.geraetenrF)
+                               If els5.DEVICE1.DOMProddata._14_AIK = "" Then Return
+                               shown = g.txtDeviceSNr.Text : info = g.lblInfo.Text
+                               g.cmdOK.PerformClick()
+                           End Sub},
+            {"deviceF", Sub(f)
+                            Dim d = CType(f, els5.deviceF)
+                            d.txtEdit(1).Text = "Door " & snr
+                            d.cmdOk.PerformClick()
+                        End Sub}},
+            Sub()
+                m.mEdit_EditMode_New.PerformClick()
+                WaitFor(Function() Stored(typ, snr) <> "")
+            End Sub)
+        Assert.Equal(snr, shown)
+        Assert.Contains("26123", info)
+        Assert.Equal("Door " & snr, Stored(typ, snr))
+        Assert.Contains(m.lv2.Items.Cast(Of ListViewItem), Function(i) i.Text = "Door " & snr)
+    End Sub
+
+    ' A PRO lock (47): STKCOM_4's query over the DalraDex stick (waitbroadcast4F); the production
+    ' data (U6, R6) with the PRO service key.
+    <Fact>
+    Public Sub NewProLock_TakesTheSerialFromItsBroadcast()
+        NewByBroadcast("47", "00970047", "waitbroadcast4F", Sub()
+                                                              Dim res As UInteger
+                                                              els5.STKCOM_4.dalradex.SendRawPacket({&H10, 4}, 2, res, False)
+                                                          End Sub, devices.RadioLink.ProBroadcast(&H47, &H970047UI))
+    End Sub
+
+    ' A cylinder (58): RFSTICK1's query over the STKCom2 stick (waitbroadcast2F); the production
+    ' data (Q*) through domcom5e over the air.
+    <Fact>
+    Public Sub NewCylinder_TakesTheSerialFromItsBroadcast()
+        NewByBroadcast("58", "00970058", "waitbroadcast2F", Sub()
+                                                              Dim res As UInteger
+                                                              els5.RFSTICK1.stkcom2.SendRawPacket({&H10, 4}, 2, res, False)
+                                                          End Sub, RfStickTests.DevicePacket("58", "00970058"))
+    End Sub
+
+End Class
