@@ -783,6 +783,7 @@ If LoadTextFile(lgz, LGCODE, MAX_SZ) = False Then Exit Function
 If FileExists(ELS5_Inifile, True, F) = False Then Exit Function
 ' Pass control (re-registration of a line's readers) as the alarm monitor reads it from els5.ini; default off.
 PassControlOk = (SearchIniString(ELS5_Inifile, "Settings", "EnablePassControl", "@") = "1")
+Read_ComPorts()
 TBL_LESER = "Devices" : TBL_STAMMSATZ = "Stamms" : TBL_ZUTRITTSRECHT = "Zutrittsrechte"
 TBL_GRUPPENZUORDNUNG = "Gruppenzuordnung" : TBL_GRUPPE = "Gruppen" : TBL_ZEITZONE = "Zeitzonen"
 TBL_FEIERTAG = "Feiertage" : TBL_FERIEN = "Ferien" : TBL_FTAGKALENDER = "FTagKalender" : TBL_SOMMERZEIT = "Sommerzeit"
@@ -796,6 +797,16 @@ Try : ExcelAvailable = CreateObject("Excel.Application") IsNot Nothing : Catch :
 If Not Create_DomCom() Then Exit Function
 MainInit = Start_els5db()
 End Function
+' The COM ports (handheld, devices, ISDN modem) and IR adapters that DomCom > Set port (comportF)
+' keeps in els5.ini; 0 where none is kept.
+Public Sub Read_ComPorts()
+Dim i As Int32
+For i = 1 To 3
+    xxCOM(i) = valI(SearchIniString(ELS5_Inifile, "Settings", Choose(i, "Handheld_ComPort", "DeviceXX_ComPort", "Mod_ISDN_ComPort"), "0"), False)
+Next i
+IRDongle1 = valI(SearchIniString(ELS5_Inifile, "Settings", "Handheld_IRDongle", "0"), False)
+IRDongle2 = valI(SearchIniString(ELS5_Inifile, "Settings", "DeviceXX_IRDongle", "0"), False)
+End Sub
 Public Function MinI(ByVal a As Int32, ByVal b As Int32) As Int32
 If a < b Then MinI = a Else MinI = b
 End Function

@@ -478,9 +478,11 @@ L1:
         If txtAPReset.Text <> "" Then txtAPReset.Text = TimeStrToValidMinutes15(txtAPReset.Text)
     End Sub
 
-    ' A field is entered with its text selected.
+    ' A field is entered with its text selected; the hint " -> COM port ..." (txtEdit(14)) opens
+    ' the port selection.
     Private Sub txtEdit_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEdit.Enter
         Dim Index As Short = txtEdit.GetIndex(CType(sender, System.Windows.Forms.TextBox))
+        If Index = 14 Then DisplayComPorts() : Exit Sub
         txtEdit(Index).SelectAll()
     End Sub
 

@@ -92,4 +92,44 @@ Public Class RfDeviceNewTests
                                                           End Sub, RfStickTests.DevicePacket("58", "00970058"))
     End Sub
 
+    ' DomCom > Set port (comportF): the handheld port chosen (COM5, /dev/ttyS4, a pty here) is kept
+    ' in els5.ini, which the next start reads (Read_ComPorts, as MainInit runs it); the device
+    ' record's port hint (deviceF's txtEdit(14), an inactive lock 97001) opens it on that port.
+    <Fact>
+    Public Sub SetPort_IsKeptForTheNextStart()
+        Dim m = Main()
+        Dim ini = els5.ELS_5.ELS5_Inifile, kept = els5.ELS_5.SearchIniString(ini, "Settings", "Handheld_ComPort", "")
+        Sql("delete from Devices where DeviceNr=97001;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values (97001, '11', '00970001', 'Door 97001', 0, 0, 100, repeat('1', 16), repeat('1', 256));")
+        Dim offered = False, checkedAgain = -1
+        Using New PtyPair("/dev/ttyS4", "/tmp/rfnew-ttyS4")
+            els5.DOMCOM1.xxCOM(1) = 0
+            DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
+                {"comportF", Sub(f)
+                                 Dim c = CType(f, els5.comportF)
+                                 offered = c.optCom1(4).Enabled
+                                 c.optCom1(4).Checked = True
+                                 c.cmdOk.PerformClick()
+                             End Sub}}, AddressOf m.mDomCom_SetPort.PerformClick)
+            Assert.True(offered)
+            Assert.Equal("5", els5.ELS_5.SearchIniString(ini, "Settings", "Handheld_ComPort", ""))
+            els5.DOMCOM1.xxCOM(1) = 0
+            els5.ELS5_FCT.Read_ComPorts()
+            Assert.Equal(5, els5.DOMCOM1.xxCOM(1))
+            els5.ELS_5.SelectedKey = "ge11_97001"
+            DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
+                {"deviceF", Sub(f)
+                                Dim d = CType(f, els5.deviceF)
+                                If checkedAgain = -1 Then checkedAgain = -2 : d.txtEdit(14).Focus() Else d.cmdEsc.PerformClick()
+                            End Sub},
+                {"comportF", Sub(f)
+                                 Dim c = CType(f, els5.comportF)
+                                 checkedAgain = Enumerable.Range(0, 8).FirstOrDefault(Function(i) c.optCom1(i).Checked)
+                                 c.cmdEsc.PerformClick()
+                             End Sub}}, Sub() els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1))
+        End Using
+        els5.ELS_5.WriteIniString(ini, "Settings", "Handheld_ComPort", kept)
+        Assert.Equal(4, checkedAgain)
+    End Sub
+
 End Class
