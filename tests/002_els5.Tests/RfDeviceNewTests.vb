@@ -132,4 +132,50 @@ Public Class RfDeviceNewTests
         Assert.Equal(4, checkedAgain)
     End Sub
 
+    ' Device > Properties > IP configuration (conf_ipF) of a lock behind a NetManager (97002) that
+    ' the search does not find (BroadcastIP points where none answers): the module data are entered
+    ' by hand (netmdataF); a serial too short for the 14 characters is refused and the run ends,
+    ' the whole one is taken, and the login goes to the module at the device's address.
+    <Fact>
+    Public Sub IpConfig_TakesTheModuleDataEnteredByHand()
+        Main()
+        Dim ini = els5.ELS_5.ELS5_Inifile, bip = els5.ELS_5.SearchIniString(ini, "Settings", "BroadcastIP", "")
+        els5.ELS_5.WriteIniString(ini, "Settings", "BroadcastIP", "127.0.0.9")
+        Sql("delete from Devices where DeviceNr=97002;" &
+            "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, DX_S0, DX_I1, DX_I2, SP_EreigLogs, SP_Ereignis) values " &
+            "(97002, '11', '00970002', '127.0.0.9', 19000, 'Door 97002', 0, 0, 100, 2, -256, 0, repeat('1', 16), repeat('1', 256));")
+        Dim serials As New Queue(Of String)({"1234", "00970099"}), entered As New List(Of String), infos As New List(Of String)
+        DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
+              {"deviceF", Sub(f)
+                              Dim d = CType(f, els5.deviceF)
+                              d.TabX.SelectedTab = d._TabX_IP
+                              d.cmdConfigIPDevice.PerformClick()
+                              d.cmdEsc.PerformClick()
+                          End Sub},
+              {"conf_ipF", Sub(f)
+                               Dim c = CType(f, els5.conf_ipF)
+                               For i = 1 To 2
+                                   c.lstInfo.Items.Clear()
+                                   c.cmdConfig.PerformClick()
+                                   infos.Add(String.Join(vbLf, c.lstInfo.Items.Cast(Of Object)))
+                               Next
+                               c.cmdEsc.PerformClick()
+                           End Sub},
+              {"netmdataF", Sub(f)
+                                Dim n = CType(f, els5.netmdataF)
+                                If serials.Count = 0 Then n.cmdEsc.PerformClick() : Return
+                                n.txtNetMSNr.Text = serials.Dequeue()
+                                n.cmdOk.PerformClick()
+                                entered.Add(CStr(n.Tag))
+                            End Sub}},
+              Sub()
+                  els5.ELS_5.SelectedKey = "ge11_97002"
+                  els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+              End Sub)
+        els5.ELS_5.WriteIniString(ini, "Settings", "BroadcastIP", bip)
+        Assert.Equal({"C012340106", "C0009700990106"}, entered.Take(2))
+        Assert.DoesNotContain("(TCP: Login)", infos(0))
+        Assert.Contains("127.0.0.9:19000 - (TCP: Login)", infos(1))
+    End Sub
+
 End Class
