@@ -80,6 +80,10 @@ Public Class RfDeviceNewTests
                                                               Dim res As UInteger
                                                               els5.STKCOM_4.dalradex.SendRawPacket({&H10, 4}, 2, res, False)
                                                           End Sub, devices.RadioLink.ProBroadcast(&H47, &H970047UI))
+        ' As after a start: R6/U6 left the service key in dalvobex's key buffer, which els5's TCP
+        ' path to a PRO lock without a key of its own does not reload, and the stick the new lock's sync word.
+        els5.DOMCOM1.dalvobex.PRO_SetAESKeyBuf32(New String("0"c, 32))
+        els5.STKCOM_4.DestSyncWord = &HD391
     End Sub
 
     ' A cylinder (58): RFSTICK1's query over the STKCom2 stick (waitbroadcast2F); the production
