@@ -216,8 +216,8 @@ Public Class Device
         End If
         If IsPro And cmd = &HD2 Then Return If(Conf.ContainsKey(&HD1), Conf(&HD1), Enumerable.Repeat(CByte(255), 12).ToArray())
         ' PRO: R6 (B2) and U6 (B5) give the production data (hardware, date, serial, variant, lengths).
-        If IsPro And cmd = &HB2 Then Return Text.Encoding.ASCII.GetBytes("0102261234704500001050030000")
-        If IsPro And cmd = &HB5 Then Return Text.Encoding.ASCII.GetBytes("0102261234704500010500301234567800")
+        If IsPro And cmd = &HB2 Then Return Text.Encoding.ASCII.GetBytes("010226123" & Typ.ToString("X2") & "04500001050030000")
+        If IsPro And cmd = &HB5 Then Return Text.Encoding.ASCII.GetBytes("010226123" & Typ.ToString("X2") & "04500010500301234567800")
         If IsPro And cmd = &HC5 Then Return {CByte(Events.Count And 255), CByte(Events.Count >> 8)}
         If IsPro And cmd = Asc("I"c) Then
             ' Up to 10 events as 14-byte PRO records: code, day*8+month\2, (month and 1)*128+

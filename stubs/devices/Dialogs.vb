@@ -64,7 +64,7 @@ Public Module Dialogs
                 Case &H62
                     data = BroadcastData(s, p(0), snr)
                 Case &H51
-                    data = BitConverter.ToString(Text.Encoding.ASCII.GetBytes("0102261235804600001050030000")).Replace("-", "")
+                    data = BitConverter.ToString(Text.Encoding.ASCII.GetBytes("010226123" & d.Typ.ToString("X2") & "04600001050030000")).Replace("-", "")
                 Case Else
                     Dim b(data.Length \ 2 - 1) As Byte
                     For i As Integer = 0 To b.Length - 1
