@@ -9,7 +9,8 @@
 ' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
 ' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
 ' \6* the special card that ]6* reads, O6* the device config that P6* reads (12 bytes, byte 4 the
-' role: 12 an RF NetManager, see Device.New), and J6* gives
+' role: 12 an RF NetManager, see Device.New), Q* gives the production data (hardware, date, serial,
+' variant, lengths), and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
@@ -63,6 +64,8 @@ Public Module Dialogs
                     data = Kept(d, cmd, 206)
                 Case &H62
                     data = BroadcastData(s, p(0), snr)
+                Case &H51
+                    data = BitConverter.ToString(Text.Encoding.ASCII.GetBytes("010226123" & d.Typ.ToString("X2") & "04600001050030000")).Replace("-", "")
                 Case Else
                     Dim b(data.Length \ 2 - 1) As Byte
                     For i As Integer = 0 To b.Length - 1
