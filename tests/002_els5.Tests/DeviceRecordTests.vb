@@ -17,6 +17,7 @@ Public Class DeviceRecordTests
             Started = True
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
             LoginAsAdmin("R")
+            Sql("insert ignore into Device_Typen (DeviceTyp, Beschreibung) values ('11', 'Reader');")
             els5.My.MyProject.Forms.els5F.Show()
             Application.DoEvents()
         End If
