@@ -30,10 +30,11 @@ Public Module Dialogs
     Public Function Answer(ByVal p() As Byte, ByVal devs As List(Of Device)) As Byte()
         If p.Length < 31 Then Return Nothing
         Dim snr As UInteger = CUInt(p(1)) << 24 Or CUInt(p(2)) << 16 Or CUInt(p(3)) << 8 Or p(4)
-        Dim d As Device = devs.FirstOrDefault(Function(x) x.SNr = snr AndAlso (x.Typ = p(0) OrElse (p(0) = &H26 AndAlso (x.Typ = &H2E OrElse x.Typ = &H2F))))
+        Dim d As Device = devs.FirstOrDefault(Function(x) x.SNr = snr AndAlso (x.Typ = p(0) OrElse (p(0) = &H26 AndAlso (x.Typ = &H2D OrElse x.Typ = &H2E OrElse x.Typ = &H2F))))
         If d Is Nothing Then Return Nothing
         Dim s As Side = SideOf(d, p(0))
         SyncLock s
+            s.Lib5.Set_SourceDevice(p(0), CInt(snr))
             Dim peerSNr As Integer = CInt(p(6)) << 24 Or CInt(p(7)) << 16 Or CInt(p(8)) << 8 Or p(9)
             Dim cmd As Byte, status As Byte = &H80, data As String = ""
             If s.Lib5.Unpack_PacketData(p(5), peerSNr, BitConverter.ToString(p).Replace("-", ""), cmd, status, data) <> 0 Then Return Nothing
@@ -100,7 +101,7 @@ Public Module Dialogs
     ' The alive (61) that a UDP access manager (26, 62) sends to 01.FFFFFFFF while it keeps no PC
     ' key (2E and 2F as 26): plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
     Public Function Alive(ByVal d As Device) As Byte()
-        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
+        Dim t As Byte = If(d.Typ = &H2D OrElse d.Typ = &H2E OrElse d.Typ = &H2F, CByte(&H26), d.Typ)
         If t <> &H26 AndAlso t <> &H62 Then Return Nothing
         Dim s As Side = SideOf(d, t)
         SyncLock s
