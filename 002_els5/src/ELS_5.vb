@@ -108,7 +108,8 @@ If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, d, 100, recf
     Get_FieldError = True
     Get_Field = ""
 Else
-    Get_Field = d(1, 1)
+    ' No row found leaves the field Nothing; callers take it as "" (VB6's empty string).
+    Get_Field = If(d(1, 1), "")
     d = Nothing
 End If
 End Function

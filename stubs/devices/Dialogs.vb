@@ -2,17 +2,17 @@
 ' domcom5e reaches them over UDP, on RadioLink.vb's port. Each device unpacks the DIALOGS packet and
 ' packs its answer with domcom5e's own device side. K2* (k) keeps the routing entry that the PC
 ' writes (index, then the 92-byte entry: type, serial, public key, ...) and L2* (l) reads it back
-' (zeros where none was written); the PC's own entry (index FE) agrees the shared key from its
+' (where none was written, from index 2 the radio partners served here, see Heard; else zeros); the PC's own entry (index FE) agrees the shared key from its
 ' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
 ' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
 ' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
-' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
+' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes), C4* the date and time,
 ' \6* the special card that ]6* reads, and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
-' device here, or one that does not decrypt, is not answered. Types 2E and 2F are addressed as 26.
+' device here, or one that does not decrypt, is not answered. Types 2D, 2E and 2F are addressed as 26.
 Option Strict On
 
 Public Module Dialogs
@@ -50,8 +50,8 @@ Public Module Dialogs
                     End If
                     data = ""
                 Case &H6C
-                    data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
-                Case &HE5, &HBC, &HF8, &HE3
+                    data = If(s.Routing.ContainsKey(ix), s.Routing(ix), Heard(d, devs, ix))
+                Case &HE5, &HBC, &HF8, &HE3, &H83
                     d.Conf(cmd) = Bytes(data)
                     data = ""
                 Case &HE6, &HBD, &HF9, &HE4
@@ -110,6 +110,16 @@ Public Module Dialogs
             l.Set_SourceDevice(t, CInt(d.SNr))
             Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(300, "0"c)))
         End SyncLock
+    End Function
+
+    ' An unwritten routing entry from index 2 on: the radio partners served here, as they hear each
+    ' other: an RF NetManager (2D) has the ELS ACM V7 readers (48, 28, 29), a reader the NetManagers
+    ' (as 26); type and serial, the rest zeros. Else zeros.
+    Private Function Heard(ByVal d As Device, ByVal devs As List(Of Device), ByVal ix As Integer) As String
+        Dim rd As Func(Of Device, Boolean) = Function(x) x.Typ = &H48 OrElse x.Typ = &H28 OrElse x.Typ = &H29
+        Dim r As List(Of Device) = devs.Where(Function(x) (d.Typ = &H2D AndAlso rd(x)) OrElse (rd(d) AndAlso x.Typ = &H2D)).ToList()
+        If ix < 2 OrElse ix - 2 >= r.Count Then Return New String("0"c, 184)
+        Return (If(rd(d), "26", r(ix - 2).Typ.ToString("X2")) & r(ix - 2).SNr.ToString("X8")).PadRight(184, "0"c)
     End Function
 
     ' What the device keeps under cmd (hex), else n zeros.
