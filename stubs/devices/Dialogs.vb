@@ -2,19 +2,19 @@
 ' domcom5e reaches them over UDP, on RadioLink.vb's port. Each device unpacks the DIALOGS packet and
 ' packs its answer with domcom5e's own device side. K2* (k) keeps the routing entry that the PC
 ' writes (index, then the 92-byte entry: type, serial, public key, ...) and L2* (l) reads it back
-' (zeros where none was written); the PC's own entry (index FE) agrees the shared key from its
+' (where none was written, from index 2 the radio partners served here, see Heard; else zeros); the PC's own entry (index FE) agrees the shared key from its
 ' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
 ' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
 ' counters, crypto, signature and nonce (1 once a PC key is kept). EA* keeps the alive config
 ' that FA* reads (87 bytes, zeros at first), XA* the extra readers that YA* reads (count and three
-' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes),
+' type+serial slots, zeros at first; T6* takes them on), CA* the validity profile that DA* reads (100 bytes), C4* the date and time,
 ' \6* the special card that ]6* reads, O6* the device config that P6* reads (12 bytes, byte 4 the
 ' role: 12 an RF NetManager, see Device.New), Q* gives the production data (hardware, date, serial,
 ' variant, lengths), and J6* gives
 ' the online config (103 bytes: DHCP flag, MAC, IP, mask, gateway, ...; zeros at first) and
 ' keeps the one sent with an update flag (its first byte) other than 0. An encrypted packet is
 ' decrypted with that key and answered encrypted; other commands go to the device's own work (Device.Execute). A packet for no
-' device here, or one that does not decrypt, is not answered. Types 2E and 2F are addressed as 26.
+' device here, or one that does not decrypt, is not answered. Types 2D, 2E and 2F are addressed as 26.
 Option Strict On
 
 Public Module Dialogs
@@ -36,6 +36,7 @@ Public Module Dialogs
         If d Is Nothing Then Return Nothing
         Dim s As Side = SideOf(d, p(0))
         SyncLock s
+            s.Lib5.Set_SourceDevice(p(0), CInt(snr))
             Dim peerSNr As Integer = CInt(p(6)) << 24 Or CInt(p(7)) << 16 Or CInt(p(8)) << 8 Or p(9)
             Dim cmd As Byte, status As Byte = &H80, data As String = ""
             If s.Lib5.Unpack_PacketData(p(5), peerSNr, BitConverter.ToString(p).Replace("-", ""), cmd, status, data) <> 0 Then Return Nothing
@@ -51,8 +52,8 @@ Public Module Dialogs
                     End If
                     data = ""
                 Case &H6C
-                    data = If(s.Routing.ContainsKey(ix), s.Routing(ix), New String("0"c, 184))
-                Case &HE5, &HBC, &HF8, &HE3, &HAF
+                    data = If(s.Routing.ContainsKey(ix), s.Routing(ix), Heard(d, devs, ix))
+                Case &HE5, &HBC, &HF8, &HE3, &HAF, &H83
                     d.Conf(cmd) = Bytes(data)
                     data = ""
                 Case &HE6, &HBD, &HF9, &HE4, &HB0
@@ -103,9 +104,9 @@ Public Module Dialogs
 
     ' The alive (61) that a UDP access manager (26, 62) sends to 01.FFFFFFFF while it keeps no PC
     ' key (2E and 2F as 26): plain, its broadcast data, the rest of its 150 data bytes zero; else Nothing.
-    ' On the air (RadioLink.Broadcast) the broadcast data alone, and the RF NetManager (2D) too, as 26.
+    ' On the air (RadioLink.Broadcast) the broadcast data alone, the RF NetManager (2D) as 26 there too.
     Public Function Alive(ByVal d As Device, Optional ByVal air As Boolean = False) As Byte()
-        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F OrElse (air AndAlso d.Typ = &H2D), CByte(&H26), d.Typ)
+        Dim t As Byte = If(d.Typ = &H2E OrElse d.Typ = &H2F OrElse d.Typ = &H2D, CByte(&H26), d.Typ)
         If t <> &H26 AndAlso t <> &H62 Then Return Nothing
         Dim s As Side = SideOf(d, t)
         SyncLock s
@@ -114,6 +115,16 @@ Public Module Dialogs
             l.Set_SourceDevice(t, CInt(d.SNr))
             Return Bytes(l.Pack_PacketData(1, -1, &H61, &H80, BroadcastData(s, t, d.SNr).PadRight(If(air, 0, 300), "0"c)))
         End SyncLock
+    End Function
+
+    ' An unwritten routing entry from index 2 on: the radio partners served here, as they hear each
+    ' other: an RF NetManager (2D) has the ELS ACM V7 readers (48, 28, 29), a reader the NetManagers
+    ' (as 26); type and serial, the rest zeros. Else zeros.
+    Private Function Heard(ByVal d As Device, ByVal devs As List(Of Device), ByVal ix As Integer) As String
+        Dim rd As Func(Of Device, Boolean) = Function(x) x.Typ = &H48 OrElse x.Typ = &H28 OrElse x.Typ = &H29
+        Dim r As List(Of Device) = devs.Where(Function(x) (d.Typ = &H2D AndAlso rd(x)) OrElse (rd(d) AndAlso x.Typ = &H2D)).ToList()
+        If ix < 2 OrElse ix - 2 >= r.Count Then Return New String("0"c, 184)
+        Return (If(rd(d), "26", r(ix - 2).Typ.ToString("X2")) & r(ix - 2).SNr.ToString("X8")).PadRight(184, "0"c)
     End Function
 
     ' What the device keeps under cmd (hex), else n zeros.
