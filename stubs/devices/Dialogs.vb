@@ -1,7 +1,7 @@
 ' Device stand-in: the UDP, RF and Mifare devices (domcom5e's types 26, 28, 2D-2F, 48, 50, ...) as
 ' domcom5e reaches them over UDP, on RadioLink.vb's port. Each device unpacks the DIALOGS packet and
 ' packs its answer with domcom5e's own device side. K2* (k) keeps the routing entry that the PC
-' writes (index, then the 92-byte entry: type, serial, public key, ...) and L2* (l) reads it back
+' writes (index, then the 92-byte entry: type, serial, public key, ...), L2* (l) reads it back and M2* deletes it
 ' (where none was written, from index 2 the radio partners served here, see Heard; else zeros); the PC's own entry (index FE) agrees the shared key from its
 ' public key and the device's own private key (X25519); B2* (b, the alive request) answers with
 ' the broadcast data: type and serial, CPU id, the device's public key, routing number, packet
@@ -53,6 +53,12 @@ Public Module Dialogs
                     data = ""
                 Case &H6C
                     data = If(s.Routing.ContainsKey(ix), s.Routing(ix), Heard(d, devs, ix))
+                Case &H6D
+                    ' M2* (03, type, serial): that partner's routing entry is deleted.
+                    For i As Integer = 2 To 10
+                        If If(s.Routing.ContainsKey(i), s.Routing(i), Heard(d, devs, i)).StartsWith(data.Substring(2, 10)) Then s.Routing(i) = New String("0"c, 184)
+                    Next
+                    data = ""
                 Case &HE5, &HBC, &HF8, &HE3, &HAF, &H83
                     d.Conf(cmd) = Bytes(data)
                     data = ""

@@ -86,39 +86,68 @@ Public Class RfNetManagerKeyTests
     End Sub
 
     ' Config > RF NetManager V7/V8, Edit, reader configuration (conf_rfnmF) of the coupled
-    ' NetManager, whose readers 96503 and 96504 are coupled through it: the second moved up,
-    ' Program reads the NetManager's reader slots (FA*) and writes them in the list's order (EA*),
-    ' which a read shows.
-    <Fact>
-    Public Sub ConfRfnm_ProgramsTheReaderOrder()
+    ' NetManager, whose readers 96503 and 96504 are coupled through it; act runs on it.
+    Private Shared Sub ConfRfnm(act As Action(Of els5.conf_rfnmF))
         StartEls5()
         CoupleNetManager()
         Sql("update Devices set DX_C3=concat('2600965001', repeat('0', 64)) where DeviceNr in (96503, 96504);")
-        Dim order As String = ""
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
-              {"deviceF", Sub(f)
-                              CType(f, els5.deviceF).cmdConfZMLE.PerformClick()
-                              CType(f, els5.deviceF).cmdEsc.PerformClick()
-                          End Sub},
-              {"conf_rfnmF", Sub(f)
-                                 Dim r = CType(f, els5.conf_rfnmF)
-                                 r.lvDevices.Items(1).Selected = True
-                                 r.cmdUp.PerformClick()
-                                 order = String.Concat(r.lvDevices.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text.Replace(".", "")))
-                                 r.cmdProg.PerformClick()
-                                 r.cmdEsc.PerformClick()
-                             End Sub}},
-              Sub()
-                  els5.ELS_5.SelectedKey = "RF2D-96501"
-                  els5.AcmRFNM.Handle_RFNM_2D(Nothing, Nothing, Nothing, 1)
-              End Sub)
+        Try
+            DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
+                  {"deviceF", Sub(f)
+                                  CType(f, els5.deviceF).cmdConfZMLE.PerformClick()
+                                  CType(f, els5.deviceF).cmdEsc.PerformClick()
+                              End Sub},
+                  {"conf_rfnmF", Sub(f)
+                                     act(CType(f, els5.conf_rfnmF))
+                                     CType(f, els5.conf_rfnmF).cmdEsc.PerformClick()
+                                 End Sub}},
+                  Sub()
+                      els5.ELS_5.SelectedKey = "RF2D-96501"
+                      els5.AcmRFNM.Handle_RFNM_2D(Nothing, Nothing, Nothing, 1)
+                  End Sub)
+        Finally
+            els5.ELS_5.ELSLINE_ONLINE2 = True
+        End Try
+    End Sub
+
+    ' What the NetManager answers to cmd (data: its hex).
+    Private Shared Function Ask(cmd As String, Optional data As String = "") As String
         Dim read As String = ""
-        els5.DOMCOM1.domcom5e.Set_DataAddr(0, -1)
-        els5.DOMCOM1.Send_DomCom("127.0.0.4", "29770", "2D", "00965001", "RFNM 96501", "FA*", -2, 2, False, read)
+        els5.DOMCOM1.domcom5e.Set_DataAddr(data.Length \ 2, -1)
+        If data <> "" Then els5.DOMCOM1.domcom5e.Set_DataHexBuf(data)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        els5.DOMCOM1.Send_DomCom("127.0.0.4", "29770", "2D", "00965001", "RFNM 96501", cmd, -2, 2, False, read)
         els5.ELS_5.ELSLINE_ONLINE2 = True
+        Return read
+    End Function
+
+    ' The second reader moved up, Program reads the NetManager's reader slots (FA*) and writes
+    ' them in the list's order (EA*), which a read shows.
+    <Fact>
+    Public Sub ConfRfnm_ProgramsTheReaderOrder()
+        Dim order As String = ""
+        ConfRfnm(Sub(r)
+                     r.lvDevices.Items(1).Selected = True
+                     r.cmdUp.PerformClick()
+                     order = String.Concat(r.lvDevices.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text.Replace(".", "")))
+                     r.cmdProg.PerformClick()
+                 End Sub)
         Assert.StartsWith("4800965004", order)
-        Assert.Equal(order, Mid(read, 55, order.Length))
+        Assert.Equal(order, Mid(Ask("FA*"), 55, order.Length))
+    End Sub
+
+    ' Check: the NetManager's routing names the reader 96502, which the list lacks (no DX_C3);
+    ' the question answered Yes deletes its entry (M2*), and its routing no longer names it.
+    <Fact>
+    Public Sub ConfRfnmCheck_DeletesAnUnlistedReadersRouting()
+        StartEls5()
+        CoupleNetManager()
+        Sql("update Devices set DX_C3=null where DeviceNr=96502;")
+        Dim routing = Function() String.Join(" ", Enumerable.Range(2, 9).Select(Function(i) Left(Ask("L2*", i.ToString("X2")), 10)))
+        Assert.Contains("4800965002", routing())
+        ConfRfnm(Sub(r) r.cmdDX.PerformClick())
+        Assert.DoesNotContain("4800965002", routing())
     End Sub
 
     ' Device > Properties of the reader 96502 (IP device: the ELS ACM RF NetManager V7/V8), IP
