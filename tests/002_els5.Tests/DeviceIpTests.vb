@@ -24,6 +24,14 @@ Public Class DeviceIpTests
         Application.DoEvents()
     End Sub
 
+    ' deviceF's act for the IP configuration: the IP tab, its configuration button, then Esc.
+    Friend Shared ReadOnly OpenIpConfig As Action(Of Form) = Sub(f)
+                                                                 Dim d = CType(f, els5.deviceF)
+                                                                 d.TabX.SelectedTab = d._TabX_IP
+                                                                 d.cmdConfigIPDevice.PerformClick()
+                                                                 d.cmdEsc.PerformClick()
+                                                             End Sub
+
     ' Runs run while a timer acts on each visible form of a name in acts, once at a time (each act
     ' in a timer of its own, so that the dialog it opens gets its turn); message boxes are
     ' answered Yes/OK, after 90 s No (so that a job that asks again and again ends).
@@ -63,12 +71,7 @@ Public Class DeviceIpTests
         Dim info As String = "", refused As Boolean
         For Each first In {True, False}
             Drive(New Dictionary(Of String, Action(Of Form)) From {
-                  {"deviceF", Sub(f)
-                                  Dim d = CType(f, els5.deviceF)
-                                  d.TabX.SelectedTab = d._TabX_IP
-                                  d.cmdConfigIPDevice.PerformClick()
-                                  d.cmdEsc.PerformClick()
-                              End Sub},
+                  {"deviceF", OpenIpConfig},
                   {"conf_ipF", Sub(f)
                                    Dim c = CType(f, els5.conf_ipF)
                                    c.cmdConfig.PerformClick()

@@ -150,12 +150,7 @@ Public Class RfDeviceNewTests
             "(97002, '11', '00970002', '127.0.0.9', 19000, 'Door 97002', 0, 0, 100, 2, -256, 0, repeat('1', 16), repeat('1', 256));")
         Dim serials As New Queue(Of String)({"1234", "00970099"}), entered As New List(Of String), infos As New List(Of String)
         DeviceIpTests.Drive(New Dictionary(Of String, Action(Of Form)) From {
-              {"deviceF", Sub(f)
-                              Dim d = CType(f, els5.deviceF)
-                              d.TabX.SelectedTab = d._TabX_IP
-                              d.cmdConfigIPDevice.PerformClick()
-                              d.cmdEsc.PerformClick()
-                          End Sub},
+              {"deviceF", DeviceIpTests.OpenIpConfig},
               {"conf_ipF", Sub(f)
                                Dim c = CType(f, els5.conf_ipF)
                                For i = 1 To 2

@@ -35,12 +35,7 @@ Public Class RfNetManagerKeyTests
     Private Shared Function IpConfig(key As String, Optional more As Dictionary(Of String, Action(Of Form)) = Nothing) As String
         Dim info As String = ""
         Dim acts As New Dictionary(Of String, Action(Of Form)) From {
-              {"deviceF", Sub(f)
-                              Dim d = CType(f, els5.deviceF)
-                              d.TabX.SelectedTab = d._TabX_IP
-                              d.cmdConfigIPDevice.PerformClick()
-                              d.cmdEsc.PerformClick()
-                          End Sub},
+              {"deviceF", DeviceIpTests.OpenIpConfig},
               {"conf_ipmfF", Sub(f)
                                  Dim c = CType(f, els5.conf_ipmfF), pressed = 0
                                  Using space As New Timer With {.Interval = 3000}
