@@ -22,7 +22,6 @@ Public Class HandheldEventTests
     ' the history shows it; the handheld then drops the events it handed over.
     <Fact>
     Public Sub ReadEvents_FromTheHandheld_StoresTheLocksEvent()
-        Dim m = els5.My.MyProject.Forms.els5F
         LoginAsAdmin("W")
         devices.NetManager.Start({"0", "04:00963000", "11:00963001", "/tmp/hhevents-ttyS16"})
         Sql("delete from Devices where DeviceNr between 96300 and 96399; delete from Device_Zuordnung where HandheldNr between 96300 and 96399; delete from Ereignisse where DeviceNr between 96300 and 96399;" &
@@ -33,52 +32,9 @@ Public Class HandheldEventTests
         Dim hh = devices.NetManager.Find(4, &H963000UI)
         hh.Carried("S 11-00-96-30-01") = Text.Encoding.ASCII.GetBytes("DOOR 96301")
         devices.NetManager.Find(&H11, &H963001UI).Present(1, &H963050UI)
-        m.Show()
         els5.DOMCOM1.xxCOM(1) = 17
-        els5.ELS_5.ELSLINE_ONLINE2 = False
-        Dim shown As String = ""
-        Try
-            m.mConfig_Device.PerformClick()
-            WaitFor(Function() m.tv1.FindNode("tvlv-geraet_HX") IsNot Nothing)
-            WaitFor(Function()
-                        m.tv1.NodeSelect(m.tv1.FindNode("tvlv-geraet_HX"))
-                        m.tv1.DoClick()
-                        Dim li = m.lv1.ListItems("tvlv-geraet_HX_04_96300")
-                        If li Is Nothing Then Return False
-                        m.lv1.SelectedItems.Clear()
-                        li.Selected = True : li.Focused = True
-                        m.lv1.DoClick(True)
-                        Return m.mEdit_ReadEvents.Available
-                    End Function)
-            Dim earlier = Application.OpenForms.OfType(Of els5.historyF).ToList()     ' an earlier class's history
-            Using t As New Timer With {.Interval = 300}
-                AddHandler t.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If Not f.Visible Then Continue For
-                                           If f.GetType().Name.Contains("MessageBox") Then
-                                               f.DialogResult = BoxAnswer(f)
-                                           ElseIf TypeOf f Is els5.lvselF AndAlso f.Tag Is Nothing Then
-                                               Dim l = CType(f, els5.lvselF)
-                                               f.Tag = "x"
-                                               f.BeginInvoke(Sub()
-                                                                 l.cmdSetAll.PerformClick()
-                                                                 l.cmdOk.PerformClick()
-                                                             End Sub)
-                                           ElseIf TypeOf f Is els5.historyF AndAlso shown = "" AndAlso Not earlier.Contains(f) Then
-                                               shown = String.Join("|", CType(f, els5.historyF).lvHistory.Items.Cast(Of ListViewItem).SelectMany(Function(x) x.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(x) x.Text))
-                                               If shown <> "" Then f.Close()
-                                           End If
-                                       Next
-                                   End Sub
-                t.Start()
-                Assert.True(m.mEdit_ReadEvents.Available)
-                Sql("update Devices set DX_S3=null where DeviceNr=96300;")
-                m.mEdit_ReadEvents.PerformClick()
-                WaitFor(Function() shown <> "" AndAlso m.MousePointer = 0)
-            End Using
-        Finally
-            els5.ELS_5.ELSLINE_ONLINE2 = True
-        End Try
+        Sql("update Devices set DX_S3=null where DeviceNr=96300;")
+        Dim shown As String = HandheldOldTests.Run(96300, "04", Function(m) m.mEdit_ReadEvents)
         Assert.Equal("30", Sql("select DX_S3 from Devices where DeviceNr=96300;"))
         Assert.Equal("00963050", Sql("select TransponderSNr from Ereignisse where DeviceNr=96301;"))
         Assert.Contains("11.00963001", shown)

@@ -48,7 +48,7 @@ Public Class HandheldOldTests
     ' Config > Devices > programming devices, the handheld nr (type t) picked, then item (Edit >
     ' Write data or Read events) with every device offered taken: what the window then shows, the
     ' lock's line of the result list (handheldF) or the history (historyF).
-    Private Shared Function Run(nr As Integer, t As String, item As Func(Of els5.els5F, ToolStripMenuItem)) As String
+    Friend Shared Function Run(nr As Integer, t As String, item As Func(Of els5.els5F, ToolStripMenuItem)) As String
         Dim m = els5.My.MyProject.Forms.els5F
         m.Show()
         els5.ELS_5.ELSLINE_ONLINE2 = False
