@@ -106,6 +106,9 @@ CREATE TABLE IF NOT EXISTS quadalin.ftagkalender (
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0
 );
+-- Holiday calendar 1, the one FEIERTAG1.Delete_FTagKalender never deletes: deviceF gives every
+-- device a calendar, so a new database needs one.
+INSERT IGNORE INTO quadalin.ftagkalender (FTagKalenderNr, Beschreibung) VALUES (1, 'Standard');
 
 -- The last column takes the "deleted holiday" flag of ftagkalenderF (unnamed).
 CREATE TABLE IF NOT EXISTS quadalin.feiertage (

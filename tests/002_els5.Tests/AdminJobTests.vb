@@ -153,8 +153,7 @@ Public Class AdminJobTests
         Dim f = Main()
         Dim year = Today.Year + 1
         Sql("delete from ftagkalender where Beschreibung='T956 Kalender'; delete from onlinecmd where Kommando='FE';" &
-            "delete from feiertage where FTagKalenderNr not in (select FTagKalenderNr from ftagkalender);" &
-            "insert ignore into ftagkalender (FTagKalenderNr, Beschreibung) values (1, 'Standard');") ' number 1 is never deleted
+            "delete from feiertage where FTagKalenderNr not in (select FTagKalenderNr from ftagkalender);")
         Run(f.mConfig_Holiday)
         Run(f.mEdit_EditMode_New,
             ("ftagkalenderF", Sub(w)
