@@ -408,6 +408,9 @@ CREATE TABLE IF NOT EXISTS quadalin.stamm_typen (
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0
 );
+-- One person type: the main window's Get_Stamm_Typen stops at "Stamm_Typen" (LG 547) without
+-- one, every person takes a type, and no code creates them.
+INSERT IGNORE INTO quadalin.stamm_typen (StammTyp, Beschreibung) VALUES ('00', 'Personen');
 
 CREATE TABLE IF NOT EXISTS quadalin.transponder_typen (
   TransponderTyp VARCHAR(2) NOT NULL PRIMARY KEY,

@@ -8,7 +8,7 @@ Imports els5alarm
 ' Runs on the MariaDB of db/setup.sh. It begins behind MainInit's atom and licence checks
 ' (Check_Online2 and Check_TcpIpOnAlarm_IniFile): what MainInit sets, then the program's own
 ' Start_els5db, ConnectAsQuadalin and Initialize_SendDevice. Its rows are its own: device 93001,
-' event 42, booking 1.
+' an earlier event of it, event 42, booking 1.
 Public Class AlarmTests
 
     Private Shared ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
@@ -34,6 +34,9 @@ Public Class AlarmTests
         Assert.True(Start_els5db())
         Assert.True(ConnectAsQuadalin())
         Exec("delete from quadalin.Ereignisse where DeviceNr = 93001")
+        ' The view's first pass (Load) lists what is stored as history and starts after its last
+        ' number; on an empty table it would take the test's first alarm as history too.
+        Exec("insert into quadalin.Ereignisse (SystemDatum, EreignisDatum, EreignisNr, EreignisLogNr, DeviceNr) values (now(), '2024-05-06 07:00:00', 0, 0, 93001)")
         Exec("delete from quadalin.Devices where DeviceNr = 93001")
         Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, LeserNr, Beschreibung, LineNr, DX_C4) values (93001, '11', '1', 'Door 93001', 1, '2A')")
         Exec("delete from quadalin.Ereignis_Nummern where EreignisNr = 42")
