@@ -1,0 +1,61 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports els5line
+
+Partial Public Class LineTests
+
+    ' /AREACONFIG: what MainInit sets for it (DoAreaConfig, the window's title), then areaconfigF
+    ' as the start makes it the main form. Its login (loginF) is answered as its Login does for the
+    ' README's ADMIN behind the licence row (Get_ELS_Config): the user's connection and DBA check.
+    ' Area 1 gets lock 90401 as in reader and lock 90402 as out reader; OK saves them in
+    ' els5line.ini (put back after) and journals the change, read back once the window is closed.
+    <Fact>
+    Public Sub AreaConfigSavesAnArea()
+        Dim ini As String = IO.File.ReadAllText(LINE_Inifile)
+        Dim title As String = AppTitle
+        Exec("delete from quadalin.Journal where Vorgang like '%Hall 90400'")
+        DoAreaConfig = True
+        AppTitle = Format2(lg(180), lg(198)) & " - LINE" & xLineNr
+        Dim f As areaconfigF = Global.els5line.My.MyProject.Forms.areaconfigF
+        Try
+            Using t As New Timer With {.Interval = 200}
+                AddHandler t.Tick, Sub()
+                                       Dim l As loginF = Application.OpenForms.OfType(Of loginF)().FirstOrDefault()
+                                       If l Is Nothing OrElse Not l.Visible Then Return
+                                       t.Stop()
+                                       UserConnName = "ADMIN" & using1I("LineCon#", xLineNr)
+                                       Dim ignored As Boolean
+                                       If ConnectAsUser("ADMIN", "els5admin", 0, ignored) AndAlso Get_User_DBAauth("ADMIN") Then l.DialogResult = DialogResult.OK
+                                   End Sub
+                t.Start()
+                f.Show()
+            End Using
+            Assert.True(f.Visible)
+            f.txtXXDesc.Text = "Plant 90400"
+            f.txtDesc.Text = "Hall 90400"
+            f.txtTime.Text = "01:30"
+            f.lv3.ListItems("DSNR-90401").Selected = True
+            f.lv3.DoClick(False)
+            f.cmdDevZuo(0).PerformClick()
+            f.lv3.ListItems("DSNR-90402").Selected = True
+            f.lv3.DoClick(False)
+            f.cmdDevZuo(2).PerformClick()
+            f.cmdOk.PerformClick()
+            f.cmdEsc.PerformClick()
+            Assert.True(f.IsDisposed)
+            Assert.Equal("Hall 90400", SearchIniString(LINE_Inifile, "AREA_01", "AreaDescription", ""))
+            Assert.Equal("90401", SearchIniString(LINE_Inifile, "AREA_01", "InDeviceID", ""))
+            Assert.Equal("90402", SearchIniString(LINE_Inifile, "AREA_01", "OutDeviceID", ""))
+            Assert.Equal("0130", SearchIniString(LINE_Inifile, "AREA_01", "TimeDuration", ""))
+        Finally
+            If Not f.IsDisposed Then f.Close()
+            DoAreaConfig = False
+            AppTitle = title
+            IO.File.WriteAllText(LINE_Inifile, ini)
+            Assert.True(ConnectAsELSline(DB_CONNECTION))
+            Read_Devices(0, "")
+        End Try
+        Assert.Equal(1, Count("quadalin.Journal", "where Bediener='ADMIN' and SQL_Aktion='U' and Vorgang like '%Hall 90400'"))
+    End Sub
+
+End Class
