@@ -2059,6 +2059,8 @@ uErr1:
         End If
         On Error GoTo uErr1
 
+        ' The runtime takes the program's folder from this path, so it gets this system's separator.
+        xFile = xFile.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
 
         If WithFocus Then
             Dim prog As Integer

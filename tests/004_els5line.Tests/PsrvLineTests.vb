@@ -12,12 +12,17 @@ Partial Public Class LineTests
     End Function
 
     ' A UDP Mifare reader of line 9 (DX_S0 7, 90410) at the device stand-in: the line's timer
-    ' starts els5psrv beside it (with MainInit's port 9609, atoms and week day names and the
-    ' address that Check_IPAddr2 gives),
-    ' the reader reports a key to it, and the event reaches quadalin.Ereignisse through the ring
-    ' file psrv-ev9.dat and the atom CHECK_TCP_EVENT5_9 that the line reads.
+    ' starts els5psrv beside it (with MainInit's folder, which ends in AddBS's backslash, port
+    ' 9609, atoms and week day names and the address that Check_IPAddr2 gives; the folder's files
+    ' are found as the programs run, under MONO_IOMAP=all), the reader reports a key to it, and
+    ' the event reaches quadalin.Ereignisse through the ring file psrv-ev9.dat and the atom
+    ' CHECK_TCP_EVENT5_9 that the line reads.
     <Fact>
     Public Sub AUdpDevicesEventReachesTheDatabaseThroughEls5psrv()
+        Dim dir As String = AppDir
+        AppDir0 = Global.els5line.My.MyProject.Application.Info.DirectoryPath
+        AppDir = AppDir0
+        AddBS(AppDir)
         PSrvPort = 9600 + xLineNr
         For i As Integer = 0 To 6
             wtag(i) = lg(28 + i) & "."
@@ -37,16 +42,17 @@ Partial Public Class LineTests
             Assert.True(Read_Devices(0, ""))
             w.Timer1.Enabled = True
             ' els5psrv runs and listens on the line's port
-            Assert.True(Until(Function() Processes(AppDir & "els5psrv.exe").Length > 0 AndAlso IO.File.ReadAllText("/proc/net/udp").Contains(":" & PSrvPort.ToString("X4") & " "), 30), Log())
+            Assert.True(Until(Function() Processes(AppDir0 & "/els5psrv.exe").Length > 0 AndAlso IO.File.ReadAllText("/proc/net/udp").Contains(":" & PSrvPort.ToString("X4") & " "), 30), Log())
             devices.NetManager.Find(&H48, &H904010).Present(1, &H904110)
             Assert.True(Until(Function() Count("quadalin.Ereignisse", "where DeviceNr=90410 and EreignisNr=97 and TransponderSNr like '00904110%' and date(EreignisDatum)=curdate()") = 1, 30), Log())
         Finally
             w.Timer1.Enabled = False
-            For Each id As Integer In Processes(AppDir & "els5psrv.exe")
+            For Each id As Integer In Processes(AppDir0 & "/els5psrv.exe")
                 Process.GetProcessById(id).Kill()
             Next
             Exec("delete from quadalin.Devices where DeviceNr=90410")
             Read_Devices(0, "")
+            AppDir = dir : AppDir0 = dir
         End Try
     End Sub
 
