@@ -627,7 +627,9 @@ L2:
         If UnloadInProgress OrElse Not PSRVTCP1.DO_DEBUGMODE Then Return
         If Me.rtb1.InvokeRequired Then
             Dim d As New AddRtbCallback(AddressOf AddToRtb)
-            Me.Invoke(d, New Object() {txt, SelCol, EnqueueMsg})
+            ' Through the box that takes the line: the form's own handle, recreated by ShowInTaskbar in
+            ' Load, returns only with its message loop, while the listener begins at once.
+            Me.rtb1.Invoke(d, New Object() {txt, SelCol, EnqueueMsg})
         Else
             sLen = Len(rtb1.Text)
             If sLen > 60000 Then
