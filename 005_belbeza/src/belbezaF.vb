@@ -135,7 +135,8 @@ Public Class belbezaF
                 rtb2.SelectedText = TagZeit
                 rtb2.SelectionStart = rtb2.Text.Length
                 rtb2.SelectionColor = SelCol
-                rtb2.SelectedText = txt & vbLf
+                ' Appended: Mono's RichTextBox loses its caret when a selection behind a wrapped line is replaced.
+                rtb2.AppendText(txt & vbLf)
 
             End If
 

@@ -42,7 +42,8 @@ Public Class ListenerTests
         FileClose(1)
     End Sub
 
-    ' belbeza's start as the program makes it, once for all tests: the reader 2F/00001234 is device
+    ' belbeza's start as the program makes it, as the README starts it (/debugmode: the trace in its
+    ' window, where each event's lines are written), once for all tests: the reader 2F/00001234 is device
     ' 12 in the database; persons 42 and 43 hold cards 0C/00000055 and 0C/00000077, each with time
     ' zone 5 on it.
     Private Shared Sub Start()
@@ -68,7 +69,7 @@ Public Class ListenerTests
                                            ITT_MAIN.SM_ANLAGEN_NR = "0100000007"
                                            ITT_MAIN.PRO_TRSCONFIG = 0
                                            ITT_MAIN.ElsConOk = True
-                                           ITT_MAIN.IDE_ACTIVE = True ' /DISPLAYWINDOW
+                                           ITT_MAIN.DO_DEBUGMODE = True ' /debugmode
                                            Form = Global.belbeza.My.MyProject.Forms.belbezaF
                                            Try
                                                Application.Run(Form)
