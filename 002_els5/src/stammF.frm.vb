@@ -11,8 +11,8 @@ Partial Friend Class stammF
         Dim cnt As Integer
         Dim Result, dbLastError As Boolean
 
-        _lvGroup_0.Clear()
-        _lvGroup_1.Clear()
+        _lvGroup_0.Clear(False)
+        _lvGroup_1.Clear(False)
         Dim DATA(,) As String
         Dim Fields As String
         Dim From As String
@@ -119,7 +119,7 @@ Partial Friend Class stammF
         Dim ItmLastZutrDef As System.Windows.Forms.ListViewItem = Nothing
         Dim keyZutr As String = ""
         With lvRechte
-            If .ListItems.Count > 0 Then .Clear()
+            If .ListItems.Count > 0 Then .Clear(False)
         End With
 
         If lstSort.ListCount > 0 Then CType(Me.lstSort, ListBox).Items.Clear()
