@@ -581,14 +581,18 @@ CREATE TABLE IF NOT EXISTS quadalin.gruppennrx (
   GruppenNr INT NOT NULL PRIMARY KEY
 );
 
+-- Positional insert (GRUPPE1.Insert_Gruppen_Zuordnung): StammNr, GruppenNr, change time and user,
+-- MandantNr.
 CREATE TABLE IF NOT EXISTS quadalin.gruppen_zuordnung (
-  GruppenNr           INT NOT NULL,
   StammNr             INT NOT NULL,
+  GruppenNr           INT NOT NULL,
   LetzteAenderung_am  DATETIME,
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0,
   PRIMARY KEY (GruppenNr, StammNr)
 );
+-- (a database made before this order takes it too)
+ALTER TABLE quadalin.gruppen_zuordnung MODIFY StammNr INT NOT NULL FIRST;
 
 CREATE TABLE IF NOT EXISTS quadalin.device_gpzuordnung (
   GruppenNr           INT NOT NULL,
