@@ -21,6 +21,15 @@ Partial Friend Class stammF
         ' them from lvZzone.
         If ShowMandant AndAlso cbMandant.ListCount = 0 Then MANDANT1.Get_Mandanten_cb(-1, 0, cbMandant)
         UnloadMode = CONSTS.UnloadModeEnum.ulUser
+        ' The zones to assign, as granteditF lists them: "---" (no right) first, then each zone.
+        lvZzone.Clear(False)
+        If Get_Zeitzonen_cb(-2, cbZzone) Then
+            itmZz = lvZzone.ListItems.Add(LG(540), 9) : itmZz.SubItems.Add("---") : itmZz.Tag = "---"
+            For i = 0 To cbZzone.ListCount - 1
+                itmZz = lvZzone.ListItems.Add(Mid(cbZzone.List(i), 6), 2)
+                itmZz.SubItems.Add(CStr(cbZzone.ItemData(i))) : itmZz.Tag = itmZz.SubItems(1).Text
+            Next
+        End If
         If lvRechte.Columns.Count > 0 Then Exit Sub ' the columns once per instance
         For i = 0 To 1
             lvGroup(i).Columns.Add(LG(901), 180) : lvGroup(i).Columns.Add("Nr", 50) : lvGroup(i).Columns.Add("", 0)
@@ -47,10 +56,12 @@ Partial Friend Class stammF
         Unload()
     End Sub
 
-    ' Started at the end of stammF_Shown: the picture is loaded after the form shows.
+    ' Started at the end of stammF_Shown: the picture is loaded after the form shows; without one
+    ' the button to choose it shows (as Handle_PicUser leaves them).
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Timer1.Enabled = False
         Get_PicData(StammNr)
+        picUser.Visible = Valid_Picture : cmdPicUser.Visible = Not Valid_Picture
     End Sub
 
     ' Started by stammF_KeyDown with the function key in Form_Keycode.
@@ -119,7 +130,8 @@ Partial Friend Class stammF
     End Sub
     Private Sub cmsPicUser_Delete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmsPicUser_Delete.Click
         If USER1.ZUGRIFFSRECHT(10 + SelStammTypNr) <= 1 Then BeepZ() : Exit Sub
-        picUser.Image = Nothing : picUser.Tag = "" : picUser.Visible = False : Valid_Picture = False
+        ' "-": OK deletes the stored picture (Insert_PicUser).
+        picUser.Image = Nothing : picUser.Tag = "-" : picUser.Visible = False : cmdPicUser.Visible = True : Valid_Picture = False
     End Sub
 
     ' The widest validity, as optionstammF offers it.

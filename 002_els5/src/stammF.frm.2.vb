@@ -287,12 +287,14 @@ Partial Friend Class stammF
 
     ''' <summary>
     ''' Saves the person: a new one through Insert_Stamm_Dummy, then every field of the form that
-    ''' differs from ar (the row shown) through Update_StammFeldX; one commit at the end.
+    ''' differs from ar (the row shown) through Update_StammFeldX, the groups, rights and picture
+    ''' that the lists and picUser show; one commit at the end.
     ''' </summary>
     Private Sub cmdOkX_Click()
         Dim guVon As String = "", guBis As String = ""
         Dim kbzr, tSNr, x As String
-        Dim i As Integer
+        Dim i, nr, mndt As Integer
+        Dim gu, dbErr, done As Boolean
         Dim xfield() As String = {"Name", "Vorname", "Feld1", "Feld2", "Feld3", "KartenNr", "Gueltig_von", "Gueltig_bis", "gesperrt", "Bemerkung"}
         Dim xidx() As Integer = {8, 9, 10, 11, 12, 7, 22, 23, 21, 36}
         For i = 1 To 6
@@ -322,7 +324,36 @@ Partial Friend Class stammF
                 ar(xidx(i)) = x
             End If
         Next i
+        ' The groups as the lists show them: Tag "0" moved in, "1" loaded (Get_Gruppen_Rechte_All).
+        For i = 0 To _lvGroup_1.Count - 1
+            itmGr = _lvGroup_1.Items(i)
+            If CStr(itmGr.Tag) = "0" AndAlso Not Insert_Gruppen_Zuordnung(StammNr, valI(itmGr.SubItems(1).Text, False), bediener, False) Then GoTo Err_
+        Next i
+        For i = 0 To _lvGroup_0.Count - 1
+            itmGr = _lvGroup_0.Items(i)
+            If CStr(itmGr.Tag) = "1" AndAlso Not Delete_Gruppen_Zuordnung(StammNr, valI(itmGr.SubItems(1).Text, False), False) Then GoTo Err_
+        Next i
+        ' The rights: the Tag holds the zone loaded, column 3 the zone shown ("---" none); a valid
+        ' person's devices are told (ZU), as granteditF has the rights functions do it.
+        gu = Check_Stamm_Gueltig(StammNr, dbErr)
+        If dbErr Then GoTo Err_
+        For i = 0 To lvRechte.Count - 1
+            itmDx = lvRechte.Items(i)
+            x = itmDx.SubItems(3).Text
+            If x <> CStr(itmDx.Tag) Then
+                nr = valI(itmDx.SubItems(1).Text, False)
+                mndt = Get_Device_Mandant(nr, dbErr)
+                If dbErr Then GoTo Err_
+                If x = "---" Then
+                    If Not Delete_Device_Rechte(StammNr, nr, bediener, mndt, False, gu, True, False, done) Then GoTo Err_
+                ElseIf Not Insert_Device_Rechte(StammNr, nr, valI(x, False), bediener, mndt, False, True, gu, False, done, done) Then
+                    GoTo Err_
+                End If
+            End If
+        Next i
         If Not Update_StammAenderung(StammNr, bediener, False) Then GoTo Err_
+        ' The picture: a new one (file or "clipboard") or "-" deleted; Insert_PicUser commits.
+        If CStr(picUser.Tag) <> "" AndAlso Not Insert_PicUser(StammNr, CStr(picUser.Tag), StammMandant, False) Then GoTo Err_
         If Not Commit() Then GoTo Err_
         Me.MousePointer = 0
         Me.Tag = "ok"
