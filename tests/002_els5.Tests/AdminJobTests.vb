@@ -16,7 +16,7 @@ Public Class AdminJobTests
     End Function
 
     Private Shared Started As Boolean
-    Private Shared Function Main() As els5.els5F
+    Friend Shared Function Main() As els5.els5F
         If Not Started Then
             Started = True
             els5.DATABASE.DisconnectUser() ' as loginF before a login: the earlier classes' logins fill HLI's 8 connections, userF needs one more
@@ -35,7 +35,7 @@ Public Class AdminJobTests
 
     ' Clicks the menu item and runs its command: each dialog named in steps gets its action in
     ' turn when it shows; message boxes are answered Yes/OK and their texts kept.
-    Private Shared Sub Run(item As ToolStripItem, ParamArray steps As (Form As String, Act As Action(Of Form))())
+    Friend Shared Sub Run(item As ToolStripItem, ParamArray steps As (Form As String, Act As Action(Of Form))())
         Dim f = els5.My.MyProject.Forms.els5F
         Dim todo As New Queue(Of (Form As String, Act As Action(Of Form)))(steps)
         Dim limit = Now.AddSeconds(30)
@@ -73,12 +73,12 @@ Public Class AdminJobTests
     End Sub
 
     ' The key of the main window's list item whose text holds the given text.
-    Private Shared Function KeyOf(text As String) As String
+    Friend Shared Function KeyOf(text As String) As String
         Return els5.My.MyProject.Forms.els5F.lv2.ListItems.Cast(Of ListViewItem).Where(Function(i) i.Text.Contains(text)).Select(Function(i) i.Name).FirstOrDefault()
     End Function
 
     ' Selects the list item of the key in the main window's right list, as a click does.
-    Private Shared Sub SelectItem(key As String)
+    Friend Shared Sub SelectItem(key As String)
         Dim lv2 = els5.My.MyProject.Forms.els5F.lv2
         lv2.SelectedItems.Clear()
         Dim li = lv2.ListItems(key)

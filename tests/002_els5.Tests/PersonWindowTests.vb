@@ -1,0 +1,140 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+' The person window (stammF) as a user opens it from els5's main window (Persons, select the
+' person, Edit) behind the licence, with AdminJobTests' login and line 956: its groups, rights with
+' their time zones and picture are saved by OK, shown again on the next opening and deleted.
+' Person and devices 935xx, group 935 (a number below 10000, as new groups take the next) and
+' the zones 7 and 8 are this file's own.
+<Collection("els5")>
+Public Class PersonWindowTests
+
+    Private Shared Function Sql(text As String) As String
+        Return TestDb.Sql(text).Replace(vbTab, " ")
+    End Function
+
+    ' Person 93501 without groups, rights or picture; group 935 gives door 93501 at zone 7, door
+    ' 93502 (100 keys at most) is in no group.
+    Private Shared Sub NewPerson()
+        Sql("delete from gruppen_zuordnung where StammNr=93501; delete from device_rechte where StammNr=93501; delete from stamm_picdata where StammNr=93501;" &
+            "delete from onlinecmd where StammNr=93501; delete from stamms where StammNr=93501; delete from device_gpzuordnung where GruppenNr=935;" &
+            "delete from gruppen where GruppenNr=935; delete from devices where DeviceNr in (93501,93502); delete from zeitzonen where ZeitzonenNr in (7,8);" &
+            "insert into zeitzonen (ZeitzonenNr, Beschreibung) values (7,'T935 Tag'),(8,'T935 Nacht');" &
+            "insert into devices (DeviceNr, DeviceTyp, LineNr, LeserNr, Beschreibung, Max_Transponder) values (93501,'11',956,'9351','T935 Tuer 1',100),(93502,'11',956,'9352','T935 Tuer 2',100);" &
+            "insert into gruppen (GruppenNr, Beschreibung) values (935,'T935 Gruppe'); insert into device_gpzuordnung (GruppenNr, DeviceNr, ZeitzonenNr) values (935,93501,7);" &
+            "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (93501,'00','00','9350AA01','93501','T935','Tom',0,'2000-01-01','2099-12-31');")
+    End Sub
+
+    ' Persons > Edit on the person: act gets the window once it has loaded the person (its
+    ' picture or the button to choose one shows) and ends with OK; more answers the dialogs it opens.
+    Private Shared Sub Edit(act As Action(Of els5.stammF), ParamArray more As (Form As String, Act As Action(Of Form))())
+        Dim f = AdminJobTests.Main()
+        AdminJobTests.Run(f.mStamm_Typen(0))
+        AdminJobTests.SelectItem(AdminJobTests.KeyOf("T935"))
+        Dim window As Action(Of Form) = Sub(w)
+                                            Dim s = CType(w, els5.stammF)
+                                            WaitFor(Function() s.picUser.Visible OrElse s.cmdPicUser.Visible)
+                                            act(s)
+                                        End Sub
+        AdminJobTests.Run(f.mEdit_EditMode_Edit, more.Prepend(("stammF", window)).ToArray())
+    End Sub
+
+    Private Shared Function Row(lv As ListView, text As String) As ListViewItem
+        Return lv.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = text)
+    End Function
+
+    ' A click on the row: selected and focused.
+    Private Shared Sub Pick(row As ListViewItem)
+        row.Selected = True : row.Focused = True
+    End Sub
+
+    ' A double click on the list (its DoubleClick event).
+    Private Shared Sub DoubleClick(lv As ListView)
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lv, {EventArgs.Empty})
+    End Sub
+
+    ' Groups tab: a double click moves the group to the person's groups (its door shows zone 7 in
+    ' the rights); OK stores the group, the door's right and its ZU for the device. The next opening
+    ' shows both; the group taken back the same way and OK remove both.
+    <Fact>
+    Public Sub Group_IsSavedShownAgainAndRemoved()
+        NewPerson()
+        Edit(Sub(s)
+                 s.TabStamm.SelectedTab = s._TabStamm_TabPage1
+                 Pick(Row(s._lvGroup_0, "T935 Gruppe"))
+                 DoubleClick(s._lvGroup_0)
+                 s.cmdOk.PerformClick()
+             End Sub)
+        Assert.Equal("93501 935", Sql("select StammNr, GruppenNr from gruppen_zuordnung where StammNr=93501;"))
+        Assert.Equal("93501 7", Sql("select DeviceNr, ZeitzonenNr from device_rechte where StammNr=93501;"))
+        Assert.Equal("ZU 93501 7", Sql("select Kommando, DeviceNr, Parameter from onlinecmd where StammNr=93501;"))
+        Dim shown As String = ""
+        Edit(Sub(s)
+                 shown = String.Join(",", s._lvGroup_1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text)) & " " & Row(s.lvRechte, "T935 Tuer 1").SubItems(3).Text
+                 s.TabStamm.SelectedTab = s._TabStamm_TabPage1
+                 Pick(Row(s._lvGroup_1, "T935 Gruppe"))
+                 DoubleClick(s._lvGroup_1)
+                 s.cmdOk.PerformClick()
+             End Sub)
+        Assert.Equal("T935 Gruppe 7", shown)
+        Assert.Equal("", Sql("select GruppenNr from gruppen_zuordnung where StammNr=93501; select DeviceNr from device_rechte where StammNr=93501;"))
+    End Sub
+
+    ' Rights tab: the door and the zone selected, Assign gives the door that zone; OK stores the
+    ' right and its ZU. The next opening shows the zone; "---" assigned and OK remove the right.
+    <Fact>
+    Public Sub RightWithTimeZone_IsSavedShownAgainAndRemoved()
+        NewPerson()
+        Edit(Sub(s)
+                 s.TabStamm.SelectedTab = s._TabStamm_TabPage2
+                 Pick(Row(s.lvRechte, "T935 Tuer 2"))
+                 Pick(Row(s.lvZzone, "T935 Nacht"))
+                 s.cmdZzoneZuo.PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub)
+        Assert.Equal("93502 8", Sql("select DeviceNr, ZeitzonenNr from device_rechte where StammNr=93501;"))
+        Assert.Equal("ZU 93502 8", Sql("select Kommando, DeviceNr, Parameter from onlinecmd where StammNr=93501;"))
+        Dim shown As String = ""
+        Edit(Sub(s)
+                 shown = Row(s.lvRechte, "T935 Tuer 2").SubItems(3).Text
+                 s.TabStamm.SelectedTab = s._TabStamm_TabPage2
+                 Pick(Row(s.lvRechte, "T935 Tuer 2"))
+                 Pick(s.lvZzone.Items(0)) ' "---", no right
+                 s.cmdZzoneZuo.PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub)
+        Assert.Equal("8", shown)
+        Assert.Equal("", Sql("select DeviceNr from device_rechte where StammNr=93501;"))
+    End Sub
+
+    ' The picture button opens the file dialog; the picture chosen there is stored by OK (its bytes
+    ' as hex). The next opening shows it; its menu's Delete and OK remove it.
+    <Fact>
+    Public Sub Picture_IsSavedShownAgainAndDeleted()
+        NewPerson()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "t935.png")
+        Using b As New Drawing.Bitmap(20, 30)
+            b.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Edit(Sub(s)
+                 s.cmdPicUser.PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub,
+             ("DialogForm", Sub(d) ' the file dialog: the file's name typed, Enter
+                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                d.AcceptButton.PerformClick()
+                            End Sub))
+        Dim bytes = IO.File.ReadAllBytes(file)
+        Assert.Equal(bytes.Length & " " & BitConverter.ToString(bytes).Replace("-", ""), Sql("select PicFile_Len, PicData_01 from stamm_picdata where StammNr=93501;"))
+        Dim shown As String = ""
+        Edit(Sub(s)
+                 shown = s.picUser.Visible & " " & s.picUser.Image.Size.ToString()
+                 s.picUser.ContextMenuStrip.Items("cmsPicUser_Delete").PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub)
+        Assert.Equal("True {Width=20, Height=30}", shown)
+        Assert.Equal("", Sql("select StammNr from stamm_picdata where StammNr=93501;"))
+    End Sub
+
+End Class
