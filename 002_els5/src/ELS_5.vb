@@ -495,6 +495,8 @@ End Function
         ELS_ZA_KOMGEH = (OPTIONEN And &HC) = &HC
         AUSSENSTELLEN = (OPTIONEN And &H10) = &H10
         USE_AREA_ZUO = (OPTIONEN And &H20) = &H20
+        ' Without the area assignment the devices stand in one list (tvlv-geraet): the default ELS version.
+        DEFAULT_ELS_VERSION = Not USE_AREA_ZUO
         HAENDLER_VERSION = (OPTIONEN And &H80) = &H80
         MANDANTEN_VERSION = (MAX_MANDANT > 1)
         ' The highest of the bits 13 .. 8 names the version (PRO, ACM, BUT, OEM); none gives ELS.

@@ -12,7 +12,7 @@ Public Class Els5Start
     Public Sub New()
         Started = els5.ELS5_FCT.MainInit("")
         OPTIONEN = &H2 : ELSLINE_ONLINE2 = True : ELS_VERSION = True : XXX_ELS_DEVICES = True
-        XXX_TRANSPONDER = True : XXX_GRUPPEN = True : XXX_FEIERTAGE = True : MAX_LESER = 25
+        XXX_TRANSPONDER = True : XXX_GRUPPEN = True : XXX_FEIERTAGE = True : MAX_LESER = 25 : DEFAULT_ELS_VERSION = True
         Windows.Forms.Application.DoEvents()
     End Sub
 End Class
