@@ -159,9 +159,10 @@ Public Class Device
     Friend Function Execute(ByVal cmd As Byte, ByVal d() As Byte, ByRef status As Byte) As Byte()
         Dim wide As Boolean = IsReader Or IsPro          ' 3-byte EPROM address, 2-byte block
         Dim n As Date = Now + ClockOffset
-        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data, D1 (Q8°) header and B6 (V6) time zone
-        ' info are kept; D2 (R8°) reads the header back, C5 (E8°) gives the event count (low byte first).
-        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6) Then Conf(cmd) = d : Return {}
+        ' PRO: C8 (H8°) transponder mode, D5 (U8°) ID data, D1 (Q8°) header, B6 (V6) time zone
+        ' info and D0 (P8) holiday periods are kept; D2 (R8°) reads the header back, C5 (E8°) gives
+        ' the event count (low byte first).
+        If IsPro And (cmd = &HC8 Or cmd = &HD5 Or cmd = &HD1 Or cmd = &HB6 Or cmd = &HD0) Then Conf(cmd) = d : Return {}
         ' MFS (12): F8° (C6) the IO config's zone block and G8° (C7) its logic tables (first
         ' byte: table 0 or 1; the last one sent is kept) are kept.
         If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
