@@ -192,6 +192,11 @@ End Select
 Resume L1
 L1:
 End Function
+' Visual Basic's ChDrive for the callers in els5: a path without a drive letter (as on this
+' system) leaves the drive as it is instead of raising ArgumentException.
+Public Sub ChDrive(ByVal Drive As String)
+If Mid(Drive, 2, 1) = ":" Then Microsoft.VisualBasic.FileSystem.ChDrive(Drive)
+End Sub
     Public Function AddByVbCrLf(ByVal s1 As String, ByVal s2 As String) As String
         If s1 = "" Then
             AddByVbCrLf = s2
