@@ -232,6 +232,9 @@ Friend Class search1F
         search1F_loaded = True
         UnloadMode = CONSTS.UnloadModeEnum.ulLoading
         Me.CenterToParent()
+        ' Mono closes the dialog when the button's DialogResult is set, before cmdEsc_Click has set
+        ' ulCancel (FormClosing would take Cancel for a user close): cmdEsc_Click sets it itself.
+        cmdEsc.DialogResult = DialogResult.None
         Me.Text = LG(684)
         frmSearch.Text = LG(631)
         lblBediener.Text = LG(65) & " :"
