@@ -20,6 +20,19 @@ Partial Friend Class els5F
         CheckLicenseFile()
         mExcCom_ShowCards.Visible = ExcelAvailable
         Display_LineAndAufenthalt()
+        ' The Stamm menu with its person jobs, and the time evaluation by the user's right.
+        For Each m As ToolStripItem In {mStamm, mStamm_x3, mStamm_TrsProgCheck, mStamm_Blacklist, mStamm_x4, mStamm_MastercardDelete}
+            m.Visible = True
+        Next
+        mStamm_MastercardDelete.Enabled = (USER1.ZUGRIFFSRECHT(24) = 15)
+        mZeitausw.Visible = (USER1.ZUGRIFFSRECHT(USER1.ZGR_ZEITAUSW) <> 0)
+        ' A password to be changed at this login, or expired, is changed once the window is up.
+        Dim PwdRules, PwdExpires, PwdChangeNextLogin, DbError As Boolean, ExpireDays, PwdLen As Integer, PwdChanged As Date
+        If SelectOrInsertUserOtherData_xx3_xx4(bediener, PwdRules, PwdExpires, PwdChangeNextLogin, ExpireDays, PwdLen, PwdChanged, DbError) Then
+            Timer2.Enabled = PwdChangeNextLogin Or (PwdExpires And PwdChanged.AddDays(ExpireDays) < Now)
+        End If
+        ' The device objects that the Unload of File > Login dropped.
+        If domcom5e Is Nothing Then Create_DomCom()
         udpListenerF.Show()
         If xLG_PG = 1 Then AppHelpFile = AppDir & "els5-gr.chm" Else AppHelpFile = AppDir & "els5-uk.chm"
         If Not FileExists(AppHelpFile, False) Then AppHelpFile = ""

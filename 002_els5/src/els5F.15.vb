@@ -13,6 +13,13 @@ Partial Friend Class els5F
         mFileX_Login_Click()
     End Sub
 
+    ' Started by els5F_Shown when the user's password must be changed (at this login, or expired):
+    ' the change runs once the main window is up; without it the program ends.
+    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        Timer2.Enabled = False
+        If Not EditCurrentUser() Then mFile_Exit_Click(mFile_Exit, e)
+    End Sub
+
     ' Each toolbar button's Tag names the menu command it runs.
     Private Sub tbToolBar_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _tbToolBar_Button1.Click, _tbToolBar_Button2.Click, _
             _tbToolBar_Button4.Click, _tbToolBar_Button5.Click, _tbToolBar_Button6.Click, _tbToolBar_Button8.Click, _tbToolBar_Button9.Click, _

@@ -6,7 +6,7 @@ Imports Xunit
 ' a menu's Start adds the program's global atom and starts its exe, which finds the atom and
 ' deletes it; without the atom it would refuse to start. The programs with an atom then stop at
 ' their own licence check (no licence row ships): their jobs are tested in their own test projects.
-' The Stamm menu and DomCom > PDAGate stay hidden (the designer hides them and no code shows them).
+' DomCom > PDAGate stays hidden (the designer hides it and no code shows it).
 <Collection("els5")>
 Public Class SiblingStartTests
 
