@@ -13,9 +13,11 @@ Public Class MainWindowTests
     ' The main window as a login shows it: the one open is unloaded first (as File > Login does),
     ' login connects, and a new one shows and sets up its menus.
     Private Shared Function NewMain(Optional login As Action = Nothing) As els5.els5F
-        If els5.ELS_5.els5F_loaded Then els5.My.MyProject.Forms.els5F.Unload()
+        For Each m In Application.OpenForms.OfType(Of els5.els5F).ToList()
+            m.Unload()
+        Next
         Sql("insert ignore into stamm_typen (StammTyp, Beschreibung) values ('00', 'Personen');")
-        If login Is Nothing Then login = Sub() LoginAsAdmin("N")
+        If login Is Nothing Then login = Sub() LoginAsAdmin("36")
         login()
         Assert.True(els5.ELS_5.Check_User(els5.ELS_5.bediener))
         Dim f = els5.My.MyProject.Forms.els5F
@@ -52,13 +54,14 @@ Public Class MainWindowTests
         Dim l = els5.My.MyProject.Forms.loginF
         f.mFile_Login.PerformClick()
         WaitFor(Function() l.Visible)
-        Assert.True(l.Visible)
-        Assert.True(f.IsDisposed)
-        Assert.Equal("admin", l.txtUsername.Text) ' the last user on this server
-        Assert.Null(els5.DOMCOM1.domcom5e)
+        Dim back = l.Visible
         ' loginF's own login is refused without a licence row: the login behind it hides the
         ' login window and shows the main window, as loginF's timer does.
         l.Hide()
+        Assert.True(back)
+        Assert.True(f.IsDisposed)
+        Assert.Equal("admin", l.txtUsername.Text) ' the last user on this server
+        Assert.Null(els5.DOMCOM1.domcom5e)
         Dim f2 = NewMain()
         Assert.True(f2.Visible)
         Assert.NotNull(els5.DOMCOM1.domcom5e)
@@ -104,7 +107,7 @@ Public Class MainWindowTests
         Try
             Run(Sub() NewMain(Sub()
                                   els5.DATABASE.DisconnectUser()
-                                  els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "W"
+                                  els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "36W"
                                   Assert.True(els5.DATABASE.ConnectAsUser("T36USER", "pw3601", 0, restricted))
                                   els5.ELS_5.bediener = "T36USER" : els5.ELS_5.kennwort = "pw3601"
                               End Sub),
@@ -118,10 +121,10 @@ Public Class MainWindowTests
             Assert.Contains("userF", Shown)
             Assert.Equal("0", Sql("select xx3 & 256 from user_otherdata where user_name='T36USER';"))
             els5.DATABASE.DisconnectUser()
-            els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "V"
+            els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & "36V"
             Assert.True(els5.DATABASE.ConnectAsUser("T36USER", "pw3602", 0, restricted))
         Finally
-            LoginAsAdmin("N")
+            LoginAsAdmin("36")
             Sql("drop user if exists 'T36USER'@'%'; delete from users where UserNr=936; delete from user_otherdata where user_name='T36USER';")
         End Try
     End Sub
