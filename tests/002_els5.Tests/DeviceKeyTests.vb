@@ -57,6 +57,7 @@ Public Class DeviceKeyTests
         Dim shown As String = ""
         Try
             m.mConfig_Device.PerformClick()
+            m.mView_Refresh.PerformClick()      ' the device list brought up to date
             WaitFor(Function() m.lv2.ListItems("D-11-95911") IsNot Nothing)
             m.lv2.SelectedItems.Clear()
             m.lv2.ListItems("D-11-95911").Selected = True : m.lv2.ListItems("D-11-95911").Focused = True
