@@ -260,8 +260,8 @@ Lerr:
         Dim ps As MsgBoxResult, SysErr As Integer, SysText As String
         On Error GoTo errprint
         Cursor.Current = Cursors.WaitCursor
-        prnFont = New Drawing.Font("Arial", fsize)
-        prnFontBold = New Drawing.Font("Arial", fsize, Drawing.FontStyle.Bold)
+        prnFont = New Drawing.Font("Arial", fsize / 0.72F)
+        prnFontBold = New Drawing.Font("Arial", fsize / 0.72F, Drawing.FontStyle.Bold)
         prnPen = New Drawing.Pen(Drawing.Color.Black)
         strFmt = New Drawing.StringFormat
         ' The default width of 1 becomes 0.25 for thin rules.
@@ -317,6 +317,10 @@ errprint:
         Dim xpos As Single = e.MarginBounds.Left
         Dim rightpos As Single = e.MarginBounds.Right
         Dim curXpos, maxxpos As Single, Ypos As Single = e.MarginBounds.Top
+        ' Mono's printer graphics place text in points whatever the page unit: the page is drawn in
+        ' points scaled to hundredths of an inch (the fonts are larger by as much, PrintTabFile)
+        e.Graphics.PageUnit = GraphicsUnit.Point
+        e.Graphics.ScaleTransform(0.72F, 0.72F)
         Dim LineHeight As Single = prtFont.GetHeight(e.Graphics)
         Dim printWidth As Single
         Dim nlen As Integer
