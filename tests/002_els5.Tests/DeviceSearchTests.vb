@@ -11,7 +11,7 @@ Public Class DeviceSearchTests
     ' Edit opens its record (deviceF) with its name.
     <Fact>
     Public Sub SearchBySerial_SelectsTheDeviceWhichEditOpens()
-        LoginAsAdmin("S")
+        LoginAsAdmin("DS")
         els5.ELS_5.UserIsDBA = True
         Sql("delete from Devices where DeviceNr=97301;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
