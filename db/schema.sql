@@ -408,6 +408,9 @@ CREATE TABLE IF NOT EXISTS quadalin.stamm_typen (
   LetzteAenderung_von VARCHAR(128),
   MandantNr           INT DEFAULT 0
 );
+-- No code inserts a person type (propertiesF only renames one), and els5's main window refuses a
+-- database without one (Get_Stamm_Typen): the type 00 that its menu shows ships.
+INSERT IGNORE INTO quadalin.stamm_typen (StammTyp, Beschreibung) VALUES ('00', 'Persons');
 
 CREATE TABLE IF NOT EXISTS quadalin.transponder_typen (
   TransponderTyp VARCHAR(2) NOT NULL PRIMARY KEY,

@@ -461,9 +461,10 @@ End Function
 
     ''' <summary>
     ''' The licence row (quadalin.VELS_Config) and what follows from it, read after the login as the
-    ''' sibling programs do: limits, version and device flags from the option bits, then I3
-    ''' (installation number), I4 (object password), S5 (extra device types), S3 (master cards),
-    ''' I7 (BUT id), I6 (PTG) and C6 (battery depassivation) of ELS_VarConfig. Without a licence row the login is refused.
+    ''' sibling programs do: limits, version and device flags from the option bits, then C1 and C2
+    ''' (card and reader label), I3 (installation number), I4 (object password), S5 (extra device
+    ''' types), S3 (master cards), I7 (BUT id), I6 (PTG) and C6 (battery depassivation) of
+    ''' ELS_VarConfig. Without a licence row the login is refused.
     ''' </summary>
     Public Function Get_ELS_Config() As Boolean
         Dim c(,) As String, recfound As Int32, DbError As Boolean, ci As Int32, lm As Int32
@@ -480,7 +481,8 @@ End Function
         ' last four characters; ELS_VarConfig I3 replaces it after a master card change (MASTERCARD1).
         lm = InStr(1, KUNDEN_SERIENNR, "-", CompareMethod.Text)
         If lm > 7 Then ANLAGEN_NR = valHexStrI(Mid(KUNDEN_SERIENNR, 1, lm - 5))
-        ' The name the program gives a reader (propertiesF writes it as C2).
+        ' The names the program gives a card and a reader (propertiesF writes them as C1 and C2).
+        karte = Read_VarConfig("C1", DbError) : If DbError Then Exit Function
         leser = Read_VarConfig("C2", DbError) : If DbError Then Exit Function
         ci = valI(Read_VarConfig("I3", DbError)) : If DbError Then Exit Function
         If ci <> 0 Then

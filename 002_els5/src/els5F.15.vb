@@ -100,9 +100,15 @@ Partial Friend Class els5F
         trsprogcheckF.ShowDialog()
     End Sub
 
+    ' The person picked in the search (OK) opens in stammF, as the device search opens its device;
+    ' the search then shows again, the persons not yet opened still picked (searchstammF_Shown),
+    ' until Esc.
     Private Sub mStamm_Search_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mStamm_Search.Click
-        searchstammF.Show()
-        searchstammF.Activate()
+        Dim d As String
+        Do While searchstammF.ShowDialog() = System.Windows.Forms.DialogResult.OK
+            d = CStr(searchstammF.lstFound.ItemData(searchstammF.lstFound.ListIndex))
+            Edit_Stamm(valI(Microsoft.VisualBasic.Strings.Left(d, Len(d) - 2), False), Microsoft.VisualBasic.Strings.Right(d, 2))
+        Loop
     End Sub
 
     ' The sibling programs start only when els5 has added their global atom first; each program

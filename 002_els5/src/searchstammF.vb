@@ -16,7 +16,7 @@ Friend Class searchstammF
     End Sub
 #End Region
     ' The person types are the rows of xFeld (one menu item of els5F.mStamm_Typen each).
-    Private ReadOnly MaxTypes As Integer = UBound(xFeld, 1) + 1, MaxKartentypen As Integer = UBound(xFeld, 1)
+    Private ReadOnly MaxTypes As Integer = UBound(xFeld, 1) + 1
     Private AddToWhere As String = ""
     Private AddToWhereInfo As String = ""
     Private FormMousePtr As Integer
@@ -330,7 +330,7 @@ Friend Class searchstammF
             cb1.Items.Add(karte)
             With els5F
                 For a = 0 To MaxTypes - 1
-                    If .mStamm_Typen(a) Is .mStamm_Typen(MaxKartentypen) AndAlso .mStamm_Typen(a).Enabled Then
+                    If .mStamm_TypenX_Visible(.mStamm_Typen(a)) AndAlso .mStamm_Typen(a).Enabled Then
                         For x = 1 To 3 ' 14-16 selectable contents
                             If StammtypenSelectX > 1 Then
                                 c = cb1.Items.Add(xFeld(a, 4) & " : " & xFeld(a, x))

@@ -37,14 +37,15 @@ Public Module TestDb
     End Function
 
     ' Logs in as the README's ADMIN under the class's own connection name, with the rights and the
-    ' reader label a licensed admin login gives; as loginF before a login, the earlier class's
-    ' connection is closed first (HLI has 8).
+    ' card and reader labels a licensed admin login gives; as loginF before a login, the earlier
+    ' class's connection is closed first (HLI has 8).
     Public Sub LoginAsAdmin(suffix As String)
         els5.DATABASE.DisconnectUser()
         els5.DATABASE.UserConnName = els5.DATABASE.ConnectionName() & suffix
         Dim restricted As Boolean
         Assert.True(els5.DATABASE.ConnectAsUser("ADMIN", "els5admin", 0, restricted))
         els5.ELS_5.bediener = "ADMIN"
+        els5.ELS_5.karte = els5.ELS_5.Read_VarConfig("C1", restricted)
         els5.ELS_5.leser = els5.ELS_5.Read_VarConfig("C2", restricted)
         For i = 1 To els5.USER1.MAX_ZUGRIFFSRECHTE
             els5.USER1.ZUGRIFFSRECHT(i) = 15
