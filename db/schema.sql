@@ -110,11 +110,12 @@ CREATE TABLE IF NOT EXISTS quadalin.ftagkalender (
 -- device a calendar, so a new database needs one.
 INSERT IGNORE INTO quadalin.ftagkalender (FTagKalenderNr, Beschreibung) VALUES (1, 'Standard');
 
--- The last column takes the "deleted holiday" flag of ftagkalenderF (unnamed).
+-- The last column takes the "deleted holiday" flag of ftagkalenderF (unnamed). Datum is a day
+-- (feiertagF and ftagkalenderF show it by DateDbToGr, which takes 10 characters).
 CREATE TABLE IF NOT EXISTS quadalin.feiertage (
   FeiertagsNr         INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   Beschreibung        VARCHAR(60),
-  Datum               DATETIME,
+  Datum               DATE,
   FTagKalenderNr      INT DEFAULT 0,
   FTagNextYearOk      INT DEFAULT 0,
   LetzteAenderung_am  DATETIME,
@@ -122,21 +123,26 @@ CREATE TABLE IF NOT EXISTS quadalin.feiertage (
   Geloescht           INT DEFAULT 0
 );
 
+-- Positional insert (ferienF), in the order of feiertage; the dates are days (ferienF reads both
+-- joined as 21 characters), the last column as in feiertage (unnamed).
 CREATE TABLE IF NOT EXISTS quadalin.ferientage (
   FerienNr            INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
-  DatumVon            DATETIME,
-  DatumBis            DATETIME,
-  FTagKalenderNr      INT DEFAULT 0,
   Beschreibung        VARCHAR(60),
+  DatumVon            DATE,
+  DatumBis            DATE,
+  FTagKalenderNr      INT DEFAULT 0,
   LetzteAenderung_am  DATETIME,
-  LetzteAenderung_von VARCHAR(128)
+  LetzteAenderung_von VARCHAR(128),
+  Geloescht           INT DEFAULT 0
 );
 
+-- Positional insert (sommerzeitF): the last column as in feiertage (unnamed).
 CREATE TABLE IF NOT EXISTS quadalin.sommerzeit (
   EinDatum            DATETIME,
   AusDatum            DATETIME,
   LetzteAenderung_am  DATETIME,
-  LetzteAenderung_von VARCHAR(128)
+  LetzteAenderung_von VARCHAR(128),
+  Geloescht           INT DEFAULT 0
 );
 
 -- ---------------------------------------------------------------- lines and devices

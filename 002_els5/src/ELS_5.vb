@@ -66,19 +66,20 @@ End If
 Dim ff As Int32, colcnt As Int32, i As Int32, reccnt As Int32, d() As String
 
 ' d and dest are used 1-based. dest must be dimensioned at least (maxrec, maxcol), and at most
-' maxrec rows are copied.
+' maxrec rows are copied. A field is read up to 512 characters, so that FTagKalender's
+' FeiertageDesc1..4 (ten 40-character holiday names each) read whole.
 ReDim d(maxcol)
 ' SqlMaxRows > 0 reads at most that many rows; the first StartRow rows are passed over.
 If SqlMaxRows > 0 And SqlMaxRows < maxrec Then maxrec = SqlMaxRows
 For i = 1 To StartRow
-    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then Exit For
+    If FetchSqlDb(512, maxcol, d, 1, IgnoreRet, komt) = False Then Exit For
 Next i
 reccnt = 0
 Do
     reccnt = reccnt + 1
     If reccnt > maxrec Then reccnt = reccnt - 1 : Exit Do
  
-    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
+    If FetchSqlDb(512, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
     If reccnt > maxrec Then reccnt = reccnt - 1 : moredata = True : Exit Do
     For i = 1 To maxcol
         dest(reccnt, i) = d(i)
@@ -101,15 +102,20 @@ If USE_FBSQL Then
     If xtable = "" Then xtable = "rdb$database"
 End If
 xorder = ""
-Dim reccnt As Int32 = 1, colcnt As Int32 = 1, recfound As Int32, moredata As Boolean
+' Fields named separated by tabs (Get_StammDesc, ferienF: "Name" & vbTab & "', '" & vbTab &
+' "Vorname") are read together and joined into one string.
+Dim reccnt As Int32 = 1, colcnt As Int32 = UBound(Split(xfield, vbTab)) + 1, recfound As Int32, moredata As Boolean, i As Int32
 ReDim d(reccnt, colcnt)
-If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, d, 100, recfound, moredata) = False Then
+If ReadXRowsXFields(xtable, Replace(xfield, vbTab, ","), xwhere, xorder, colcnt, reccnt, d, 100, recfound, moredata) = False Then
     d = Nothing
     Get_FieldError = True
     Get_Field = ""
 Else
     ' No row gives "", as a field that is read.
-    Get_Field = If(d(1, 1), "")
+    Get_Field = ""
+    For i = 1 To colcnt
+        Get_Field = Get_Field & d(1, i)
+    Next i
     d = Nothing
 End If
 End Function

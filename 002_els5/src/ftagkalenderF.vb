@@ -438,6 +438,7 @@ labelErr:
                         ActiveList = lvFTag.Items.Item(SelectX)
                     Else
                         ActiveList = lvFTag.Items.Add(SelectX, Data(BasisDatum, 1), -1)
+                        lvFTag.xSubItems(ActiveList.Index, 3) = "" ' a new row gets its three year columns, read below
                     End If
                     Rows = ActiveList.Index
                     If Jahr = CStr(Fields) Then
@@ -1136,8 +1137,8 @@ labelErr:
     ''' <summary>
     ''' Saves the calendar row. It rebuilds the packed strings from lvFTag, compares them with ar()
     ''' and updates only changed columns, or inserts a new row with the first free number. Returns
-    ''' False on an empty description, on failure, and also when nothing changed. WriteFeiertage
-    ''' then runs when the user may insert and delete, even if nothing changed here.
+    ''' False on an empty description or on failure. WriteFeiertage then runs when the user may
+    ''' insert and delete, even if nothing changed here.
     ''' </summary>
     Private Function UpdateFTagKalender() As Boolean
         Dim node As System.Windows.Forms.TreeNode
@@ -1278,9 +1279,10 @@ labelErr:
             Case "update"
                 FTagKalenderNr = ValI(txtEdit(0).Text, False)
                 weiter = (txtEdit(1).Text <> ar(1 + 1))
-                ' Nothing changed: skips the SQL and the result assignment, but still reaches the
-                ' WriteFeiertage step.
+                ' Nothing changed: skips the SQL, but still reaches the WriteFeiertage step; no
+                ' failure, so the callers go on (DeleteFeiertage commits its dated rows' delete).
                 If (Not weiter) And (Not Beschreibung) And (Not FeiertageChanged) And (Not TagMonatChanged) And (Not BewegNrChanged) And (Not NextYearChanged) Then
+                    UpdateFTagKalender = True
                     GoTo Cancel_Renamed
                 End If
                 CheckSql1 = Using1S("update # ", ftklTable)
