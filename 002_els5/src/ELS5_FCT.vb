@@ -1113,7 +1113,9 @@ End Function
 
 Public Sub AddBS(ByRef f As String)
 If f = "" Then Exit Sub
-If Right(f, 1) <> "\" Then f = f + "\"
+' This system's separator: a native library takes a path as it is (libgdiplus loading AppDir's
+' badge.png does not read a backslash as one).
+If Right(f, 1) <> "\" And Right(f, 1) <> "/" Then f = f + System.IO.Path.DirectorySeparatorChar
 End Sub
     Public Sub AnsiToOemBuff(ByVal AnsiStr As String, _
             ByRef OemStr As String, ByVal AnsiLen As Integer)

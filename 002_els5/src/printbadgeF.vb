@@ -360,9 +360,10 @@ L1:     If DO_DEBUGMODE Then Dim err As String = Information.Err().Description :
 
         Me.ximage4 = New System.Drawing.Bitmap(pic1.Image) ' Card1.cdr/Card1.svg 1050 x 680 pixel
         gImage4 = System.Drawing.Graphics.FromImage(ximage4)
-        ' SourceAnd combines the captured text with the badge image, so dark text darkens it and
-        ' white areas leave it unchanged.
-        gImage4.CopyFromScreen(Me.Left + rtb1.Left, Me.Top + rtb1.Top, 0, 0, cardSize, CopyPixelOperation.SourceAnd)
+        ' The captured text goes onto the badge image, its white areas leaving the image unchanged:
+        ' the text layer above (white made transparent) is drawn, since Mono's CopyFromScreen
+        ' under X11 copies only (no SourceAnd).
+        gImage4.DrawImage(ximage3, 0, 0)
         pic1.Image = New System.Drawing.Bitmap(ximage4)
 
         ' The photo is loaded only when the template contained #(BILD).
