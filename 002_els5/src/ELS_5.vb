@@ -66,19 +66,20 @@ End If
 Dim ff As Int32, colcnt As Int32, i As Int32, reccnt As Int32, d() As String
 
 ' d and dest are used 1-based. dest must be dimensioned at least (maxrec, maxcol), and at most
-' maxrec rows are copied.
+' maxrec rows are copied. A field is read up to 512 characters, so that FTagKalender's
+' FeiertageDesc1..4 (ten 40-character holiday names each) read whole.
 ReDim d(maxcol)
 ' SqlMaxRows > 0 reads at most that many rows; the first StartRow rows are passed over.
 If SqlMaxRows > 0 And SqlMaxRows < maxrec Then maxrec = SqlMaxRows
 For i = 1 To StartRow
-    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then Exit For
+    If FetchSqlDb(512, maxcol, d, 1, IgnoreRet, komt) = False Then Exit For
 Next i
 reccnt = 0
 Do
     reccnt = reccnt + 1
     If reccnt > maxrec Then reccnt = reccnt - 1 : Exit Do
  
-    If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
+    If FetchSqlDb(512, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
     If reccnt > maxrec Then reccnt = reccnt - 1 : moredata = True : Exit Do
     For i = 1 To maxcol
         dest(reccnt, i) = d(i)
@@ -101,15 +102,20 @@ If USE_FBSQL Then
     If xtable = "" Then xtable = "rdb$database"
 End If
 xorder = ""
-Dim reccnt As Int32 = 1, colcnt As Int32 = 1, recfound As Int32, moredata As Boolean
+' Fields named separated by tabs (Get_StammDesc, ferienF: "Name" & vbTab & "', '" & vbTab &
+' "Vorname") are read together and joined into one string.
+Dim reccnt As Int32 = 1, colcnt As Int32 = UBound(Split(xfield, vbTab)) + 1, recfound As Int32, moredata As Boolean, i As Int32
 ReDim d(reccnt, colcnt)
-If ReadXRowsXFields(xtable, xfield, xwhere, xorder, colcnt, reccnt, d, 100, recfound, moredata) = False Then
+If ReadXRowsXFields(xtable, Replace(xfield, vbTab, ","), xwhere, xorder, colcnt, reccnt, d, 100, recfound, moredata) = False Then
     d = Nothing
     Get_FieldError = True
     Get_Field = ""
 Else
     ' No row gives "", as a field that is read.
-    Get_Field = If(d(1, 1), "")
+    Get_Field = ""
+    For i = 1 To colcnt
+        Get_Field = Get_Field & d(1, i)
+    Next i
     d = Nothing
 End If
 End Function
@@ -461,9 +467,10 @@ End Function
 
     ''' <summary>
     ''' The licence row (quadalin.VELS_Config) and what follows from it, read after the login as the
-    ''' sibling programs do: limits, version and device flags from the option bits, then I3
-    ''' (installation number), I4 (object password), S5 (extra device types), S3 (master cards),
-    ''' I7 (BUT id), I6 (PTG) and C6 (battery depassivation) of ELS_VarConfig. Without a licence row the login is refused.
+    ''' sibling programs do: limits, version and device flags from the option bits, then C1 and C2
+    ''' (card and reader label), I3 (installation number), I4 (object password), S5 (extra device
+    ''' types), S3 (master cards), I7 (BUT id), I6 (PTG) and C6 (battery depassivation) of
+    ''' ELS_VarConfig. Without a licence row the login is refused.
     ''' </summary>
     Public Function Get_ELS_Config() As Boolean
         Dim c(,) As String, recfound As Int32, DbError As Boolean, ci As Int32, lm As Int32
@@ -480,7 +487,8 @@ End Function
         ' last four characters; ELS_VarConfig I3 replaces it after a master card change (MASTERCARD1).
         lm = InStr(1, KUNDEN_SERIENNR, "-", CompareMethod.Text)
         If lm > 7 Then ANLAGEN_NR = valHexStrI(Mid(KUNDEN_SERIENNR, 1, lm - 5))
-        ' The name the program gives a reader (propertiesF writes it as C2).
+        ' The names the program gives a card and a reader (propertiesF writes them as C1 and C2).
+        karte = Read_VarConfig("C1", DbError) : If DbError Then Exit Function
         leser = Read_VarConfig("C2", DbError) : If DbError Then Exit Function
         ci = valI(Read_VarConfig("I3", DbError)) : If DbError Then Exit Function
         If ci <> 0 Then
