@@ -30,7 +30,7 @@ Public Class BadgeTests
         Sql("delete from Devices where DeviceNr=93524; delete from stamms where StammNr=93521;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, Beschreibung, LineNr, Status) values (93524, '24', '00935024', 'Reader 93524', 0, 1);" &
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, Vorname, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (93521, '00', '01', '00935055', 'T935Badge', 'Berta', 0, '2000-01-01', '2099-12-31', 0);")
-        LoginAsAdmin("B")
+        LoginAsAdmin("BG")
         Dim main = els5.My.MyProject.Forms.els5F
         main.Show()
         Application.DoEvents()

@@ -16,7 +16,7 @@ Public Class CalendarTests
     Private Shared Function Main() As els5.els5F
         If Not Started Then
             Started = True
-            LoginAsAdmin("K")
+            LoginAsAdmin("CK")
         End If
         els5.LINE1.LineArray = {0, 935} : els5.LINE1.xLineCount = 1 ' the lines the load reads
         Dim f = els5.My.MyProject.Forms.els5F

@@ -15,7 +15,7 @@ Public Class PersonSearchTests
     ' (stammF); the search then shows again and Esc closes it.
     <Fact>
     Public Sub Search_FindsThePersonOpensItAndEscCloses()
-        LoginAsAdmin("S")
+        LoginAsAdmin("PS")
         Sql("delete from stamms where StammNr=93511;" &
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, KartenNr, Name, Vorname, Gesperrt, Gueltig_von, Gueltig_bis) values (93511, '00', '00', '9351AA01', '93511', 'T935Finder', 'Tina', 0, '2000-01-01', '2099-12-31');")
         Dim main = els5.My.MyProject.Forms.els5F
