@@ -9,7 +9,7 @@ Imports Xunit
 <Collection("els5")>
 Public Class AdminJobTests
 
-    Private Shared ReadOnly Messages As New List(Of String)
+    Friend Shared ReadOnly Messages As New List(Of String)
 
     Private Shared Function Sql(text As String) As String
         Return TestDb.Sql(text).Replace(vbTab, " ")

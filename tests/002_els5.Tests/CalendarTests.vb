@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
@@ -9,7 +8,6 @@ Imports Xunit
 <Collection("els5")>
 Public Class CalendarTests
 
-    Private Shared ReadOnly Boxes As New List(Of String)
     Private Shared ReadOnly Year As String = CStr(Today.Year + 1)
 
     Private Shared Started As Boolean
@@ -25,56 +23,17 @@ Public Class CalendarTests
         Return f
     End Function
 
-    ' Clicks the menu item and waits until its command is done: each dialog named in steps gets its
-    ' action in turn when it shows (run after the tick: a dialog it opens has its own loop);
-    ' message boxes are kept in Boxes and answered Yes/OK.
-    Private Shared Sub Run(item As ToolStripItem, ParamArray steps As (Form As String, Act As Action(Of Form))())
-        Dim f = els5.My.MyProject.Forms.els5F, limit = Now.AddSeconds(30)
-        Dim todo As New Queue(Of (Form As String, Act As Action(Of Form)))(steps)
-        Boxes.Clear()
-        Using t As New Timer With {.Interval = 200}
-            AddHandler t.Tick, Sub()
-                                   For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If Not w.Visible OrElse w Is f Then Continue For
-                                       If Now > limit Then ' a dialog the steps leave open
-                                           Boxes.Add("left open: " & w.GetType().Name)
-                                           w.DialogResult = DialogResult.Cancel
-                                       ElseIf w.GetType().Name.Contains("MessageBox") Then
-                                           Boxes.Add(CStr(w.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(w)))
-                                           w.DialogResult = BoxAnswer(w)
-                                       ElseIf todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
-                                           Dim act = todo.Dequeue().Act
-                                           w.BeginInvoke(Sub()
-                                                             Try
-                                                                 act(w)
-                                                             Catch ex As Exception
-                                                                 Boxes.Add(ex.ToString())
-                                                             End Try
-                                                         End Sub)
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            item.PerformClick()
-            Do
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop Until (todo.Count = 0 AndAlso Not f.Timer1.Enabled AndAlso f.MousePointer = 0) OrElse Now > limit
-        End Using
-        Assert.True(todo.Count = 0, String.Join(" | ", Boxes))
-    End Sub
-
     ' Config > Holiday, Edit on calendar 935: act gets the calendar dialog (ftagkalenderF).
     Private Shared Sub EditCalendar(act As Action(Of els5.ftagkalenderF), ParamArray more As (Form As String, Act As Action(Of Form))())
         Dim f = Main()
-        Run(f.mConfig_Holiday)
+        AdminJobTests.Run(f.mConfig_Holiday)
         f.lv2.SelectedItems.Clear()
         Dim li = f.lv2.ListItems("FTKL-935")
         li.Selected = True : li.Focused = True
         f.lv2.DoClick(True)
         Application.DoEvents()
         Dim first As (Form As String, Act As Action(Of Form)) = ("ftagkalenderF", Sub(w) act(CType(w, els5.ftagkalenderF)))
-        Run(f.mEdit_EditMode_Edit, {first}.Concat(more).ToArray())
+        AdminJobTests.Run(f.mEdit_EditMode_Edit, {first}.Concat(more).ToArray())
     End Sub
 
     ' Calendar 935 as a new database holds calendar 1: its name alone. The first OK in its dialog
@@ -107,7 +66,7 @@ Public Class CalendarTests
                                        h.txtEdit(2).Text = "T935 Vorabend"
                                        h.cmdOk.PerformClick()
                                    End Sub))
-        Assert.Empty(Boxes.Where(Function(b) b.Contains("Error")))
+        Assert.Empty(AdminJobTests.Messages.Where(Function(b) b.Contains("Error")))
         Assert.Equal(Year & "-12-22 T935 Vorabend", Sql("select date(Datum), Beschreibung from feiertage where FTagKalenderNr=935 and Beschreibung like 'T935%';").Replace(vbTab, " "))
         Dim shown As List(Of String) = Nothing
         EditCalendar(Sub(k)
@@ -118,10 +77,10 @@ Public Class CalendarTests
                          k.cmdDelete.PerformClick()
                          k.cmdEsc.PerformClick()
                      End Sub)
-        Assert.Empty(Boxes.Where(Function(b) b.Contains("Error")))
+        Assert.Empty(AdminJobTests.Messages.Where(Function(b) b.Contains("Error")))
         Assert.True(shown.Any(Function(r) r.StartsWith("T935 Vorabend  22.12." & Year)), String.Join(" | ", shown))
         Assert.True(shown.Count > 1, String.Join(" | ", shown))
-        Assert.True("" = Sql("select FeiertagsNr from feiertage where FTagKalenderNr=935 and Beschreibung like 'T935%';"), String.Join(" | ", Boxes))
+        Assert.True("" = Sql("select FeiertagsNr from feiertage where FTagKalenderNr=935 and Beschreibung like 'T935%';"), String.Join(" | ", AdminJobTests.Messages))
     End Sub
 
     ' Edit on calendar 935, vacations (offered with a device that keeps them, an OEM reader):
@@ -160,7 +119,7 @@ Public Class CalendarTests
         End Try
         Assert.StartsWith("01.07." & Year & " - 10.07." & Year & "  (", Assert.Single(shown))
         Assert.EndsWith(") T935 Sommerferien", shown(0))
-        Assert.Contains(Boxes, Function(b) b.Contains("01.07." & Year & " - 10.07." & Year))
+        Assert.Contains(AdminJobTests.Messages, Function(b) b.Contains("01.07." & Year & " - 10.07." & Year))
         Assert.Equal("", Sql("select FerienNr from ferientage where FTagKalenderNr=935;"))
     End Sub
 
@@ -170,8 +129,8 @@ Public Class CalendarTests
     Public Sub SummerTime_IsStoredShownAgainAndDeleted()
         Dim f = Main()
         Sql("delete from sommerzeit;")
-        Run(f.mConfig_Summertime)
-        Run(f.mEdit_EditMode_New, ("sommerzeitF", Sub(w)
+        AdminJobTests.Run(f.mConfig_Summertime)
+        AdminJobTests.Run(f.mEdit_EditMode_New, ("sommerzeitF", Sub(w)
                                                       Dim s = CType(w, els5.sommerzeitF)
                                                       s.txtEdit(1).Text = "28.03." & Year : s.txtEdit(2).Text = "31.10." & Year
                                                       s.cmdOk.PerformClick()
@@ -182,13 +141,13 @@ Public Class CalendarTests
         li.Selected = True : li.Focused = True
         f.lv2.DoClick(True)
         Dim shown As String = Nothing
-        Run(f.mEdit_EditMode_Edit, ("sommerzeitF", Sub(w)
+        AdminJobTests.Run(f.mEdit_EditMode_Edit, ("sommerzeitF", Sub(w)
                                                        Dim s = CType(w, els5.sommerzeitF)
                                                        shown = s.txtEdit(1).Text & " " & s.txtEdit(2).Text
                                                        s.cmdEsc.PerformClick()
                                                    End Sub))
         Assert.Equal("28.03." & Year & " 31.10." & Year, shown)
-        Run(f.mEdit_EditMode_Delete)
+        AdminJobTests.Run(f.mEdit_EditMode_Delete)
         Assert.Equal("", Sql("select EinDatum from sommerzeit;"))
         Assert.Equal(0, f.lv2.ListItems.Count)
     End Sub
