@@ -122,6 +122,8 @@ CREATE TABLE IF NOT EXISTS quadalin.feiertage (
   LetzteAenderung_von VARCHAR(128),
   Geloescht           INT DEFAULT 0
 );
+-- (a database made before takes these forms too)
+ALTER TABLE quadalin.feiertage MODIFY Datum DATE;
 
 -- Positional insert (ferienF), in the order of feiertage; the dates are days (ferienF reads both
 -- joined as 21 characters), the last column as in feiertage (unnamed).
@@ -135,6 +137,8 @@ CREATE TABLE IF NOT EXISTS quadalin.ferientage (
   LetzteAenderung_von VARCHAR(128),
   Geloescht           INT DEFAULT 0
 );
+ALTER TABLE quadalin.ferientage MODIFY Beschreibung VARCHAR(60) AFTER FerienNr, MODIFY DatumVon DATE,
+  MODIFY DatumBis DATE, ADD COLUMN IF NOT EXISTS Geloescht INT DEFAULT 0;
 
 -- Positional insert (sommerzeitF): the last column as in feiertage (unnamed).
 CREATE TABLE IF NOT EXISTS quadalin.sommerzeit (
@@ -144,6 +148,7 @@ CREATE TABLE IF NOT EXISTS quadalin.sommerzeit (
   LetzteAenderung_von VARCHAR(128),
   Geloescht           INT DEFAULT 0
 );
+ALTER TABLE quadalin.sommerzeit ADD COLUMN IF NOT EXISTS Geloescht INT DEFAULT 0;
 
 -- ---------------------------------------------------------------- lines and devices
 
