@@ -28,7 +28,7 @@ Public Class RfDeviceNewTests
         Return Sql("select Beschreibung from Devices where DeviceTyp='" & typ & "' and DeviceSerienNr='" & snr & "';")
     End Function
 
-    ' Edit > New of type typ: selectF picks it; while the wait dialog (wait) listens, the stick
+    ' Edit > New of type typ: selectF picks it; once the wait dialog (wait) listens, the stick
     ' sends (send, so that the stand-in knows where it is) and the device broadcasts packet once;
     ' geraetenrF's OK once the production data are read, deviceF's OK with a name.
     Private Shared Sub NewByBroadcast(typ As String, snr As String, wait As String, send As Action, packet As Byte())
@@ -46,14 +46,17 @@ Public Class RfDeviceNewTests
                             s.cmdOK.PerformClick()
                         End Sub},
             {wait, Sub(f)
-                       If Not heard.Add(f) Then Return
+                       ' (its receive has begun when its progress timer runs)
+                       Dim t = If(TypeOf f Is els5.waitbroadcast2F, CType(f, els5.waitbroadcast2F).Timer1, CType(f, els5.waitbroadcast4F).Timer1)
+                       If Not t.Enabled OrElse Not heard.Add(f) Then Return
                        send()
                        Threading.Thread.Sleep(200)
                        devices.RadioLink.Broadcast(packet, &HFFFF)
                    End Sub},
             {"geraetenrF", Sub(f)
                                Dim g = CType(f, els5.geraetenrF)
-                               If els5.DEVICE1.DOMProddata._14_AIK = "" Then Return
+                               ' (before its Shown clears them, the data are the last device's)
+                               If els5.DEVICE1.DOMProddata._14_AIK = "" OrElse g.txtDeviceSNr.Text = "" Then Return
                                shown = g.txtDeviceSNr.Text : info = g.lblInfo.Text
                                g.cmdOK.PerformClick()
                            End Sub},
