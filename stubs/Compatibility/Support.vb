@@ -105,8 +105,13 @@ Public Module Support
         Return Y * 1440 / m_DpiY
     End Function
 
-    ' Modal = 1 shows the form modally.
+    ' Modal = 1 shows the form modally. Mono's ShowDialog disables the open forms and enables them
+    ' again only when the form closes, not when it ends by Hide: as in VB6, they are given back however
+    ' it ends.
     Public Sub ShowForm(ByVal Form As Form, Optional ByVal Modal As Integer = 0, Optional ByVal OwnerForm As Form = Nothing)
-        If Modal = 1 Then Form.ShowDialog(OwnerForm) Else Form.Show(OwnerForm)
+        If Modal <> 1 Then Form.Show(OwnerForm) : Exit Sub
+        Dim Others As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Enabled).ToList()
+        Form.ShowDialog(OwnerForm)
+        Others.ForEach(Sub(f) f.Enabled = True)
     End Sub
 End Module

@@ -8,12 +8,12 @@ Partial Public Class LineTests
     ' as the start makes it the main form. Its login (loginF) is answered as its Login does for the
     ' README's ADMIN behind the licence row (Get_ELS_Config): the user's connection and DBA check.
     ' Area 1 gets lock 90401 as in reader and lock 90402 as out reader; OK saves them in
-    ' els5line.ini (put back after) and journals the change, read back once the window is closed.
-    <Fact>
-    Public Sub AreaConfigSavesAnArea()
+    ' els5line.ini (put back after) and journals the change, read back once its Close has closed
+    ' the window; job runs between OK and Close.
+    Private Sub AreaConfig(ByVal hall As String, ByVal job As Action(Of areaconfigF))
         Dim ini As String = IO.File.ReadAllText(LINE_Inifile)
         Dim title As String = AppTitle
-        Exec("delete from quadalin.Journal where Vorgang like '%Hall 90400'")
+        Exec("delete from quadalin.Journal where Vorgang like '%" & hall & "'")
         DoAreaConfig = True
         AppTitle = Format2(lg(180), lg(198)) & " - LINE" & xLineNr
         Dim f As areaconfigF = Global.els5line.My.MyProject.Forms.areaconfigF
@@ -32,7 +32,7 @@ Partial Public Class LineTests
             End Using
             Assert.True(f.Visible)
             f.txtXXDesc.Text = "Plant 90400"
-            f.txtDesc.Text = "Hall 90400"
+            f.txtDesc.Text = hall
             f.txtTime.Text = "01:30"
             f.lv3.ListItems("DSNR-90401").Selected = True
             f.lv3.DoClick(False)
@@ -41,12 +41,9 @@ Partial Public Class LineTests
             f.lv3.DoClick(False)
             f.cmdDevZuo(2).PerformClick()
             f.cmdOk.PerformClick()
+            job(f)
             f.cmdEsc.PerformClick()
             Assert.True(f.IsDisposed)
-            Assert.Equal("Hall 90400", SearchIniString(LINE_Inifile, "AREA_01", "AreaDescription", ""))
-            Assert.Equal("90401", SearchIniString(LINE_Inifile, "AREA_01", "InDeviceID", ""))
-            Assert.Equal("90402", SearchIniString(LINE_Inifile, "AREA_01", "OutDeviceID", ""))
-            Assert.Equal("0130", SearchIniString(LINE_Inifile, "AREA_01", "TimeDuration", ""))
         Finally
             If Not f.IsDisposed Then f.Close()
             DoAreaConfig = False
@@ -55,7 +52,34 @@ Partial Public Class LineTests
             Assert.True(ConnectAsELSline(DB_CONNECTION))
             Read_Devices(0, "")
         End Try
-        Assert.Equal(1, Count("quadalin.Journal", "where Bediener='ADMIN' and SQL_Aktion='U' and Vorgang like '%Hall 90400'"))
+        Assert.Equal(1, Count("quadalin.Journal", "where Bediener='ADMIN' and SQL_Aktion='U' and Vorgang like '%" & hall & "'"))
+    End Sub
+
+    <Fact>
+    Public Sub AreaConfigSavesAnArea()
+        AreaConfig("Hall 90400", Sub(f)
+                                     Assert.Equal("Hall 90400", SearchIniString(LINE_Inifile, "AREA_01", "AreaDescription", ""))
+                                     Assert.Equal("90401", SearchIniString(LINE_Inifile, "AREA_01", "InDeviceID", ""))
+                                     Assert.Equal("90402", SearchIniString(LINE_Inifile, "AREA_01", "OutDeviceID", ""))
+                                     Assert.Equal("0130", SearchIniString(LINE_Inifile, "AREA_01", "TimeDuration", ""))
+                                 End Sub)
+    End Sub
+
+    ' Areas ... opens the area's persons (aufenthaltF) modally; its toolbar Exit hides it, and the
+    ' area window is usable again: its Close then closes it and commits the journal.
+    <Fact>
+    Public Sub TheAreasListClosedWithItsExitGivesTheAreaWindowBack()
+        AreaConfig("Hall 90409", Sub(f)
+                                     Using t As New Timer With {.Interval = 200}
+                                         AddHandler t.Tick, Sub()
+                                                                Dim a As aufenthaltF = Application.OpenForms.OfType(Of aufenthaltF)().FirstOrDefault()
+                                                                If a IsNot Nothing AndAlso a.Visible AndAlso Not a.Timer1.Enabled AndAlso a.Cursor Is Cursors.Default Then a._tbToolBar_Button3.PerformClick()
+                                                            End Sub
+                                         t.Start()
+                                         f.cmdShow.PerformClick()
+                                     End Using
+                                     Assert.True(f.Enabled)
+                                 End Sub)
     End Sub
 
 End Class
