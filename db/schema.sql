@@ -140,6 +140,16 @@ CREATE TABLE IF NOT EXISTS quadalin.ferientage (
 ALTER TABLE quadalin.ferientage MODIFY Beschreibung VARCHAR(60) AFTER FerienNr, MODIFY DatumVon DATE,
   MODIFY DatumBis DATE, ADD COLUMN IF NOT EXISTS Geloescht INT DEFAULT 0;
 
+-- A calendar's holidays and vacations go with it: FEIERTAG1.Delete_FTagKalender deletes only the
+-- calendar's row, and the next new calendar takes its number. Those that a database made before
+-- kept of its deleted calendars go too.
+CREATE OR REPLACE TRIGGER quadalin.ftagkalender_feiertage AFTER DELETE ON quadalin.ftagkalender
+  FOR EACH ROW DELETE FROM quadalin.feiertage WHERE FTagKalenderNr = OLD.FTagKalenderNr;
+CREATE OR REPLACE TRIGGER quadalin.ftagkalender_ferientage AFTER DELETE ON quadalin.ftagkalender
+  FOR EACH ROW DELETE FROM quadalin.ferientage WHERE FTagKalenderNr = OLD.FTagKalenderNr;
+DELETE FROM quadalin.feiertage WHERE FTagKalenderNr NOT IN (SELECT FTagKalenderNr FROM quadalin.ftagkalender);
+DELETE FROM quadalin.ferientage WHERE FTagKalenderNr NOT IN (SELECT FTagKalenderNr FROM quadalin.ftagkalender);
+
 -- Positional insert (sommerzeitF): the last column as in feiertage (unnamed).
 CREATE TABLE IF NOT EXISTS quadalin.sommerzeit (
   EinDatum            DATETIME,

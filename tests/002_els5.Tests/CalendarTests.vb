@@ -123,6 +123,41 @@ Public Class CalendarTests
         Assert.Equal("", Sql("select FerienNr from ferientage where FTagKalenderNr=935;"))
     End Sub
 
+    ' Config > Holiday, Delete on a calendar with a holiday and a vacation, at the first free
+    ' number: none of its holidays and vacations stays, and New, which takes that number again,
+    ' lists neither when its calendar is opened (holidays and the vacations the dialog loads).
+    <Fact>
+    Public Sub DeletedCalendar_TakesItsHolidaysAndVacations()
+        Dim f = Main()
+        Sql("delete from ftagkalender where Beschreibung in ('T935 Alt', 'T935 Neu');")
+        Dim nr = Sql("select min(FTagKalenderNr) + 1 from ftagkalender where FTagKalenderNr + 1 not in (select FTagKalenderNr from ftagkalender);")
+        Sql(String.Format("insert into ftagkalender (FTagKalenderNr, Beschreibung) values ({0}, 'T935 Alt');" &
+            "insert into feiertage (Beschreibung, Datum, FTagKalenderNr) values ('T935 Vorabend', '{1}-12-23', {0});" &
+            "insert into ferientage (Beschreibung, DatumVon, DatumBis, FTagKalenderNr) values ('T935 Ferien', '{1}-08-01', '{1}-08-05', {0});", nr, Year))
+        AdminJobTests.Run(f.mConfig_Holiday)
+        AdminJobTests.Run(f.mView_Refresh) ' the list shown already does not reload
+        AdminJobTests.SelectItem("FTKL-" & nr.PadLeft(3, "0"c))
+        AdminJobTests.Run(f.mEdit_EditMode_Delete)
+        Assert.Equal("0 0", Sql(String.Format("select (select count(*) from feiertage where FTagKalenderNr={0}), (select count(*) from ferientage where FTagKalenderNr={0});", nr)).Replace(vbTab, " "))
+        AdminJobTests.Run(f.mEdit_EditMode_New, ("ftagkalenderF", Sub(w)
+                                                                      Dim k = CType(w, els5.ftagkalenderF)
+                                                                      k.txtEdit(1).Text = "T935 Neu"
+                                                                      k.cmdOk.PerformClick()
+                                                                      k.cmdEsc.PerformClick()
+                                                                  End Sub))
+        Assert.Equal(nr, Sql("select FTagKalenderNr from ftagkalender where Beschreibung='T935 Neu';"))
+        Dim shown As List(Of String) = Nothing, vacations = -1
+        AdminJobTests.SelectItem("FTKL-" & nr.PadLeft(3, "0"c))
+        AdminJobTests.Run(f.mEdit_EditMode_Edit, ("ftagkalenderF", Sub(w)
+                                                                       Dim k = CType(w, els5.ftagkalenderF)
+                                                                       shown = Rows(k) : vacations = k.lvFerien.Items.Count
+                                                                       k.cmdEsc.PerformClick()
+                                                                   End Sub))
+        Sql("delete from ftagkalender where Beschreibung='T935 Neu';")
+        Assert.True(shown.Count > 1 AndAlso Not shown.Any(Function(r) r.StartsWith("T935")), String.Join(" | ", shown))
+        Assert.Equal(0, vacations)
+    End Sub
+
     ' Config > Summer time, New: the period (sommerzeitF) is stored at 2:00 and 3:00 and listed;
     ' Edit shows its dates again; Delete, confirmed, removes it.
     <Fact>
