@@ -62,3 +62,10 @@ mariadb -e "CREATE USER IF NOT EXISTS 'quadalin'@'%'; CREATE USER IF NOT EXISTS 
 mkdir -p /etc/mono/assemblies/System.Data
 printf '<configuration>\n  <dllmap dll="libodbc.so.2" target="%s/bin/libodbc32.so" />\n</configuration>\n' \
   "$(cd ../stubs/odbc && pwd)" > /etc/mono/assemblies/System.Data/System.Data.config
+
+# Windows' Notepad and WordPad, which the parts start by bare name: the stand-in stubs/notepad (built
+# by the build) on the PATH under each name they use (Mono looks in the current folder and the PATH
+# only, and tells case apart).
+for x in Notepad.exe notepad.exe NOTEPAD.EXE write.exe; do
+  ln -sf "$(cd ../stubs/notepad && pwd)/bin/Debug/net48/notepad.exe" /usr/local/bin/$x
+done

@@ -7,8 +7,7 @@ Imports Microsoft.Win32
 Friend Class aufenthaltF
 	Inherits System.Windows.Forms.Form
 	
-    ' Windows' Notepad; elsewhere the desktop's opener, which hands the text file to its editor
-    ReadOnly NOTEPAD_EXE As String = If(Environment.OSVersion.Platform = PlatformID.Unix, "xdg-open", "NOTEPAD.EXE")
+    Const NOTEPAD_EXE As String = "NOTEPAD.EXE"
     Dim DeviceList As String
     Dim StammList As String
     Dim RefreshTime As Integer

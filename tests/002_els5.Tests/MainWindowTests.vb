@@ -158,4 +158,32 @@ Public Class MainWindowTests
         Assert.Contains("zeitauswF", Shown)
     End Sub
 
+    ' Stamm > transponder program check, run to list all: the report it writes opens in Notepad (the
+    ' stand-in stubs/notepad, on the PATH by db/setup.sh), given the file, which lists the person
+    ' with a Hitag-S card in authentication mode. Person 93601 is this file's.
+    <Fact>
+    Public Sub TransponderProgramCheck_OpensItsReportInNotepad()
+        Dim f = NewMain()
+        Sql("delete from stamms where StammNr=93601; insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, Vorname, gesperrt, ST_S1, Gueltig_von, Gueltig_bis, MandantNr)" &
+            " values (93601, '00', '0C', '00936001', 'T36 Hitag', 'Hanna', 0, 1, '2000-01-01', '2099-12-31', 0);")
+        Dim file = els5.ELS_5.TS_SESSION_ID & "HitagSTrsProgCheck.txt", notepad = "Notepad.exe" & vbNullChar & file
+        IO.File.Delete(file)
+        els5.ELS_5.PRO_TRSMODE_INTELLIGENT = True
+        Try
+            Run(AddressOf f.mStamm_TrsProgCheck.PerformClick,
+                Function(w) If(TypeOf w Is els5.trsprogcheckF, Sub()
+                                                                    CType(w, els5.trsprogcheckF).chkListAll.Checked = True
+                                                                    CType(w, els5.trsprogcheckF).cmdStart.PerformClick()
+                                                                End Sub, Nothing),
+                Function() SiblingStartTests.Running(notepad).Length > 0)
+            Assert.Single(SiblingStartTests.Running(notepad))
+            Assert.Contains("T36 Hitag", IO.File.ReadAllText(file))
+        Finally
+            els5.ELS_5.PRO_TRSMODE_INTELLIGENT = False
+            For Each p In SiblingStartTests.Running(notepad)
+                Process.GetProcessById(p).Kill()
+            Next
+        End Try
+    End Sub
+
 End Class

@@ -10,7 +10,7 @@ Imports Xunit
 <Collection("els5")>
 Public Class SiblingStartTests
 
-    Private Shared Function Running(ByVal exe As String) As Integer()
+    Friend Shared Function Running(ByVal exe As String) As Integer()
         Return IO.Directory.GetDirectories("/proc").Select(Function(d) IO.Path.GetFileName(d)) _
             .Where(Function(p) IsNumeric(p) AndAlso IO.File.Exists("/proc/" & p & "/cmdline") AndAlso _
                    IO.File.ReadAllText("/proc/" & p & "/cmdline").Contains(exe)) _

@@ -49,11 +49,11 @@ Public Class AufenthaltTests
         SaveSetting(AppTitle, "Settings", "DeviceList", "")
         IO.File.Delete(AufenthaltLogFile)
 
-        ' an editor stand-in on the PATH records the file it is asked to open
+        ' a Notepad on the PATH, ahead of stubs/notepad's, records the file it is asked to open
         Dim bin = IO.Path.Combine(IO.Path.GetTempPath(), "aufenthalt-editor")
         IO.Directory.CreateDirectory(bin)
-        IO.File.WriteAllText(IO.Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & bin & "/opened""" & vbLf)
-        Shell("chmod +x " & IO.Path.Combine(bin, "xdg-open"), AppWinStyle.Hide, True)
+        IO.File.WriteAllText(IO.Path.Combine(bin, "NOTEPAD.EXE"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & bin & "/opened""" & vbLf)
+        Shell("chmod +x " & IO.Path.Combine(bin, "NOTEPAD.EXE"), AppWinStyle.Hide, True)
         IO.File.Delete(IO.Path.Combine(bin, "opened"))
         Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
 
