@@ -27,6 +27,7 @@ Public Class onlineF
         stb2 = New StatusStrip
         For i As Integer = 0 To 9
             stb2.Items.Add(New ToolStripStatusLabel With {.BorderSides = ToolStripStatusLabelBorderSides.All, .Visible = (i <> 9)})
+            AddHandler stb2.Items(i).Click, AddressOf stb2_ItemClick
         Next
         CType(stb2.Items(0), ToolStripStatusLabel).Spring = True
         Timer1 = New Timer(components) With {.Interval = 100}
@@ -124,6 +125,12 @@ Public Class onlineF
         CloseSockets()
         DisconnectELSline(DB_CONNECTION)
         Stop_els5db()
+    End Sub
+
+    ' A click on an area's panel (3..6) has the polling loop show that area's persons (ShowAreaTrspList).
+    Private Sub stb2_ItemClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim i As Integer = stb2.Items.IndexOf(CType(sender, ToolStripItem))
+        If i >= 3 AndAlso i <= 6 Then ShowAreaTrspListIdx = i - 2
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer1.Tick

@@ -82,4 +82,24 @@ Partial Public Class LineTests
                                  End Sub)
     End Sub
 
+    ' The line's window: a click on area 1's panel has the polling loop write the persons in
+    ' the area (AUFENTHALT1.TXT) and open it in Notepad (stubs/notepad, on the PATH by db/setup.sh).
+    <Fact>
+    Public Sub AnAreasPanelOpensItsPersonsInNotepad()
+        Dim txt As String = AppDir & "AUFENTHALT1.TXT"
+        IO.File.Delete(txt)
+        AreaConfig("Hall 90411", Sub(f)
+                                     Assert.True(Read_Devices(0, ""))
+                                     Dim w As onlineF = Global.els5line.My.MyProject.Forms.onlineF
+                                     w.stb2.Items(3).PerformClick()
+                                     w.Timer1.Enabled = True
+                                     Until(Function() Processes(txt).Length > 0, 10)
+                                     w.Timer1.Enabled = False
+                                 End Sub)
+        Dim ids As Integer() = Processes(txt)
+        Assert.Single(ids)
+        Process.GetProcessById(ids(0)).Kill()
+        Assert.Contains("Hall 90411", IO.File.ReadAllText(txt))
+    End Sub
+
 End Class
