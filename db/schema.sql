@@ -630,12 +630,19 @@ CREATE TABLE IF NOT EXISTS quadalin.ereignis_nummern (
 
 -- The event numbers 0 to 299 (MAX_EREIGNISNR) that els5, the line, the alarm monitor and evt5-export
 -- read at their start (an empty table stops them); the product's event texts can't be had, so each
--- number holds a placeholder text in every language and log class 0. els5import copies real ones.
+-- number holds a placeholder text in every language and log class 0 (but for the key events
+-- below). els5import copies real ones.
 INSERT IGNORE INTO quadalin.ereignis_nummern (EreignisNr, Beschreibung_1, Beschreibung_2, Beschreibung_3,
   Beschreibung_4, Beschreibung_5, Beschreibung_6, Beschreibung_7, Beschreibung_8, EreignisLogNr, EreignisKlasse, LetzteAenderung_am)
   WITH RECURSIVE n(i) AS (SELECT 0 UNION ALL SELECT i + 1 FROM n WHERE i < 299)
   SELECT i, CONCAT('Ereignis ', i), CONCAT('Event ', i), CONCAT('Event ', i), CONCAT('Event ', i),
     CONCAT('Event ', i), CONCAT('Event ', i), CONCAT('Event ', i), CONCAT('Event ', i), 0, 0, NOW() FROM n;
+-- The key events the device stand-in's locks and readers log take the log classes the code gives
+-- them (MF_EVENTS1: 1 access, 2 denied): 128 access (a type 14 device's is 132), 147 access denied.
+-- Placeholder rows of a database made before take them too; rows copied from a real one stay.
+UPDATE quadalin.ereignis_nummern SET EreignisLogNr = IF(EreignisNr = 147, 2, 1)
+  WHERE EreignisNr IN (128, 132, 147) AND EreignisLogNr = 0 AND Beschreibung_1 = CONCAT('Ereignis ', EreignisNr)
+  AND Beschreibung_2 = CONCAT('Event ', EreignisNr);
 
 CREATE TABLE IF NOT EXISTS quadalin.ereignis_locknr (
   LockNr INT NOT NULL DEFAULT 0

@@ -99,11 +99,13 @@ Public Class onlineF
         WindowState = CFormWindowState(valI(GetSetting(AppTitle, "Settings", ONL_WINDOWSTATE, "0")))
         SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING, xLineNr), "1")
         Show()
+        ' The event numbers' texts (Beschreibung_<n>) follow the program language, as in els5.
+        xLG_DB = xLG_PG
         If ConnectAsELSline(DB_CONNECTION) AndAlso Get_ELS_Config() AndAlso Get_DB_I8_VERSION(DbError) _
                 AndAlso Create_DalvoBex() AndAlso Create_DomCom5e() Then
             Read_Lines(True, DbError)
             If Not DbError AndAlso Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() _
-                    AndAlso Read_Devices(0, "") Then
+                    AndAlso Read_Devices(0, "") AndAlso Read_EventDesc() Then
                 LastTick = Now
                 SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING_1, xLineNr), Format(LastTick, "yyyy-MM-dd HH:mm:ss"))
                 Timer1.Enabled = True

@@ -12,8 +12,10 @@
 ' holidays (K) and time zones (L) are kept, R gives door state and whether events wait, W/V read out
 ' the events (up to 8 a reply), Q (U on the UDP devices) gives the version; an MFS (12) keeps its IO
 ' config (F8°/G8°). A key presented to the device
-' (Present) makes an event: code 1 known key, 2 unknown key (this stand-in's own codes; 8-byte
-' record: code, day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
+' (Present) makes an event: code 128 (access) for a key the device keeps, 147 (access denied)
+' for another, the event numbers that els5 and the line read from a lock's record (a PRO record
+' gives 147 as 129, which they read as 147; a type 14's 128 they read as 132; 8-byte record: code,
+' day*8+hour\4, (hour mod 4)*64+minute, month*16+key type, key number).
 ' A frame whose checksum or CRC does not match is not answered. The PRO key is given at the start
 ' (32 hex digits, default all zero). Butler (0E, 16h), KDS (17h) and PTG (18h) frames are not served.
 ' A handheld (04-09) answers at once; what is relayed through it for a device (F, G, H, S: the
@@ -75,7 +77,7 @@ Public Class Device
             Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
             Dim n As Date = Now + ClockOffset
             Shown = {keyTyp, CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)}
-            Events.Add(New Byte() {CByte(If(known, 1, 2)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
+            Events.Add(New Byte() {CByte(If(known, 128, 147)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
                                    CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)})
         End SyncLock
     End Sub
@@ -229,7 +231,7 @@ Public Class Device
             If cmd = Asc("J"c) Then Handed(a) = Logged(a).Count
             Dim ev As List(Of Byte()) = Logged(a).Skip(If(cmd = Asc("I"c) And Handed.ContainsKey(a), Handed(a), 0)).ToList()
             If Typ >= 6 Then
-                Dim r As List(Of Byte()) = ev.Select(Function(e) If(d(0) < &H14, e.Concat({CByte(0), CByte(0)}).ToArray(), ProRecord(e, n).Take(10).ToArray())).ToList()
+                Dim r As List(Of Byte()) = ev.Select(Function(e) If(d(0) < &H14, e.Concat({CByte(0), CByte(0)}).ToArray(), ProRecord(e, n, d(0)).Take(10).ToArray())).ToList()
                 If Typ >= 8 Then Return r.Skip((d(5) + d(6) * 256) * 8).Take(8).SelectMany(Function(x) x).ToArray()
                 r = r.Skip(Math.Max(0, r.Count - 500)).ToList()
                 Return New Byte() {0, 0, CByte((r.Count * 10) And 255), CByte((r.Count * 10) >> 8)}.Concat(Enumerable.Repeat(CByte(0), 6)).Concat(r.SelectMany(Function(x) x)).
@@ -255,7 +257,7 @@ Public Class Device
             ' (year-2000)*2+hour\16, (hour and 15)*16+minute\4, (minute and 3)*64, key type, number, 0 0 0 0.
             Dim ev As Byte()() = Events.Take(10).ToArray()
             Events.RemoveRange(0, ev.Length)
-            Return ev.SelectMany(Function(e) ProRecord(e, n)).ToArray()
+            Return ev.SelectMany(Function(e) ProRecord(e, n, Typ)).ToArray()
         End If
         Select Case Chr(cmd)
             Case "Q"c, "U"c
@@ -325,10 +327,11 @@ Public Class Device
         End Select
     End Function
 
-    ' An event (8-byte record) as a PRO record of the year of n.
-    Private Shared Function ProRecord(ByVal e() As Byte, ByVal n As Date) As Byte()
+    ' An event (8-byte record) as a PRO record of the year of n for a device of type t: 147 (access
+    ' denied) is 129 there, except on a type 14, which reads 129 as an access.
+    Private Shared Function ProRecord(ByVal e() As Byte, ByVal n As Date, ByVal t As Byte) As Byte()
         Dim h As Integer = (e(1) And 7) * 4 + e(2) \ 64, m As Integer = e(2) And 63, mo As Integer = e(3) \ 16
-        Return New Byte() {e(0), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
+        Return New Byte() {If(e(0) = 147 And t <> &H14, CByte(129), e(0)), CByte((e(1) \ 8) * 8 + mo \ 2), CByte((mo And 1) * 128 + (n.Year - 2000) * 2 + h \ 16), CByte((h And 15) * 16 + m \ 4), CByte((m And 3) * 64),
                            CByte(e(3) And 15), e(4), e(5), e(6), e(7), 0, 0, 0, 0}
     End Function
 

@@ -3,7 +3,8 @@
 ' start). It answers domcom5e like the other devices (Dialogs.vb). A key presented at it (input line
 ' "key TT SSSSSSSS KT KKKKKKKK", Device.Present) goes out at once as its event dialog: 60 | length |
 ' packet counter | event counter | serial number 0 | event count 1 (low byte first), then the
-' event: code (1 known key, 2 unknown key: this stand-in's own codes) | 00 | the time in seconds
+' event: code and info (80 00: access, for a key the device keeps; 81 20: wrong key, access
+' denied, for another; which els5 and the line read as events 128 and 147) | the time in seconds
 ' from 1970 (low byte first) | key type | key number | 3 bytes 0; from its type and serial number to
 ' the plant (01 + plant number), plain (2 zero bytes, then the CRC-16 low byte first), from
 ' 127.0.0.1 to els5psrv's UDP port (9600 + line number, on the address els5psrv binds).
@@ -53,7 +54,7 @@ Public Class PsrvReader
             Count += 1UI
             p.AddRange(Be(Plant)) : p.Add(Typ) : p.AddRange(Be(SNr)) : p.AddRange({0, 20, 30, &H60, 28})
             p.AddRange(Le(Count)) : p.AddRange(Le(Count)) : p.AddRange({0, 0}) : p.AddRange(Le(1))
-            p.AddRange({CByte(If(Keys.Any(Function(k) k.Length > 4 AndAlso Be(keyNr).SequenceEqual(k.Skip(1).Take(4))), 1, 2)), 0})
+            p.AddRange(If(Keys.Any(Function(k) k.Length > 4 AndAlso Be(keyNr).SequenceEqual(k.Skip(1).Take(4))), New Byte() {128, 0}, New Byte() {129, 32}))
             p.AddRange(Le(CUInt(DateTimeOffset.UtcNow.ToUnixTimeSeconds()))) : p.Add(keyTyp) : p.AddRange(Be(keyNr)) : p.AddRange({0, 0, 0, 0, 0})
         End SyncLock
         Dim b() As Byte = p.ToArray()

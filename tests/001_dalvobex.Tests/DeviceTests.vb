@@ -134,7 +134,7 @@ Public Class DeviceTests
         devices.NetManager.Find(&H11, &H1202).Present(2, &H99)
         Assert.Equal(0, d.Send_Command(&H11, &H1202, "W", -1, 1000, 1000, 0, True, True, False, True, False, ret))
         Assert.Equal(16, ret.Length)
-        Assert.Equal({1, 1, 2, 3, 4, 2, 0, 0, 0, &H99}, {Asc(ret(0)), Asc(ret(4)), Asc(ret(5)), Asc(ret(6)), Asc(ret(7)), Asc(ret(8)), Asc(ret(12)), Asc(ret(13)), Asc(ret(14)), Asc(ret(15))})
+        Assert.Equal({128, 1, 2, 3, 4, 147, 0, 0, 0, &H99}, {Asc(ret(0)), Asc(ret(4)), Asc(ret(5)), Asc(ret(6)), Asc(ret(7)), Asc(ret(8)), Asc(ret(12)), Asc(ret(13)), Asc(ret(14)), Asc(ret(15))})
         Assert.Equal(Now.Minute, Asc(ret(2)) And 63)
         Assert.Equal(-4, d.Send_Command(&H11, &H1202, "W", -1, 1000, 1000, 0, True, True, False, True, False, ret))
         sock.PortOpen = False

@@ -61,6 +61,31 @@ Public Class DeviceJobTests
         Assert.Equal("00950055", Sql("select TransponderSNr from Ereignisse where DeviceNr=95001;"))
     End Sub
 
+    ' Read events at the lock where the key of a person with a right on it was shown (the lock
+    ' keeps the key, as Write data leaves it; the person's history row as the person window
+    ' writes it): the access event is stored with the person, whom the history shows.
+    <Fact>
+    Public Sub ReadEvents_StoresThePersonOfTheKey()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95001; delete from stamms where StammNr=95003; delete from device_rechte where StammNr=95003; delete from stamm_history where StammNr=95003;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, Vorname, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95003, '00', '00', '00950073', 'Person 95003', 'Paul', 0, '2000-01-01', '2099-12-31', 0);" &
+            "insert into stamm_history values ('2000-01-01', '0000950073', null, 'Person 95003', 'Paul', 95003, '00', 0, 'ADMIN', 0);" &
+            "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95003, 95001, 1);")
+        Dim lock = devices.NetManager.Find(&H11, &H950001UI)
+        lock.Keys.Add(New Byte() {0, 0, &H95, 0, &H73, 1})
+        lock.Present(0, &H950073UI)
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95001"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("128 95003", Sql("select concat(EreignisNr, ' ', StammNr) from Ereignisse where DeviceNr=95001;"))
+        Dim h = els5.HISTORY1.historyFX(1)
+        Try
+            Assert.Contains("Person 95003", String.Join("|", h.lvHistory.ListItems.Cast(Of ListViewItem).SelectMany(Function(x) x.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(x) x.Text)))
+        Finally
+            h.Close()
+        End Try
+    End Sub
+
     ' Line > Properties (Handle_Lines 1, lineF): the dialog shows the stored line; a new name
     ' and COM port are saved with OK.
     <Fact>

@@ -17,6 +17,7 @@ Public Class LineTests
         AppTitle = "ELS5 LINE9"
         xLineNr = 9
         Assert.True(LoadTextFile(AppDir & "els5line.lg", "UK", MAX_SZ))
+        xLG_PG = 2 : xLG_DB = xLG_PG
         TBL_KOMMANDO = lg(21)
         DB_SERV = "els5db"
         DB_START = DB_SERV & ":els5"
@@ -36,7 +37,7 @@ Public Class LineTests
         Assert.True(Get_DB_I8_VERSION(err) AndAlso Create_DalvoBex() AndAlso Create_DomCom5e())
         Read_Lines(True, err)
         Assert.False(err)
-        Assert.True(Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() AndAlso Read_Devices(0, ""))
+        Assert.True(Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() AndAlso Read_Devices(0, "") AndAlso Read_EventDesc())
         Assert.Equal(2, ActiveDevices)
     End Sub
 

@@ -44,7 +44,7 @@ Partial Public Class LineTests
             ' els5psrv runs and listens on the line's port
             Assert.True(Until(Function() Processes(AppDir0 & "/els5psrv.exe").Length > 0 AndAlso IO.File.ReadAllText("/proc/net/udp").Contains(":" & PSrvPort.ToString("X4") & " "), 30), Log())
             devices.NetManager.Find(&H48, &H904010).Present(1, &H904110)
-            Assert.True(Until(Function() Count("quadalin.Ereignisse", "where DeviceNr=90410 and EreignisNr=97 and TransponderSNr like '00904110%' and date(EreignisDatum)=curdate()") = 1, 30), Log())
+            Assert.True(Until(Function() Count("quadalin.Ereignisse", "where DeviceNr=90410 and EreignisNr=147 and TransponderSNr like '00904110%' and date(EreignisDatum)=curdate()") = 1, 30), Log())
         Finally
             w.Timer1.Enabled = False
             For Each id As Integer In Processes(AppDir0 & "/els5psrv.exe")
