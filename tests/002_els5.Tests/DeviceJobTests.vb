@@ -48,22 +48,10 @@ Public Class DeviceJobTests
     End Sub
 
     ' Device > Read events (Handle_Devices 11, eventF; els5 reads the device itself when the
-    ' licence has no line online option): a key shown at the lock becomes an event there; the
-    ' readout stores it in quadalin.Ereignisse and opens the history.
-    <Fact>
-    Public Sub ReadEvents_StoresTheDevicesEvent()
-        StartEls5()
-        Sql("delete from Ereignisse where DeviceNr=95001;")
-        devices.NetManager.Find(&H11, &H950001UI).Present(1, &H950055UI)
-        els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95001"))
-        els5.ELS_5.ELSLINE_ONLINE2 = True
-        Assert.Equal("00950055", Sql("select TransponderSNr from Ereignisse where DeviceNr=95001;"))
-    End Sub
-
-    ' Read events at the lock where the key of a person with a right on it was shown (the lock
-    ' keeps the key, as Write data leaves it; the person's history row as the person window
-    ' writes it): the access event is stored with the person, whom the history shows.
+    ' licence has no line online option) at the lock where the key of a person with a right on it
+    ' was shown (the lock keeps the key, as Write data leaves it; the person's history row as the
+    ' person window writes it): the readout stores the access event in quadalin.Ereignisse with the
+    ' person, and opens the history, which shows the person.
     <Fact>
     Public Sub ReadEvents_StoresThePersonOfTheKey()
         StartEls5()
@@ -77,7 +65,7 @@ Public Class DeviceJobTests
         els5.ELS_5.ELSLINE_ONLINE2 = False
         WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95001"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
-        Assert.Equal("128 95003", Sql("select concat(EreignisNr, ' ', StammNr) from Ereignisse where DeviceNr=95001;"))
+        Assert.Equal("128 95003 00950073", Sql("select concat(EreignisNr, ' ', StammNr, ' ', TransponderSNr) from Ereignisse where DeviceNr=95001;"))
         Dim h = els5.HISTORY1.historyFX(1)
         Try
             Assert.Contains("Person 95003", String.Join("|", h.lvHistory.ListItems.Cast(Of ListViewItem).SelectMany(Function(x) x.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(x) x.Text)))
