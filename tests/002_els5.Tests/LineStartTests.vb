@@ -100,7 +100,7 @@ Public Class LineStartTests
                       f.cmdStartStop.PerformClick()
                   End Sub)
         Assert.Equal(RemoveShortCut(Global.els5.My.MyProject.Forms.els5F.mLine_Stop.Text), shown)
-        Assert.True(w.IsDisposed)
+        Assert.True(Until(Function() w.IsDisposed, 60)) ' the line closes when its loop takes the XX
         Assert.Equal("", "" & Get_Field("quadalin.OnlineCmd", "Kommando", "where LineNr=8", False, False))
     End Sub
 
