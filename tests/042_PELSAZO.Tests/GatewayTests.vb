@@ -15,7 +15,7 @@ Public Class GatewayTests
 
     Private Const KeyHex As String = "00112233445566778899AABBCCDDEEFF"
     Private ReadOnly Ports As New List(Of Process)
-    Private ReadOnly Gateway As Process
+    Private Gateway As Process
     Private ReadOnly Dir As String = Path.GetDirectoryName(GetType(PELSAZO.pelsazoF).Assembly.Location)
 
     Public Sub New()
@@ -31,9 +31,7 @@ Public Class GatewayTests
         ' Xvfb resets when its last client goes, and a gateway that starts meanwhile finds no display:
         ' this process opens the display once and stays its client.
         Windows.Forms.Application.DoEvents()
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "PELSAZO.exe") & """") With {.UseShellExecute = False}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Gateway = Process.Start(psi)
+        Gateway = Start("")
         ' the key as MainInit makes it, for this process's Encode_1_15
         PELSAZO1.AESKey32 = KeyHex
         PELSAZO1.AESKey16 = ""
@@ -41,6 +39,12 @@ Public Class GatewayTests
             PELSAZO1.AESKey16 &= Chr(CInt("&H" & Mid(KeyHex, i, 2)))
         Next
     End Sub
+
+    Private Function Start(ByVal args As String) As Process
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Dir, "PELSAZO.exe") & """ " & args) With {.UseShellExecute = False}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(psi)
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Gateway.HasExited Then Gateway.Kill() : Gateway.WaitForExit()
@@ -157,6 +161,60 @@ Public Class GatewayTests
             Next
         End Using
         Assert.Equal(5, CInt(found))
+    End Sub
+
+    ' xdotool: a user's mouse and keys on this display
+    Private Shared Function XDo(ByVal args As String) As String
+        Using p As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim s As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return s
+        End Using
+    End Function
+
+    ' The Notepad stand-ins (stubs/notepad, on the PATH by db/setup.sh) started from this folder
+    Private Function Notepads() As Integer()
+        Return Directory.GetDirectories("/proc").Select(Function(d) Path.GetFileName(d)) _
+            .Where(Function(p) IsNumeric(p) AndAlso File.Exists("/proc/" & p & "/cmdline") AndAlso
+                   File.ReadAllText("/proc/" & p & "/cmdline").Contains("Notepad.exe" & vbNullChar & Dir)) _
+            .Select(Function(p) CInt(p)).ToArray()
+    End Function
+
+    ' The main window shows in debug mode. With Scroll Lock pressed on it once, a double click on
+    ' its status bar's first panel opens pelsazo.ini in Notepad; pressed again, it opens nothing.
+    <Fact>
+    Public Sub ScrollLock_LetsTheStatusBarOpenPelsazoIniInNotepad()
+        Gateway.Kill() : Gateway.WaitForExit()
+        ' the address that the gateway finds, so that its start sees no change (WMI, which Mono
+        ' lacks, would report its error in a message box)
+        Dim ini As String = Path.Combine(Dir, "pelsazo.ini")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[Settings]" & vbLf, "[Settings]" & vbLf & "IP_Address=" & New PELSAZO.IP_FCT().Get_RemoteIP("", 0) & vbLf))
+        Gateway = Start("/DEBUGMODE")
+        ' the main window, titled in the ini's language (GR)
+        Dim w As String = ""
+        For i As Integer = 1 To 120
+            w = XDo("search --onlyvisible --name Hauptfenster").Trim()
+            If w <> "" Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Dim height As Integer = CInt(XDo("getwindowgeometry --shell " & w).Split({vbLf}, StringSplitOptions.None).First(Function(l) l.StartsWith("HEIGHT=")).Substring(7))
+        Dim pressAndDoubleClick = Sub() XDo("mousemove --window " & w & " 40 " & (height - 8) & " windowfocus " & w & " key Scroll_Lock click --repeat 2 --delay 80 1")
+        Try
+            pressAndDoubleClick()
+            For i As Integer = 1 To 40
+                If Notepads().Length > 0 Then Exit For
+                Threading.Thread.Sleep(500)
+            Next
+            Assert.Single(Notepads())
+            Process.GetProcessById(Notepads()(0)).Kill()
+            pressAndDoubleClick()
+            Threading.Thread.Sleep(5000)
+            Assert.Empty(Notepads())
+        Finally
+            For Each p As Integer In Notepads()
+                Process.GetProcessById(p).Kill()
+            Next
+        End Try
     End Sub
 
 End Class
