@@ -10,8 +10,9 @@
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
 ' them all; X, the closing command of a write, is taken), the clock set with D is read with E,
 ' holidays (K) and time zones (L) are kept, R gives door state and whether events wait, W/V read out
-' the events (up to 8 a reply), Q (U on the UDP devices) gives the version; an MFS (12) keeps its IO
-' config (F8°/G8°). A key presented to the device
+' the events (up to 8 a reply; the ACM readers 32, 34, 36, 3C, 3E, 3F as a PRO record's first 10
+' bytes), Q (U on the UDP devices) gives the version; an MFS (12) keeps its IO config (F8°/G8°), an
+' ACM reader its holiday periods (P8). A key presented to the device
 ' (Present) makes an event: code 128 (access) for a key the device keeps, 147 (access denied)
 ' for another, the event numbers that els5 and the line read from a lock's record (a PRO record
 ' gives 147 as 129, which they read as 147; a type 14's 128 they read as 132; 8-byte record: code,
@@ -170,10 +171,11 @@ Public Class Device
         If Typ = &H12 And (cmd = &HC6 Or cmd = &HC7) Then Conf(cmd) = d : Return {}
         ' ACM reader (31-3F): U8° (D5) programs extra reader n (n | type | serial; type FF: none),
         ' S8° (D3) gives their count (byte 2) and those fitted (byte 8, bit n-1), V8° (D6) reader n's
-        ' type and serial (X, which takes them on, every device takes).
+        ' type and serial (X, which takes them on, every device takes); P8 (D0) keeps the holiday periods.
         If Typ >= &H31 And Typ <= &H3F Then
             Dim fitted As Byte() = Enumerable.Range(1, 3).Where(Function(i) Conf.ContainsKey(CByte(i)) AndAlso Conf(CByte(i))(1) <> 255).Select(Function(i) CByte(i)).ToArray()
             If cmd = &HD5 Then Conf(d(0)) = d : Return {}
+            If cmd = &HD0 Then Conf(cmd) = d : Return {}
             If cmd = &HD3 Then Return {0, CByte(fitted.Length), 0, 0, 0, 0, 0, CByte(fitted.Sum(Function(i) 1 << (i - 1))), 0, 0}
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
         End If
@@ -318,8 +320,10 @@ Public Class Device
                 If d.Length > 0 Then Zones(d(0)) = d.Skip(1).ToArray()
                 Return {}
             Case "W"c, "V"c
+                ' ACM readers 32, 34, 36, 3C, 3E and 3F give a PRO record's first 10 bytes.
                 Dim ev As Byte()() = Events.Take(8).ToArray()
                 Events.RemoveRange(0, ev.Length)
+                If Array.IndexOf(New Byte() {&H32, &H34, &H36, &H3C, &H3E, &H3F}, Typ) >= 0 Then Return ev.SelectMany(Function(x) ProRecord(x, n, Typ).Take(10)).ToArray()
                 Return ev.SelectMany(Function(x) x).ToArray()
             Case Else
                 status = 2

@@ -3,7 +3,8 @@ Imports Xunit
 
 ' The device jobs of els5 as its main window runs them, behind the licence (what a licensed
 ' admin login sets, no licence row), against the device stand-in on 127.0.0.1 (a lock, type 11,
-' serial 00950001, device 95001 of line 0; numbers 95001-95099 are this file's own).
+' serial 00950001, device 95001 of line 0, and an ACM reader, type 32, serial 00950032, device
+' 95004; numbers 95001-95099 are this file's own).
 <Collection("els5")>
 Public Class DeviceJobTests
 
@@ -15,10 +16,11 @@ Public Class DeviceJobTests
         If Started Then Return
         Started = True
         LoginAsAdmin("D")
-        Port = devices.NetManager.Start({"0", "11:00950001"})
+        Port = devices.NetManager.Start({"0", "11:00950001", "32:00950032"})
         Sql("delete from Devices where DeviceNr between 95001 and 95099;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
-            "(95001, '11', '00950001', '127.0.0.1', " & Port & ", 'Door 95001', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+            "(95001, '11', '00950001', '127.0.0.1', " & Port & ", 'Door 95001', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95004, '32', '00950032', '127.0.0.1', " & Port & ", 'Reader 95004', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
@@ -140,6 +142,27 @@ Public Class DeviceJobTests
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
         Assert.Contains(devices.NetManager.Find(&H11, &H950001UI).Keys, Function(k) k.SequenceEqual(New Byte() {0, 0, &H95, 0, &H77, 31}))
+    End Sub
+
+    ' Write data, then Read events, at an ACM reader (32): the reader keeps the key of the person
+    ' with a right on it; of that key and an unknown one shown there, the readout (10-byte records)
+    ' stores the access with the person and the denied event without one.
+    <Fact>
+    Public Sub AcmReader_KeepsTheKeyAndGivesItsEvents()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr=95004; delete from stamms where StammNr=95004; delete from device_rechte where StammNr=95004;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95004, '00', '00', '00950074', 'Person 95004', 0, '2000-01-01', '2099-12-31', 0);" &
+            "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95004, 95004, 1);")
+        els5.ELS_5.ELSLINE_ONLINE2 = False
+        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+                   Sub() els5.DEVICE1.Execute_Progdev("95004", "32", "<Reader 95004>"))
+        Dim reader = devices.NetManager.Find(&H32, &H950032UI)
+        Assert.Contains(reader.Keys, Function(k) k.Take(5).SequenceEqual(New Byte() {0, 0, &H95, 0, &H74}))
+        reader.Present(0, &H950074UI)
+        reader.Present(0, &H950099UI)
+        WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95004"))
+        els5.ELS_5.ELSLINE_ONLINE2 = True
+        Assert.Equal("128 95004 00950074|147 0 00950099", Sql("select concat(EreignisNr, ' ', StammNr, ' ', TransponderSNr) from Ereignisse where DeviceNr=95004 order by EreignisNr;").Replace(vbLf, "|"))
     End Sub
 
 End Class
