@@ -651,7 +651,7 @@ Public Class udpListenerF
 
 
     Private Sub tssl2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tssl2.Click
-        StartProgramm(Me, "notepad", Me.tssl2.Text, True)
+        StartProgramm(Me, "Notepad.exe", " " & Me.tssl2.Text, True)
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick

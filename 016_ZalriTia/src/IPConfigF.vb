@@ -1307,7 +1307,7 @@ ExitPoint:
         dlg.InitialDirectory = di.FullName
         dlg.FileName = fi.Name
         If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            txt = "notepad.exe" & " " & Chr(34) & fn & Chr(34)
+            txt = "notepad.exe" & " " & Chr(34) & dlg.FileName & Chr(34)
             Try
                 res = Shell(txt, vbNormalFocus)
             Catch Ex As Exception

@@ -129,6 +129,22 @@ Public Class DeviceIpTests
         Assert.Equal(ip, logged())
     End Sub
 
+    ' The monitor's status bar names its log as a link: a click opens UDPListener.log in Notepad
+    ' (the stand-in that db/setup.sh puts on the PATH).
+    <Fact>
+    Public Sub UdpMonitor_LogLinkOpensTheLogInNotepad()
+        StartEls5()
+        Dim m = els5.My.MyProject.Forms.udpListenerF
+        Dim notepad = "Notepad.exe" & vbNullChar & els5.ELS_5.AppDir & "UDPListener.log"
+        WithDialog("", Nothing, AddressOf m.tssl2.PerformClick)     ' closes the box of a failed start
+        WaitFor(Function() SiblingStartTests.Running(notepad).Length > 0)
+        Dim ids = SiblingStartTests.Running(notepad)
+        For Each p In ids
+            Process.GetProcessById(p).Kill()
+        Next
+        Assert.Single(ids)
+    End Sub
+
     ' File > Properties > More > battery depassivation (propertiesF, properties1F,
     ' BatteryDepassivF): the hour and weekday of the four channels and the service events of the
     ' first are stored as the configuration C6, and shown again when the dialog opens.

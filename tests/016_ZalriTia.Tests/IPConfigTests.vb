@@ -87,4 +87,42 @@ Public Class IPConfigTests
         End Using
     End Sub
 
+    ' Log file: the dialog offers today's log; the user picks an earlier day's instead, and Notepad
+    ' (the stand-in that db/setup.sh puts on the PATH) opens the file picked.
+    <Fact>
+    Public Sub LogFile_OpensThePickedFileInNotepad()
+        Dim picked As String = "SolnoRio-2001-01-15.txt", offered As String = ""
+        Dim dir As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ZalriTia.IPConfigF).Assembly.Location), "SolnoRio-IPLogData")
+        IO.Directory.CreateDirectory(dir)
+        IO.File.WriteAllText(IO.Path.Combine(dir, picked), "")
+        Dim notepad = Function() IO.Directory.GetDirectories("/proc").Where(Function(d) IO.File.Exists(d & "/cmdline") AndAlso
+                                                                                IO.File.ReadAllText(d & "/cmdline").Contains("notepad.exe" & vbNullChar)).ToArray()
+        Using f As New ZalriTia.IPConfigF, user As New Windows.Forms.Timer With {.Interval = 300}
+            f.Show()
+            AddHandler user.Tick, Sub()
+                                      For Each o As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                          Dim name As ComboBox = o.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.Text.StartsWith("SolnoRio-"))
+                                          If o.Visible AndAlso name IsNot Nothing Then
+                                              offered = name.Text
+                                              name.Text = picked
+                                              o.AcceptButton.PerformClick()
+                                          End If
+                                      Next
+                                  End Sub
+            user.Start()
+            f.cmdOpenLogFile.PerformClick()
+            Dim t As Date = Now.AddSeconds(10)
+            While notepad().Length = 0 AndAlso Now < t
+                Thread.Sleep(50)
+            End While
+        End Using
+        Dim opened() As String = notepad().Select(Function(d) IO.File.ReadAllText(d & "/cmdline")).ToArray()
+        For Each d As String In notepad()
+            Process.GetProcessById(CInt(IO.Path.GetFileName(d))).Kill()
+        Next
+        Assert.Equal("SolnoRio-" & Format(Now, "yyyy-MM-dd") & ".txt", offered)
+        Assert.Single(opened)
+        Assert.EndsWith("/" & picked & vbNullChar, opened(0))
+    End Sub
+
 End Class
