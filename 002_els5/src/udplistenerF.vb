@@ -27,6 +27,14 @@ Public Class udpListenerF
     Private UDP_StopListenerRequest As Boolean
     Private StartMinimized As Boolean
 
+    Public Sub New()
+        InitializeComponent()
+        ' Mono builds the window anew when ShowInTaskbar changes on a shown form, and for a
+        ' minimized one waits in Load for a map that never comes; set before the window exists,
+        ' Load's own assignment changes nothing.
+        Me.ShowInTaskbar = DO_DEBUGMODE
+    End Sub
+
     Public Sub Unload()
         If Not listThread Is Nothing Then
             AddToRtb("UDP ListenerThread stopped", Color.DarkViolet)

@@ -51,6 +51,13 @@ Public Class udpListenerF
     Private UnloadInProgress As Boolean
     Private UDP_StopListenerRequest As Boolean
     Private AcmITTExists As Boolean
+    Public Sub New()
+        InitializeComponent()
+        ' Mono builds the window anew when ShowInTaskbar changes on a shown form, and for a
+        ' minimized one (/min) waits in Load for a map that never comes; set before the window
+        ' exists, Load's own assignment changes nothing.
+        Me.ShowInTaskbar = PSRVTCP1.DO_DEBUGMODE
+    End Sub
     Public Sub Unload()
         If listThread IsNot Nothing Then
             AddToRtb("UDP ListenerThread stopped", Color.DarkViolet, False)
@@ -627,8 +634,7 @@ L2:
         If UnloadInProgress OrElse Not PSRVTCP1.DO_DEBUGMODE Then Return
         If Me.rtb1.InvokeRequired Then
             Dim d As New AddRtbCallback(AddressOf AddToRtb)
-            ' Through the box that takes the line: the form's own handle, recreated by ShowInTaskbar in
-            ' Load, returns only with its message loop, while the listener begins at once.
+            ' Through the box that takes the line, whose handle is there from Load on.
             Me.rtb1.Invoke(d, New Object() {txt, SelCol, EnqueueMsg})
         Else
             sLen = Len(rtb1.Text)

@@ -129,6 +129,37 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    ' els5 started with /DEBUG (DO_DEBUGMODE, as MainInit sets it): the main window shows and
+    ' beside it the UDP monitor, which lists the device whose two alives it got.
+    <Fact>
+    Public Sub DebugMode_ShowsTheUdpMonitor_WhichListsTheAlivesSentToIt()
+        els5.ELS_5.DO_DEBUGMODE = True
+        Try
+            Dim f As els5.els5F
+            ' A window that freezes holds this thread: the run ends with the reason instead.
+            Using freeze As New Threading.Timer(Sub() Environment.FailFast("els5 /DEBUG: the main window froze"), Nothing, 60000, -1)
+                f = NewMain()
+            End Using
+            Dim m = els5.My.MyProject.Forms.udpListenerF
+            Dim alive(&HBE) As Byte
+            Array.Copy(New Byte() {&HFF, &HFF, &HFF, &HFF, &HFF, &H26, 0, &H93, &H61, 1}, alive, 10)
+            alive(13) = &H61
+            Using u As New Net.Sockets.UdpClient
+                For i = 1 To 2
+                    u.Send(alive, alive.Length, Split(m.Text, """")(1), 47138)
+                Next
+            End Using
+            Dim alives = Function() m.lvIPData.Items.Cast(Of ListViewItem).Where(Function(r) r.SubItems(3).Text = "2600936101").Select(Function(r) r.SubItems(6).Text).FirstOrDefault()
+            WaitFor(Function() alives() = "2")
+            Assert.True(f.Visible)
+            Assert.True(m.Visible)
+            Assert.Equal("2", alives())
+        Finally
+            els5.ELS_5.DO_DEBUGMODE = False
+            NewMain()
+        End Try
+    End Sub
+
     ' Stamm and Zeitauswertung (hidden in the designer) show after a login; their items open their
     ' windows: a person type its branch of the tree, the blacklist, the transponder check, the
     ' master cards and the time evaluation.

@@ -87,16 +87,16 @@ Public Class PsrvTests
     End Function
 
     ' Read shared for writing: a read that denies it makes els5psrv's FileOpen fail (error 75).
-    Private Shared Function EventFile() As Byte()
-        Using f As New IO.FileStream(Dir & "psrv-ev1.dat", IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+    Private Shared Function EventFile(Optional ByVal file As String = "") As Byte()
+        Using f As New IO.FileStream(If(file = "", Dir & "psrv-ev1.dat", file), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             Dim b(CInt(f.Length) - 1) As Byte
             f.Read(b, 0, b.Length)
             Return b
         End Using
     End Function
 
-    Private Shared Function PtrIn() As Integer
-        Return BitConverter.ToInt32(EventFile(), 64000 * 32)
+    Private Shared Function PtrIn(Optional ByVal file As String = "") As Integer
+        Return BitConverter.ToInt32(EventFile(file), 64000 * 32)
     End Function
 
     Private Shared Function Record(ByVal n As Integer) As Byte()
@@ -164,5 +164,29 @@ Public Class PsrvTests
         Assert.Equal(New Byte() {&H48, 0, 0, &H12, &H34, 0, 0}, r.Take(7).ToArray())
         Assert.Equal(New Byte() {127, 0, 0, 1, 0, 0, 0, 11}, r.Skip(11).Take(8).ToArray())
         Assert.Equal("AM", Text.Encoding.ASCII.GetString(r, 30, 2))
+    End Sub
+
+    ' els5psrv as els5line starts it when the line runs in debug mode (/min /debugmode), from a
+    ' copy of its folder for line 3 (port 9603) with this device list: it listens on its port and
+    ' takes the reader's event into its new event file (whose ptrIN starts at 1).
+    <Fact>
+    Public Sub MinimizedInDebugMode_ListensAndTakesAnEvent()
+        Dim line3 As String = StartTests.LineFolder(3) & "/", ev3 As String = line3 & "psrv-ev3.dat"
+        WriteDeviceList(line3 & "psrv-dx3.dat")
+        IO.File.Delete(ev3)
+        Dim psi As New ProcessStartInfo("mono", """" & line3 & "els5psrv.exe"" /min /debugmode") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p As Process = Process.Start(psi), dev As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim listens As Boolean = Wait(Function() IO.File.ReadAllText("/proc/net/udp").Contains(":2583 "), 20)
+            If listens Then
+                Dim ev() As Byte = Packet(False, EventData(&H25))
+                dev.Send(ev, ev.Length, New IPEndPoint(Srv.Address, 9603))
+                Wait(Function() PtrIn(ev3) = 2, 5)
+            End If
+            If Not p.HasExited Then p.Kill()
+            Assert.True(listens)
+        End Using
+        Assert.Equal(2, PtrIn(ev3))
+        Assert.Equal(&H25, CInt(EventFile(ev3)(32 + 5)))
     End Sub
 End Class
