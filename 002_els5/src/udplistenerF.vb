@@ -27,6 +27,14 @@ Public Class udpListenerF
     Private UDP_StopListenerRequest As Boolean
     Private StartMinimized As Boolean
 
+    Public Sub New()
+        InitializeComponent()
+        ' Mono builds the window anew when ShowInTaskbar changes on a shown form, and for a
+        ' minimized one waits in Load for a map that never comes; set before the window exists,
+        ' Load's own assignment changes nothing.
+        Me.ShowInTaskbar = DO_DEBUGMODE
+    End Sub
+
     Public Sub Unload()
         If Not listThread Is Nothing Then
             AddToRtb("UDP ListenerThread stopped", Color.DarkViolet)
@@ -651,7 +659,7 @@ Public Class udpListenerF
 
 
     Private Sub tssl2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tssl2.Click
-        StartProgramm(Me, "notepad", Me.tssl2.Text, True)
+        StartProgramm(Me, "Notepad.exe", " " & Me.tssl2.Text, True)
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
