@@ -186,9 +186,23 @@ CREATE TABLE IF NOT EXISTS quadalin.device_typen (
   DeviceTyp    VARCHAR(2) NOT NULL PRIMARY KEY,
   Beschreibung VARCHAR(60)
 );
--- The RF NetManager's type, the only one els5's Config > RF NetManager > New offers (Insert_Device
--- picks from this table); els5import copies the product's whole catalogue.
-INSERT IGNORE INTO quadalin.device_typen (DeviceTyp, Beschreibung) VALUES ('2D', 'ELS ACM RF NetManager V7/V8');
+-- The types els5 offers when it makes a device (Insert_Device picks from this table: Config >
+-- devices, handhelds, modems, RF NetManager), named after the code's own names for them (004's
+-- TYP_* constants, the comments and texts at their uses); els5import copies the product's catalogue.
+INSERT IGNORE INTO quadalin.device_typen (DeviceTyp, Beschreibung) VALUES
+  ('04', 'Handheld P400/P500/P600'), ('05', 'Handheld P400/P500/P600'), ('06', 'Handheld P700/P800'),
+  ('07', 'Handheld P700/P800'), ('08', 'Handheld P900'), ('09', 'Handheld P900'),
+  ('0A', 'Analog modem'), ('0B', 'ISDN terminal adapter'), ('0E', 'Butler reader'),
+  ('11', 'Knob cylinder'), ('12', 'Control unit MFS'), ('13', 'Reader control unit'),
+  ('14', 'Control unit V10'), ('15', 'Control unit OEM'), ('16', 'Control unit Butler'),
+  ('18', 'PTG reader'), ('21', 'ELS Term'), ('24', 'ELS USB desk reader V7'),
+  ('26', 'ELS AccessManager V7'), ('28', 'ELS Guard'), ('29', 'ELS LoQ'),
+  ('2D', 'ELS ACM RF NetManager V7/V8'), ('2E', 'ELS ACM Terminal V7'), ('2F', 'ELS ACM ITT V7'),
+  ('31', 'ACM reader'), ('32', 'ACM control unit'), ('3C', 'PTG ACM reader'),
+  ('3E', 'ACM control unit 3E'), ('3F', 'ACM control unit 3F'), ('42', 'Virtual device'),
+  ('47', 'ELS Pro cylinder 47'), ('48', 'ELS Pro cylinder 48'), ('49', 'ELS Pro 49'),
+  ('53', 'Cylinder 53'), ('58', 'ELS Pro cylinder 58'), ('62', 'ACM control unit 62'),
+  ('63', 'USB reader'), ('6D', 'ACM RF NetManager 6D'), ('71', 'Guard fitting 71');
 
 CREATE TABLE IF NOT EXISTS quadalin.devices (
   DeviceNr            INT NOT NULL PRIMARY KEY,
@@ -220,6 +234,10 @@ CREATE TABLE IF NOT EXISTS quadalin.devices (
 CREATE TABLE IF NOT EXISTS quadalin.devicenrx (
   DeviceNr INT NOT NULL PRIMARY KEY
 );
+-- The last device number handed out (Get_NextFreeDeviceNr takes the highest of it and Devices plus
+-- one and stores it here): new devices are numbered from 10001, the five digits the line's areas take.
+INSERT INTO quadalin.devicenrx (DeviceNr)
+  SELECT 10000 FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM quadalin.devicenrx);
 
 CREATE TABLE IF NOT EXISTS quadalin.device_history (
   LetzteAenderung_am  DATETIME,
@@ -437,6 +455,12 @@ CREATE TABLE IF NOT EXISTS quadalin.transponder_typen (
   TransponderTyp VARCHAR(2) NOT NULL PRIMARY KEY,
   Beschreibung   VARCHAR(60)
 );
+-- The key types els5 offers when it makes a person (Insert_Stamm) and the master card, named after
+-- the code's TTYP_* constants and their comments.
+INSERT IGNORE INTO quadalin.transponder_typen (TransponderTyp, Beschreibung) VALUES
+  ('00', 'Hitag 2'), ('01', 'Hitag 1'), ('02', 'Deister RW 5600'), ('03', 'Deister RW 5610'),
+  ('09', 'Mifare C'), ('0A', 'Butler'), ('0C', 'Hitag S'), ('2A', 'EM 1'), ('2B', 'EM 2'),
+  ('47', 'Mifare D'), ('F2', 'Master card'), ('FF', 'Undefined');
 
 CREATE TABLE IF NOT EXISTS quadalin.stamms (
   StammNr             INT NOT NULL PRIMARY KEY,

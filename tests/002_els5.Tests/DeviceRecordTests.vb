@@ -17,7 +17,6 @@ Public Class DeviceRecordTests
             Started = True
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception.ToString())
             LoginAsAdmin("R")
-            Sql("insert ignore into Device_Typen (DeviceTyp, Beschreibung) values ('11', 'Reader');")
             els5.My.MyProject.Forms.els5F.Show()
             Application.DoEvents()
         End If
@@ -59,8 +58,9 @@ Public Class DeviceRecordTests
         Return Sql("select " & column & " from Devices where DeviceTyp='11' and DeviceSerienNr='" & serial & "';")
     End Function
 
-    ' Config > devices, Edit > New: the type (lock, 11) is picked, the serial number entered
-    ' (geraetenrF) and the name given (deviceF); the new lock shows in the list and the database.
+    ' Config > devices, Edit > New: the type (lock, 11, a row db/schema.sql ships) is picked, the
+    ' serial number entered (geraetenrF) and the name given (deviceF); the new lock shows in the list
+    ' and the database, with a five-digit number that DeviceNrX keeps as the last one handed out.
     ' Edit > Edit renames it; Edit > Delete, confirmed, removes it from both.
     <Fact>
     Public Sub NewEditDelete_TheDeviceRecord()
@@ -77,7 +77,7 @@ Public Class DeviceRecordTests
                                    For Each it As ListViewItem In s.lvSelect.Items
                                        it.Selected = it.SubItems(1).Text = "11"
                                    Next
-                                   s.cmdOK.PerformClick()
+                                   If s.lvSelect.SelectedItems.Count = 0 Then s.cmdEsc.PerformClick() Else s.cmdOK.PerformClick()
                                End Sub
                     Case TypeOf f Is els5.geraetenrF AndAlso CType(f, els5.geraetenrF).cbDeviceTyp.SelectedIndex >= 0
                         Dim g = CType(f, els5.geraetenrF)
@@ -95,6 +95,8 @@ Public Class DeviceRecordTests
                 Return Nothing
             End Function)
         Assert.Equal("Door 95101", Dev("00951001", "Beschreibung"))
+        Assert.Matches("^[1-9][0-9]{4}$", Dev("00951001", "DeviceNr"))
+        Assert.Equal(Sql("select DeviceNr from DeviceNrX;"), Dev("00951001", "DeviceNr"))
         Assert.Equal("Door 95101", m.lv2.SelectedItems.Cast(Of ListViewItem).Single().Text)
 
         Run(AddressOf m.mEdit_EditMode_Edit.PerformClick,

@@ -54,6 +54,36 @@ Public Class PersonWindowTests
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lv, {EventArgs.Empty})
     End Sub
 
+    ' Persons > New: the key types db/schema.sql ships are offered (selectF), Hitag 1 (01) is picked,
+    ' its number entered (transpondernrF) and the name given (stammF); OK stores the person with
+    ' that key, which reads back with its type's name.
+    <Fact>
+    Public Sub NewPerson_TakesAShippedKeyType()
+        Sql("delete from stamms where TransponderTyp='01' and TransponderSNr='9350AB01';")
+        els5.ELS_5.MAX_PERSON = 1000 ' the licence's number of persons
+        Dim f = AdminJobTests.Main()
+        AdminJobTests.Run(f.mStamm_Typen(0))
+        Dim offered As String = ""
+        AdminJobTests.Run(f.mEdit_EditMode_New,
+            ("selectF", Sub(w)
+                            Dim s = CType(w, els5.selectF)
+                            offered = String.Join(",", s.lvSelect.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+                            Pick(s.lvSelect.Items.Cast(Of ListViewItem).Single(Function(i) i.SubItems(1).Text = "01"))
+                            s.cmdOK.PerformClick()
+                        End Sub),
+            ("transpondernrF", Sub(w)
+                                   CType(w, els5.transpondernrF).txtTrspSNr.Text = "9350AB01"
+                                   CType(w, els5.transpondernrF).cmdOK.PerformClick()
+                               End Sub),
+            ("stammF", Sub(w)
+                           Dim s = CType(w, els5.stammF)
+                           s.txtEdit(1).Text = "T935 New" : s.txtEdit(2).Text = "Nina"
+                           s.cmdOk.PerformClick()
+                       End Sub))
+        Assert.StartsWith("00,01,02,03,", offered)
+        Assert.Equal("T935 New Nina Hitag 1", Sql("select Name, Vorname, TT_Beschreibung from vstamms where TransponderTyp='01' and TransponderSNr='9350AB01';"))
+    End Sub
+
     ' Groups tab: a double click moves the group to the person's groups (its door shows zone 7 in
     ' the rights); OK stores the group, the door's right and its ZU for the device. The next opening
     ' shows both; the group taken back the same way and OK remove both.

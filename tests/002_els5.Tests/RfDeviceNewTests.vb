@@ -15,7 +15,6 @@ Public Class RfDeviceNewTests
         If Port = 0 Then
             LoginAsAdmin("Z")
             els5.ELS_5.XXX_PRO_DEVICES = True
-            Sql("insert ignore into Device_Typen (DeviceTyp, Beschreibung) values ('47', 'PRO lock'), ('58', 'Cylinder');")
             Port = devices.NetManager.Start({"0", "47:00970047", "58:00970058"})
             Environment.SetEnvironmentVariable("ELS5_RF_STICK", "127.0.0.1:" & Port)
             els5.My.MyProject.Forms.els5F.Show()

@@ -30,8 +30,6 @@ Public Class TempRechteTests
         Exec("delete from quadalin.Zeitzonen where ZeitzonenNr in (71, 72)")
         Exec("delete from quadalin.Stamm_Typen where StammTyp='00'")
         Exec("insert into quadalin.Users (UserNr, user_name, Zugriffsrechte, MandantNr) values (77101, 'TMPRECHT', '" & New String("O"c, 60) & "', 0)")
-        Exec("insert ignore into quadalin.Device_Typen (DeviceTyp, Beschreibung) values ('11', 'Reader')")
-        Exec("insert ignore into quadalin.Transponder_Typen (TransponderTyp, Beschreibung) values ('01', 'Key')")
         Exec("insert into quadalin.Stamm_Typen (StammTyp, Beschreibung, Feld1) values ('00', 'Persons', 'Dept')")
         Exec("insert into quadalin.Stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, KartenNr, Name, Vorname, gesperrt, MandantNr) values (77101, '00', '01', '00077101', '7101', 'Temp', 'Tina', 0, 0)")
         Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, Beschreibung, LineNr, Status, MandantNr) values (77101, '11', '00077101', '7101', 'Door 77101', 7, 1, 0)")

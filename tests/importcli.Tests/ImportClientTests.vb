@@ -105,7 +105,7 @@ Public Class ImportClientTests
 
     <Fact>
     Public Sub DeviceCsv_CreatesADeviceARow()
-        Sql("delete from Devices where DeviceSerienNr in ('00C01234', '00C01235'); insert ignore into Device_Typen (DeviceTyp, Beschreibung) values ('11', 'Reader');")
+        Sql("delete from Devices where DeviceSerienNr in ('00C01234', '00C01235');")
         RunImport(2, "G.-Serien-Nr.;G.-Typ;Körper-Nr.;A-Länge;I-Länge;Bauart;Einsatzort/Kommission;Händler;Version" & vbLf &
                      "00C01234;11;GTE-30;30;35;Knaufzylinder;Tür 1;Muster;1.0" & vbLf &
                      "00C01235;11;GTE-35;35;30;Knaufzylinder;Tür 2;Muster;1.0" & vbLf)
