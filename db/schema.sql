@@ -109,6 +109,10 @@ CREATE TABLE IF NOT EXISTS quadalin.ftagkalender (
 -- Holiday calendar 1, the one FEIERTAG1.Delete_FTagKalender never deletes: deviceF gives every
 -- device a calendar, so a new database needs one.
 INSERT IGNORE INTO quadalin.ftagkalender (FTagKalenderNr, Beschreibung) VALUES (1, 'Standard');
+-- Calendar 0, the one Get_Default_FTagKalenderNr gives the types that keep no holidays (areas,
+-- modems, readers 0E, 24, 31, 33, 35, 3D, 63): deviceF's calendar list must hold it (it shows it as
+-- <LG(1193)>); the calendar lists elsewhere leave it out.
+INSERT IGNORE INTO quadalin.ftagkalender (FTagKalenderNr, Beschreibung) VALUES (0, 'No calendar');
 
 -- The last column takes the "deleted holiday" flag of ftagkalenderF (unnamed). Datum is a day
 -- (feiertagF and ftagkalenderF show it by DateDbToGr, which takes 10 characters).
@@ -203,6 +207,13 @@ INSERT IGNORE INTO quadalin.device_typen (DeviceTyp, Beschreibung) VALUES
   ('47', 'ELS Pro cylinder 47'), ('48', 'ELS Pro cylinder 48'), ('49', 'ELS Pro 49'),
   ('53', 'Cylinder 53'), ('58', 'ELS Pro cylinder 58'), ('62', 'ACM control unit 62'),
   ('63', 'USB reader'), ('6D', 'ACM RF NetManager 6D'), ('71', 'Guard fitting 71');
+-- The subtypes geraetenrF offers in their place and stores (21: 22; 31: 33, 35; 32: 34, 36; 49: 40,
+-- 41, 4B, 4D, 4F; 58: 50, 5C), named the same way.
+INSERT IGNORE INTO quadalin.device_typen (DeviceTyp, Beschreibung) VALUES
+  ('22', 'ELS/TW Term'), ('33', 'ACM reader 33'), ('35', 'ACM reader 35'),
+  ('34', 'ACM control unit 34'), ('36', 'ACM control unit 36'), ('40', 'ELS Pro cylinder 40'),
+  ('41', 'ELS Pro cylinder 41'), ('4B', 'ELS Pro cylinder 4B'), ('4D', 'ELS Pro cylinder 4D'),
+  ('4F', 'ELS Pro cylinder 4F'), ('50', 'ELS Pro cylinder 50'), ('5C', 'ELS Pro cylinder 5C');
 
 CREATE TABLE IF NOT EXISTS quadalin.devices (
   DeviceNr            INT NOT NULL PRIMARY KEY,
@@ -743,6 +754,11 @@ CREATE TABLE IF NOT EXISTS quadalin.ze_buchungen (
   ZE_Buchung   INT NOT NULL PRIMARY KEY,
   Beschreibung VARCHAR(60)
 );
+-- The bookings 0 to MAX_ZE_BUCHUNG (4) whose names els5, the line and the alarm monitor read at their
+-- start (an empty table stops the alarm monitor): 0 none, 1 and 2 in and out (komgeh's areas 1 and
+-- 2), 3 and 4 named after the action codes the line writes for them (Write_KomGeh: KO, GE, KG, DG).
+INSERT IGNORE INTO quadalin.ze_buchungen (ZE_Buchung, Beschreibung) VALUES
+  (0, 'No booking'), (1, 'In'), (2, 'Out'), (3, 'KG'), (4, 'DG');
 
 -- One fixed-width record string per booking (komgeh export); the column name is made up.
 CREATE TABLE IF NOT EXISTS quadalin.ze_transferdaten (

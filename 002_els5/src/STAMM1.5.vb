@@ -160,6 +160,8 @@ Partial Module STAMM1
 
         If maxListOf1 = 0 Then
             els5F.cbVonBis.Visible = False
+            ' The empty list is drawn too, so that the persons added to it show.
+            Handle_Refresh_lv2(3, lv2, ListIt2, IsRefresh)
             Get_Stamms_lv12 = True
             GoTo LabEnd
         End If

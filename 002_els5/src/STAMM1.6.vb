@@ -311,6 +311,8 @@ PrintCSV_Error:
                             StammTyp = str0(StammTypNrX, 2)
                         End If
                         Edit_Stamm(StammNr, StammTyp, False)
+                        ' The edited person's row shows what the form stored.
+                        Refresh_Stamm_lv12(Nothing, lv2.SelectedItem, StammNr, False)
                 End Select
 
             Case 2 'lstItem = StammNr

@@ -459,8 +459,9 @@ Exit_Function:
         Dim stammResult As DialogResult = stammF.ShowDialog()
         DoEvents(False)
         xvec = Nothing
-        ' Only a confirmed form counts as a successful insert.
+        ' Only a confirmed form counts as a successful insert; the new person goes into the lists.
         Insert_Stamm = stammResult = DialogResult.OK
+        If Insert_Stamm Then Insert_Stamm_lv12(els5F.lv1, els5F.lv2, stamm.StammNr)
       End If
     End With
 

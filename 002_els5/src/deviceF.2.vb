@@ -217,7 +217,7 @@ Partial Friend Class deviceF
             End Select
             If IsCciIO = False Then IsCciIO = IsProDevice And Not IsXxxMFDevice
             If IsCciIO Then
-                Dim kbD As Microsoft.VisualBasic.Devices.Keyboard = My.Computer.Keyboard
+                Dim kbD As My.MyKeyboard = My.Computer.Keyboard
                 ' Needs Shift plus Scroll Lock, without Alt. With Ctrl also held, one key is
                 ' written. Otherwise the first key is tried, and the second only if that write
                 ' fails. Failures show no message.

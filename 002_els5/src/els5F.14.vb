@@ -3,7 +3,8 @@ Partial Friend Class els5F
 
     ''' <summary>
     ''' Runs once after Load (a remote start without a window calls it from Load): the mandant
-    ''' caption, the person types, the menus that depend on files and rights, then the tree.
+    ''' caption, the person types, the texts of events, device types, key types and bookings, the
+    ''' menus that depend on files and rights, then the tree.
     ''' </summary>
     Private Sub els5F_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Dim FenvoLioCliFound As Boolean
@@ -15,6 +16,7 @@ Partial Friend Class els5F
         If MANDANTEN_VERSION Then Display_MandantInfo(True)
         Get_Stamm_Typen(SearchIsVisible)
         HISTORY1.Read_EventDesc()
+        DEVICE1.Get_Device_Typen() : STAMM1.Read_TransponderDesc() : HISTORY1.Read_ZEBucDesc()
         CheckDLLClientMenuItems()
         CheckELSClientMenuItems(FenvoLioCliFound)
         CheckLicenseFile()

@@ -106,7 +106,7 @@ Public Class onlineF
                 AndAlso Create_DalvoBex() AndAlso Create_DomCom5e() Then
             Read_Lines(True, DbError)
             If Not DbError AndAlso Get_ThisLineNr() AndAlso Check_PSrvPortDb() AndAlso Check_IPAddr2() _
-                    AndAlso Read_Devices(0, "") AndAlso Read_EventDesc() Then
+                    AndAlso Read_Devices(0, "") AndAlso Read_EventDesc() AndAlso Read_ZEBucDesc() Then
                 LastTick = Now
                 SaveSetting(AppTitle, "Settings", using1I(ONL_RUNNING_1, xLineNr), Format(LastTick, "yyyy-MM-dd HH:mm:ss"))
                 Timer1.Enabled = True

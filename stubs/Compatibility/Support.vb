@@ -47,7 +47,7 @@ Public Module Support
         Return o.ItemData
     End Function
 
-    ' A plain item is replaced by a ListBoxItem of the same text; the selection stays.
+    ' A plain item is replaced by a ListBoxItem of the same text; the selection and check stay.
     Public Sub SetItemData(ByVal LstBox As Control, ByVal Index As Integer, ByVal ItemData As Integer)
         Dim Items As IList = ItemsOf(LstBox)
         Dim o As ListBoxItem = TryCast(Items(Index), ListBoxItem)
@@ -71,9 +71,13 @@ Public Module Support
         End If
     End Sub
 
+    ' Mono's CheckedListBox clears a replaced item's check: it is given back.
     Private Sub SetItem(ByVal LstBox As Control, ByVal Index As Integer, ByVal Item As Object)
         Dim Sel As Integer = DirectCast(LstBox, ListControl).SelectedIndex
+        Dim Chk As CheckedListBox = TryCast(LstBox, CheckedListBox)
+        Dim State As CheckState = If(Chk Is Nothing, CheckState.Unchecked, Chk.GetItemCheckState(Index))
         ItemsOf(LstBox)(Index) = Item
+        If State <> CheckState.Unchecked Then Chk.SetItemCheckState(Index, State)
         If Sel = Index AndAlso DirectCast(LstBox, ListControl).SelectedIndex <> Sel Then DirectCast(LstBox, ListControl).SelectedIndex = Sel
     End Sub
 

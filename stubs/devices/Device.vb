@@ -3,16 +3,17 @@
 ' sends to its device type and serial number, and keeps its own state:
 ' - standard frame (41 | type | SNr | cmd | LEN | data | sum | 0D, XOR scrambled with the key made
 '   from type and serial number): a lock (any other type) acknowledges each command with "z" and
-'   hands its answer on the data request "Z"; a reader (ACM 31-3F, OEM 08, 09, 15h) and "R"
-'   answer at once;
+'   hands its answer on the data request "Z"; a reader (ACM 31-3F, OEM 08, 09, 15h), the control
+'   unit V10 (14h), which els5 sends no send-only step, and "R" answer at once;
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
 '   for N, O, R, CA, DA, R6, U6, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
 ' them all; X, the closing command of a write, is taken), the clock set with D is read with E,
 ' holidays (K) and time zones (L) are kept, R gives door state and whether events wait, W/V read out
-' the events (up to 8 a reply; the ACM readers 32, 34, 36, 3C, 3E, 3F as a PRO record's first 10
-' bytes), Q (U on the UDP devices) gives the version; an MFS (12) keeps its IO config (F8°/G8°), an
-' ACM reader its holiday periods (P8). A key presented to the device
+' the events (up to 8 a reply; the control units 14, 15 and the ACM readers 32, 34, 36, 3C, 3E, 3F
+' as a PRO record's first 10 bytes), Q (U on the UDP devices) gives the version; an MFS (12) keeps
+' its IO config (F8°/G8°), an ACM reader and a 15 their holiday periods (P8), a PTG ACM reader (3C)
+' its keys as index numbers (O8³, E8³, G8³). A key presented to the device
 ' (Present) makes an event: code 128 (access) for a key the device keeps, 147 (access denied)
 ' for another, the event numbers that els5 and the line read from a lock's record (a PRO record
 ' gives 147 as 129, which they read as 147; a type 14's 128 they read as 132; 8-byte record: code,
@@ -75,7 +76,7 @@ Public Class Device
     ' A key presented at the device: logged as an event with the device's clock.
     Public Overridable Sub Present(ByVal keyTyp As Byte, ByVal keyNr As UInteger)
         SyncLock Me
-            Dim known As Boolean = Keys.Any(Function(k) ReadSNr(k, 1) = keyNr)
+            Dim known As Boolean = Keys.Any(Function(k) If(Typ = &H3C, k(0) + k(1) * 256 = ((keyNr - 1UI) And &HFFFFUI), ReadSNr(k, 1) = keyNr))
             Dim n As Date = Now + ClockOffset
             Shown = {keyTyp, CByte(keyNr >> 24), CByte((keyNr >> 16) And 255UI), CByte((keyNr >> 8) And 255UI), CByte(keyNr And 255UI)}
             Events.Add(New Byte() {CByte(If(known, 128, 147)), CByte(n.Day * 8 + n.Hour \ 4), CByte((n.Hour Mod 4) * 64 + n.Minute), CByte(n.Month * 16 + (keyTyp And 15)),
@@ -108,7 +109,7 @@ Public Class Device
             End If
             Dim status As Byte = 0
             Dim r() As Byte = Execute(cmd, data, status)
-            If IsReader Or Typ < 8 Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
+            If IsReader Or Typ < 8 Or Typ = &H14 Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
             Pending = Tuple.Create(cmd, status, r)
             Dim a() As Byte = {12, &H61, Typ, 0, 0, 0, 0, Asc("z"c), 2, b(L - 1), 0, 0, 13}
             WriteSNr(a, 3, SNr)
@@ -176,12 +177,35 @@ Public Class Device
             Dim fitted As Byte() = Enumerable.Range(1, 3).Where(Function(i) Conf.ContainsKey(CByte(i)) AndAlso Conf(CByte(i))(1) <> 255).Select(Function(i) CByte(i)).ToArray()
             If cmd = &HD5 Then Conf(d(0)) = d : Return {}
             If cmd = &HD0 Then Conf(cmd) = d : Return {}
+            ' Q8 (D1) keeps the service data (SPS1 writes the reader's name) and gives it back when
+            ' sent without data, as deviceF's version read asks first; W8 (D7): the Hitag-S key that
+            ' the version read writes is kept, and never shown.
+            If cmd = &HD1 And d.Length > 0 Then Conf(cmd) = d : Return {}
+            If cmd = &HD1 Then Return If(Conf.ContainsKey(cmd), Conf(cmd), {})
+            If cmd = &HD7 Then Conf(cmd) = d : Return {}
             If cmd = &HD3 Then Return {0, CByte(fitted.Length), 0, 0, 0, 0, 0, CByte(fitted.Sum(Function(i) 1 << (i - 1))), 0, 0}
             If cmd = &HD6 Then Return If(Conf.ContainsKey(d(0)), Conf(d(0)).Skip(1).ToArray(), {})
         End If
         ' OEM reader (15): S8° (D3) gives the add-on modules fitted (Modules, one digit a slot: 3 a
         ' module with 2 outputs, 1 one with 4) in bytes 3-4, one hex digit a slot.
         If Typ = &H15 And cmd = &HD3 Then Return {0, 0, Convert.ToByte(Mid(Modules & "0000", 1, 2), 16), Convert.ToByte(Mid(Modules & "0000", 3, 2), 16), 0, 0, 0, 0, 0, 0}
+        ' Control unit OEM (15): P8 (D0) keeps the holiday periods, as an ACM reader.
+        If Typ = &H15 And cmd = &HD0 Then Conf(cmd) = d : Return {}
+        ' PTG ACM reader (3C): J8³ (CA) transponder mode and M8³ (CD) ID data are kept. It keeps its
+        ' keys as the index numbers els5 writes (key number And FFFFh, less 1, low byte first): O8³
+        ' (CF) writes them (index, sByte1, sByte4, time zone), E8³ (C5) deletes those it lists, G8³
+        ' (C7) all.
+        If Typ = &H3C And (cmd = &HCA Or cmd = &HCD) Then Conf(cmd) = d : Return {}
+        If Typ = &H3C And (cmd = &HCF Or cmd = &HC5 Or cmd = &HC7) Then
+            Dim size As Integer = If(cmd = &HCF, 5, 2)
+            For i As Integer = 0 To d.Length - size Step size
+                Dim x As Integer = i
+                Keys.RemoveAll(Function(k) k(0) = d(x) And k(1) = d(x + 1))
+                If cmd = &HCF Then Keys.Add(d.Skip(i).Take(5).ToArray())
+            Next
+            If cmd = &HC7 Then Keys.Clear()
+            Return {}
+        End If
         ' USB reader (24, 63): IA* (E9) gives the key last presented at it (type, number); asked
         ' for a block (data), its 62 bytes: type, number, config (in authentication mode, A0).
         ' LA (EC) writes are kept, PA (F0) reads the last one back.
@@ -320,10 +344,10 @@ Public Class Device
                 If d.Length > 0 Then Zones(d(0)) = d.Skip(1).ToArray()
                 Return {}
             Case "W"c, "V"c
-                ' ACM readers 32, 34, 36, 3C, 3E and 3F give a PRO record's first 10 bytes.
+                ' Control units 14, 15 and ACM readers 32, 34, 36, 3C, 3E, 3F give a PRO record's first 10 bytes.
                 Dim ev As Byte()() = Events.Take(8).ToArray()
                 Events.RemoveRange(0, ev.Length)
-                If Array.IndexOf(New Byte() {&H32, &H34, &H36, &H3C, &H3E, &H3F}, Typ) >= 0 Then Return ev.SelectMany(Function(x) ProRecord(x, n, Typ).Take(10)).ToArray()
+                If Array.IndexOf(New Byte() {&H14, &H15, &H32, &H34, &H36, &H3C, &H3E, &H3F}, Typ) >= 0 Then Return ev.SelectMany(Function(x) ProRecord(x, n, Typ).Take(10)).ToArray()
                 Return ev.SelectMany(Function(x) x).ToArray()
             Case Else
                 status = 2

@@ -58,13 +58,21 @@ Public Class DeviceRecordTests
         Return Sql("select " & column & " from Devices where DeviceTyp='11' and DeviceSerienNr='" & serial & "';")
     End Function
 
+    ' The events of deviceF's event list (lstSpEreig) that are not ticked, by number.
+    Private Shared Function UntickedEvents(d As els5.deviceF) As String
+        Return String.Join(" ", Enumerable.Range(0, d.lstSpEreig.Items.Count).Where(Function(i) Not d.lstSpEreig.GetItemChecked(i)).Select(Function(i) Microsoft.VisualBasic.Compatibility.VB6.GetItemData(d.lstSpEreig, i) And 255))
+    End Function
+
     ' Config > devices, Edit > New: the type (lock, 11, a row db/schema.sql ships) is picked, the
-    ' serial number entered (geraetenrF) and the name given (deviceF); the new lock shows in the list
-    ' and the database, with a five-digit number that DeviceNrX keeps as the last one handed out.
-    ' Edit > Edit renames it; Edit > Delete, confirmed, removes it from both.
+    ' serial number entered (geraetenrF) and the name given (deviceF, whose event list shows every
+    ' event ticked); the new lock shows in the list and the database, with a five-digit number that
+    ' DeviceNrX keeps as the last one handed out, and every event logged. Edit > Edit, with the
+    ' access event (128) stored off, shows that one unticked, renames the lock and keeps it off;
+    ' Edit > Delete, confirmed, removes it from both.
     <Fact>
     Public Sub NewEditDelete_TheDeviceRecord()
         Dim m = Main()
+        Dim events As String = Nothing, unticked As String = Nothing
         Sql("delete from Devices where DeviceTyp='11' and DeviceSerienNr='00951001';")
         m.mConfig_Device.PerformClick()
         Application.DoEvents()
@@ -88,6 +96,7 @@ Public Class DeviceRecordTests
                     Case TypeOf f Is els5.deviceF
                         Dim d = CType(f, els5.deviceF)
                         Return Sub()
+                                   events = CStr(d.lstSpEreig.Items.Count) : unticked = UntickedEvents(d)
                                    d.txtEdit(1).Text = "Door 95101"
                                    d.cmdOk.PerformClick()
                                End Sub
@@ -98,18 +107,50 @@ Public Class DeviceRecordTests
         Assert.Matches("^[1-9][0-9]{4}$", Dev("00951001", "DeviceNr"))
         Assert.Equal(Sql("select DeviceNr from DeviceNrX;"), Dev("00951001", "DeviceNr"))
         Assert.Equal("Door 95101", m.lv2.SelectedItems.Cast(Of ListViewItem).Single().Text)
+        Assert.NotEqual("0", events)
+        Assert.Equal("", unticked)
+        Assert.Equal(New String("1"c, 256), Dev("00951001", "SP_Ereignis"))
 
+        Sql("update Devices set SP_Ereignis=concat(repeat('1', 128), '0', repeat('1', 127)) where DeviceTyp='11' and DeviceSerienNr='00951001';")
         Run(AddressOf m.mEdit_EditMode_Edit.PerformClick,
             Function(f) If(TypeOf f Is els5.deviceF, Sub()
+                                                        unticked = UntickedEvents(CType(f, els5.deviceF))
                                                         CType(f, els5.deviceF).txtEdit(1).Text = "Door 95101 hall"
                                                         CType(f, els5.deviceF).cmdOk.PerformClick()
                                                     End Sub, Nothing))
         Assert.Equal("Door 95101 hall", Dev("00951001", "Beschreibung"))
         Assert.Equal("Door 95101 hall", m.lv2.SelectedItems.Cast(Of ListViewItem).Single().Text)
+        Assert.Equal("128", unticked)
+        Assert.Equal(New String("1"c, 128) & "0" & New String("1"c, 127), Dev("00951001", "SP_Ereignis"))
 
         Run(AddressOf m.mEdit_EditMode_Delete.PerformClick, Function(f) Nothing)
         Assert.Equal("", Dev("00951001", "DeviceNr"))
         Assert.DoesNotContain(m.lv2.Items.Cast(Of ListViewItem), Function(i) i.Text.StartsWith("Door 95101"))
+    End Sub
+
+    ' With the licence's area option (the tree's area branch, as the start adds it): Config > areas
+    ' selects the area root, where Edit > New opens the area record (deviceF, type FF) on calendar 0, the one an area gets
+    ' (db/schema.sql ships it); OK stores the area, which shows in the list.
+    <Fact>
+    Public Sub NewArea_AtTheAreaRoot_IsStored()
+        Dim m = Main()
+        Sql("delete from Devices where DeviceTyp='FF' and Beschreibung='Area 95103';")
+        els5.ELS_5.USE_AREA_ZUO = True
+        els5.TVLV_FCT.clsArea.Class_Init(m.tv1.FindNode("tvlv-root"), "Areas")
+        Try
+            m.mConfig_Area.PerformClick()
+            Application.DoEvents()
+            Run(AddressOf m.mEdit_EditMode_New.PerformClick,
+                Function(f) If(TypeOf f Is els5.deviceF, Sub()
+                                                            CType(f, els5.deviceF).txtEdit(1).Text = "Area 95103"
+                                                            CType(f, els5.deviceF).cmdOk.PerformClick()
+                                                        End Sub, Nothing))
+            Assert.Equal("0", Sql("select FTagKalenderNr from Devices where DeviceTyp='FF' and Beschreibung='Area 95103';"))
+            Assert.Contains(m.lv2.Items.Cast(Of ListViewItem), Function(i) i.Text = "Area 95103")
+        Finally
+            els5.ELS_5.USE_AREA_ZUO = False
+            m.tv1.FindNode("tvlv-area").Remove()
+        End Try
     End Sub
 
     ' Device > Properties (Handle_Devices 1) on an ACM terminal (type 2F, a PRO device): deviceF reads its IO settings from
@@ -129,6 +170,58 @@ Public Class DeviceRecordTests
                                                     End Sub, Nothing))
         Assert.True(shown)
         Assert.Empty(Boxes)
+    End Sub
+
+    ' The area design with the device families licensed (a licensed admin login's flags; the main
+    ' window shown anew, as a login shows it, so that its tree has the area and handheld roots):
+    ' Edit > New in an area offers the ELS AccessManager (26) and the Pro cylinder (47), which the
+    ' device type names read at the start let in, and at the handheld root the Butler reader at
+    ' its control unit and the ACM reader by their names. Area 95190 is this file's.
+    <Fact>
+    Public Sub NewInAnAreaAndAtTheHandheldRoot_OffersTheTypesByTheirNames()
+        Sql("delete from Devices where DeviceNr=95190; insert into Devices (DeviceNr, DeviceTyp, Beschreibung, LineNr, Status) values (95190, 'FF', 'Area 95190', 0, 1);")
+        Dim offered As New List(Of String), name = Function(t As String) Sql("select Beschreibung from device_typen where DeviceTyp='" & t & "';")
+        Dim NewAt = Sub(node As String)
+                        Dim m = els5.My.MyProject.Forms.els5F
+                        WaitFor(Function()
+                                    m.tv1.FindNode("tvlv-area")?.Expand()
+                                    m.tv1.NodeSelect(m.tv1.FindNode(node))
+                                    m.tv1.DoClick()
+                                    Return m.tv1.SelectedNode?.Name = node AndAlso m.MousePointer = 0
+                                End Function)
+                        offered.Clear()
+                        Run(AddressOf m.mEdit_EditMode_New.PerformClick,
+                            Function(f) If(TypeOf f Is els5.selectF, Sub()
+                                                                          Dim s = CType(f, els5.selectF)
+                                                                          offered.AddRange(s.lvSelect.Items.Cast(Of ListViewItem).Select(Function(i) i.Name & "=" & i.Text))
+                                                                          s.cmdEsc.PerformClick()
+                                                                      End Sub, Nothing))
+                    End Sub
+        Dim ShowMain = Sub()
+                           For Each w In Application.OpenForms.OfType(Of els5.els5F).ToList()
+                               w.Unload()
+                           Next
+                           LoginAsAdmin("R")
+                           els5.My.MyProject.Forms.els5F.Show()
+                           Application.DoEvents()
+                       End Sub
+        Main()
+        Dim area = els5.ELS_5.USE_AREA_ZUO, acm = els5.ELS_5.XXX_ACM_DEVICES, pro = els5.ELS_5.XXX_PRO_DEVICES, but = els5.ELS_5.XXX_BUT_LESER, acmLeser = els5.ELS_5.XXX_ACM_LESER
+        Try
+            els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.DEFAULT_ELS_VERSION = False : els5.ELS_5.XXX_ACM_DEVICES = True
+            els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True : els5.ELS_5.XXX_ACM_LESER = True
+            ShowMain()
+            NewAt("tvlv-area_FF_95190")
+            Assert.Contains(offered, Function(o) o.StartsWith("gtyp-26="))
+            Assert.Contains("gtyp-47=" & name("47"), offered)
+            NewAt("tvlv-hheld")
+            Assert.Contains("gtyp-0E16=" & name("0E") & " -> " & name("16"), offered)
+            Assert.Contains("gtyp-31=" & els5.ELS_5.LG(1549) & " (" & name("31") & ")", offered)
+        Finally
+            els5.ELS_5.USE_AREA_ZUO = area : els5.ELS_5.DEFAULT_ELS_VERSION = Not area : els5.ELS_5.XXX_ACM_DEVICES = acm
+            els5.ELS_5.XXX_PRO_DEVICES = pro : els5.ELS_5.XXX_BUT_LESER = but : els5.ELS_5.XXX_ACM_LESER = acmLeser
+            ShowMain()
+        End Try
     End Sub
 
 End Class

@@ -56,7 +56,7 @@ Public Class PersonWindowTests
 
     ' Persons > New: the key types db/schema.sql ships are offered (selectF), Hitag 1 (01) is picked,
     ' its number entered (transpondernrF) and the name given (stammF); OK stores the person with
-    ' that key, which reads back with its type's name.
+    ' that key, which reads back with its type's name; the main list shows the person at once.
     <Fact>
     Public Sub NewPerson_TakesAShippedKeyType()
         Sql("delete from stamms where TransponderTyp='01' and TransponderSNr='9350AB01';")
@@ -82,6 +82,7 @@ Public Class PersonWindowTests
                        End Sub))
         Assert.StartsWith("00,01,02,03,", offered)
         Assert.Equal("T935 New Nina Hitag 1", Sql("select Name, Vorname, TT_Beschreibung from vstamms where TransponderTyp='01' and TransponderSNr='9350AB01';"))
+        Assert.Equal("T935 New, Nina", f.lv2.ListItems("S-01-" & Sql("select StammNr from stamms where TransponderSNr='9350AB01';")).Text)
     End Sub
 
     ' Groups tab: a double click moves the group to the person's groups (its door shows zone 7 in

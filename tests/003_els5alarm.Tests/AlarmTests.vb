@@ -8,7 +8,7 @@ Imports els5alarm
 ' Runs on the MariaDB of db/setup.sh. It begins behind MainInit's atom and licence checks
 ' (Check_Online2 and Check_TcpIpOnAlarm_IniFile): what MainInit sets, then the program's own
 ' Start_els5db, ConnectAsQuadalin and Initialize_SendDevice. Its rows are its own: device 93001,
-' an earlier event of it, event 42, booking 1.
+' an earlier event of it, event 42; the bookings are those db/schema.sql ships.
 Public Class AlarmTests
 
     Private Shared ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
@@ -41,8 +41,6 @@ Public Class AlarmTests
         Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, LeserNr, Beschreibung, LineNr, DX_C4) values (93001, '11', '1', 'Door 93001', 1, '2A')")
         Exec("delete from quadalin.Ereignis_Nummern where EreignisNr = 42")
         Exec("insert into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_1, Beschreibung_2, EreignisLogNr, LetzteAenderung_am) values (42, 'Sabotage', 'Tamper alarm', 2, now(*))")
-        Exec("delete from quadalin.ZE_Buchungen where ZE_Buchung = 1")
-        Exec("insert into quadalin.ZE_Buchungen (ZE_Buchung, Beschreibung) values (1, 'In')")
         View = Global.els5alarm.My.MyProject.Forms.alarmviewF
         View.Show()
         Pump(500)
