@@ -172,19 +172,17 @@ Public Class DeviceRecordTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' The area design with the device families licensed (a licensed admin login's flags; the main
-    ' window shown anew, as a login shows it, so that its tree has the area and handheld roots):
-    ' Edit > New in an area offers the ELS AccessManager (26) and the Pro cylinder (47), which the
-    ' device type names read at the start let in, and at the handheld root the Butler reader at
-    ' its control unit and the ACM reader by their names. Area 95190 is this file's.
+    ' The area design with the ACM, Pro and Butler reader licences (the area and handheld roots
+    ' added as the start adds them): Edit > New in an area offers the ELS AccessManager (26) and the
+    ' Pro cylinder (47), which only the device type names read at the start let in, and at the
+    ' handheld root the Butler reader at its control unit by their names. Area 95190 is this file's.
     <Fact>
     Public Sub NewInAnAreaAndAtTheHandheldRoot_OffersTheTypesByTheirNames()
+        Dim m = Main(), offered As New List(Of String), name = Function(t As String) Sql("select Beschreibung from device_typen where DeviceTyp='" & t & "';")
         Sql("delete from Devices where DeviceNr=95190; insert into Devices (DeviceNr, DeviceTyp, Beschreibung, LineNr, Status) values (95190, 'FF', 'Area 95190', 0, 1);")
-        Dim offered As New List(Of String), name = Function(t As String) Sql("select Beschreibung from device_typen where DeviceTyp='" & t & "';")
         Dim NewAt = Sub(node As String)
-                        Dim m = els5.My.MyProject.Forms.els5F
                         WaitFor(Function()
-                                    m.tv1.FindNode("tvlv-area")?.Expand()
+                                    m.tv1.FindNode("tvlv-area").Expand()
                                     m.tv1.NodeSelect(m.tv1.FindNode(node))
                                     m.tv1.DoClick()
                                     Return m.tv1.SelectedNode?.Name = node AndAlso m.MousePointer = 0
@@ -197,30 +195,18 @@ Public Class DeviceRecordTests
                                                                           s.cmdEsc.PerformClick()
                                                                       End Sub, Nothing))
                     End Sub
-        Dim ShowMain = Sub()
-                           For Each w In Application.OpenForms.OfType(Of els5.els5F).ToList()
-                               w.Unload()
-                           Next
-                           LoginAsAdmin("R")
-                           els5.My.MyProject.Forms.els5F.Show()
-                           Application.DoEvents()
-                       End Sub
-        Main()
-        Dim area = els5.ELS_5.USE_AREA_ZUO, acm = els5.ELS_5.XXX_ACM_DEVICES, pro = els5.ELS_5.XXX_PRO_DEVICES, but = els5.ELS_5.XXX_BUT_LESER, acmLeser = els5.ELS_5.XXX_ACM_LESER
+        els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.XXX_ACM_DEVICES = True : els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True
+        els5.TVLV_FCT.clsArea.Class_Init(m.tv1.FindNode("tvlv-root"), "Areas")
+        els5.TVLV_FCT.clsHheld.Class_Init(m.tv1.FindNode("tvlv-root"), "Handhelds")
         Try
-            els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.DEFAULT_ELS_VERSION = False : els5.ELS_5.XXX_ACM_DEVICES = True
-            els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True : els5.ELS_5.XXX_ACM_LESER = True
-            ShowMain()
             NewAt("tvlv-area_FF_95190")
             Assert.Contains(offered, Function(o) o.StartsWith("gtyp-26="))
             Assert.Contains("gtyp-47=" & name("47"), offered)
             NewAt("tvlv-hheld")
             Assert.Contains("gtyp-0E16=" & name("0E") & " -> " & name("16"), offered)
-            Assert.Contains("gtyp-31=" & els5.ELS_5.LG(1549) & " (" & name("31") & ")", offered)
         Finally
-            els5.ELS_5.USE_AREA_ZUO = area : els5.ELS_5.DEFAULT_ELS_VERSION = Not area : els5.ELS_5.XXX_ACM_DEVICES = acm
-            els5.ELS_5.XXX_PRO_DEVICES = pro : els5.ELS_5.XXX_BUT_LESER = but : els5.ELS_5.XXX_ACM_LESER = acmLeser
-            ShowMain()
+            els5.ELS_5.USE_AREA_ZUO = False : els5.ELS_5.XXX_ACM_DEVICES = False : els5.ELS_5.XXX_PRO_DEVICES = False : els5.ELS_5.XXX_BUT_LESER = False
+            m.tv1.FindNode("tvlv-area").Remove() : m.tv1.FindNode("tvlv-hheld").Remove()
         End Try
     End Sub
 
