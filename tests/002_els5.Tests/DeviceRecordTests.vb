@@ -176,6 +176,8 @@ Public Class DeviceRecordTests
     ' added as the start adds them): Edit > New in an area offers the ELS AccessManager (26) and the
     ' Pro cylinder (47), which only the device type names read at the start let in, and at the
     ' handheld root the Butler reader at its control unit by their names. Area 95190 is this file's.
+    ' The licence counts the readers a New may add (MAX_LESER): one for 100, as the other tests'
+    ' devices stay in the database.
     <Fact>
     Public Sub NewInAnAreaAndAtTheHandheldRoot_OffersTheTypesByTheirNames()
         Dim m = Main(), offered As New List(Of String), name = Function(t As String) Sql("select Beschreibung from device_typen where DeviceTyp='" & t & "';")
@@ -195,7 +197,8 @@ Public Class DeviceRecordTests
                                                                           s.cmdEsc.PerformClick()
                                                                       End Sub, Nothing))
                     End Sub
-        els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.XXX_ACM_DEVICES = True : els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True
+        Dim maxLeser = els5.ELS_5.MAX_LESER
+        els5.ELS_5.MAX_LESER = 100 : els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.XXX_ACM_DEVICES = True : els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True
         els5.TVLV_FCT.clsArea.Class_Init(m.tv1.FindNode("tvlv-root"), "Areas")
         els5.TVLV_FCT.clsHheld.Class_Init(m.tv1.FindNode("tvlv-root"), "Handhelds")
         Try
@@ -205,7 +208,7 @@ Public Class DeviceRecordTests
             NewAt("tvlv-hheld")
             Assert.Contains("gtyp-0E16=" & name("0E") & " -> " & name("16"), offered)
         Finally
-            els5.ELS_5.USE_AREA_ZUO = False : els5.ELS_5.XXX_ACM_DEVICES = False : els5.ELS_5.XXX_PRO_DEVICES = False : els5.ELS_5.XXX_BUT_LESER = False
+            els5.ELS_5.MAX_LESER = maxLeser : els5.ELS_5.USE_AREA_ZUO = False : els5.ELS_5.XXX_ACM_DEVICES = False : els5.ELS_5.XXX_PRO_DEVICES = False : els5.ELS_5.XXX_BUT_LESER = False
             m.tv1.FindNode("tvlv-area").Remove() : m.tv1.FindNode("tvlv-hheld").Remove()
         End Try
     End Sub
