@@ -3,8 +3,9 @@
 ' sends to its device type and serial number, and keeps its own state:
 ' - standard frame (41 | type | SNr | cmd | LEN | data | sum | 0D, XOR scrambled with the key made
 '   from type and serial number): a lock (any other type) acknowledges each command with "z" and
-'   hands its answer on the data request "Z"; a reader (ACM 31-3F, OEM 08, 09, 15h), the control
-'   unit V10 (14h), which els5 sends no send-only step, and "R" answer at once;
+'   hands its answer on the data request "Z" (a control unit V10, 14h, to which els5 sends the
+'   data request alone first, answers no "Z" while no answer waits, till els5 sends the command);
+'   a reader (ACM 31-3F, OEM 08, 09, 15h) and "R" answer at once;
 ' - PRO frame (types 20-22, 40-4F; SEQ, data, pad 2D, CRC-16, AES-128 with the device key or,
 '   for N, O, R, CA, DA, R6, U6, with AES128.ProKey): answered at once.
 ' Memory written with B is read back with C, keys written with F/G are read back with T (H deletes
@@ -102,14 +103,14 @@ Public Class Device
             Dim cmd As Byte = b(7)
             Dim data() As Byte = b.Skip(9).Take(b(8)).ToArray()
             If cmd = Asc("Z"c) And Not IsReader Then
-                If Pending Is Nothing Then Return Reply(cmd, 2, {}, b(L - 1))
+                If Pending Is Nothing Then Return If(Typ = &H14, Nothing, Reply(cmd, 2, {}, b(L - 1)))
                 Dim p As Tuple(Of Byte, Byte, Byte()) = Pending
                 Pending = Nothing
                 Return Reply(p.Item1, p.Item2, p.Item3, b(L - 1))
             End If
             Dim status As Byte = 0
             Dim r() As Byte = Execute(cmd, data, status)
-            If IsReader Or Typ < 8 Or Typ = &H14 Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
+            If IsReader Or Typ < 8 Or cmd = Asc("R"c) Or cmd = &HCA Or cmd = &HCB Then Return Reply(cmd, status, r, b(L - 1))
             Pending = Tuple.Create(cmd, status, r)
             Dim a() As Byte = {12, &H61, Typ, 0, 0, 0, 0, Asc("z"c), 2, b(L - 1), 0, 0, 13}
             WriteSNr(a, 3, SNr)

@@ -171,7 +171,7 @@ Public Class DeviceJobTests
     ' Write data, then Read events, at a control unit V10 (14), a control unit OEM (15) and a PTG ACM reader (3C, PTG cards:
     ' key type 02, serial 0000 and the card number): each keeps the keys of the two persons with a
     ' right on it; of those keys and an unknown one shown there, the readout (10-byte records)
-    ' stores the accesses with the persons and the denied event without.
+    ' stores the accesses (on the 14 as 132) with the persons and the denied event without.
     <Fact>
     Public Sub ControlUnitsAndPtgReader_KeepTheKeysAndGiveTheirEvents()
         StartEls5()
