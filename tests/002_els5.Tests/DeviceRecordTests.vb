@@ -197,7 +197,7 @@ Public Class DeviceRecordTests
                                                                           s.cmdEsc.PerformClick()
                                                                       End Sub, Nothing))
                     End Sub
-        Dim maxLeser = els5.ELS_5.MAX_LESER
+        Dim maxLeser = els5.ELS_5.MAX_LESER, area = els5.ELS_5.USE_AREA_ZUO, acm = els5.ELS_5.XXX_ACM_DEVICES, pro = els5.ELS_5.XXX_PRO_DEVICES, but = els5.ELS_5.XXX_BUT_LESER
         els5.ELS_5.MAX_LESER = 100 : els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.XXX_ACM_DEVICES = True : els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True
         els5.TVLV_FCT.clsArea.Class_Init(m.tv1.FindNode("tvlv-root"), "Areas")
         els5.TVLV_FCT.clsHheld.Class_Init(m.tv1.FindNode("tvlv-root"), "Handhelds")
@@ -208,7 +208,7 @@ Public Class DeviceRecordTests
             NewAt("tvlv-hheld")
             Assert.Contains("gtyp-0E16=" & name("0E") & " -> " & name("16"), offered)
         Finally
-            els5.ELS_5.MAX_LESER = maxLeser : els5.ELS_5.USE_AREA_ZUO = False : els5.ELS_5.XXX_ACM_DEVICES = False : els5.ELS_5.XXX_PRO_DEVICES = False : els5.ELS_5.XXX_BUT_LESER = False
+            els5.ELS_5.MAX_LESER = maxLeser : els5.ELS_5.USE_AREA_ZUO = area : els5.ELS_5.XXX_ACM_DEVICES = acm : els5.ELS_5.XXX_PRO_DEVICES = pro : els5.ELS_5.XXX_BUT_LESER = but
             m.tv1.FindNode("tvlv-area").Remove() : m.tv1.FindNode("tvlv-hheld").Remove()
         End Try
     End Sub
