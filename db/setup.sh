@@ -45,6 +45,12 @@ CREATE USER IF NOT EXISTS 'elsline'@'%' IDENTIFIED BY ''; GRANT ALL PRIVILEGES O
 SQL
 
 mariadb < schema.sql
+# The first user's program user row, as els5's Config > users makes it for the logged-in DBA who
+# has none (USER1.Get_User_Desc: all 60 rights 'O', the description of ten dots, his mandant 0);
+# els5-temprechte and evt5-export look their user up there.
+mariadb -e "INSERT INTO quadalin.users SELECT (SELECT IFNULL(MAX(UserNr), 0) + 1 FROM quadalin.users),
+  '$FIRST_USER', '..........', REPEAT('O', 60), NOW(), '$FIRST_USER', 0 FROM DUAL
+  WHERE NOT EXISTS (SELECT 1 FROM quadalin.users WHERE user_name = '$FIRST_USER');"
 mariadb evt5 < evt5.sql   # the event archive of evt5-export, from its template evt5.db0
 
 DRIVER=$(grep -o '^\[MariaDB[^]]*\]' /etc/odbcinst.ini | head -1 | tr -d '[]')

@@ -46,7 +46,9 @@ Public Class ImportTests
 
     Private Shared Sub NewDatabase(dsn As String, port As Integer)
         Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & dsn & " " & port)
-        Sql(port, "drop database quadalin; drop database domtronic;")
+        ' a new server's ADMIN has setup.sh's password (an import gives the program users it copies,
+        ' ADMIN's row of setup.sh too, the password 1234 on the destination: importF's grant connect)
+        Sql(port, "drop database quadalin; drop database domtronic; alter user ADMIN identified by 'els5admin';")
         Run("bash", Path.Combine(Root, "029_els5import", "mariadb2.sh") & " " & dsn & " " & port)
     End Sub
 
@@ -76,7 +78,7 @@ Public Class ImportTests
     ' What importF does from its start to cmdOk in ODBC mode: MainInit (config True: the start
     ' option CONFIG, the configuration with the customer row is copied too), the DSN list, the
     ' entered source and destination, then the copy.
-    Private Sub RunImport(Optional config As Boolean = True)
+    Private Sub RunImport(Optional config As Boolean = True, Optional destinationCode As String = "els5admin")
         Environment.SetEnvironmentVariable("SQLANY17", "/opt/sqlanywhere17")
         Dim sourceFile = Path.Combine(Path.GetTempPath(), "els.db")
         File.WriteAllText(sourceFile, "")
@@ -92,7 +94,7 @@ Public Class ImportTests
                 f.cbDSN.SelectedIndex = f.cbDSN.Items.IndexOf("IMPORT-els5")
                 f.txtElsDb(0).Text = sourceFile
                 f.txtName(0).Text = "ADMIN" : f.txtCode(0).Text = "els5admin"
-                f.txtName(1).Text = "ADMIN" : f.txtCode(1).Text = "els5admin"
+                f.txtName(1).Text = "ADMIN" : f.txtCode(1).Text = destinationCode
                 f.GetType().GetMethod("cmdOk_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cmdOk, EventArgs.Empty})
             End Using
         End Using
@@ -122,7 +124,8 @@ Public Class ImportTests
         NewDatabase("els5import17-els5", SrcPort)
         SourceData("1")
         Messages.Clear()
-        RunImport(config:=False)
+        ' the first import gave the copied program users, ADMIN too, the password 1234
+        RunImport(config:=False, destinationCode:="1234")
         Assert.Equal("6", Sql(DstPort, "select count(*) from Stamms"))
         Assert.Equal("3", Sql(DstPort, "select count(*) from Stamms where MandantNr = 2"))
         Assert.Equal("2", Sql(DstPort, "select count(*) from Devices where MandantNr = 2"))

@@ -45,8 +45,6 @@ Public Class EvtExportTests
         Assert.True(ConnectAsQuadalin())
 
         Sql("ELSSRV-els5", "delete from quadalin.Ereignisse where LfdNr between 9700001 and 9700099")
-        Sql("ELSSRV-els5", "delete from quadalin.Users where UserNr = 97001")
-        Sql("ELSSRV-els5", "insert into quadalin.Users (UserNr, user_name, Beschreibung, MandantNr) values (97001, 'ADMIN', 'evt5 test', 0)")
         Sql("ELSSRV-els5", "replace into quadalin.Ereignis_Nummern (EreignisNr, Beschreibung_1, Beschreibung_2, EreignisLogNr, LetzteAenderung_am) values (297, 'Tuer offen', 'Door open', 0, now())")
         Sql("ELSSRV-els5", "update quadalin.ELS_VarConfig set C5 = '" & dir & "', S2 = 1, I5 = 5, C4 = null")
         Sql("ELSSRV-evt5", "drop database if exists `evt5_" & full & "`")
