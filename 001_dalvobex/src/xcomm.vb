@@ -154,6 +154,9 @@ Namespace Global.skwcomm4
                 If n = 0 Then Return ""
                 Dim b(n - 1) As Byte
                 If Fd >= 0 Then n = read_serial(Fd, b, 0, n) Else n = Port.Read(b, 0, n)
+                ' The helper's handle does not block: a read that finds nothing (the bytes counted
+                ' were taken meanwhile by another thread on this port) gives -1.
+                If n <= 0 Then Return ""
                 Dim s As New System.Text.StringBuilder(n)
                 For i As Integer = 0 To n - 1
                     s.Append(Chr(b(i)))

@@ -27,7 +27,10 @@ Public Class GatewayTests
         For Each n As Integer In {6, 7}
             Ports.Add(Process.Start("socat", "pty,link=/dev/ttyS" & n & ",raw,echo=0 pty,link=/tmp/pelsazo-ttyS" & n & ",raw,echo=0"))
         Next
-        Threading.Thread.Sleep(500)
+        For i As Integer = 1 To 100
+            If {"/dev/ttyS6", "/dev/ttyS7", "/tmp/pelsazo-ttyS6", "/tmp/pelsazo-ttyS7"}.All(AddressOf File.Exists) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
         ' Xvfb resets when its last client goes, and a gateway that starts meanwhile finds no display:
         ' this process opens the display once and stays its client.
         Windows.Forms.Application.DoEvents()
