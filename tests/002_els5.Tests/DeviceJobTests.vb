@@ -4,7 +4,8 @@ Imports Xunit
 ' The device jobs of els5 as its main window runs them, behind the licence (what a licensed
 ' admin login sets, no licence row), against the device stand-in on 127.0.0.1 (a lock, type 11,
 ' serial 00950001, device 95001 of line 0, and an ACM reader, type 32, serial 00950032, device
-' 95004; numbers 95001-95099 are this file's own).
+' 95004, and on ports of their own a control unit V10 (14), a control unit OEM (15) and a PTG ACM
+' reader (3C), devices 95014-95016; numbers 95001-95099 are this file's own).
 <Collection("els5")>
 Public Class DeviceJobTests
 
@@ -16,11 +17,17 @@ Public Class DeviceJobTests
         If Started Then Return
         Started = True
         LoginAsAdmin("D")
+        ' the 14, 15 and 3C each on a port of its own, as on a line of its own: the scrambled frames
+        ' of devices on one port differ only in their checksum (the last start gives the RF stick's port)
+        Dim own() As Integer = {"14:00950014", "15:00950015", "3C:0095003C"}.Select(Function(x) devices.NetManager.Start({"0", x})).ToArray()
         Port = devices.NetManager.Start({"0", "11:00950001", "32:00950032"})
         Sql("delete from Devices where DeviceNr between 95001 and 95099;" &
             "insert into Devices (DeviceNr, DeviceTyp, DeviceSerienNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, Max_Transponder, SP_EreigLogs, SP_Ereignis) values " &
             "(95001, '11', '00950001', '127.0.0.1', " & Port & ", 'Door 95001', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
-            "(95004, '32', '00950032', '127.0.0.1', " & Port & ", 'Reader 95004', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
+            "(95004, '32', '00950032', '127.0.0.1', " & Port & ", 'Reader 95004', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95014, '14', '00950014', '127.0.0.1', " & own(0) & ", 'Control unit 95014', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95015, '15', '00950015', '127.0.0.1', " & own(1) & ", 'Control unit 95015', 0, 1, 100, repeat('1', 16), repeat('1', 256))," &
+            "(95016, '3C', '0095003C', '127.0.0.1', " & own(2) & ", 'Reader 95016', 0, 1, 100, repeat('1', 16), repeat('1', 256));")
         els5.My.MyProject.Forms.els5F.Show()
         Application.DoEvents()
     End Sub
@@ -163,6 +170,34 @@ Public Class DeviceJobTests
         WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events("95004"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Equal("128 95004 00950074|147 0 00950099", Sql("select concat(EreignisNr, ' ', StammNr, ' ', TransponderSNr) from Ereignisse where DeviceNr=95004 order by EreignisNr;").Replace(vbLf, "|"))
+    End Sub
+
+    ' Write data, then Read events, at a control unit V10 (14), a control unit OEM (15) and a PTG ACM reader (3C, PTG cards:
+    ' key type 02, serial 0000 and the card number): each keeps the keys of the two persons with a
+    ' right on it; of those keys and an unknown one shown there, the readout (10-byte records)
+    ' stores the accesses (on the 14 as 132) with the persons and the denied event without.
+    <Fact>
+    Public Sub ControlUnitsAndPtgReader_KeepTheKeysAndGiveTheirEvents()
+        StartEls5()
+        Sql("delete from Ereignisse where DeviceNr in (95014, 95015, 95016); delete from stamms where StammNr between 95012 and 95017; delete from device_rechte where StammNr between 95012 and 95017;" &
+            "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95012, '00', '00', '00950083', 'Person 95012', 0, '2000-01-01', '2099-12-31', 0), (95013, '00', '00', '00950084', 'Person 95013', 0, '2000-01-01', '2099-12-31', 0), (95014, '00', '00', '00950081', 'Person 95014', 0, '2000-01-01', '2099-12-31', 0), " &
+            "(95015, '00', '00', '00950082', 'Person 95015', 0, '2000-01-01', '2099-12-31', 0), (95016, '00', '02', '00000016', 'Person 95016', 0, '2000-01-01', '2099-12-31', 0), (95017, '00', '02', '00000017', 'Person 95017', 0, '2000-01-01', '2099-12-31', 0);" &
+            "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95012, 95014, 1), (95013, 95014, 1), (95014, 95015, 1), (95015, 95015, 1), (95016, 95016, 1), (95017, 95016, 1);")
+        Dim found As New List(Of String)
+        For Each d In {"14 95014 00950014 0 00950083 00950084", "15 95015 00950015 0 00950081 00950082", "3C 95016 0095003C 2 00000016 00000017"}
+            Dim p = d.Split(" "c)
+            els5.ELS_5.ELSLINE_ONLINE2 = False
+            WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+                       Sub() els5.DEVICE1.Execute_Progdev(p(1), p(0), "<" & p(1) & ">"))
+            Dim dev = devices.NetManager.Find(Convert.ToByte(p(0), 16), Convert.ToUInt32(p(2), 16))
+            For Each k In {p(4), p(5), "00000099"}
+                dev.Present(CByte(p(3)), Convert.ToUInt32(k, 16))
+            Next
+            WithDialog("-", Nothing, Sub() els5.DEVICE1.Read_Events(p(1)))
+            els5.ELS_5.ELSLINE_ONLINE2 = True
+            found.Add(Sql("select concat(EreignisNr, ' ', StammNr, ' ', TransponderSNr) from Ereignisse where DeviceNr=" & p(1) & " order by EreignisNr, TransponderSNr;").Replace(vbLf, "|"))
+        Next
+        Assert.Equal({"132 95012 00950083|132 95013 00950084|147 0 00000099", "128 95014 00950081|128 95015 00950082|147 0 00000099", "128 95016 00000016|128 95017 00000017|147 0 00000099"}, found)
     End Sub
 
 End Class
