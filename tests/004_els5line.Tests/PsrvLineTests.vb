@@ -40,6 +40,9 @@ Partial Public Class LineTests
         Dim w As onlineF = Global.els5line.My.MyProject.Forms.onlineF
         Try
             Assert.True(Read_Devices(0, ""))
+            ' As at the line's start: an earlier test's polling pass without UDP devices has
+            ' taken the one start of els5psrv (FirstPSrvStartDone) in this process.
+            FirstPSrvStartDone = False
             w.Timer1.Enabled = True
             ' els5psrv runs and listens on the line's port
             Assert.True(Until(Function() Processes(AppDir0 & "/els5psrv.exe").Length > 0 AndAlso IO.File.ReadAllText("/proc/net/udp").Contains(":" & PSrvPort.ToString("X4") & " "), 30), Log())
