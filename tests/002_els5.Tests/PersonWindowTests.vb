@@ -160,6 +160,7 @@ Public Class PersonWindowTests
         Assert.Equal(bytes.Length & " " & BitConverter.ToString(bytes).Replace("-", ""), Sql("select PicFile_Len, PicData_01 from stamm_picdata where StammNr=93501;"))
         Dim shown As String = ""
         Edit(Sub(s)
+                 WaitFor(Function() s.picUser.Visible)     ' stammF reads the picture on a timer after it shows
                  shown = s.picUser.Visible & " " & s.picUser.Image.Size.ToString()
                  s.picUser.ContextMenuStrip.Items("cmsPicUser_Delete").PerformClick()
                  s.cmdOk.PerformClick()
