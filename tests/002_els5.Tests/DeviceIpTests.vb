@@ -95,7 +95,7 @@ Public Class DeviceIpTests
                               End Sub}},
                   Sub()
                       els5.ELS_5.SelectedKey = "ge11_95201"
-                      els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                      DeviceProperties()
                   End Sub)
             els5.ELS_5.device.DallevexPara = ""     ' what a new start of els5 holds
         Next

@@ -49,7 +49,7 @@ Public Class DeviceJobTests
                               End Sub,
                    Sub()
                        els5.ELS_5.SelectedKey = "ge11_95001"
-                       els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                       DeviceProperties()
                    End Sub)
         Assert.Equal("127.0.0.1:" & Port, shownIp)
         Assert.Equal("True", shown)

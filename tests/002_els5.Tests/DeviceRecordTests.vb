@@ -163,7 +163,7 @@ Public Class DeviceRecordTests
             "insert into Device_OtherData (DeviceNr, LeserIdx, DXOD_S1, DXOD_S2) values (95102, 200, '1', '12');")
         Dim shown = False
         els5.ELS_5.SelectedKey = "ge2F_95102"
-        Run(Sub() els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1),
+        Run(Sub() DeviceProperties(),
             Function(f) If(TypeOf f Is els5.deviceF, Sub()
                                                         shown = True
                                                         CType(f, els5.deviceF).cmdEsc.PerformClick()

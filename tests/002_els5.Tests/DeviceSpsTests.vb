@@ -57,7 +57,7 @@ Public Class DeviceSpsTests
                                        Next
                                    End Sub
             timer.Start()
-            els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+            DeviceProperties()
         End Using
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Empty(Errors)

@@ -53,7 +53,7 @@ Public Class DeviceUdpTests
                                                             End Sub),
                            Sub()
                                els5.ELS_5.SelectedKey = "ge26_96001"
-                               els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                               DeviceProperties()
                            End Sub)
                 If first Then Assert.Contains("(UDP: Set device online config)", info)
             Next

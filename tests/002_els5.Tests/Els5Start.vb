@@ -61,6 +61,14 @@ Public Module TestDb
         Loop
     End Sub
 
+    ' Device > Properties (Handle_Devices 1, deviceF) as the main window runs it: its loop unloads
+    ' the closed dialog (deviceF's UnloadTimer) before the user's next step; opened again before
+    ' that, the pending unload would hit the dialog while it shows.
+    Public Sub DeviceProperties()
+        els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+        WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
+    End Sub
+
     ' A message box's answer: answer (Yes unless given) where it has a Yes button, OK where not.
     Public Function BoxAnswer(box As Form, Optional answer As DialogResult = DialogResult.Yes) As DialogResult
         Return If(box.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)

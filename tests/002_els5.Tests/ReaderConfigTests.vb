@@ -66,7 +66,7 @@ Public Class ReaderConfigTests
             els5.ELS_5.ELSLINE_ONLINE2 = False
             els5.ELS_5.SelectedKey = "ge" & typ & "_" & nr
             Try
-                els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                DeviceProperties()
             Finally
                 els5.ELS_5.ELSLINE_ONLINE2 = True
             End Try

@@ -132,7 +132,7 @@ Public Class RfDeviceNewTests
                                  Dim c = CType(f, els5.comportF)
                                  checkedAgain = Enumerable.Range(0, 8).FirstOrDefault(Function(i) c.optCom1(i).Checked)
                                  c.cmdEsc.PerformClick()
-                             End Sub}}, Sub() els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1))
+                             End Sub}}, Sub() DeviceProperties())
         End Using
         els5.ELS_5.WriteIniString(ini, "Settings", "Handheld_ComPort", kept)
         Assert.Equal(4, checkedAgain)
@@ -171,7 +171,7 @@ Public Class RfDeviceNewTests
                             End Sub}},
               Sub()
                   els5.ELS_5.SelectedKey = "ge11_97002"
-                  els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                  DeviceProperties()
               End Sub)
         els5.ELS_5.WriteIniString(ini, "Settings", "BroadcastIP", bip)
         Assert.Equal({"C012340106", "C0009700990106"}, entered.Take(2))

@@ -61,7 +61,7 @@ Public Class RfNetManagerKeyTests
         Try
             DeviceIpTests.Drive(acts, Sub()
                                           els5.ELS_5.SelectedKey = key
-                                          els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                                          DeviceProperties()
                                       End Sub)
         Finally
             els5.ELS_5.ELSLINE_ONLINE2 = True

@@ -78,7 +78,7 @@ Public Class RfNetManagerTests
                             End Sub}},
               Sub()
                   els5.ELS_5.SelectedKey = "ge48_95804"
-                  els5.DEVICE1.Handle_Devices(Nothing, Nothing, Nothing, 1)
+                  DeviceProperties()
               End Sub)
         Assert.Equal("127.0.0.58", Sql("select TCP_HostAdresse from Devices where DeviceNr=95804;"))
     End Sub
