@@ -100,8 +100,6 @@ Public Class DeviceKeyTests
                            End Using
                        End Sub)
             WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
-            ' still loaded, closed but not disposed (see DeviceProperties): unloaded as the main window's Unload_Mandant_Forms does
-            If els5.ELS_5.deviceF_loaded Then els5.My.MyProject.Forms.deviceF.Unload()
         Finally
             els5.ELS_5.ELSDB_ONLINE1 = False
         End Try
