@@ -57,7 +57,7 @@ Public Class BadgeTests
                                                f.Close()
                                            End If
                                        ElseIf TypeOf f Is els5.deviceF Then
-                                           If (printer OrElse Now > limit) AndAlso Not Application.OpenForms.OfType(Of els5.stammF).Any(Function(x) x.Visible) Then CType(f, els5.deviceF).cmdEsc.PerformClick()
+                                           If (printer OrElse Now > limit) AndAlso Not Application.OpenForms.OfType(Of els5.stammF).Any(Function(x) x.Visible) Then Esc(CType(f, els5.deviceF))
                                        ElseIf p IsNot Nothing Then ' the printer dialog over the badge
                                            printer = True
                                            badge = p.rtb1.Text : image = p.pic1.Image IsNot Nothing

@@ -48,8 +48,10 @@ Public Class DeviceIpTests
                                            Dim once As New Timer With {.Interval = 50}
                                            AddHandler once.Tick, Sub()
                                                                      once.Stop()
-                                                                     acts(name)(f)
-                                                                     busy.Remove(f)
+                                                                     f.BeginInvoke(Sub()
+                                                                                       acts(name)(f)
+                                                                                       busy.Remove(f)
+                                                                                   End Sub)
                                                                  End Sub
                                            once.Start()
                                        End If

@@ -91,9 +91,11 @@ Public Class DeviceKeyTests
                                                       Dim d = Application.OpenForms.OfType(Of els5.deviceF).FirstOrDefault(Function(f) f.Visible)
                                                       If d Is Nothing OrElse d.Cursor IsNot Cursors.Default OrElse seen.Add(d) Then Return
                                                       t.Stop()
-                                                      d.TabX.SelectedTab = d._TabX_Other
-                                                      d.cmdConfigTTyp2.PerformClick()
-                                                      d.cmdEsc.PerformClick()
+                                                      d.BeginInvoke(Sub()
+                                                                        d.TabX.SelectedTab = d._TabX_Other
+                                                                        d.cmdConfigTTyp2.PerformClick()
+                                                                        d.cmdEsc.PerformClick()
+                                                                    End Sub)
                                                   End Sub
                                t.Start()
                                els5.DEVICE1.Edit_Device(nr)

@@ -69,6 +69,18 @@ Public Module TestDb
         WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
     End Sub
 
+    ' Esc on deviceF from a timer's tick, as a message of its loop (see WithDialog); one at a time,
+    ' as a busy dialog stays open and a later tick presses again.
+    Private EscPending As Boolean
+    Friend Sub Esc(d As els5.deviceF)
+        If EscPending Then Return
+        EscPending = True
+        d.BeginInvoke(Sub()
+                          EscPending = False
+                          d.cmdEsc.PerformClick()
+                      End Sub)
+    End Sub
+
     ' A message box's answer: answer (Yes unless given) where it has a Yes button, OK where not.
     Public Function BoxAnswer(box As Form, Optional answer As DialogResult = DialogResult.Yes) As DialogResult
         Return If(box.Controls.Cast(Of Control).Any(Function(c) c.Text.Contains("Yes") OrElse c.Text.Contains("Ja")), answer, DialogResult.OK)
@@ -76,6 +88,9 @@ Public Module TestDb
 
     ' Runs act on the first visible form of the given class while run's modal dialog is open;
     ' message boxes with a Yes button are answered answer (Yes unless given), the others OK.
+    ' act comes as a message of the form's loop, as a user's click does: a dialog closed in a
+    ' timer's tick is still modal until the loop gets its next message, and its own 40 ms
+    ' UnloadTimer (deviceF's) could meet it so under load.
     Public Sub WithDialog(formName As String, act As Action(Of Form), run As Action, Optional answer As DialogResult = DialogResult.Yes)
         Dim done As Boolean
         Using t As New Timer With {.Interval = 300}
@@ -86,7 +101,7 @@ Public Module TestDb
                                            f.DialogResult = BoxAnswer(f, answer)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
-                                           act(f)
+                                           f.BeginInvoke(act, f)
                                        End If
                                    Next
                                End Sub

@@ -56,7 +56,7 @@ Public Class UsbTransponderTests
                                        ElseIf f.GetType().Name = "stammF" AndAlso shown = "" Then
                                            shown = Texts(f) : f.Close()
                                        ElseIf f.GetType().Name = "deviceF" AndAlso (shown <> "" Or clock.ElapsedMilliseconds > 15000) Then
-                                           CType(f, els5.deviceF).cmdEsc.PerformClick()
+                                           Esc(CType(f, els5.deviceF))
                                        End If
                                    Next
                                End Sub
