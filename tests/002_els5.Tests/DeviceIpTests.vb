@@ -48,10 +48,11 @@ Public Class DeviceIpTests
                                            Dim once As New Timer With {.Interval = 50}
                                            AddHandler once.Tick, Sub()
                                                                      once.Stop()
-                                                                     f.BeginInvoke(Sub()
-                                                                                       acts(name)(f)
-                                                                                       busy.Remove(f)
-                                                                                   End Sub)
+                                                                     Dim go As Action = Sub()
+                                                                                            acts(name)(f)
+                                                                                            busy.Remove(f)
+                                                                                        End Sub
+                                                                     If f.IsHandleCreated Then f.BeginInvoke(go) Else go()
                                                                  End Sub
                                            once.Start()
                                        End If

@@ -101,7 +101,7 @@ Public Module TestDb
                                            f.DialogResult = BoxAnswer(f, answer)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
-                                           f.BeginInvoke(act, f)
+                                           If f.IsHandleCreated Then f.BeginInvoke(act, f) Else act(f)
                                        End If
                                    Next
                                End Sub
