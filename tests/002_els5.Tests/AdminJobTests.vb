@@ -52,7 +52,7 @@ Public Class AdminJobTests
                                            w.DialogResult = If(w.Controls.Cast(Of Control).Any(Function(c) c.Text = "Yes" OrElse c.Text = "Ja"), DialogResult.Yes, DialogResult.OK)
                                        ElseIf todo.Count > 0 AndAlso w.GetType().Name = todo.Peek().Form Then
                                            Dim act = todo.Dequeue().Act ' run after the tick: Mono's timer doesn't tick within its own handler
-                                           w.BeginInvoke(Sub()
+                                           Post(w, Sub()
                                                              Try
                                                                  act(w)
                                                              Catch ex As Exception

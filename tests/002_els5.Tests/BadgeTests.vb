@@ -52,7 +52,7 @@ Public Class BadgeTests
                                            If badge Is Nothing Then
                                                badge = ""
                                                Dim b = CType(f.Controls.Find("cmdBadge", True).First(), Button)
-                                               f.BeginInvoke(Sub() b.PerformClick())
+                                               Post(f, Sub() b.PerformClick())
                                            ElseIf p Is Nothing AndAlso (printer OrElse Now > limit) Then
                                                f.Close()
                                            End If

@@ -62,7 +62,7 @@ Public Class DeviceCardTests
                                   For i = 0 To s.lvSelect.ListItems.Count - 1
                                       s.lvSelect.ListItems(i).Selected = s.lvSelect.ListItems(i).Name = "D-11-95301"
                                   Next
-                                  f.BeginInvoke(Sub() s.cmdOK.PerformClick())
+                                  Post(f, Sub() s.cmdOK.PerformClick())
                               End Sub, Sub() m.mDomCom_ReadCards.PerformClick())
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.Equal("ok", CStr(els5.My.MyProject.Forms.cardreadF.Tag))
@@ -118,9 +118,9 @@ Public Class DeviceCardTests
             m.mConfig_Device_AS.PerformClick()
             WaitFor(Function() m.lv1.ListItems("tvlv-geraet_MX_0A_95310") IsNot Nothing)
             Click(m.lv1, "tvlv-geraet_MX_0A_95310")
-            WithDialog("deviceF", Sub(f) f.BeginInvoke(Sub()
+            WithDialog("deviceF", Sub(f) Post(f, Sub()
                                                             Dim df = CType(f, els5.deviceF)
-                                                            WithDialog("modemparaF", Sub(p) p.BeginInvoke(Sub()
+                                                            WithDialog("modemparaF", Sub(p) Post(p, Sub()
                                                                                                               Dim mp = CType(p, els5.modemparaF)
                                                                                                               mp.txtPara(1).Text = "0815 95310"
                                                                                                               mp.cmdOK.PerformClick()
@@ -163,7 +163,7 @@ Public Class DeviceCardTests
         Try
             WithDialog("licenseF", Sub(f)
                                        terms = True
-                                       f.BeginInvoke(Sub() CType(f, els5.licenseF).cmdOk.PerformClick())
+                                       Post(f, Sub() CType(f, els5.licenseF).cmdOk.PerformClick())
                                    End Sub,
                        Sub() WithDialog("upgradeF", Sub(f)
                                                         Dim u = CType(f, els5.upgradeF)

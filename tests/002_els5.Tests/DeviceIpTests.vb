@@ -52,7 +52,7 @@ Public Class DeviceIpTests
                                                                                             acts(name)(f)
                                                                                             busy.Remove(f)
                                                                                         End Sub
-                                                                     If f.IsHandleCreated Then f.BeginInvoke(go) Else go()
+                                                                     Post(f, go)
                                                                  End Sub
                                            once.Start()
                                        End If

@@ -124,7 +124,7 @@ Public Class DeviceJobTests
                                       End Sub,
                    Sub() WithDialog("searchdeviceF", Sub(f)
                                                          search = CType(f, els5.searchdeviceF)
-                                                         f.BeginInvoke(Sub() search.cmdSearchRFDevice.PerformClick())
+                                                         Post(f, Sub() search.cmdSearchRFDevice.PerformClick())
                                                      End Sub,
                                     Sub() els5.My.MyProject.Forms.els5F.mDomCom_Search.PerformClick()))
         Assert.True(search.DeviceSearchedByRFOrIR)
@@ -144,7 +144,7 @@ Public Class DeviceJobTests
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95001, '00', '00', '00950077', 'Person 95001', 0, '2000-01-01', '2099-12-31', 0);" &
             "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95001, 95001, 31);")
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+        WithDialog("progselF", Sub(f) Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
                    Sub() els5.DEVICE1.Execute_Progdev("95001", "11", "<Door 95001>"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
@@ -161,7 +161,7 @@ Public Class DeviceJobTests
             "insert into stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, Name, gesperrt, Gueltig_von, Gueltig_bis, MandantNr) values (95004, '00', '00', '00950074', 'Person 95004', 0, '2000-01-01', '2099-12-31', 0);" &
             "insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (95004, 95004, 1);")
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+        WithDialog("progselF", Sub(f) Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
                    Sub() els5.DEVICE1.Execute_Progdev("95004", "32", "<Reader 95004>"))
         Dim reader = devices.NetManager.Find(&H32, &H950032UI)
         Assert.Contains(reader.Keys, Function(k) k.Take(5).SequenceEqual(New Byte() {0, 0, &H95, 0, &H74}))
@@ -187,7 +187,7 @@ Public Class DeviceJobTests
         For Each d In {"14 95014 00950014 0 00950083 00950084", "15 95015 00950015 0 00950081 00950082", "3C 95016 0095003C 2 00000016 00000017"}
             Dim p = d.Split(" "c)
             els5.ELS_5.ELSLINE_ONLINE2 = False
-            WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+            WithDialog("progselF", Sub(f) Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
                        Sub() els5.DEVICE1.Execute_Progdev(p(1), p(0), "<" & p(1) & ">"))
             Dim dev = devices.NetManager.Find(Convert.ToByte(p(0), 16), Convert.ToUInt32(p(2), 16))
             For Each k In {p(4), p(5), "00000099"}

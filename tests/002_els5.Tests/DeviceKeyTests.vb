@@ -38,7 +38,7 @@ Public Class DeviceKeyTests
         Sql("update Devices set DX_S3=0, DX_T2=null where DeviceNr=95947; delete from Ereignisse where DeviceNr=95947;")
         devices.NetManager.Find(&H47, &H959547UI).Present(2, &H959555UI)
         els5.ELS_5.ELSLINE_ONLINE2 = False
-        WithDialog("progselF", Sub(f) f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
+        WithDialog("progselF", Sub(f) Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick()),
                    Sub() els5.DEVICE1.Execute_Progdev("95947", "47", "<Lock 95947>"))
         WithDialog("none", Sub(f) Return, Sub() els5.DEVICE1.Read_Events("95947"))
         els5.ELS_5.ELSLINE_ONLINE2 = True
@@ -91,7 +91,7 @@ Public Class DeviceKeyTests
                                                       Dim d = Application.OpenForms.OfType(Of els5.deviceF).FirstOrDefault(Function(f) f.Visible)
                                                       If d Is Nothing OrElse d.Cursor IsNot Cursors.Default OrElse seen.Add(d) Then Return
                                                       t.Stop()
-                                                      d.BeginInvoke(Sub()
+                                                      Post(d, Sub()
                                                                         d.TabX.SelectedTab = d._TabX_Other
                                                                         d.cmdConfigTTyp2.PerformClick()
                                                                         d.cmdEsc.PerformClick()

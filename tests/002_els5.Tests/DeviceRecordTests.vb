@@ -38,7 +38,7 @@ Public Class DeviceRecordTests
                                Continue For
                            End If
                            Dim act = answer(f)
-                           If act IsNot Nothing Then done.Add(f) : f.BeginInvoke(act)
+                           If act IsNot Nothing Then done.Add(f) : Post(f, act)
                        Next
                    End Sub
         Using timer As New Timer With {.Interval = 300}

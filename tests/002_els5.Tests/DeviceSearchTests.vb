@@ -24,7 +24,7 @@ Public Class DeviceSearchTests
                                  End Sub)
         WithDialog("searchdeviceF", Sub(f)
                                         Dim s = CType(f, els5.searchdeviceF)
-                                        f.BeginInvoke(Sub()
+                                        Post(f, Sub()
                                                           For i = 0 To s.lstSearch.Items.Count - 1
                                                               s.lstSearch.SetSelected(i, s.lstSearch.ItemData(i) = 4)     ' serial number
                                                           Next

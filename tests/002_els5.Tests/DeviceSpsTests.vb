@@ -40,7 +40,7 @@ Public Class DeviceSpsTests
                                            ElseIf TypeOf f Is els5.deviceF Then
                                                done.Add(f)
                                                Dim d = CType(f, els5.deviceF)
-                                               f.BeginInvoke(Sub()
+                                               Post(f, Sub()
                                                                  d.txtEdit(1).Text = "Door 95601 IO"
                                                                  Dim page = d.cmdConfigSPS.Parent
                                                                  Do Until TypeOf page Is TabPage
@@ -52,7 +52,7 @@ Public Class DeviceSpsTests
                                                              End Sub)
                                            ElseIf TypeOf f Is els5.progselF Then
                                                done.Add(f)
-                                               f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick())
+                                               Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick())
                                            End If
                                        Next
                                    End Sub

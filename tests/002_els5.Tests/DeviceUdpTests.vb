@@ -40,10 +40,10 @@ Public Class DeviceUdpTests
         els5.ELS_5.WriteIniString(ini, "UDP_Settings", "UDP_DevicePort", "29730")
         Try
             For Each first In {True, False}
-                WithDialog("deviceF", Sub(f) f.BeginInvoke(Sub()
+                WithDialog("deviceF", Sub(f) Post(f, Sub()
                                                                 Dim d = CType(f, els5.deviceF)
                                                                 d.TabX.SelectedTab = d._TabX_IP
-                                                                WithDialog("conf_ipmfF", Sub(c) c.BeginInvoke(Sub()
+                                                                WithDialog("conf_ipmfF", Sub(c) Post(c, Sub()
                                                                                                                   Dim p = CType(c, els5.conf_ipmfF)
                                                                                                                   p.cmdConfig.PerformClick()
                                                                                                                   info = String.Join(vbLf, p.lstInfo.Items.Cast(Of Object))
@@ -80,7 +80,7 @@ Public Class DeviceUdpTests
         m.lv2.ListItems("D-11-96011").Focused = True
         m.lv2.DoClick(True)
         Application.DoEvents()
-        WithDialog("optiondeviceF", Sub(f) f.BeginInvoke(Sub()
+        WithDialog("optiondeviceF", Sub(f) Post(f, Sub()
                                                               Dim o = CType(f, els5.optiondeviceF)
                                                               o.optDevice(2).Checked = True
                                                               o.cmdOk.PerformClick()

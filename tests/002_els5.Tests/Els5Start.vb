@@ -69,16 +69,34 @@ Public Module TestDb
         WaitFor(Function() Not els5.ELS_5.deviceF_loaded)
     End Sub
 
-    ' Esc on deviceF from a timer's tick, as a message of its loop (see WithDialog); one at a time,
-    ' as a busy dialog stays open and a later tick presses again.
+    ' Esc on deviceF from a timer's tick (see Post); one at a time, as a busy dialog stays open and
+    ' a later tick presses again.
     Private EscPending As Boolean
     Friend Sub Esc(d As els5.deviceF)
         If EscPending Then Return
         EscPending = True
-        d.BeginInvoke(Sub()
-                          EscPending = False
-                          d.cmdEsc.PerformClick()
-                      End Sub)
+        Post(d, Sub()
+                    EscPending = False
+                    d.cmdEsc.PerformClick()
+                End Sub)
+    End Sub
+
+    ' Runs act on c's thread after the timer's tick (BeginInvoke; directly once c has no handle),
+    ' then posts c an empty message (WM_NULL, through Mono's internal XplatUI.PostMessage, which no
+    ' public member offers). Mono runs ticks and BeginInvoke inside GetMessage, which returns to a
+    ' modal loop, and lets it see that act closed its dialog, only with a message; while none is
+    ' queued it checks its timers first. A user's click is such a message. Without it a pause of
+    ' 40 ms (load, a collection) let the dialog's own UnloadTimer (deviceF's) unload it while still
+    ' modal, and the next opening failed in deviceF_Shown (IPF Nothing).
+    Private ReadOnly Msg As Type = GetType(Form).Assembly.GetType("System.Windows.Forms.Msg")
+    Private ReadOnly PostMessage As Reflection.MethodInfo = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage",
+        Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static, Nothing, {GetType(IntPtr), Msg, GetType(IntPtr), GetType(IntPtr)}, Nothing)
+    Friend Sub Post(c As Control, act As Action)
+        Dim run As Action = Sub()
+                                act()
+                                If c.IsHandleCreated AndAlso Not c.IsDisposed Then PostMessage.Invoke(Nothing, {c.Handle, [Enum].ToObject(Msg, 0), IntPtr.Zero, IntPtr.Zero})
+                            End Sub
+        If c.IsHandleCreated Then c.BeginInvoke(run) Else run()
     End Sub
 
     ' A message box's answer: answer (Yes unless given) where it has a Yes button, OK where not.
@@ -88,9 +106,7 @@ Public Module TestDb
 
     ' Runs act on the first visible form of the given class while run's modal dialog is open;
     ' message boxes with a Yes button are answered answer (Yes unless given), the others OK.
-    ' act comes as a message of the form's loop, as a user's click does: a dialog closed in a
-    ' timer's tick is still modal until the loop gets its next message, and its own 40 ms
-    ' UnloadTimer (deviceF's) could meet it so under load.
+    ' act runs through Post.
     Public Sub WithDialog(formName As String, act As Action(Of Form), run As Action, Optional answer As DialogResult = DialogResult.Yes)
         Dim done As Boolean
         Using t As New Timer With {.Interval = 300}
@@ -101,7 +117,7 @@ Public Module TestDb
                                            f.DialogResult = BoxAnswer(f, answer)
                                        ElseIf f.GetType().Name = formName AndAlso Not done Then
                                            done = True
-                                           If f.IsHandleCreated Then f.BeginInvoke(act, f) Else act(f)
+                                           Post(f, Sub() act(f))
                                        End If
                                    Next
                                End Sub

@@ -48,7 +48,7 @@ Public Class FileMenuTests
                            If Not f.Visible OrElse TypeOf f Is els5.els5F Then Continue For
                            Dim act = answer(f)
                            If act IsNot Nothing Then
-                               f.BeginInvoke(act)
+                               Post(f, act)
                            ElseIf f.GetType().Name.Contains("MessageBox") Then
                                Boxes += 1
                                f.DialogResult = BoxAnswer(f)

@@ -76,11 +76,11 @@ Public Class HandheldOldTests
                                                 f.DialogResult = BoxAnswer(f)
                                             ElseIf TypeOf f Is els5.progselF AndAlso Not picked Then
                                                 picked = True
-                                                f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick())
+                                                Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick())
                                             ElseIf TypeOf f Is els5.lvselF AndAlso Not chosen Then
                                                 Dim l = CType(f, els5.lvselF)
                                                 chosen = True
-                                                f.BeginInvoke(Sub()
+                                                Post(f, Sub()
                                                                   l.cmdSetAll.PerformClick()
                                                                   l.cmdOk.PerformClick()
                                                               End Sub)

@@ -68,10 +68,10 @@ Public Class HandheldProgTests
                                                f.DialogResult = BoxAnswer(f)
                                            ElseIf TypeOf f Is els5.progselF AndAlso f.Tag Is Nothing Then
                                                f.Tag = "x"
-                                               f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick())
+                                               Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick())
                                            ElseIf TypeOf f Is els5.lvselF Then
                                                Dim l = CType(f, els5.lvselF)
-                                               f.BeginInvoke(Sub()
+                                               Post(f, Sub()
                                                                  l.cmdSetAll.PerformClick()
                                                                  l.cmdOk.PerformClick()
                                                              End Sub)

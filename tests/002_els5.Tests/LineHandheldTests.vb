@@ -31,7 +31,7 @@ Public Class LineHandheldTests
     ' Opens lineF for line 7 as its properties do; act runs on it once it is shown, outside the
     ' timer, and the dialog is closed after it.
     Private Shared Sub WithLine7(act As Action(Of els5.lineF))
-        WithDialog("lineF", Sub(f) f.BeginInvoke(Sub()
+        WithDialog("lineF", Sub(f) Post(f, Sub()
                                                      Dim l = CType(f, els5.lineF)
                                                      Try
                                                          act(l)
@@ -55,7 +55,7 @@ Public Class LineHandheldTests
         IO.Directory.CreateDirectory(dir)
         Dim shown As String = ""
         WithLine7(Sub(l)
-                      WithDialog("showdirF", Sub(s) s.BeginInvoke(Sub()
+                      WithDialog("showdirF", Sub(s) Post(s, Sub()
                                                                       Dim d = CType(s, els5.showdirF)
                                                                       Try
                                                                           Dim n As TreeNode = d.tv1.Nodes(0).Nodes(0)
@@ -85,7 +85,7 @@ Public Class LineHandheldTests
         Dim root As String = "", pc As String = ""
         WithLine7(Sub(l)
                       l.txtEdit(2).Text = ""
-                      WithDialog("enumnetF", Sub(s) s.BeginInvoke(Sub()
+                      WithDialog("enumnetF", Sub(s) Post(s, Sub()
                                                                       Dim n = CType(s, els5.enumnetF)
                                                                       root = n.tv1.Nodes(0).Name
                                                                       n.cmdEsc.PerformClick()
@@ -106,10 +106,10 @@ Public Class LineHandheldTests
         els5.ELS_5.PassControlOk = True
         Dim zuo As String = ""
         WithLine7(Sub(l)
-                      WithDialog("ummeldF", Sub(s) s.BeginInvoke(Sub()
+                      WithDialog("ummeldF", Sub(s) Post(s, Sub()
                                                                      Dim u = CType(s, els5.ummeldF)
                                                                      Try
-                                                                         WithDialog("selectF", Sub(x) x.BeginInvoke(Sub()
+                                                                         WithDialog("selectF", Sub(x) Post(x, Sub()
                                                                                                                         Dim sf = CType(x, els5.selectF)
                                                                                                                         sf.lvSelect.ListItems(0).Selected = True
                                                                                                                         sf.cmdOk.PerformClick()

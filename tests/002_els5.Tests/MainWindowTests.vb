@@ -38,7 +38,7 @@ Public Class MainWindowTests
                                            w.DialogResult = BoxAnswer(w)
                                        Else
                                            Dim act = answer(w)
-                                           If act IsNot Nothing Then Shown.Add(w.GetType().Name) : w.BeginInvoke(act)
+                                           If act IsNot Nothing Then Shown.Add(w.GetType().Name) : Post(w, act)
                                        End If
                                    Next
                                End Sub

@@ -35,7 +35,7 @@ Public Class PersonSearchTests
                                        ElseIf TypeOf f Is els5.searchstammF AndAlso found Is Nothing Then
                                            Dim s = CType(f, els5.searchstammF)
                                            found = ""
-                                           s.BeginInvoke(Sub()
+                                           Post(s, Sub()
                                                              s.txt1(0).Text = "T935Find"
                                                              s.cmdOk.PerformClick() ' search
                                                              found = String.Join(" | ", s.lstFound.Items.Cast(Of Object))
@@ -43,7 +43,7 @@ Public Class PersonSearchTests
                                                          End Sub)
                                        ElseIf TypeOf f Is els5.searchstammF AndAlso person IsNot Nothing AndAlso Not closed Then
                                            closed = True
-                                           f.BeginInvoke(Sub() CType(f, els5.searchstammF).cmdEsc.PerformClick())
+                                           Post(f, Sub() CType(f, els5.searchstammF).cmdEsc.PerformClick())
                                        End If
                                    Next
                                End Sub

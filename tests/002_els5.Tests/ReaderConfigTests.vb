@@ -43,7 +43,7 @@ Public Class ReaderConfigTests
                                        ElseIf TypeOf f Is els5.deviceF Then
                                            done.Add(f)
                                            Dim d = CType(f, els5.deviceF)
-                                           f.BeginInvoke(Sub()
+                                           Post(f, Sub()
                                                              Dim b = button(d), page = b.Parent
                                                              Do Until TypeOf page Is TabPage
                                                                  page = page.Parent
@@ -58,7 +58,7 @@ Public Class ReaderConfigTests
                                            done.Add(f)
                                            n += 1
                                            Dim act = acts(n - 1)
-                                           f.BeginInvoke(Sub() act(f))
+                                           Post(f, Sub() act(f))
                                        End If
                                    Next
                                End Sub

@@ -84,7 +84,7 @@ Public Class ReaderStickTests
         Sql("update Devices set DX_S3=0, DX_T2=null where DeviceNr=95547;")
         els5.ELS_5.ELSLINE_ONLINE2 = False
         WithForms(Function(f)
-                      If f.GetType().Name = "progselF" Then f.BeginInvoke(Sub() CType(f, els5.progselF).cmdOk.PerformClick())
+                      If f.GetType().Name = "progselF" Then Post(f, Sub() CType(f, els5.progselF).cmdOk.PerformClick())
                       Return True
                   End Function,
                   Sub() els5.DEVICE1.Execute_Progdev("95547", "47", "<Lock 95547>"))
