@@ -48,11 +48,10 @@ Public Class DeviceIpTests
                                            Dim once As New Timer With {.Interval = 50}
                                            AddHandler once.Tick, Sub()
                                                                      once.Stop()
-                                                                     Dim go As Action = Sub()
-                                                                                            acts(name)(f)
-                                                                                            busy.Remove(f)
-                                                                                        End Sub
-                                                                     Post(f, go)
+                                                                     Post(f, Sub()
+                                                                                 acts(name)(f)
+                                                                                 busy.Remove(f)
+                                                                             End Sub)
                                                                  End Sub
                                            once.Start()
                                        End If
