@@ -174,9 +174,9 @@ Partial Module DEVICE1
 
          ' Liste auf DataArray laden
          '
-         TableName = "quadalin.Device_Typen" : Columns = "DeviceTyp,Beschreibung" : Where = using1S("where DeviceTyp in (#)", BB) : Order = "order by DeviceTyp" : Spalten = 2 : Anzahl = 20 : ReDim DataArray(Anzahl, Spalten)
-         ' Anzahl is only the starting capacity. Anzahl2 holds the number of rows actually read,
-         ' and rows and columns start at 1.
+         TableName = "quadalin.Device_Typen" : Columns = "DeviceTyp,Beschreibung" : Where = using1S("where DeviceTyp in (#)", BB) : Order = "order by DeviceTyp" : Spalten = 2 : Anzahl = UBound(Split(BB, ",")) + 1 : ReDim DataArray(Anzahl, Spalten)
+         ' Anzahl is the number of types that BB names. Anzahl2 holds the number of rows actually
+         ' read, and rows and columns start at 1.
          ImportedData = ReadXRowsXFields(TableName, Columns, Where, Order, Spalten, Anzahl, DataArray, 100, Anzahl2, NichtGefunden, 0, 0)
          If Not ImportedData Then DataArray = Nothing : Exit Function
          Select Case xHandheldNr

@@ -324,6 +324,13 @@ Partial Friend Class stammF
                 ar(xidx(i)) = x
             End If
         Next i
+        ' The Extension Participation box of a PRO key (0C) in indexed or intelligent mode, when
+        ' changed: stored and told to the devices (ZU), as optionstammF does it.
+        If stamm.TransponderTyp.Value = "0C" And (PRO_TRSMODE_INDIZIERT Or PRO_TRSMODE_INTELLIGENT) AndAlso chkExtensionParticipation.Checked <> ExtensionParticipation_OldValue Then
+            x = CStr(Math.Abs(CInt(chkExtensionParticipation.Checked)))
+            If Not Update_StammFeldX(StammNr, "ExtensionParticipation", x, Translate("Extension Participation") & "=" & x, bediener, False) Then GoTo Err_
+            Send_OnlineCmd("ZU", 0, StammNr, "", False, 0, False)
+        End If
         ' The groups as the lists show them: Tag "0" moved in, "1" loaded (Get_Gruppen_Rechte_All).
         For i = 0 To _lvGroup_1.Count - 1
             itmGr = _lvGroup_1.Items(i)

@@ -172,9 +172,10 @@ Public Class DeviceRecordTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' The area design with the ACM, Pro and Butler reader licences (the area and handheld roots
-    ' added as the start adds them): Edit > New in an area offers the ELS AccessManager (26) and the
-    ' Pro cylinder (47), which only the device type names read at the start let in, and at the
+    ' The area design with every device family's licence, the PRO intelligent mode and the Butler
+    ' reader licence (the area and handheld roots added as the start adds them): Edit > New in an
+    ' area offers the ELS AccessManager (26) and the Pro cylinder (47), which only the device type
+    ' names read at the start let in, and all its types, past 20 (62 and 71 last), and at the
     ' handheld root the Butler reader at its control unit by their names. Area 95190 is this file's.
     ' The licence counts the readers a New may add (MAX_LESER): one for 100, as the other tests'
     ' devices stay in the database.
@@ -198,17 +199,21 @@ Public Class DeviceRecordTests
                                                                       End Sub, Nothing))
                     End Sub
         Dim maxLeser = els5.ELS_5.MAX_LESER, area = els5.ELS_5.USE_AREA_ZUO, acm = els5.ELS_5.XXX_ACM_DEVICES, pro = els5.ELS_5.XXX_PRO_DEVICES, but = els5.ELS_5.XXX_BUT_LESER
+        Dim families = {els5.ELS_5.XXX_ELS_DEVICES, els5.ELS_5.XXX_V10_DEVICES, els5.ELS_5.XXX_OEM_DEVICES, els5.ELS_5.XXX_BUT_DEVICES, els5.ELS_5.XXX_PTG_DEVICES, els5.ELS_5.PRO_TRSMODE_INTELLIGENT}
         els5.ELS_5.MAX_LESER = 100 : els5.ELS_5.USE_AREA_ZUO = True : els5.ELS_5.XXX_ACM_DEVICES = True : els5.ELS_5.XXX_PRO_DEVICES = True : els5.ELS_5.XXX_BUT_LESER = True
+        els5.ELS_5.XXX_ELS_DEVICES = True : els5.ELS_5.XXX_V10_DEVICES = True : els5.ELS_5.XXX_OEM_DEVICES = True : els5.ELS_5.XXX_BUT_DEVICES = True : els5.ELS_5.XXX_PTG_DEVICES = True : els5.ELS_5.PRO_TRSMODE_INTELLIGENT = True
         els5.TVLV_FCT.clsArea.Class_Init(m.tv1.FindNode("tvlv-root"), "Areas")
         els5.TVLV_FCT.clsHheld.Class_Init(m.tv1.FindNode("tvlv-root"), "Handhelds")
         Try
             NewAt("tvlv-area_FF_95190")
             Assert.Contains(offered, Function(o) o.StartsWith("gtyp-26="))
             Assert.Contains("gtyp-47=" & name("47"), offered)
+            Assert.Contains("gtyp-62=" & name("62"), offered) : Assert.Contains("gtyp-71=" & name("71"), offered)
             NewAt("tvlv-hheld")
             Assert.Contains("gtyp-0E16=" & name("0E") & " -> " & name("16"), offered)
         Finally
             els5.ELS_5.MAX_LESER = maxLeser : els5.ELS_5.USE_AREA_ZUO = area : els5.ELS_5.XXX_ACM_DEVICES = acm : els5.ELS_5.XXX_PRO_DEVICES = pro : els5.ELS_5.XXX_BUT_LESER = but
+            els5.ELS_5.XXX_ELS_DEVICES = families(0) : els5.ELS_5.XXX_V10_DEVICES = families(1) : els5.ELS_5.XXX_OEM_DEVICES = families(2) : els5.ELS_5.XXX_BUT_DEVICES = families(3) : els5.ELS_5.XXX_PTG_DEVICES = families(4) : els5.ELS_5.PRO_TRSMODE_INTELLIGENT = families(5)
             m.tv1.FindNode("tvlv-area").Remove() : m.tv1.FindNode("tvlv-hheld").Remove()
         End Try
     End Sub

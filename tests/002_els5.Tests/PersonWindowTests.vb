@@ -26,15 +26,16 @@ Public Class PersonWindowTests
             "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (93501,'00','00','9350AA01','93501','T935','Tom',0,'2000-01-01','2099-12-31');")
     End Sub
 
-    ' Persons > Edit on the person: act gets the window once it has loaded the person (its
-    ' picture or the button to choose one shows) and ends with OK; more answers the dialogs it opens.
+    ' Persons > Edit on the person: act gets the window once it has loaded the person (its Shown
+    ' has read the person's key type, which Edit_Stamm sets to "?", and its picture or the button to
+    ' choose one shows) and ends with OK; more answers the dialogs it opens.
     Private Shared Sub Edit(act As Action(Of els5.stammF), ParamArray more As (Form As String, Act As Action(Of Form))())
         Dim f = AdminJobTests.Main()
         AdminJobTests.Run(f.mStamm_Typen(0))
         AdminJobTests.SelectItem(AdminJobTests.KeyOf("T935"))
         Dim window As Action(Of Form) = Sub(w)
                                             Dim s = CType(w, els5.stammF)
-                                            WaitFor(Function() s.picUser.Visible OrElse s.cmdPicUser.Visible)
+                                            WaitFor(Function() els5.ELS_5.stamm.TransponderTyp.Value <> "?" AndAlso (s.picUser.Visible OrElse s.cmdPicUser.Visible))
                                             act(s)
                                         End Sub
         AdminJobTests.Run(f.mEdit_EditMode_Edit, more.Prepend(("stammF", window)).ToArray())
@@ -137,6 +138,33 @@ Public Class PersonWindowTests
              End Sub)
         Assert.Equal("8", shown)
         Assert.Equal("", Sql("select DeviceNr from device_rechte where StammNr=93501;"))
+    End Sub
+
+    ' A PRO key (0C) in indexed mode: the Extension Participation box unticked and OK store 0 and
+    ' tell the person's devices (ZU); the next opening shows it unticked, and ticked with OK it is 1.
+    <Fact>
+    Public Sub ExtensionParticipation_IsSavedAndShownAgain()
+        NewPerson()
+        Sql("update stamms set TransponderTyp='0C' where StammNr=93501; insert into device_rechte (StammNr, DeviceNr, ZeitzonenNr) values (93501, 93501, 7);")
+        Dim indexed = els5.ELS_5.PRO_TRSMODE_INDIZIERT, shown = True
+        els5.ELS_5.PRO_TRSMODE_INDIZIERT = True
+        Try
+            Edit(Sub(s)
+                     s.chkExtensionParticipation.Checked = False
+                     s.cmdOk.PerformClick()
+                 End Sub)
+            Assert.Equal("0", Sql("select ExtensionParticipation from stamms where StammNr=93501;"))
+            Assert.Equal("ZU", Sql("select distinct Kommando from onlinecmd where StammNr=93501;"))
+            Edit(Sub(s)
+                     shown = s.chkExtensionParticipation.Checked
+                     s.chkExtensionParticipation.Checked = True
+                     s.cmdOk.PerformClick()
+                 End Sub)
+            Assert.False(shown)
+            Assert.Equal("1", Sql("select ExtensionParticipation from stamms where StammNr=93501;"))
+        Finally
+            els5.ELS_5.PRO_TRSMODE_INDIZIERT = indexed
+        End Try
     End Sub
 
     ' The picture button opens the file dialog; the picture chosen there is stored by OK (its bytes
