@@ -294,6 +294,7 @@ namespace belvara
                     // Clears the previous reply so stale packets cannot be merged into this one.
                     inputValue = new byte[0];
                     receivePacketsData = new byte[0][];
+                    ResponseReceivedCompleteEvent.Reset();
 
                     // Send may scan and connect first. Connection timeouts thrown there end up in
                     // the catch below.
@@ -836,14 +837,12 @@ namespace belvara
         }
 
         /// <summary>
-        /// The manual event is reset first, so a signal left from an earlier reply does not end
-        /// this wait. On a signal the device gets 0x0F for a complete reply or 0xF0 for an
+        /// The manual event is reset by the callers before the request goes out, so a signal left
+        /// from an earlier reply does not end this wait. On a signal the device gets 0x0F for a complete reply or 0xF0 for an
         /// incomplete one. On timeout nothing is written and false is returned.
         /// </summary>
         private bool WaitForResponseFromDevice(int maxWaitTime = 2050)
         {
-            ResponseReceivedCompleteEvent.Reset();
-
             if (!ResponseReceivedCompleteEvent.WaitOne(maxWaitTime + testTimeoutoffset))
             {
                 DOMBleHelper.LoggerLog("Timeout while waiting for Response.", "ResponseReceivedCompleteEvent");
@@ -932,8 +931,6 @@ namespace belvara
         /// </summary>
         private bool WaitForReceiveAcknowledgement()
         {
-            ReceiveAcknowledgementEvent.Reset();
-
             if (!ReceiveAcknowledgementEvent.WaitOne(300 + testTimeoutoffset))
             {
                 DOMBleHelper.LoggerLog(string.Format("Timeout: Receive Acknowledgement is missing."));
@@ -953,6 +950,8 @@ namespace belvara
         {
             DOMBleHelper.LoggerLog("send data = " + BitConverter.ToString(data));
             var cxaDataParts = DOMBleHelper.SplitByteArrayIntoBlePackets(data, 18);
+            ReceiveAcknowledgementEvent.Reset();
+            ResponseReceivedCompleteEvent.Reset();
             foreach (var cxaDataPart in cxaDataParts)
             {
                 var CmdCollectionResult = base.ble_cmd_attclient_write_command(
