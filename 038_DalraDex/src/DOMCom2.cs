@@ -1086,7 +1086,7 @@ namespace DalraDex
 					bSendBuf[17] = (byte)dts.Month;
 					bSendBuf[18] = (byte)(dts.Year / 100);
 					bSendBuf[19] = (byte)(dts.Year % 100);
-					bSendBuf[20] = (byte)(DateAndTime.Weekday(DateAndTime.Now, FirstDayOfWeek.Monday) - 1);
+					bSendBuf[20] = (byte)(DateAndTime.Weekday(dts, FirstDayOfWeek.Monday) - 1);
 					bSendBuf[21] = (byte)(dts.Hour);
 					bSendBuf[22] = (byte)(dts.Minute);
 					bSendBuf[23] = (byte)(dts.Second);
@@ -1156,7 +1156,7 @@ namespace DalraDex
 					string sCmd;
 					if (cmd > 0x20 && cmd < 127)
 					{
-						sCmd = Convert.ToString(cmd);
+						sCmd = ((char)cmd).ToString();
 					}
 					else
 					{
