@@ -457,6 +457,7 @@ namespace STKCom2
 							_PortName = PortName;
 							return true;
 						}
+						STK_CloseVCP();
 					}
 					catch (Exception myex)
 					{
@@ -516,6 +517,7 @@ namespace STKCom2
 					_PortName = PortName;
 					return true;
 				}
+				STK_CloseVCP();
 			}
 			catch (Exception myex)
 			{
@@ -590,7 +592,7 @@ namespace STKCom2
 			if (!this.ReadSyncWord(ref wChk, ref dwRes))
 				return false;
 
-			if (wChk != this.wSyncWord)
+			if (wChk != (ushort)(bRegValues47[4] * 0x100 + bRegValues47[5]))
 			{
 				dwRes = 0x4000FFFF;
 				return false;
