@@ -460,7 +460,8 @@ Okay:
                 tmpStr = retinfo
                 retinfo = TranslatePtgEvent(iTmp, tmpStr)
             Case Else
-                retcode = -4
+                retcode = 0
+                x = True
                 GoTo Fehler
         End Select
         x = True
