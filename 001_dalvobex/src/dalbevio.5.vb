@@ -43,9 +43,9 @@ Partial Public Class domcom
         Do
             xTimer(xwait, 1)
             loop_ok = True
+            xData = ""
             Do
                 System.Windows.Forms.Application.DoEvents()
-                xData = ""
                 retcount = Get_CommData(xData)
                 If retcount < 0 Then
                     retinfo = xData
