@@ -290,6 +290,7 @@ Partial Public Class domcom
                         If (A_Read_Door) Then
                             cpk_last_result = retcode
                             cpk_last_retinfo = retinfo
+                            A_Read_Door = False
                             ' Moves ch_sel so that the +4 step at the loop end lands on the last
                             ' 4-byte group. With sendbufXLen 16, ch_sel becomes 9 and then 13,
                             ' which is group 4. The failure is kept so "M" can report it below.
@@ -834,7 +835,7 @@ Partial Public Class domcom
                         If (recvbuf(s) = 0) Then
                             ' OK
 
-                        ElseIf (recvbuf(s) = 2) Then
+                        ElseIf (recvbuf(s) = 1) Or (recvbuf(s) = 2) Then
                             retcode = recvbuf(s)
                             A_Trace = True
 
