@@ -745,7 +745,7 @@ ReplyError:
                     evbuf(9) = 255
                     evbuf(10) = 255
                 End If
-            Case "T"
+            Case If(String.Equals(Mid(PtgEvent, 1, 1), "T"), "T", vbNullChar)
                 'FrontpanelEvents
                 'Konversion: PtgTSL = (1*CumulateTage)+H+T+H+Mon+J+J; Spalte 1-4, High 1-4
                 'PTGMoteur bis June 2003 - Firmware 1002
