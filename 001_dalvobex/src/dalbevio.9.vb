@@ -116,8 +116,8 @@ Partial Public Class domcom
                     sendbuf(13) = Val(Mid(myDate, 7, 2))
                     sendbuf(14) = Val(Mid(myDate, 9, 2))
                     ' Counting from Monday gives 0 for Monday and 6 for Sunday. This reads the
-                    ' local clock even when the date itself is UTC.
-                    sendbuf(15) = Weekday(Now, FirstDayOfWeek.Monday) - 1
+                    ' same clock as the date, UTC for device type 71.
+                    sendbuf(15) = Weekday(If(DeviceTyp = 71, utcNow, Now), FirstDayOfWeek.Monday) - 1
                     sendbuf(16) = Val(Mid(myTime, 1, 2))
                     sendbuf(17) = Val(Mid(myTime, 4, 2))
                     sendbuf(18) = Val(Mid(myTime, 7, 2))
