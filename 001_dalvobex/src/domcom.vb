@@ -32,7 +32,7 @@ Partial Public Class domcom
                 retinfo = rxTemp : retcode = Response
                 Return False
             ElseIf Response > 0 Then
-                If Len(rxTemp) = ExpectedReplyCount Then
+                If Len(rxTemp) >= ExpectedReplyCount Then
                     NoResponse = False
                     Exit While
                 Else
@@ -46,7 +46,7 @@ Partial Public Class domcom
         If NoResponse Then
             retinfo = HexAsciiStr(rxTemp) : retcode = -5
             Return False
-        ElseIf rxTemp = ExpectedReply Then ' get a
+        ElseIf String.Equals(rxTemp, ExpectedReply, System.StringComparison.Ordinal) Then ' get a
             Return True
         Else
             retinfo = HexAsciiStr(rxTemp) : retcode = -8
