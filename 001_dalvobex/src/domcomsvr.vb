@@ -90,7 +90,7 @@ Partial Public Class domcom
                             ' and the terminator.
                             dlen = CByte(Val("&H" & Mid(recv1, 2, 2)))
                         End If
-                        If dlen > 0 AndAlso rlen = dlen + 5 Then
+                        If dlen > 0 AndAlso rlen = dlen + 5 AndAlso rlen <= 255 Then
                             timeout = False
                             Exit Do
                         End If
