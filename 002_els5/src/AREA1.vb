@@ -51,6 +51,7 @@ Module AREA1
         Dim topNode As Integer
 againX:
         SelZuoDevicesList = ""
+        Flag = 0
         SelAreaDevices = ""
         DbError = False
         Get_ZuodevDevicesOrAreas(True, hdev, 0, TaggedDevices, DbError)
@@ -73,7 +74,10 @@ againX:
                 incrI(Flag, 1)
             End If
         Next
-        Get_AreaDevices(hdev, SelZuoDevicesList, TaggedDevices)
+        If Not Get_AreaDevices(hdev, SelZuoDevicesList, TaggedDevices) Then
+            DbError = True
+            Return Nothing
+        End If
         If ELSLINE_ONLINE2 Or MAX_LESER <= 1000 Then
             Title = LG(1025)
         Else
