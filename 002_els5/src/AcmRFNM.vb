@@ -321,8 +321,8 @@ Module AcmRFNM
                         DeviceNr = -1
                     End If
                 End If
-                ' Get_RFNM_lv12 uses the 2D layout only when this returns "2D".
-                DeviceTyp = DEVICE1.Get_DeviceTyp2(Device.DeviceNr, Device.DeviceTyp.Value, DbError)
+                ' Get_RFNM_lv12 uses the 2D layout only for "2D".
+                DeviceTyp = "2D"
                 Get_RFNM_lv12(lv1, lv2, DeviceTyp, DeviceNr, True)
 
             Case Enums.AcmMode.Connect 'live-data
@@ -432,7 +432,7 @@ ex:
                         DeviceNr = -1
                     End If
                 End If
-                DeviceTyp = DEVICE1.Get_DeviceTyp2(Device.DeviceNr, Device.DeviceTyp.Value, DbError)
+                DeviceTyp = "6D"
                 Get_RFNM_lv12(lv1, lv2, DeviceTyp, DeviceNr, True)
 
             Case Enums.AcmMode.Connect 'live-data
