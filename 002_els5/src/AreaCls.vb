@@ -15,7 +15,7 @@ Friend Class AreaCls
 			
 			' A search ("tvlv_slist") reloads only lv1 and leaves lv2 as it is.
 			bSearch = (lv1.lKey = "tvlv_slist")
-			If Not bSearch Then
+			If Not bSearch And Not bRefresh Then
 				lv2.Clear()
 				lv2.Refresh()
 			End If
