@@ -80,10 +80,10 @@ Public Class Clbk
 	End Function
 	
 	Sub SetDeviceRechte(ByVal StammIndex As Integer, ByVal DeviceIndex As Integer, ByVal ZZoneNr As Integer)
-		' Rights are ignored until both counts are at least 1. The table is sized once, on the
-		' first write, so later count changes above zero leave it at its old size.
+		' Rights are ignored until both counts are at least 1. The table is sized on the first
+		' write, and sized again, without its old values, when a write finds the counts changed.
 		If Not (xStammNrAnz < 1 Or xDeviceNrAnz < 1) Then
-			If Not RedimRechteDone Then
+			If Not RedimRechteDone OrElse UBound(xDeviceRechte, 1) <> xStammNrAnz OrElse UBound(xDeviceRechte, 2) <> xDeviceNrAnz Then
 				ReDim xDeviceRechte(xStammNrAnz, xDeviceNrAnz)
 				RedimRechteDone = True
 			End If
