@@ -720,6 +720,7 @@ L1:
             xorder = ""
             Count = 1
         Else
+            If Not CheckFeldX(feldX, xErr) Then Get_NextStammDataFeldXI = "" : Exit Function
             If SQLWildCardInString(xsearch) Then
                 xwhere = using2S("where # like #", feldX, SQLAppendWildCard(DATABASE.CheckSql(xsearch, True)))
             Else
@@ -1434,6 +1435,7 @@ L0:
         Dim xwhere As String = ""
         If Not CheckConnect2(xErr) Then Get_DeviceFeldXI = "" : Exit Function
         If DeviceNr = -1 Then
+            If Not AccessCheck(2, 1, xErr) Then Get_DeviceFeldXI = "" : Exit Function
             Dim i As Integer
             i = InStr(xfield, " where ", CompareMethod.Text)
             If i = 0 Then xwhere = "" Else xwhere = Mid$(xfield, i + 1) : xfield = Mid$(xfield, 1, i - 1)
@@ -2912,7 +2914,7 @@ L0:
 
         Dim slvKey As String
         slvKey = "Z-" & str0(ZZoneNr, 3)
-        Dim i As Integer
+        Dim i As Integer = -1
         Dim VwName As String = ""
         Dim StckResult As Boolean
 
@@ -2928,7 +2930,7 @@ L0:
         StckResult = Delete_Zeitzone(slvKey, abfragen, True)
         IsRemoteApplication = ELS_NoVisible
         If StckResult Then
-            If i > 0 Then
+            If i >= 0 Then
                 Dim ilv As Integer
                 On Error Resume Next
                 els5F.lv2.ListItems.RemoveAt(i)
@@ -3247,8 +3249,8 @@ NextZsp:
         Uid = DATABASE.CheckSql(StringMaxChars(ClientUid, 20), True)
 
         IsRemoteApplication = True
-        zgr2 = xfield & "=" & AddHk(xset)
-        zgr1 = Update_ZZoneFeldX(ZZoneNr, zgr2, journal, ClientUid, False)
+        zgr2 = xfield & "=" & AddHk(DATABASE.CheckSql(xset, True))
+        zgr1 = Update_ZZoneFeldX(ZZoneNr, zgr2, journal, Uid, False)
         If zgr1 Then
             zgr2 = "LetzteAenderung_am=now(*),LetzteAenderung_von=" & AddHk(Uid)
             zgr1 = Update_ZZoneFeldX(ZZoneNr, zgr2, "", Uid, DoCommit)
