@@ -358,6 +358,7 @@ Z0:
         End If
 
 Z1:
+        If l_oService IsNot Nothing Then l_oService.Dispose()
         l_oService = Nothing
         Exit Function
 
