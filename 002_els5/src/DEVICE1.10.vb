@@ -263,17 +263,17 @@ Partial Module DEVICE1
                   Icon_Index = 36
                Case "47", "48"
                   Icon_Index = 37
-                  ' Index_CB is the row the list scrolls to. Types "47", "48", "28" and "29"
-                  ' overwrite it, while "53" only sets it when nothing was set before.
-                  Index_CB = Index
+                  ' Index_CB is the list position the list scrolls to, plus one. Types "47", "48",
+                  ' "28" and "29" overwrite it, while "53" only sets it when nothing was set before.
+                  Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "28", "29"
                   Icon_Index = 39
-                  Index_CB = Index
+                  Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "49"
                   Icon_Index = 33
                Case "53"
                   Icon_Index = 33
-                  If Index_CB = 0 Then Index_CB = Index
+                  If Index_CB = 0 Then Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "58"
                   Icon_Index = 33
                Case "24", "26", "2E", "2F", "62", "63"
@@ -325,7 +325,7 @@ Partial Module DEVICE1
          DataArray = Nothing
 
          If Index_CB > 0 Then
-            ' DataArray rows start at 1 and list items at 0, hence the minus one.
+            ' Index_CB holds the list position plus one, hence the minus one.
             CenterListItemIndex(selectF.lvSelect, Index_CB - 1, True)
          End If
 
