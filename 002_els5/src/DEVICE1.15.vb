@@ -23,6 +23,7 @@ Partial Module DEVICE1
         Dim DeviceDescS As String
         Dim ItemText As String
         Dim DeviceTypL As String = ""
+        Dim hhTypL As String = ""
         Dim msgX As String
         Dim txt1 As String = ""
 
@@ -78,12 +79,16 @@ Partial Module DEVICE1
                 Case "21", "22"
                     XLSelected = True
                     cpptCnt2 = 1
-                Case "40", "41", "42", "47", "49", "4B", "4D", "4F"
+                Case "40", "41", "42", "47", "48", "49", "4B", "4D", "4F", "28", "29"
                     XLSelected = True
                     cpptCnt2 = 1
+                Case "26", "2E", "2F"
+                    XLSelected = True
+                    accessCnt = 1
                 Case Else
                     DeviceCnt = 1
             End Select
+            If DevCntX = 0 Then DeviceCnt = 1
 
         Else
 
@@ -320,6 +325,7 @@ showORedit:
                                 DeviceNrS = Mid(.ListItems(cnt1).Name, 6)
                                 DeviceDescS = "<" & .ListItems(cnt1).Text() & ">"
                                 DevCntX += 1
+                                hhTypL = DeviceTypL
 
                             Case Else
                                 ' In online mode non-handheld devices get a "PR" command and are
@@ -425,6 +431,7 @@ showORedit:
                 End If
                 ' Recomputed from the handheld's own type; DeviceCnt is 0 here, so no other device
                 ' set the flag.
+                DeviceTypL = hhTypL
                 XLSelected = (DeviceTypL = "08" Or DeviceTypL = "09")
             End If
             ' 0A/0B numbers were counted in DeviceCnt but collected in lvX, not DeviceNrS. Taking
