@@ -144,10 +144,11 @@ Partial Module DEVICE1
                     LineNr = Get_LineNr(DeviceNr, DbError) : If DbError Then Exit Sub
                     If Device_IsOnline2Device(DevType, DeviceNr, True) Then IsOnlineArray(LineNr) = True    'UDP multicast
                     ' False, False keeps the deletion inside one transaction. A single failure
-                    ' rolls back every deletion of this run, and DataChanged is reset so nothing
-                    ' is sent or refreshed.
+                    ' rolls back every deletion of this run, the lists are reloaded from the
+                    ' database, and DataChanged is reset so nothing is sent or committed.
                     If Not Delete_Device(CurrKey, False, False, IsHheldDelete) Then
                         Rollback()
+                        If DataChanged Then Get_Devices_lv2(-1, lv2, True) : Call els5F.Refresh_tv1(False, False, True)
                         DataChanged = False
                         Exit Do
                     Else
