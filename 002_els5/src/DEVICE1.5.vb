@@ -32,6 +32,7 @@ Partial Module DEVICE1
             If MaxDevice = 0 Then
                 MaxDevice = Get_Count("quadalin.Devices", "", 1, DbError)
                 If DbError Then
+                    CheckMandant = HasCheckMandant
                     Exit Function
                 End If
             End If
