@@ -69,7 +69,7 @@ Partial Module DEVICE1
                             If xDeviceTypen(41) <> "" Then
                             End If
                             If xDeviceTypen(66) <> "" Then If Flag_TypemodeIndiziert = True Then DeviceTyp = AddByComma1(DeviceTyp, "'42'")
-                            If xDeviceTypen(83) <> "" Then
+                            If xDeviceTypen(88) <> "" Then
                                 DeviceTyp = AddByComma1(DeviceTyp, "'53'")
                                 DeviceTyp = AddByComma1(DeviceTyp, "'58'")
                                 DeviceTyp = AddByComma1(DeviceTyp, "'62'")
