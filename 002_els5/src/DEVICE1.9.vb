@@ -281,6 +281,7 @@ Partial Module DEVICE1
               els5F.Select_tv1("tvlv-geraet_X1", DoUnexpand, False)
             End If
             strKey = tvlvDeviceKey(str64, els5F.lv1.lKey, Missing)
+            If Missing Then Exit Function
 
             els5F.lv1.SelectKeyItem(strKey, False, False, True)
             If els5F.lv1.SelectCount > 0 Then
