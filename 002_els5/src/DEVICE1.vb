@@ -440,7 +440,7 @@ Partial Module DEVICE1
                         Dim dbError As Boolean
                         Zugelassen = Get_AreaProgFlag(xdevice(tag).DeviceNr, dbError)
                         ' A database error leaves the function with 0 before the dialog is shown.
-                        If dbError Then Exit Function
+                        If dbError Then lvsel.Unload() : lvsel = Nothing : Exit Function
                         If Zugelassen Then
                             .xSubItems(Nxtag, k) = "<!>"
                         Else
