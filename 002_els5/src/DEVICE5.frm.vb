@@ -122,7 +122,10 @@ Ende:
                     ' YY; the other protocols just wait one second.
                     If i = 1 Then
                         HANDHELD1.Delete_HandheldStamm(device.DeviceNr, 0, True, delErr)
-                        If delErr Then Exit For
+                        If delErr Then
+                            Success = False
+                            Exit For
+                        End If
 
                         tbl = "quadalin.HandheldCmd"
                         where = "where " & "HandheldNr" & "=" & device.DeviceNr
