@@ -327,7 +327,7 @@ Partial Module DOMCOM1
 				' Type 3F stretches these timeouts, by 2 over the network and by 4 on serial.
 				' Example: D on a serial 3F waits 1500 * 4 = 6000 ms. The ³ commands keep 4900 ms.
 				Multiplier = 1
-				If DeviceTyp = "3F" Then
+				If DeviceZHKType = "3F" Then
 					If WinSockEnabled Then
 						Multiplier = 2
 					Else
@@ -1074,7 +1074,7 @@ CheckResult:
 							pause(2000)
 							' After a 2-second pause, a T command is sent to check whether H was
 							' accepted. A -4 reply counts as success.
-							If dalvobex.Send_Command(CByte("&H" & DeviceTyp), CInt("&H" & DeviceSNr), "T", 0, MAX_TIMEOUT1, DC_Timeout, WaitDataR, True, True, IsHandheld, WinSockEnabled, StickCom, RC) = -4 Then
+							If dalvobex.Send_Command(CByte("&H" & DeviceZHKType), CInt("&H" & DeviceSNr), "T", 0, MAX_TIMEOUT1, DC_Timeout, WaitDataR, True, True, IsHandheld, WinSockEnabled, StickCom, RC) = -4 Then
 								Results = -4
 								Req = False
 							Else
