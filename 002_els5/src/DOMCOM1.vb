@@ -501,7 +501,7 @@ ErrHP:
             Errtext = "Secret-Key konnte nicht in den ID-Geber geschrieben werden.!"
             MsgBox1(Errtext, vbExclamation Or vbApplicationModal, "DEBUGMODE")
         End If
-        GoTo Merke2
+        GoTo Ende1
 
 Ende1:
         Write_SecretKey = CommandOk
