@@ -186,9 +186,8 @@ Module ENUMNET1
             End If
         End If
 
-        WNet_CloseEnum(hEnum)
-
 ExitHere:
+        If hEnum <> 0 Then WNet_CloseEnum(hEnum)
         Exit Sub
 ErrorHandler:
         MsgBoxDbg("ENUMNET1.enumNet()" & vbCrLf & Err.Description, MsgBoxStyle.Exclamation, "")
@@ -305,9 +304,8 @@ ErrorHandler:
             End If
         End If
 
-        WNet_CloseEnum(hEnum)
-
 ExitHere:
+        If hEnum <> 0 Then WNet_CloseEnum(hEnum)
         Exit Sub
 ErrorHandler:
         MsgBoxDbg("ENUMNET1.enumServer()" & vbCrLf & Err.Description, MsgBoxStyle.Exclamation, "")
