@@ -51,8 +51,12 @@ Friend Class EnforcePwdF
 
         ' Sauver les données
         MousePointer = 11
-        SaveEnforcePwd()
+        Dim bSaved As Boolean = SaveEnforcePwd()
         MousePointer = 0
+        If Not bSaved Then
+            BeepX()
+            Return
+        End If
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
