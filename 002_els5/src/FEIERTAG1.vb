@@ -40,7 +40,7 @@ Module FEIERTAG1
 
         ' Fills the FTag buffer of DOMCOM1.dalvobex that progdev sends, so it must run before
         ' progdev.
-        Prepare_Ferien(ftagKalenderNr)
+        If Prepare_Ferien(ftagKalenderNr) = False Then xdevice(dIdx).DeviceTypDesc = "error" : Exit Sub
 
         pbProgdev.Value = 0 : pbProgdev.Maximum = 1
 
