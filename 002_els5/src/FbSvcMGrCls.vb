@@ -353,14 +353,12 @@ Friend Class FbSvcMGrCls
             SetErrorMessage(status20)
             GoTo Close_Service
         End If
-        ' From here, errors come from parsing and not from the status vector, so both codes are
-        ' set to -1.
-        SqlCode = -1
-        FbErrorCode = -1
+        ' From here, errors come from parsing and not from the status vector, so SetParseError
+        ' sets both codes to -1.
         ' The response starts with the item byte, then a two-byte length with the low byte first.
         ' Example: 68, 44, 1 gives 1*256+44 = 300.
         If resvData.bufArray(0) <> isc_info_svc_get_users Then
-            ErrMsg = "Data error (isc_info_svc_get_users) in response buffer"
+            SetParseError("Data error (isc_info_svc_get_users) in response buffer")
             GoTo Close_Service
         End If
         total = resvData.bufArray(2) * 256 + resvData.bufArray(1)
@@ -369,12 +367,16 @@ Friend Class FbSvcMGrCls
         If total = 0 Or total > Len(resvData) Then
             Select Case resvData.bufArray(3)
                 Case isc_info_end
-                    ErrMsg = "No user data found"
+                    SetParseError("No user data found")
                 Case isc_info_data_not_ready
-                    ErrMsg = "No user data available at this moment"
+                    SetParseError("No user data available at this moment")
                 Case Else
-                    ErrMsg = "Format error in response buffer(3)"
+                    SetParseError("Format error in response buffer(3)")
             End Select
+            GoTo Close_Service
+        End If
+        If total > Len(resvData) - 4 Then
+            SetParseError("User data truncated in response buffer(3)")
             GoTo Close_Service
         End If
         'res  uo-rs-fn-mn-ln-ui-\n ..result uo-rs-fn-mn-ln-ui-\n ... isc_info_end
@@ -394,7 +396,7 @@ Friend Class FbSvcMGrCls
                      isc_spb_sec_lastname
                     'nothing
                 Case Else
-                    ErrMsg = "Format error in response buffer(" & CStr(P) & ")"
+                    SetParseError("Format error in response buffer(" & CStr(P) & ")")
                     GoTo Close_Service
             End Select
             Select Case resvData.bufArray(m)
@@ -410,13 +412,13 @@ Friend Class FbSvcMGrCls
                 Case Else
                     ' Text tags are a tag, a two-byte length with the low byte first, and the
                     ' text. Example: 7, 5, 0, "GUEST" takes 8 bytes.
-                    L = resvData.bufArray(P + 2) * 256 + resvData.bufArray(P + 1)
                     P += 3
                     If P > total Then
                         P = total
                         RespTruncated = True
                         Exit While
                     End If
+                    L = resvData.bufArray(P - 1) * 256 + resvData.bufArray(P - 2)
                     If L > 0 Then
                         dbi = ""
                         For i = 1 To L
@@ -445,11 +447,11 @@ Friend Class FbSvcMGrCls
 ' that check is reported ahead of truncation.
 Buffer_Error:
         If resvData.bufArray(P) <> isc_info_end Then
-            ErrMsg = "Format error in response buffer(" & P & ")"
+            SetParseError("Format error in response buffer(" & P & ")")
             GoTo Close_Service
         End If
         If RespTruncated Then
-            ErrMsg = "User data truncated in response buffer(" & P & ")"
+            SetParseError("User data truncated in response buffer(" & P & ")")
             GoTo Close_Service
         End If
         ISC_HandleUserInfo = True
@@ -511,5 +513,12 @@ GetErrMsg:
             ErrMsg = msgText
         End If
 
+    End Sub
+    Private Sub SetParseError(ByVal msg As String)
+        If ErrMsg = "" Then
+            SqlCode = -1
+            FbErrorCode = -1
+            ErrMsg = msg
+        End If
     End Sub
 End Class
