@@ -2255,22 +2255,23 @@ ExitFalse:
                         If .ListItems.Item(rp).Selected = True Then
                             xKey = .ListItems.Item(rp).Name
                             ix_key = tvlvGruppeKey(xKey)
-                            ' In multiselect mode no question is asked per group and nothing is
-                            ' committed per group. All successful deletes are committed together
-                            ' after the loop.
+                            ' In multiselect mode no question is asked per group. Each group is
+                            ' committed on its own, and a failed group is rolled back.
                             If Delete_Gruppe(.ListItems.Item(rp).Name, _
-                                         False, False, zrDeleteCnt) = True Then
+                                         False, True, zrDeleteCnt) = True Then
                                 els5F.Remove_lv1tv1(ix_key)
                                 .ListItems.RemoveAt(.ListItems.Item(rp).Index)
                                 rp = rp - 1
                                 lvDelete = True
+                            Else
+                                Rollback()
                             End If
                         End If
                     Loop
                     ' Commit Delete here.....
                     If lvDelete = True Then
-                        ' If the shared commit fails, everything is rolled back and the list is
-                        ' reloaded, because its items were already removed. The value -1 matches
+                        ' Each group was committed on its own above. If this commit fails, the list
+                        ' is reloaded, because its items were already removed. The value -1 matches
                         ' no group, so nothing is preselected.
                         If Commit() = False Then
                             Rollback()
