@@ -1681,7 +1681,10 @@ retry_write:
 
             datenstring = "insert into quadalin.ZE_TransferDaten values (" & sqlVals & ")"
 
-            SQL_ExecInsertStatement("ZE_TransferDaten", "", "", datenstring, 0, DataDone, , , DoCommit)
+            If Not SQL_ExecInsertStatement("ZE_TransferDaten", "", "", datenstring, 0, DataDone, , , DoCommit) Then
+                ErrDesc = "<Insert failed: ZE_TransferDaten>"
+                Exit Function
+            End If
 
         Else
             datidx = Len(komgehRec)
