@@ -379,7 +379,7 @@ Public Function Insert_MandantenHandheld0(ByVal HandheldNr As Integer, ByVal Dev
     End If
     ' Fall Vorhandensein eines Detenbestands:
     ' Mandanten aufgrund der Devices ins Geteratelager übertragen:
-    max = Get_Count("quadalin.Devices", "", 1, DbError)
+    max = MAX_MANDANT + 1
     xtable = "quadalin.VMandantenDevice" : xfrom = "MandantNr" : xwhere = "where DeviceNr=" & DeviceNr
 
     ReDim DataA(max, 1)
@@ -391,7 +391,7 @@ Public Function Insert_MandantenHandheld0(ByVal HandheldNr As Integer, ByVal Dev
         ' Each tenant above 0 linked to DeviceNr is copied to HandheldNr; values that do not
         ' convert to a tenant above 0 are skipped.
         If MndtNr > 0 Then
-            If Not Insert_MandantenDevice(HandheldNr, MndtNr, True, MndtInsertDone) Then
+            If Not Insert_MandantenDevice(HandheldNr, MndtNr, DoCommit, MndtInsertDone) Then
                 DataA = Nothing : Exit Function
             End If
         End If
