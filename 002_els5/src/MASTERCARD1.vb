@@ -1569,6 +1569,7 @@ funcEnd:
             ' Prüfung, ob spalte bereits existiert, dann kann sie nicht angelegt werden und es erfolgt keine sql-Befehl um sie anzulegen. 
             DATABASE.IgnoreRetOpenCursor = -143
             If Not ReadXRowsXFields("quadalin.Stamms", "ExtensionParticipation", String.Format("where Stammnr={0}", rows(1, 1)), "", 1, 1, rows, -143, RecsCount, hasNext) Then
+                DATABASE.IgnoreRetOpenCursor = 0
                 Return False
             End If
             DATABASE.IgnoreRetOpenCursor = 0
@@ -1600,6 +1601,7 @@ funcEnd:
             ' Prüfung, ob spalte bereits existiert, dann kann sie nicht angelegt werden und es erfolgt keine sql-Befehl um sie anzulegen. 
             DATABASE.IgnoreRetOpenCursor = -143
             If Not ReadXRowsXFields("quadalin.Devices", "BuzzerActive", String.Format("where DeviceNr={0}", rows(1, 1)), "", 1, 1, rows, -143, RecsCount, hasNext) Then
+                DATABASE.IgnoreRetOpenCursor = 0
                 Return False
             End If
             DATABASE.IgnoreRetOpenCursor = 0
