@@ -557,6 +557,10 @@ Module MF_EVENTS1
                         EreignisNrELS = 177 'AutomaticEnable Relay2
                         LogNrELS = 0
                         Ereignis = "(" & LG(1629) & ")"
+                    Case 1
+                        EreignisNrELS = 184 'AutomaticDisable Relay2
+                        LogNrELS = 0
+                        Ereignis = "(" & LG(1629) & ")"
                     Case 2
                         EreignisNrELS = 177 'AutomaticEnable Relay2
                         LogNrELS = 0
