@@ -722,7 +722,7 @@ Module MIFARE1
                             mByte1 = 143
                             vonbisFlag0 = True 'Prog. Switch Contact
                         Case Else        ' Prog-Kontakt
-                            If zzone = 1 Then mByte1 = 95 Else mByte1 = 31
+                            If xKeyBuf(xdevIdx, i).zzone = 32 Then mByte1 = 95 Else mByte1 = 31
                     End Select
 
                     zzone = xKeyBuf(xdevIdx, i).zzone
@@ -2192,6 +2192,8 @@ EndInfo:
                     Val2 = &HFF
                 End If
                 If Val1 <> 0 AndAlso Val2 <> 0 Then
+                    Array.Clear(vals1, 0, vals1.Length)
+                    Array.Clear(vals2, 0, vals2.Length)
                     If (Val1 And &H1) <> 0 Then vals1(0) = True
                     If (Val1 And &H2) <> 0 Then vals1(1) = True
                     If (Val1 And &H4) <> 0 Then vals1(2) = True
