@@ -411,7 +411,7 @@ Module ONLINE
                                        CmdStatus) Then DbError = True : Exit For
                 If CmdStatus Or (stat = "1") Then
                     If SelLen > 1 Then 'Mehrere Leser selektiert:
-                        Send_OnlineCmd("R1", valI(UrsDeviceNr, False), 0, stat, True, LineNrArrN(iRow))
+                        If Not Send_OnlineCmd("R1", valI(UrsDeviceNr, False), 0, stat, False, LineNrArrN(iRow)) Then DbError = True : Exit For
                     End If
                     LoeschOnline = True
                 End If
