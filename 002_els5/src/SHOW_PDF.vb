@@ -28,7 +28,8 @@ Module SHOW_PDF
         psi.UseShellExecute = True
         psi.CreateNoWindow = True
         Try
-            System.Diagnostics.Process.Start(psi)
+            Using proc As System.Diagnostics.Process = System.Diagnostics.Process.Start(psi)
+            End Using
         Catch ex As Exception When Environment.OSVersion.Platform <> PlatformID.Unix OrElse Not System.IO.File.Exists(FileName)
             retinfo = FileName & vbNewLine & ex.Message
             Return False
