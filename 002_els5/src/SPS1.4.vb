@@ -394,8 +394,9 @@ Partial Module SPS1
                                     If device.DeviceTyp.Value <> "42" Then '*** 2017-06-29
                                         tmp1 = using1S(LG(1526), insSPS(1))
                                         MsgBox1(tmp1, MsgBoxStyle.Exclamation, "")
-                                        ' This jump skips the cursor reset and the clearing of
-                                        ' insSPS and filebuffer. The function returns False.
+                                        ' This jump skips the clearing of insSPS and filebuffer.
+                                        ' The function returns False.
+                                        .Cursor = System.Windows.Forms.Cursors.Default
                                         GoTo Return1
                                     End If
                                 End If
