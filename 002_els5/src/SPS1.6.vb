@@ -163,6 +163,8 @@ Partial Module SPS1
 		If xSPS_ConfigNr = 1 And SPS_ConfigCnt > 1 Then
 			LI1 = using1S(LG(845), xSPS_Desc) 'es existieren noch weitere SPS-Einstellungen
 			LI2 = "( " & LG(846) & " )" 'diese müssen zuvor gelöscht werden.
+			MsgBox1(LI1 & vbNewLine & LI2, MsgBoxStyle.Exclamation, "")
+			Exit Function
 		End If
 		
 		If IsProBSDevice Then
