@@ -184,16 +184,13 @@ Partial Module SPS1
                 End If
             End If
 
-            .cbSPSConfig.Tag = CStr(.cbSPSConfig.ListIndex)
             ' For office devices, V(0) holds the mapped code rather than the list index. The hex
             ' texts join in the order V(0), V(1), V(2), V(3), so V(0) forms the most significant
             ' part of the DX_I4 value.
             DXI4 = ByteStringToHex(V(0))
             For i = 1 To 2
-                .txtEdit(8 + i).Tag = V(i)
                 DXI4 = DXI4 & ByteStringToHex(V(i))
             Next
-            .chkLPMode.Tag = V(CInt(3)) 'DXI4_LP_MODE
             DXI4 = DXI4 & ByteStringToHex(V(3))
             Ub = valHexStrI(DXI4)
 
@@ -225,6 +222,11 @@ Partial Module SPS1
                         If Not Update_DeviceAenderung(device.DeviceTyp, CStr(device.DeviceNr), "", bediener, -1, True) Then Exit Function
                         IO_changed = True
                     End If
+                    .cbSPSConfig.Tag = CStr(.cbSPSConfig.ListIndex)
+                    For i = 1 To 2
+                        .txtEdit(8 + i).Tag = V(i)
+                    Next
+                    .chkLPMode.Tag = V(CInt(3)) 'DXI4_LP_MODE
                 End If
                 If Bx(4) Or Bx(5) Then
                     X1X = LG(1836) & "="
@@ -270,13 +272,13 @@ Partial Module SPS1
                     DXOD_S1 = 255   'not yet available
                 End If
                 If CStr(BattIndex) <> CStr(.cbBattDepassiv.Tag) Then
-                    .cbBattDepassiv.Tag = CStr(BattIndex)
                     If Not Write_DeviceOtherData(device.DeviceNr, 200, "DXOD_S1", CStr(DXOD_S1)) Then Exit Function
                     X1X = LG(1551) & "=" & CStr(BattIndex)
                     S1 = Get_LeserName50(device.DeviceNr) & " : "
                     S1 = S1 & Format2(LG(494), X1X)
                     If Not Update_DeviceAenderung _
                     (device.DeviceTyp, CStr(device.DeviceNr), S1, bediener, device.DeviceMndt, True) Then Exit Function
+                    .cbBattDepassiv.Tag = CStr(BattIndex)
                     IO_changed = True
                 End If
             End If
