@@ -692,7 +692,7 @@ skip2:
                                                 hexZw = hex0(z1z2z3z4, 4)
                                                 strAddr1 = strAddr1 & hexZw
                                                 'Hold Open Time ein|aus
-                                                z1z2z3z4 = valHexStrB(Mid(v1(1, 1), SPS_ZZ_OFS_ACM, 4))
+                                                z1z2z3z4 = valHexStrI(Mid(v1(1, 1), SPS_ZZ_OFS_ACM, 4))
                                                 hexZw = hex0(z1z2z3z4, 4)
                                                 strAddr1 = strAddr1 & hexZw
 
