@@ -441,15 +441,22 @@ lbl_close:
                         If lvItem Is Nothing Then Exit Do
                         XLVkey = lvItem.Name
                         xTVkey = TVLV_FCT.tvlvStammKey(XLVkey, dirtError)
-                        If dirtError Then Exit Sub
+                        If dirtError Then
+                            Rollback()
+                            If StammNr Then Get_Stamms_lv12(lv1, lv2, xUsedStammTypNr, True)
+                            Exit Sub
+                        End If
                         If Delete_Stamm(XLVkey, False, False, deleteOk) Then
                             If deleteOk Then
                                 If lv1.ItemExists(xTVkey) Then els5F.Remove_lv1tv1(xTVkey)
                                 If lv2.ItemExists(XLVkey) Then .ListItems.RemoveAt(lvItem.Index)
                                 StammNr = True
+                            Else
+                                lvItem.Selected = False
                             End If
                         Else
                             Rollback()
+                            If StammNr Then Get_Stamms_lv12(lv1, lv2, xUsedStammTypNr, True)
                             StammNr = False
                             Exit Do
                         End If
@@ -486,6 +493,7 @@ lbl_close:
     Public Function Read_BinData(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
            ByRef dest As String, ByVal DataLen As Integer, Optional ByVal IgnoreRet As Integer = 0, Optional ByRef IgnoreRetDone As Boolean = False) As Boolean
         Dim sqlCmd As String, n As Integer
+        Dim cleanupDone As Boolean
 
         '1: prepare statement and cursor
         If USE_FBSQL Then xtable = Replace(xtable, "quadalin.", "", 1, 1, CompareMethod.Text)
@@ -493,10 +501,11 @@ lbl_close:
         ' time. xwhere must bring its own "where".
         sqlCmd = using2S("PREPARE S3 FROM SELECT # FROM #", xfield, xtable)
         If xwhere <> "" Then sqlCmd = sqlCmd & " " & xwhere
-        ' An early failure returns False without running the CLOSE and DROP below.
+        ' An early failure returns False; a failed OPEN first drops S3, where -180 (nothing left
+        ' to drop) is no error.
         If Not SendWsqlExec(sqlCmd, n, 3, IgnoreRetDone, "") Then Exit Function
         If Not SendWsqlExec("DECLARE C3 CURSOR FOR S3", n, 0, IgnoreRetDone, "") Then Exit Function
-        If Not SendWsqlExec("OPEN C3", n, 0, IgnoreRetDone, sqlCmd) Then Exit Function
+        If Not SendWsqlExec("OPEN C3", n, 0, IgnoreRetDone, sqlCmd) Then SendWsqlExec("DROP STATEMENT S3", n, -180, cleanupDone, "") : Exit Function
 
         '3: read data
         If BinFetchSqlDb(dest, 3, DataLen, IgnoreRet, IgnoreRetDone) Then
