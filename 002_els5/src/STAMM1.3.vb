@@ -222,7 +222,7 @@ Partial Module STAMM1
 
         'clear
         With els5F
-            For j = 1 To 4
+            For j = 0 To 4
                 .mStamm_Typen(j).Checked = False
             Next j
             .mStamm_Search.Enabled = False
