@@ -453,6 +453,7 @@ endPacketData40:
         ' 220, 123 and 124 lengths mark the packet as nonce-protected.
         Select Case FrameLen
             Case 87, 88, 184
+                RF_PacketNonceActive = False
                 'fall true
             Case 220, 123, 124
                 RF_PacketNonceActive = True
