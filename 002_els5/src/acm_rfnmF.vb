@@ -157,6 +157,7 @@ Friend Class acm_rfnmF
                         End If
                     End If
                 Next
+                If RFNMDeviceCount < Ubound1 Then ReDim Preserve Daten_Item(RFNMDeviceCount - 1)
                 lvDevices.BeginUpdate()
                 lvDevices.Items.AddRange(Daten_Item)
                 lvDevices.EndUpdate()
