@@ -617,6 +617,10 @@ Friend Class cardshowF
         xSubItems = Nothing
         stammarray = Nothing
       ElseIf k = 0 Then
+        If SpecialFunction And stammarray(stamm, 11) <> "" Then
+          lv1.xSubItems(ListIndex, TaggedDevices + 4) = _
+              Build_SBytes(valI(stammarray(stamm, 11), False), valHexStrI(xSubItems(1, 3)), ".....", IsProBSDevice)
+        End If
         xSubItems = Nothing
         stammarray = Nothing
         Return True
@@ -1278,7 +1282,7 @@ disconnect_error:
           itmX = lvCardShow.Get_NextSelected(Index)
           If itmX Is Nothing Then
             Exit Do
-          ElseIf Not STAMM1.Delete_Stamm("S-XX-" & Mid(itmX.Name, 15), Not Mult, True, ok) Then
+          ElseIf Not STAMM1.Delete_Stamm("S-XX-" & Mid(itmX.Name, If(MIFARE1.IsMifareTransponder(Mid(itmX.Name, 3, 2)), 21, 15)), Not Mult, True, ok) Then
             Exit Do
           ElseIf ok Then
             .ListItems.RemoveAt(itmX.Index)
