@@ -1788,7 +1788,7 @@ DoneSendDallevex_VersionCmd:
 	End Function
 	
 	''' <summary>
-	''' For ITT over TCP only; over RS232 it returns True without any exchange. Blank module fields
+	''' For ITT over TCP only; over RS232 it returns False without any exchange. Blank module fields
 	''' fall back to "CF", "FFFFFFFF" and "0100", so a 14-char value exists for the default key.
 	''' Unlike the other Get commands, mask and gateway flow from the module into the device record
 	''' here. Success needs type "CF" on an ITT device; DallevexPara is then set to 14 chars and
@@ -1800,7 +1800,7 @@ DoneSendDallevex_VersionCmd:
 		Dim IntIP As Integer
 		Dim NetMaskChanged, GateChanged As Boolean
 		
-		If (DEVICE1.IsRS232IPConfig) Then Return True
+		If (DEVICE1.IsRS232IPConfig) Then Return False
 		
 		DallevexTypSNrVerPort = ""
 		If Trim(dallevex.Typ.Value) = "" Then
@@ -2333,7 +2333,7 @@ SearchRS232Error:
 		table = "quadalin.Devices"
 		xName = using1S("update # set ", table)
 		xName = xName & "DX_I3=" & DXI3
-		xName = xName & ",DX_C1=" & StringS("0", 32)
+		xName = xName & ",DX_C1=" & AddHk(StringS("0", 32))
 		xName = xName & ",DX_C3=" & AddHk(DallevexTypSNrVerKey)
 		xName = xName & using1S(" where DeviceNr in (#)", DeviceNrs)
 		
