@@ -343,9 +343,9 @@ Partial Friend Class conf_ipmfF
             ConfuPort = Me.UDP_DevicePort
         End If
 
-        i = 1
+        i = 0
         Do
-            ' i is incremented before use, so the first routing index queried is 02.
+            ' i is incremented before use, so the first routing index queried is 01.
             i = i + 1
             sBefehl = "L2*"
             RTNo = -1
