@@ -648,7 +648,7 @@ LABEL_Exit:
             domcom5e.Set_DataHexBuf(hx)
             If Send_DomCom(DevIP, DevSock, TypDev, SNrDev, DeviceDesc, "J6*", -2, 2, False, VorwahlRF1) = False Then
                 lmsg = "ERROR " & Format2(h1, VorwahlRF1)
-                AddList(lmsg, False)
+                AddList(lmsg, True)
                 AddList(StringS("-", 150), False)
                 GoTo LABEL_Exit
             End If
