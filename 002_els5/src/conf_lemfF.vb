@@ -243,6 +243,8 @@ Friend Class conf_lemfF
                 xSetFocus(txtDesc(LeserIdx), False)
                 Exit Function
             Else
+                ' A booking type alone does not fill a slot, so an empty slot keeps no selection.
+                cbKomGeh(LeserIdx).SelectedIndex = -1
                 ' An empty slot may not come before a filled one. Slot 0 must be filled if slot 1
                 ' or 2 has a serial, and slot 1 if slot 2 has one.
                 Select Case LeserIdx
