@@ -12,7 +12,7 @@ Friend Class conf_rfnmF
     ''' by 10 reply chars (2 type, 8 serial), e.g. "03" &amp; "42" &amp; "12345678"; element 0 stays
     ''' unused.
     ''' </summary>
-    Private RoutingData(8) As String
+    Private RoutingData(9) As String
     Private FormMousePtr As Integer
     Private FormLoaded As Boolean
     Public Sub Unload()
@@ -340,7 +340,9 @@ Friend Class conf_rfnmF
     Private Sub cmdOk_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOk.Click
         MousePointer = 11 : EnableButtons(False)
         Dim UpdInsDone As Boolean
-        UpdateOrInsertRfnmDevices(UpdInsDone)
+        If Not UpdateOrInsertRfnmDevices(UpdInsDone) Then
+            EnableButtons(True) : MousePointer = 0 : Exit Sub
+        End If
         EnableButtons(True) : MousePointer = 0
         Me.Tag = "ok"
         Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -398,7 +400,7 @@ Friend Class conf_rfnmF
             If DeviceNr = 0 Then                           'DeviceNr wurde geloescht
                 WhereClause = using2S("where DeviceTyp='#' and DeviceSerienNr='#' and LeserIdx in (1,2,3,4,5,6,7,8)", TNr, SNr)
                 Dim DeleteStatement As String = using1S("delete from # ", "quadalin.Device_OtherData") & WhereClause
-                If Not SQL_ExecDeleteStatement("quadalin.Device_OtherData", "", "", DeleteStatement, 0, NoData1, "", -1, True) Then Exit Sub
+                If Not SQL_ExecDeleteStatement("quadalin.Device_OtherData", "", "", DeleteStatement, 0, NoData1, "", -1, True) Then GoTo Finish
                 DelRowsFound += 1
             Else
                 LeserIdxNr = ELS5_FCT.valI(ReadData(RowIdx, 3), False)
