@@ -179,13 +179,13 @@ Public Class debugvlistF
                     sb = New StringBuilder
 
                     For i = istart To iend
-                        If Me.itmX(i).Selected Then
+                        If Me.lvDebug.SelectedIndices.Contains((i - Me.ptr + Me.MaxItems) Mod Me.MaxItems) Then
                             sb.AppendLine(Me.itmX(i).Text & vbTab & Me.itmX(i).SubItems(1).Text)
                         End If
                     Next i
                     If Me.cnt > Me.MaxItems Then
                         For i = istart2 To iend2
-                            If Me.itmX(i).Selected Then
+                            If Me.lvDebug.SelectedIndices.Contains((i - Me.ptr + Me.MaxItems) Mod Me.MaxItems) Then
                                 sb.AppendLine(Me.itmX(i).Text & vbTab & Me.itmX(i).SubItems(1).Text)
                             End If
                         Next i
