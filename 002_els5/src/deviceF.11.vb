@@ -39,7 +39,7 @@ Partial Friend Class deviceF
         Dim flgMod_typeNew, flgAK, flgAU, flgZuoDev, bolTcpAddrChnged, bolTcpPortChnged As Boolean
         Dim flgBuzzerAct, bolIsMaster, bolIsDeviceList, flgFTagNr, flgDevIntSta As Boolean
         Dim bolIPdevTypeHasDXS3, bolLineChkResult, bolIPdevTypeHasDXI2, bolIPdevTypeHasDXI1, bolChkIPidx As Boolean
-        Dim bolPortOk As Boolean
+        Dim bolPortOk, bolSaved As Boolean
 
         ' PreSet Checks
         strTMP1 = CheckSql(txtEdit(1).Text, True)
@@ -63,7 +63,7 @@ Partial Friend Class deviceF
         End If
         If EditSerialNrEnabled Then
             '#16852
-            strTMP1 = Trim(txtEdit(2).Text)
+            strTMP1 = Trim(CheckSql(txtEdit(2).Text, True))
             If strTMP1 = "" Then
                 BeepZ()
                 xSetFocus(txtEdit(2), False)
@@ -1066,7 +1066,7 @@ Partial Friend Class deviceF
                         Else
                             els5F.lv2.UnSelectAll()
                             For anzahl1 = 1 To .ListItems.Count
-                                If lv2_Split(.ListItems(anzahl1 - 1).Name, 2) = CStr(device.DeviceNr) Then
+                                If lv2_Split(.ListItems(anzahl1 - 1).Name, intSplitNr) = CStr(device.DeviceNr) Then
                                     lvItem2 = .ListItems(anzahl1 - 1)
                                     lvItem2.EnsureVisible()
                                     lvItem2.Selected = True
@@ -1206,6 +1206,7 @@ Partial Friend Class deviceF
                 If strMasterCardId <> "" AndAlso txtMasterCard.Text <> "" _
                    AndAlso Not DEVICE1.UpdateX_DeviceFeldX(device.DeviceNr, "DX_I5", strMasterCardId, True) Then
                     Rollback()
+                    MousePointer = MousePointerConstants.vbDefault
                     GoTo CloseDialog
                 End If
             End If
@@ -1370,8 +1371,9 @@ Partial Friend Class deviceF
             End If
         End If
         MousePointer = MousePointerConstants.vbDefault
+        bolSaved = True
 CloseDialog:
-        If closeForm Then
+        If closeForm AndAlso (bolSaved OrElse CStr(Me.Tag) = "cancel") Then
             UnloadMode = CONSTS.UnloadModeEnum.ulOk
             DialogResult = System.Windows.Forms.DialogResult.OK
         End If
