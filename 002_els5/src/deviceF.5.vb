@@ -337,7 +337,7 @@ LoopEndRC:
                 ' The cached row values are updated only after a successful save, so the next
                 ' change check compares against stored data.
                 ar(DXS1_IDX) = CStr(TTyp)
-                If device.DeviceTyp.Value = "16" Then ar(DXC2_IDX) = dxLANDAVEX
+                If device.DeviceTyp2.Value = "16" Then ar(DXC2_IDX) = dxLANDAVEX
             Else
                 GoTo LoopEndi
             End If
@@ -359,7 +359,7 @@ LoopEndRC:
                 is_PrgErrOK = True
                 ' Type 16 needs a second one-byte write at address 73, using the same clamp as the
                 ' actuation time.
-                If device.DeviceTyp.Value = "16" Then
+                If device.DeviceTyp2.Value = "16" Then
                     tDatNr = 73
                     I = GetLeftNumeric(Selected_cb(cbOutOfField), 1) * MTRA_IDX
                     If I < MTRA_IDX Then I = MTRA_IDX
