@@ -99,6 +99,8 @@ Partial Friend Class deviceF
                 ok = UpdateX_DeviceFeldX(device.DeviceNr, "DX_I5", ar(0), True)
                 If Not ok Then
                     Rollback()
+                    mastercardF.Unload()
+                    MousePointer = 0
                     Exit Sub
                 End If
             End If
@@ -175,6 +177,8 @@ Partial Friend Class deviceF
                             ok = UpdateX_DeviceFeldX(device.DeviceNr, "DX_I5", MasterCardID0, True)
                             If Not ok Then
                                 Rollback()
+                                acm_rfnmF.Unload()
+                                MousePointer = 0
                                 Exit Sub
                             End If
 
