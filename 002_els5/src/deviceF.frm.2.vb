@@ -443,7 +443,7 @@ Partial Friend Class deviceF
                                             GoTo Cleanup
                                         End If
                                     End If
-                                    If hex_typ = "32" Or hex_typ = "34" Or hex_typ = "36" Then
+                                    If hex_typ = "26" Or hex_typ = "32" Or hex_typ = "34" Or hex_typ = "36" Then
                                         If rd_max <> 0 Then
                                             If SB_ZM_RD.CheckAndUpdateRDConf(hex_typ, BenNr, Get_Trsp, rd_max, rd_values, pStr, False, GetModus_change_rd_conf) = False Then
                                                 Error_found = True
@@ -523,6 +523,8 @@ Partial Friend Class deviceF
                                     msg = using2S(LG(166), ar(8), DEVICE1.LeserName(BenNr, leserstr, leserdesc, _DeviceTyp)) & " "
                                     msg = msg & LG(167)
                                     MsgBox1(msg, MsgBoxStyle.Information, "")
+                                ElseIf Error_found = True Then
+                                    GoTo Cleanup
                                 ElseIf DeviceMandant <> 0 And StartHeldMandant <> DeviceMandant Then 
                                     WrongStatusAnzahl = WrongStatusAnzahl + 1
                                     msg = using2S(LG(166), ar(8), DEVICE1.LeserName(BenNr, leserstr, leserdesc, _DeviceTyp)) & " "
@@ -590,9 +592,9 @@ Cleanup:
 			    End If
 		    Else
                 ' Config-only changes are committed on their own. If that commit fails, they are
-                ' rolled back without a message.
+                ' rolled back and the summary below is not shown.
                 If GetModus_change_max_Trsp Or GetModus_change_zm_conf Or GetModus_change_rd_conf Or GetModus_change_pro_conf Or GetModus_change_acm26_conf Then
-                    If Commit() = False Then Rollback()
+                    If Commit() = False Then Rollback() : Error_found = True
                 End If
             End If
 		
