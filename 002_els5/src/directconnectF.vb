@@ -8,6 +8,8 @@ Partial Friend Class directconnectF
 
     Private WithEvents UnloadTimer As New Timer
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
     Dim xdev As DeviceType = Nothing
     Dim UnloadMode As UnloadModeEnum = UnloadModeEnum.ulUser
     Dim IRDongle2X As Integer
@@ -43,7 +45,7 @@ Partial Friend Class directconnectF
         'UPGRADE_NOTE: Objekt xxdev wird möglicherweise von der Garbage Collection erfasst, bevor die Finalize-Methode ausgeführt wird. Klicken Sie hier für weitere Informationen: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
         If FormLoaded = False Then Exit Sub
 
-        If xdev.IP_Adresse = "" Then
+        If xdev.IP_Adresse = "" OrElse Not lblIP(0).Enabled Then
             ' The setting is stored 1-based (COM3 is index 2, stored as 3). Shown only accepts 1
             ' to 16 and subtracts 1 again.
             If cbCOM.SelectedIndex >= 0 Then SaveSetting(AppTitle, "Settings", "directconnectF_ComPort", cbCOM.SelectedIndex + 1)
@@ -534,7 +536,12 @@ ErrExit:
         xdev.Initialize()
 
         Dim UserIcon As Bitmap = els5F.imgSmallIcons.Images(33)
-        Me.Icon = System.Drawing.Icon.FromHandle(UserIcon.GetHicon)
+        Dim hUserIcon As IntPtr = UserIcon.GetHicon
+        Using tmpIcon As Icon = System.Drawing.Icon.FromHandle(hUserIcon)
+            Me.Icon = CType(tmpIcon.Clone(), Icon)
+        End Using
+        DestroyIcon(hUserIcon)
+        UserIcon.Dispose()
 
         Me.Text = ELS5_INFO & LG(1281)
         Me.HelpContextID = 10016
