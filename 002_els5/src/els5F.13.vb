@@ -31,7 +31,7 @@ Partial Friend Class els5F
 			On Error Resume Next
 			sb2.Items(4).Text = " " & xNode.Name & " "
 			sb2.Items(5).Text = " " & xfile & " "
-			On Error GoTo 0
+			On Error GoTo Err_2
 		End If
 		
 		' A dragged name that begins with the target's name, ignoring case, is the target itself
