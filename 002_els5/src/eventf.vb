@@ -104,6 +104,7 @@ Friend Class eventF
             Dim n As Double = DateTimeDbToDouble(DateTimeToDB())
             If .MaxEventDateDb > n Then
                 Dim xMsg As String = xxdev & vbCrLf & using1S(ELS_5.LG(975), DateTimeDbToGr(r)) & vbCrLf & "( ELS internal name: Device.MaxEventDateDb )" & vbCrLf & vbCrLf & ELS_5.LG(575)
+                If MsgBox1(xMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "") <> MsgBoxResult.Yes Then Return False
             End If
         End With
         Return True
@@ -560,7 +561,8 @@ Friend Class eventF
 
                     z = LeserName(er, ev, fr, fp) & vbCrLf
                     ' "J" and the handheld modes first read the newest stored event date. If that
-                    ' query fails, the readout returns without the summary.
+                    ' query fails, or a date in the future is not confirmed, the readout returns
+                    ' without the summary.
                     If s1 = "J" Then
                         SetLabelCaption(lblEventInfo, z & ELS_5.LG(619) & " ..........")
                         If ReadMaxEventDateDb(i, z) = False Then Return
@@ -687,13 +689,12 @@ Friend Class eventF
                                 Continue Do
                             End If
                         ElseIf xBlock = 0 And ReadEventBlocks = False Then
-                            buffer = New Byte(16) {}
-                            For n = 1 To 16
+                            buffer = New Byte(20) {}
+                            For n = 1 To MinI(20, Len(z0))
                                 buffer(n) = CByte(Asc(Mid(z0, n, 1)))
                             Next
-                            ' e is twice the first header byte and must not pass aAddr. Otherwise
-                            ' the pointer bytes at 3 + e and 4 + e would be read from outside the
-                            ' header area.
+                            ' e is twice the first header byte and must not pass aAddr (16 at most),
+                            ' so the pointer bytes at 3 + e and 4 + e lie within the 20 bytes read.
                             e = 2 * buffer(1)
                             If e > aAddr Then
                                 MsgBoxDbg("GET_EVENTS: POINTER-ERROR" & vbCrLf & z, MsgBoxStyle.Exclamation, "")
@@ -1033,6 +1034,7 @@ Friend Class eventF
         If HostAndZutritt = True Then
             zDo = xdevice(1)
             Get_ZuodevDevicesOrAreas(False, zDo, 0, TaggedDevices, Error1)
+            If Error1 = True Then Error2 = True
             If Error1 = True Or TaggedDevices = 0 Then GoTo _999
             Dim xTitel As String = ELS_5.LG(309) & " ..."
             Dim xText As String = using1S(ELS_5.LG(612), zDo.DeviceDesc)
@@ -1364,6 +1366,7 @@ _999:
         pbEvents(0).Value = 0
         pbEvents(0).Maximum = 60
         Timer1.Interval = 1000
+        Timer1.Enabled = True
         System.Windows.Forms.Application.DoEvents()
 
         ' The form is disabled while the closing "%" command runs, so it cannot be cancelled.
