@@ -524,7 +524,7 @@ Friend Class feiertagF
 
         lblAction.Text = ""
         lblLastChanged.Text = ""
-        If System.Drawing.ColorTranslator.ToOle(txtEdit(1).BackColor) = 15794175 Then
+        If System.Drawing.ColorTranslator.ToOle(txtEdit(1).BackColor) = &HF1FFFF Then
 
             txtEdit(1).Enabled = True
             txtEdit(2).Enabled = True
