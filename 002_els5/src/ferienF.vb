@@ -169,9 +169,11 @@ Friend Class ferienF
 
         context = "DatumVon" & vbTab & AddHk(",") & vbTab & "DatumBis"
         s1 = "where FTagKalenderNr=" & FTagKalenderNr
-        ' Looks for entries in this calendar whose start or end date falls inside the new range.
+        ' Looks for entries in this calendar whose start or end date falls inside the new range,
+        ' or that enclose the new range.
         s1 = s1 & using2S(" and ((DatumVon between '#' and '#')", FVon_Gr, FBis_Gr)
-        s1 = s1 & using2S(" or (DatumBis between '#' and '#'))", FVon_Gr, FBis_Gr)
+        s1 = s1 & using2S(" or (DatumBis between '#' and '#')", FVon_Gr, FBis_Gr)
+        s1 = s1 & using2S(" or (DatumVon <= '#' and DatumBis >= '#'))", FVon_Gr, FBis_Gr)
 
 
         sql = Get_Field(xtable, context, s1, xerror, False)
