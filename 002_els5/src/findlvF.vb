@@ -87,7 +87,10 @@ Friend Class findlvF
                     End If
                     ItemCount = FoundAtPos + 1
                 Loop
-                If FindstrUBound = 0 Then FindstrUBound = 1
+                If FindstrUBound = 0 Then
+                    FindstrUBound = 1
+                    findstr(1) = ""
+                End If
                 ' add
                 With cbFind
                     ItemCount = 0
