@@ -58,12 +58,12 @@ Public Class frm_SelectMasterCard
             ' two leaves the choice unchanged.
             Dim splitStrings() As String = Split(mastercardF.lvMasterCards.SelectedItem.Tag, vbTab, , 0)
             If splitStrings.Length = 2 Then
-                ' Picking the number already shown keeps SelectedMasterCardHRNumber as it was.
+                ' Picking the number already shown leaves the text box and label as they were.
                 If splitStrings(1) <> txtMasterCard.Text Then
                     lblMasterCard.Tag = splitStrings(0)
                     txtMasterCard.Text = splitStrings(1)
-                    SelectedMasterCardHRNumber = txtMasterCard.Text
                 End If
+                SelectedMasterCardHRNumber = splitStrings(1)
             End If
         End If
 
