@@ -809,11 +809,13 @@ Friend Class geraetenrF
                                 If Get_MasterCardCount() > 1 Then
                                     frmSelect = New frm_SelectMasterCard()
                                     If frmSelect.ShowDialog() <> System.Windows.Forms.DialogResult.OK OrElse frmSelect.SelectedMasterCardHRNumber = "" Then
+                                        frmSelect.Dispose()
                                         MsgBox1(Translation.Translate("Keine Masterkarte ausgewählt!"), MsgBoxStyle.Critical, "")
                                         Me.Close()
                                         Exit Sub
                                     End If
                                     Set_SM_PrivateKey_ByHRNumber("F2", frmSelect.SelectedMasterCardHRNumber)
+                                    frmSelect.Dispose()
                                 Else
                                     Set_SM_PrivateKey_ByHRNumber("F2", GetDefaultMasterCardHRNumber())
                                 End If
@@ -936,6 +938,7 @@ Friend Class geraetenrF
                 ' 38 and 45 are the entries for 0x26 and 0x2D.
                 strDeviceNamW = xDeviceTypen(38)
                 strDeviceNamX = xDeviceTypen(45)
+                cbDeviceTyp.Clear()
                 cbDeviceTyp.Items.Insert(0, "2D.")
                 If bCheckDON Then
                     cbDeviceTyp.Enabled = False
@@ -1057,6 +1060,7 @@ Friend Class geraetenrF
                 ' 98 and 109 are the entries for 0x62 and 0x6D.
                 strDeviceNamW = xDeviceTypen(98)
                 strDeviceNamX = xDeviceTypen(109)
+                cbDeviceTyp.Clear()
                 cbDeviceTyp.Items.Insert(0, "6D.")
                 If bCheckDON Then
                     cbDeviceTyp.Enabled = False
@@ -1285,11 +1289,13 @@ Friend Class geraetenrF
                                 If Get_MasterCardCount() > 1 Then
                                     frmSelect = New frm_SelectMasterCard()
                                     If frmSelect.ShowDialog() <> System.Windows.Forms.DialogResult.OK OrElse frmSelect.SelectedMasterCardHRNumber = "" Then
+                                        frmSelect.Dispose()
                                         MsgBox1(Translation.Translate("Keine Masterkarte ausgewählt!"), MsgBoxStyle.Critical, "")
                                         Me.Close()
                                         Exit Sub
                                     End If
                                     Set_SM_PrivateKey_ByHRNumber("F2", frmSelect.SelectedMasterCardHRNumber)
+                                    frmSelect.Dispose()
                                 Else
                                     Set_SM_PrivateKey_ByHRNumber("F2", GetDefaultMasterCardHRNumber())
                                 End If
@@ -1560,6 +1566,8 @@ Friend Class geraetenrF
         ' After the broadcast, a type 26 reply under type 42 is checked for its role. A terminal,
         ' RF-NetManager or ITT is refused with its own type name.
         Handle_ELSProBroadcast()
+        ' A failed broadcast has closed the dialog: DialogResult is set, or under Mono it is hidden.
+        If Me.DialogResult <> System.Windows.Forms.DialogResult.None OrElse Not Me.Visible Then Exit Sub
         If _DeviceTyp = "42" Then
             strTmpTyp = Mid(DOMCOM1.xBroadcastData._02_DEVICE_TYP_SNR, 1, 2)
             strTmpSnr = Mid(DOMCOM1.xBroadcastData._02_DEVICE_TYP_SNR, 3, 8)
