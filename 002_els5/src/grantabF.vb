@@ -272,9 +272,9 @@ Friend Class grantabF
 		MousePointer = 11
 		' The hourglass is painted before the database reads.
 		Me.Refresh()
-		Call Get_OutputDescAll()
 		chkSBits(1).Text = LG(1452)
 		chkSBits(2).Text = LG(1453)
+		Call Get_OutputDescAll()
 		Call Get_SBits_Array()
 		' The buttons stay disabled until the rights are read.
 		cmdOk.Enabled = True
