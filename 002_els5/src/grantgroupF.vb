@@ -79,6 +79,7 @@ Friend Class grantgroupF
         '
         Dim UnSetGroup() As Boolean
         Dim AddTrans() As Boolean
+        Dim HolderInGroup() As Boolean
         '
         Dim StammKeyHeader As String
         Dim Table As String
@@ -134,6 +135,7 @@ Friend Class grantgroupF
                 End If
                 ReDim UnSetGroup(lv2.SelectCount - 1)
                 ReDim AddTrans(lv2.SelectCount - 1)
+                ReDim HolderInGroup(lv2.SelectCount - 1)
                 ' There is one progress step per device row, per checked group and per selected
                 ' item. For example, 3 items and 20 device rows give 60 steps, and step 15 shows
                 ' 15 * 100 \ 60 = 25 %. Skipped "FF" items still count a step, so the bar reaches
@@ -171,8 +173,9 @@ Friend Class grantgroupF
                                             where = "where StammNr=" & CStr(StammNr) & " and GruppenNr=" & CStr(GrpNr)
                                             StammKey = ELS_5.Get_Field(Table, StammKeyHeader, where, DbError, False)
                                             If DbError Then GoTo fatal_error
-                                            GruppeZugeordnet = StammKey = CStr(StammNr)
+                                            HolderInGroup(ii) = StammKey = CStr(StammNr)
                                         End If
+                                        GruppeZugeordnet = HolderInGroup(ii)
                                         ' The And/Or precedence makes this an exclusive or. It is
                                         ' True when adding to a group the holder is not yet in, or
                                         ' when removing from a group the holder is in.
@@ -503,6 +506,9 @@ fatal_error:
 			' Verbuchung OK
 			cmdOk.Tag = CStr(KeyVal)
 			cmdEsc.Tag = CStr(SkipCnt)
+		Else
+			DATABASE.Rollback()
+			Me.Tag = "cancel"
 		End If
     End Sub
 	
