@@ -13,6 +13,8 @@ Friend Class gruppeF
 	
 	Const MAX_EDIT As Short = 2
 	
+	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+	
 	Dim WithEvents UnloadTimer As New System.Windows.Forms.Timer
 	
 	Dim itmDx As System.Windows.Forms.ListViewItem
@@ -349,7 +351,11 @@ Friend Class gruppeF
 							End If
 							' This count and message repeat for every device whose zone changed.
 							Dim GpViewCount As Integer = Get_Result("quadalin.VGruppen_Zuordnung", "count(StammNr)", "where GruppenNr=" & GruppenNr, dum)
-							If dum = True Then Exit Sub
+							If dum = True Then
+								Rollback()
+								Call Get_Group_Devices()
+								Exit Sub
+							End If
 							If GpViewCount > 0 Then
 								If GpViewCount = 1 Then
 									ViewMsg = using1S(LG(1845), AddChr34(ar(2)))
@@ -665,7 +671,7 @@ Friend Class gruppeF
 			End With
 		End If
 		itmZz = lvZeitzonen.SelectedItem
-		ValueX = valI(itmZz.SubItems(1).Text, False)
+		If Not itmZz Is Nothing Then ValueX = valI(itmZz.SubItems(1).Text, False)
 		
 		If Index = 0 Then
 			If _lvGpDevices_1.SortKey >= 0 Then _lvGpDevices_1.SortKey = -1
@@ -1029,7 +1035,9 @@ Friend Class gruppeF
 		
 		Dim ImgX As System.Drawing.Bitmap
 		ImgX = els5F.imgSmallIcons.Images(18)
-		Me.Icon = System.Drawing.Icon.FromHandle(ImgX.GetHicon)
+		Dim hIcon As IntPtr = ImgX.GetHicon
+		Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
+		Call DestroyIcon(hIcon)
 		
 		pic1.Image = els5F.imgLargeIcons.Images(18)
 		
