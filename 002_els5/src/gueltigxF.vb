@@ -206,7 +206,8 @@ Exit1:
         Dim minuten As Date, insDate As Date
         tbl1 = "Gueltig_bis" : where1 = WhereStammNr(stamm.StammNr)
         order1 = ""
-        res1 = Mid$(Get_FieldWithOrder("quadalin.Stamms", tbl1, where1, order1, False, Err1), 1, 19)
+        Dim res1Str As String = Mid$(Get_FieldWithOrder("quadalin.Stamms", tbl1, where1, order1, False, Err1), 1, 19)
+        If Err1 Or res1Str = "" Then res1 = Now Else res1 = res1Str
         ' Proposals start at whichever is later: the record's stored Gueltig_bis or now.
         If res1 < Now Then
             res1 = Now
