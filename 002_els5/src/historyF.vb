@@ -768,6 +768,8 @@ Exit_Form_Activate:
             ' EventDeleteDone is set only when ELSLINE_ONLINE2 is off.
             EventDeleteDone = Not ELSLINE_ONLINE2
          End If
+      Else
+         Rollback()
       End If
 
 Exit_lvHistory_Delete_Click:
