@@ -160,6 +160,7 @@ Friend Class journalF
                 Me.lvJournal.View = System.Windows.Forms.View.List
             Else
                 Call StartUnloadTimer()
+                Exit Sub
             End If
         ElseIf (ReturnCode = System.Windows.Forms.DialogResult.OK) Then
             ' OK gedrückt
