@@ -7,6 +7,7 @@ Friend Class mastercardF
     Private f As findlvF
     Private FormMousePtr As Integer
     Private FormLoaded As Boolean
+    Private UpdateFailed As Boolean
 
 
     Sub Unload()
@@ -221,7 +222,7 @@ Friend Class mastercardF
 
                 caption = caption & xST_S5
 
-                Call SQL_ExecUpdateStatement("quadalin.Stamms", "", caption, SQLstatement, 0, ErrUpd, ELS_5.bediener, ELS_5.mandant.MandantNr)
+                If Not SQL_ExecUpdateStatement("quadalin.Stamms", "", caption, SQLstatement, 0, ErrUpd, ELS_5.bediener, ELS_5.mandant.MandantNr) Then UpdateFailed = True
 
 
             End If
@@ -252,6 +253,8 @@ Friend Class mastercardF
 
         If ShowEditMasterCards Then
 
+            UpdateFailed = False
+
             For i = 0 To lvMasterCards.Count - 1 'nur die Mastercard-Liste
 
                 ' Only rows marked "update" by the activate or inactivate menu are written. The
@@ -281,6 +284,9 @@ Friend Class mastercardF
                 End If
 
             Next i
+
+            ' The dialog stays open when a status change could not be saved.
+            If UpdateFailed Then Return
 
         Else
 
