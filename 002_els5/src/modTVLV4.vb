@@ -146,8 +146,7 @@ Friend Class GeraetCls
     Select Case DeviceTyp
 
       Case "HX" 'Programmier-Geraete  Ausnahme
-        ' This type list must match the handheld list in HheldCls.Show_Handhelds_lv, which has no
-        ' '3D'.
+        ' This type list must match the handheld list in HheldCls.Show_Handhelds_lv.
         DeviceTyp = AddByComma("'04','05','06','07','08','09'", AddHk("0E"))
         DeviceTyp = AddByComma(DeviceTyp, AddHk("24"))
         DeviceTyp = AddByComma(DeviceTyp, AddHk("31"))
@@ -222,10 +221,12 @@ Show_OnOrOffOrActiveDevices:  'nur Online oder Offline
     End If
 
     If SearchInLv2 Then
-      ' Needs a NodeKey with at least four "_" parts, since s(2) and s(3) are read.
+      ' Only a NodeKey with at least four "_" parts selects in lv2, since s(2) and s(3) are read.
       s = Split(NodeKey, "_", , CompareMethod.Text)
-      GeraetKey = using2S("D-#-#", s(2), s(3))
-      lv2.SelectKeyItem(GeraetKey, False, False, True)
+      If UBound(s) >= 3 Then
+        GeraetKey = using2S("D-#-#", s(2), s(3))
+        lv2.SelectKeyItem(GeraetKey, False, False, True)
+      End If
     Else
       If Refresh Then
         If lv2.SelectedItem IsNot Nothing Then
@@ -305,12 +306,11 @@ Show_OnOrOffOrActiveDevices:  'nur Online oder Offline
       ' X1
       If ELSLINE_ONLINE2 Then
         UserKey = "tvlv-geraet_X1"
-        ' With online lines the "without assignment" text goes on the X1 node here, while the list
-        ' view puts it on X0.
-        RootNode.Nodes.Add(UserKey, Format2(OnlineGeraeteDesc, OhneZuoDesc), 29).SelectedImageIndex = 29
+        ' With online lines the "without assignment" text goes on the X0 node, as in the list view.
+        RootNode.Nodes.Add(UserKey, OnlineGeraeteDesc, 29).SelectedImageIndex = 29
         ' X0
         UserKey = "tvlv-geraet_X0"
-        RootNode.Nodes.Add(UserKey, OfflineGeraeteDesc, nodeIx).SelectedImageIndex = nodeIx
+        RootNode.Nodes.Add(UserKey, Format2(OfflineGeraeteDesc, OhneZuoDesc), nodeIx).SelectedImageIndex = nodeIx
 
       Else
         ' X1
@@ -489,6 +489,7 @@ Friend Class HheldCls
       '31 - Laser-II
       '33 - Helix
       '35 - Summit
+      '3D - ACM reader
       '63 - Pentagon
       If HANDHELD1.Get_HandheldsShort_lv1(AddByComma(
         AddByComma(
@@ -496,7 +497,8 @@ Friend Class HheldCls
         AddByComma(
         AddByComma(
         AddByComma(
-        "'04','05','06','07','08','09'", AddHk("0E")), AddHk("24")), AddHk("31")), AddHk("33")), AddHk("35")), AddHk("63")),
+        AddByComma(
+        "'04','05','06','07','08','09'", AddHk("0E")), AddHk("24")), AddHk("31")), AddHk("33")), AddHk("35")), AddHk("3D")), AddHk("63")),
         NodeKey, lv1) Then
 
         ' In search-list mode only lv1 is filled; lv2 is left as it is.
