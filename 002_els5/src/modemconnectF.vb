@@ -336,6 +336,7 @@ ExitProc:
         pbConnect.Value = 0
         pbConnect.Maximum = 60
         Timer1.Interval = 1000
+        Timer1.Enabled = True
         System.Windows.Forms.Application.DoEvents()
 
         ' The form is disabled and Esc hidden while hanging up, so the hang-up cannot be cancelled
