@@ -104,8 +104,6 @@ Friend Class modemparaF
             UpdatedS = StringToDbHex(txtPara(1).Text)
             SQLset = SQLset & "DX_C2=" & UpdatedS & ","
             LogText = AddByComma(LogText, using2S("# -> #", xModem.DialNumber, UpdatedS))
-            ' Keeps the number shown in the parent device dialog in step with the saved value.
-            deviceF.txtEdit(3).Text = txtPara(1).Text
         End If
 
         ' Dial Days
@@ -134,6 +132,8 @@ Friend Class modemparaF
             MousePointer = 0
             Exit Sub
         End If
+        ' Keeps the number shown in the parent device dialog in step with the saved value.
+        If SQLstmU02 Then deviceF.txtEdit(3).Text = txtPara(1).Text
         MousePointer = 0
         UnloadMode = UnloadModeEnum.ulOk
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
