@@ -117,7 +117,7 @@ Friend Class msgbox4F
                 Dim HBt As Integer = ELS5_FCT.CTwipsY(cmdYes.Top)
                 yWid = ELS5_FCT.CTwipsY(.lblText.Height)
                 Dim yFinFrm As Integer = ELS5_FCT.CTwipsY(.Height)
-                If yTop + yWid > yWid - 200 Then
+                If yTop + yWid > HBt - 200 Then
                     ' The form must end 1365 twips below the label. The buttons move down by the
                     ' same delta, which keeps their gap under the text.
                     yFinLbl = yTop + yWid + 1365
