@@ -70,8 +70,9 @@ Friend Class printbadgeF
             rtf = Replace(rtf, z1, z2, 1, -1, CompareMethod.Text)
         Next
         '#(BILD)
-        z1 = "#(BILD)" : z2 = Chr(160)
-        ' Only the first #(BILD) is replaced, case-sensitively, by character 160, which ShowBadge
+        z1 = "#(BILD)" : z2 = "\'a0"
+        ' Only the first #(BILD) is replaced, case-sensitively, by character 160 (written as its RTF
+        ' escape, as Mono's RTF reader takes a raw one for "?"), which ShowBadge
         ' searches for as the photo position. Any character 160 earlier in the text would be taken
         ' as the marker instead.
         rtf = Replace(rtf, z1, z2, 1, 1, CompareMethod.Binary)
@@ -90,7 +91,7 @@ L99:    ConvertRTF = False
             j = Asc(Mid(s, i, 1))
             ' Codes below 32 or above 122 are written as \' escapes. This also covers { and },
             ' which would otherwise open or close an RTF group.
-            If j < 32 Or j > 122 Then
+            If j < 32 Or j > 122 Or j = 92 Then
                 StringToRTF = StringToRTF & "\'" & LCase(hex0(j, 2))
             Else
                 StringToRTF = StringToRTF & Chr(j)
@@ -333,14 +334,14 @@ L1:     If DO_DEBUGMODE Then Dim err As String = Information.Err().Description :
 
                     ' The marker is removed again so it does not appear on the printed card.
                     s1 = rtb1.Rtf
-                    s1 = Replace(s1, Chr(160), "", 1, 1, CompareMethod.Text)
+                    s1 = Replace(s1, "\'a0", "", 1, 1, CompareMethod.Text)
                     rtb1.Rtf = s1
 
                     PicPosFound = True
                     Exit For
             End Select
         Next
-        g1 = Nothing
+        g1.Dispose() : g1 = Nothing
         rtb1.SelectionStart = 0
         rtb1.SelectionLength = 0
         rtb1.Visible = True
@@ -443,12 +444,12 @@ L0:     Display_ErrMsg(Err, Me.Name, LastProgStep, CStr(StammNr))
         If s1 = "" Then s1 = "23" : WriteIniString(ELS5_Inifile, s2, s3, s1)
         Dim PictureWidth As Integer = valI(s1)
         If PictureWidth < 10 Then PictureWidth = 10
-        If PictureWidth > picW Then PictureWidth = picW
+        If PictureWidth > CardWidth Then PictureWidth = CardWidth
         s3 = "PictureHeight" : s1 = SearchIniString(ELS5_Inifile, s2, s3, "")
         If s1 = "" Then s1 = "31" : WriteIniString(ELS5_Inifile, s2, s3, s1)
         Dim PictureHeight As Integer = valI(s1)
         If PictureHeight < 10 Then PictureHeight = 10
-        If PictureHeight > picH Then PictureHeight = picH
+        If PictureHeight > CardHeight Then PictureHeight = CardHeight
         pic2W = (PictureWidth * 3777) \ 1000
         pic2H = (PictureHeight * 3777) \ 1000
 
@@ -510,6 +511,9 @@ L0:     Display_ErrMsg(Err, Me.Name, LastProgStep, CStr(StammNr))
 
     Private Sub printbadgeF_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         SaveSetting(AppTitle, "Settings", "printbadgeF_PrnDeviceName", LastUsedPrinterName)
+        If gImage2 IsNot Nothing Then gImage2.Dispose()
+        If gImage3 IsNot Nothing Then gImage3.Dispose()
+        If gImage4 IsNot Nothing Then gImage4.Dispose()
         gImage2 = Nothing : gImage3 = Nothing : gImage4 = Nothing
         ximage1 = Nothing : ximage2 = Nothing : ximage3 = Nothing : ximage4 = Nothing
     End Sub
