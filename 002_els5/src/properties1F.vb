@@ -88,6 +88,29 @@ Friend Class properties1F
         MousePointer = 11
 
         If Not DevicesOk Then
+            W = 0
+            ' The S5 word uses 0x100/0x200 for PG1, 0x400/0x800 for PDA and 0x1/0x2 for ELS, so
+            ' the off state of these three is written explicitly. The others set a bit only when
+            ' on. For example, only PG1 and ELS on gives 0x100 Or 0x800 Or 0x1 = 0x901.
+            If chkDevices(0).CheckState <> 0 Then W = W Or &H100 Else W = W Or &H200
+            If chkDevices(1).CheckState <> 0 Then W = W Or &H400 Else W = W Or &H800
+            If chkDevices(2).CheckState <> 0 Then W = W Or &H1000
+            If chkDevices(3).CheckState <> 0 Then W = W Or &H2000
+            If chkDevices(4).CheckState <> 0 Then W = W Or &H1 Else W = W Or &H2
+            If chkDevices(5).CheckState <> 0 Then W = W Or &H4
+            If chkDevices(6).CheckState <> 0 Then W = W Or &H8
+            If chkDevices(7).CheckState <> 0 Then W = W Or &H10
+            If chkDevices(8).CheckState <> 0 Then W = W Or &H20
+            SAVE_DEVICES = valI(Read_VarConfig("S5", OLD_VALUE), False)
+            ' When Read_VarConfig sets OLD_VALUE, S5 is not written, and OK and DevicesOk stay as
+            ' they were.
+            If OLD_VALUE Then GoTo L_EXIT
+            ' OLD_VALUE is reused here to mean that the new word differs from the stored one. The
+            ' information message appears only then.
+            OLD_VALUE = (W <> SAVE_DEVICES)
+            ' On a failed write, cmdOK stays enabled and DevicesOk stays False, so pressing OK
+            ' again retries.
+            If Not Write_VarConfig("S5", CStr(W), True) Then GoTo L_EXIT
             For i = 0 To 8
                 If CStr(chkDevices(i).Tag) <> CStr(chkDevices(i).CheckState) Then
                     If i = 0 Then ' PG1
@@ -113,30 +136,6 @@ Friend Class properties1F
                     chkDevices(i).Tag = CStr(chkDevices(i).CheckState)
                 End If
             Next i
-
-            W = 0
-            ' The S5 word uses 0x100/0x200 for PG1, 0x400/0x800 for PDA and 0x1/0x2 for ELS, so
-            ' the off state of these three is written explicitly. The others set a bit only when
-            ' on. For example, only PG1 and ELS on gives 0x100 Or 0x800 Or 0x1 = 0x901.
-            If XXX_PG1_DEVICES Then W = W Or &H100 Else W = W Or &H200
-            If XXX_PDA_DEVICES Then W = W Or &H400 Else W = W Or &H800
-            If XXX_BUT_LESER Then W = W Or &H1000
-            If XXX_ACM_LESER Then W = W Or &H2000
-            If XXX_ELS_DEVICES Then W = W Or &H1 Else W = W Or &H2
-            If XXX_OEM_DEVICES Then W = W Or &H4
-            If XXX_BUT_DEVICES Then W = W Or &H8
-            If XXX_ACM_DEVICES Then W = W Or &H10
-            If XXX_PRO_DEVICES Then W = W Or &H20
-            SAVE_DEVICES = valI(Read_VarConfig("S5", OLD_VALUE), False)
-            ' When Read_VarConfig sets OLD_VALUE, S5 is not written, and OK and DevicesOk stay as
-            ' they were.
-            If OLD_VALUE Then GoTo L_EXIT
-            ' OLD_VALUE is reused here to mean that the new word differs from the stored one. The
-            ' information message appears only then.
-            OLD_VALUE = (W <> SAVE_DEVICES)
-            ' On a failed write, cmdOK stays enabled and DevicesOk stays False, so pressing OK
-            ' again retries.
-            If Not Write_VarConfig("S5", CStr(W), True) Then GoTo L_EXIT
             If OLD_VALUE Then MsgBox1(using1S(LG(788), AddHk("DOM ELS5")), MsgBoxStyle.Information, "")
             DevicesOk = True
         End If
