@@ -666,6 +666,8 @@ lblExit:
                         cbDB.SelectedIndex = cbDB.Items.Add(fpath)
                     End If
                     LoadEvtDb(fpath)
+                Else
+                    LoadEvtDb(CStr(cbDB.SelectedItem))
                 End If
             End If
         End If
@@ -922,9 +924,9 @@ lblExit:
                 If KOMGEH Then
                     Idx = .AddItem(LG(636), -1)
                     .ItemData(Idx) = -7
-                End If
 
-                incrI(EventGroupIdx, 1)
+                    incrI(EventGroupIdx, 1)
+                End If
             End If
         End With
         'vars
@@ -1392,6 +1394,7 @@ lblnext:
     ''' Double-click acts like OK, including the range check.
     ''' </summary>
     Private Sub lvEreigInfoDevice_DblClick() Handles lvEreigInfoDevice.DblClick
+        If Not cmdOk.Enabled Then Exit Sub
         Call cmdOk_Click(cmdOk, New System.EventArgs())
     End Sub
 
@@ -1402,16 +1405,17 @@ lblnext:
     End Sub
 
     Private Sub lvEreignisInfo_DblClick() Handles lvEreignisInfo.DblClick
+        If Not cmdOk.Enabled Then Exit Sub
         Call cmdOk_Click(cmdOk, New System.EventArgs())
     End Sub
 
     ''' <summary>
     ''' Picking an info entry switches the info filter from "all" to the selection. A code list
-    ''' index above 6 is set back to the first entry.
+    ''' index above EventGroupIdx is set back to the first entry.
     ''' </summary>
     Private Sub lvEreignisInfo_ClickX() Handles lvEreignisInfo.ClickX
         If cbEreignisNr.Items.Count > 0 Then
-            If cbEreignisNr.ListIndex > 6 Then cbEreignisNr.ListIndex = 0
+            If cbEreignisNr.ListIndex > EventGroupIdx Then cbEreignisNr.ListIndex = 0
         End If
         If chkErInfoAll.CheckState = System.Windows.Forms.CheckState.Checked Then
             chkErInfoAll.CheckState = System.Windows.Forms.CheckState.Unchecked
