@@ -118,6 +118,7 @@ Friend Class searchdeviceF
 
         Dim P As Integer
         Dim TypeV As String
+        Dim SV As String
         Dim tStatus As String
 
         lblFound.Text = ""
@@ -141,6 +142,7 @@ Friend Class searchdeviceF
                     SQL_Where &= " or "
                 End If
                 Temp = Lst.ItemData(ListIdx)
+                SV = s
                 Select Case Temp
                     Case 1
                         SQL_Where &= " upper(Beschreibung) like "
@@ -155,7 +157,7 @@ Friend Class searchdeviceF
                                 SQL_Where &= " convert(varchar(11),DeviceTyp + '.' + DeviceSerienNr) like "
                             ElseIf USE_FBSQL Then
                                 TypeV = SQLAppendWildCard(Mid$(s, 1, P - 1))
-                                s = Mid$(s, P + 1)
+                                SV = Mid$(s, P + 1)
                                 SQL_Where &= using1S(" DeviceTyp like # and DeviceSerienNr like ", TypeV)
                             Else
                                 SQL_Where &= " STRING(DeviceTyp,'.',DeviceSerienNr) like "
@@ -172,11 +174,11 @@ Friend Class searchdeviceF
                     Case 6    'IP_Adresse (only DBA)
                         SQL_Where &= " upper(TCP_HostAdresse) like "
                 End Select
-                SQL_Where &= SQLAppendWildCard(UCase$(s))
+                SQL_Where &= SQLAppendWildCard(UCase$(SV))
             End If
         Next ListIdx
         Lst = Nothing
-        SQL_Where &= ")"
+        If Not WhereFirst Then SQL_Where &= ")"
 
         SQL_Order_By = "order by MandantNr,DeviceTyp,Beschreibung,LeserNr,DeviceNr"
         ReDim ary(ary_max, ary_col_cnt)
