@@ -140,6 +140,11 @@ Friend Class sommerzeitF
             txtEdit.Item(2).Focus()
             Exit Sub
         End If
+        If w < Date10ToInteger(txtEdit.Item(CInt(1)).Text) Then
+            BeepZ()
+            txtEdit.Item(2).Focus()
+            Exit Sub
+        End If
         txtEdit.Item(CInt(2)).Text = errtxt
 
 
