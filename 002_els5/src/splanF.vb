@@ -382,8 +382,8 @@ ErrorHandler:
                 ' The status bar is rewritten only when this value changes.
                 Dim ProgressPercent As Integer = CInt(i * 100 \ anz_stamm)
                 If ProgressPercent <> n1 Then
-                    sb1.Text = using1I(n2, n1)
                     n1 = ProgressPercent
+                    sb1.Text = using1I(n2, n1)
                 End If
 
             Next i
