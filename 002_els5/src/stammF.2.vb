@@ -123,11 +123,9 @@ Partial Friend Class stammF
         ' Both bounds are inclusive.
         gueltig = (b8 <= heute) And (e8 >= heute)
 
-        ' The picture is only ever shown here, never hidden, so it stays visible after validity
+        ' The picture follows the current validity, so it is hidden again once validity
         ' returns.
-        If Not gueltig Then
-            picNichtGueltig.Visible = True
-        End If
+        picNichtGueltig.Visible = Not gueltig
 
         If chkGesperrt.CheckState = System.Windows.Forms.CheckState.Checked Then
             picGesperrt.Visible = True
