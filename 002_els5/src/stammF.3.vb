@@ -284,10 +284,11 @@ l1:
                         Mid$(LineBuffer(li), LastLineSize, 2) = Hex(PicData(l - 1))
                 End Select
 
-                ' A line holds PartsPerChunk bytes, so after that many a fresh zero-filled line
-                ' starts. With BLOCKLEN 6000 that is 3000 bytes per line, so the 32768-byte limit
-                ' needs 11 lines. With 8192 it is 4096 bytes per line and 8 lines.
-                If l Mod PartsPerChunk = 0 Then
+                ' A line holds PartsPerChunk bytes, so after that many, unless it was the last
+                ' byte, a fresh zero-filled line starts. With BLOCKLEN 6000 that is 3000 bytes per
+                ' line, so the 32768-byte limit needs 11 lines. With 8192 it is 4096 bytes per line
+                ' and 8 lines.
+                If l Mod PartsPerChunk = 0 And l < PicLen Then
                     li = li + 1 'new line
                     LineBuffer(li) = StringS("0", BLOCKLEN)
                     LastLineSize = 1
