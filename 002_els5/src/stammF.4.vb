@@ -239,6 +239,8 @@ Partial Friend Class stammF
                                         cmdABZuo.Enabled = False
                                     Case 69
                                         itmDx.ImageIndex = 70
+                                    Case 75
+                                        itmDx.ImageIndex = 76
                                     Case Else
                                         itmDx.ImageIndex = 8
                                 End Select
@@ -288,6 +290,8 @@ Partial Friend Class stammF
                                         End If
                                     Case 70
                                         itmDx.ImageIndex = 69
+                                    Case 76
+                                        itmDx.ImageIndex = 75
                                 End Select
                                 lvRechte.xSubItems(Kx, 3) = itmZz.SubItems(1).Text
                             End If
