@@ -360,11 +360,13 @@ Public Class udpListenerF
             ep = New IPEndPoint(IPAddress.Any, 0)
 
         Catch se As SocketException
+            If listSocket IsNot Nothing Then listSocket.Close()
             AddToRtb("UDP Listener_Thread - Error: " & se.ErrorCode & " - " & se.Message, Color.DarkViolet)
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red)
             Exit Sub
 
         Catch ex As Exception
+            If listSocket IsNot Nothing Then listSocket.Close()
             AddToRtb("UDP Listener_Thread - Error: " & Err.Number & " - " & ex.Message, Color.DarkViolet)
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red)
             Exit Sub
