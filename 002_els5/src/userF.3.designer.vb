@@ -431,7 +431,7 @@ Partial Friend Class userF
         Me.tb0.Dock = System.Windows.Forms.DockStyle.None
         Me.tb0.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
         Me.tb0.ImageList = Me.imgButtonIcons
-        Me.tb0.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsb0_Button1, Me.tsb0_x1, Me.ToolStripButton1, Me.tsb0_Button2, Me.tsb0_Button3, Me.tsb0_Button4})
+        Me.tb0.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsb0_Button1, Me.tsb0_x1, Me.tsb0_Button2, Me.tsb0_Button3, Me.tsb0_Button4})
         Me.tb0.Location = New System.Drawing.Point(136, 8)
         Me.tb0.Name = "tb0"
         Me.tb0.Size = New System.Drawing.Size(99, 25)
@@ -479,7 +479,7 @@ Partial Friend Class userF
         Me.tsb0_Button2.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsb0_Button2.Name = "tsb0_Button2"
         Me.tsb0_Button2.Size = New System.Drawing.Size(23, 22)
-        Me.tsb0_Button2.Tag = "3"
+        Me.tsb0_Button2.Tag = "2"
         '
         'tsb0_Button3
         '
@@ -488,7 +488,7 @@ Partial Friend Class userF
         Me.tsb0_Button3.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
         Me.tsb0_Button3.Name = "tsb0_Button3"
         Me.tsb0_Button3.Size = New System.Drawing.Size(23, 22)
-        Me.tsb0_Button3.Tag = "4"
+        Me.tsb0_Button3.Tag = "3"
         '
         'tsb0_Button4
         '
