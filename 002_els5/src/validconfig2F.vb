@@ -311,6 +311,7 @@ RET_ERR:
             i = 0
             Do
                 txtHhmm(i).Tag = "23:50"
+                optHhmm(i).Checked = False
                 optHhmm(i).Checked = True
                 chkWriteValid(i).Checked = True
                 chkAccess(i).Checked = False
