@@ -234,6 +234,7 @@ Friend Class validconfig3F
         Dim fld2 As String
         Dim Eingang As Integer
         Dim ZE As Integer
+        Dim ValidCfg8 As String
         Dim NotExist As Boolean
 
         Table = "quadalin.IO_Device_InputDesc"
@@ -259,8 +260,8 @@ Friend Class validconfig3F
         ' Entry n is characters 8n+1 to 8n+8, so tab 0 reads 1-8 and tab 4 reads 33-40.
         ZE = 1
         For Eingang = 0 To 4
-            XXValidCfg6 = Mid(XXValidCfg40, ZE, 8)
-            ShowValidConfig_Online(Eingang, XXValidCfg6)
+            ValidCfg8 = Mid(XXValidCfg40, ZE, 8)
+            ShowValidConfig_Online(Eingang, ValidCfg8)
             ZE = ZE + 8
         Next Eingang
         QueryValidConfig_Online = True
