@@ -316,7 +316,16 @@ L1:
             excCol(NColumn).NumberFormat = "[h]:mm"
             ' The monthly target is the working days (column 40) times the daily target (column
             ' 41).
-            excCol(NColumn).FormulaR1C1 = "=ZS(-2) * ZS(-1)"
+            Select Case ELS_5.ExcelCountryCode
+                Case 31
+                    excCol(NColumn).FormulaR1C1 = "=RK[-2] * RK[-1]"
+                Case 33
+                    excCol(NColumn).FormulaR1C1 = "=LC(-2) * LC(-1)"
+                Case 49
+                    excCol(NColumn).FormulaR1C1 = "=ZS(-2) * ZS(-1)"
+                Case Else
+                    excCol(NColumn).FormulaR1C1 = "=RC[-2] * RC[-1]"
+            End Select
 
             NColumn = 43 'SALDO Vormonat
             excCol(NColumn).HorizontalAlignment = xlHAlignRight
@@ -324,7 +333,16 @@ L1:
             excCol(NColumn).NumberFormat = "[h]:mm"
             ' The previous balance is taken one row up and one column to the right, which is the
             ' balance column of the row above.
-            excCol(NColumn).FormulaR1C1 = "=Z(-1)S(1)"
+            Select Case ELS_5.ExcelCountryCode
+                Case 31
+                    excCol(NColumn).FormulaR1C1 = "=R[-1]K[1]"
+                Case 33
+                    excCol(NColumn).FormulaR1C1 = "=L(-1)C(1)"
+                Case 49
+                    excCol(NColumn).FormulaR1C1 = "=Z(-1)S(1)"
+                Case Else
+                    excCol(NColumn).FormulaR1C1 = "=R[-1]C[1]"
+            End Select
 
             NColumn = 44 'SALDO
             excCol(NColumn).HorizontalAlignment = xlHAlignRight
@@ -333,7 +351,16 @@ L1:
             excCol(NColumn).NumberFormat = "[h]:mm"
             ' The balance is the month sum (44 - 7 = column 37) plus the previous balance (column
             ' 43) minus the monthly target (column 42).
-            excCol(NColumn).FormulaR1C1 = "=ZS(-7)+ZS(-1)-ZS(-2)"
+            Select Case ELS_5.ExcelCountryCode
+                Case 31
+                    excCol(NColumn).FormulaR1C1 = "=RK[-7]+RK[-1]-RK[-2]"
+                Case 33
+                    excCol(NColumn).FormulaR1C1 = "=LC(-7)+LC(-1)-LC(-2)"
+                Case 49
+                    excCol(NColumn).FormulaR1C1 = "=ZS(-7)+ZS(-1)-ZS(-2)"
+                Case Else
+                    excCol(NColumn).FormulaR1C1 = "=RC[-7]+RC[-1]-RC[-2]"
+            End Select
         End If
 
         '---------------------------------------------------------------------------
@@ -789,7 +816,7 @@ L1:
         Dim StammNr, es1, es2, mt, monatsz, tageszt, eins, aktUpd, kom As Integer
         Dim mt1, mt2, mt3, mt4, xzt, xvon, xmax, i, xRes As Integer
         Dim d, d2, alist, StammName, xSql As String
-        Dim fg1, fg2, Manz, xFetch, Opened As Boolean
+        Dim fg1, fg2, Manz, xFetch, Opened, S3Prepared As Boolean
         Dim xwhere, xtab, xopt, xFeld As String
         Dim xz6 As String = ""
         Dim xName As String = ""
@@ -923,6 +950,7 @@ L1:
                 xSql = Replace(xSql, "quadalin.", "", 1, 1, CompareMethod.Text)
             End If
             If Not DATABASE.SendWsqlExec(xSql, xRes, 3, xFetch, "") Then GoTo ShowCancel
+            S3Prepared = True
             If Not DATABASE.SendWsqlExec("DECLARE C3 CURSOR FOR S3", xRes, 0, xFetch, "") Then GoTo ShowCancel
             ' Each day prepares, opens, closes and drops its own S3/C3, and the names are reused
             ' on the next day.
@@ -1091,8 +1119,8 @@ L1:
                                 Me.lvZA.xSubItems(aktUpd, 2) = d2
                                 Me.lvZA.xSubItems(aktUpd, 3) = Mid(xZE(2), 12, 5)
                                 Me.lvZA.xSubItems(aktUpd, 7) = ""
-                                fg2 = True
                             End If
+                            fg2 = True
                             '---------------------------------------------------------------
                     End Select
                 End If
@@ -1111,6 +1139,7 @@ L1:
             ' S3 again.
             DATABASE.SendWsqlExec("CLOSE C3", xRes, 0, xFetch, "")
             DATABASE.SendWsqlExec("DROP STATEMENT S3", xRes, 0, xFetch, "")
+            S3Prepared = False
             '-------------------------------------------------------------------------
             If Not OnlyMonthResult Then
                 ' A row opened by a final code 3 or 4 has nothing to close it and is dropped. A
@@ -1245,6 +1274,10 @@ DrawSum:
         End If
 
 ShowCancel:
+        If S3Prepared Then
+            DATABASE.SendWsqlExec("CLOSE C3", xRes, 0, xFetch, "")
+            DATABASE.SendWsqlExec("DROP STATEMENT S3", xRes, 0, xFetch, "")
+        End If
         CancelRequest = True
     End Sub
     '---------------------------------------------------------------------------
