@@ -901,6 +901,9 @@ Friend Class zeitzoneF
 
 	Private Sub zeitzoneF_FormClosing(ByVal Sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
+		' Unload has already removed the loaded intv elements; nothing is left to reset.
+		If UnloadMode = UnloadModeEnum.ulUnload Then Exit Sub
+
 		' *** LABELS ***
 
 		lblAction.Text = ""
