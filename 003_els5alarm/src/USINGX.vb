@@ -103,12 +103,13 @@ Module USINGX
             If k1 <> i Then Exit For
             j = j + 1
         Next i
+        If k1 < i Then k1 = 0
         i = Len(LTrim(Str(p1)))
         If (i > j) Then
             Dim d1 As Integer
             d1 = i - j
             ' The second run moves right by the spaces inserted for p1.
-            k1 = k1 + d1
+            If k1 > 0 Then k1 = k1 + d1
             r = u
             u = Mid(r, 1, i1 - 1) & Space(d1) & Mid(r, i1)
             j = i
@@ -158,11 +159,12 @@ Module USINGX
             If k1 <> i Then Exit For
             j = j + 1
         Next i
+        If k1 < i Then k1 = 0
         i = Len(p1)
         If (i > j) Then
             Dim d1 As Integer
             d1 = i - j
-            k1 = k1 + d1
+            If k1 > 0 Then k1 = k1 + d1
             r = u
             u = Mid(r, 1, i1 - 1) & Space(d1) & Mid(r, i1)
             j = i
