@@ -66,7 +66,7 @@ Friend Class alarmtextF
         ' The alarm number comes from the sixth column of the selected row, the same one Shown
         ' reads.
         iAlarm = valI(lblAlarm(5).Text)
-        If Not IsNumeric(iAlarm) Then Beep() : Exit Function
+        If Not IsNumeric(lblAlarm(5).Text) Then Beep() : Exit Function
 
         ' Feststellen, ob Text evtl verändert wurde. Wenn verändert => speichern
         ALARMtext = Trim(txtText.Text)
