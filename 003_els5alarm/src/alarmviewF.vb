@@ -218,8 +218,11 @@ Friend Class alarmviewF
         ' EreignisInfo, 10 ZE_Buchung, 11 StammNr.
         ReDim Values(Anz1, 11)
         ' On a failed read, Lfd_Nr is not advanced, so the next tick asks for the same range
-        ' again.
-        If Not ReadXRowsXFields("quadalin.VEreignisse", Fields, SuchFeld, SuchText, 11, Anz1, Values, 100, Anz, False) Then GoTo exxx
+        ' again. A failed first pass sets Lfd_Nr back to 0, so the next tick rebuilds the lists.
+        If Not ReadXRowsXFields("quadalin.VEreignisse", Fields, SuchFeld, SuchText, 11, Anz1, Values, 100, Anz, False) Then
+            If Sort_Desc Then Lfd_Nr = 0
+            GoTo exxx
+        End If
 
         For ix = 1 To Anz
 
@@ -639,7 +642,7 @@ exxx:
         If Flag01 Then GoTo exitalarmviewF
 
         xuText = "" : If USE_MSSQL Then xuText = "MSSQL - "
-        xuText = "" : If USE_FBSQL Then xuText = "FBSQL - "
+        If USE_FBSQL Then xuText = "FBSQL - "
         Text = Tag.ToString & " - " & xuText & Kunde_Name
 
         karte = Read_VarConfig("C1", Flag01)
