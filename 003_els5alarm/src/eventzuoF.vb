@@ -73,6 +73,7 @@ Friend Class eventzuoF
         Case "3F" : mIX = 13  ' Reader-Controll
         Case "42"
           mAA = ""
+          mDeviceNr = valI(AA(mRow, 1))
           If ALARM1.Get_DeviceOtherData(mDeviceNr, 300, "DeviceTyp", mAA) = False Then Exit Function
           Select Case mAA
             Case "22" : mIX = 12
