@@ -492,6 +492,8 @@ L1:
 
         If DOutNo < 0 OrElse DOutNo >= D_OUT_cnt Then
             TcpErrMsg = using1I("<D-OUT: # not available>", DOutNo)
+            tcpClient.Close()
+            tcpClient = Nothing
             Return False
         End If
 
