@@ -42,10 +42,10 @@ Friend Class msgbox1F
             Width = CPixelsX(rWidth)
         End If
         t = CTwipsY(Me.lblText.Top)
-        CTwipsY(Me.cmdOk.Top)
+        w = CTwipsY(Me.cmdOk.Top)
         h = CTwipsY(Me.lblText.Height)
         rHeight = CTwipsY(Me.Height)
-        If t + h > h - 200 Then
+        If t + h > w - 200 Then
             ' The form grows only by the amount it falls short. For example, t 390, h 1200 and
             ' form 2000 give 790 more.
             l = t + h + 1200 - rHeight
