@@ -51,10 +51,10 @@ Friend Class msgbox2F
             Width = CPixelsX(rWidth)
         End If
         t = CTwipsY(Me.lblText.Top)
-        CTwipsY(Me.cmdYes.Top)
+        w = CTwipsY(Me.cmdYes.Top)
         h = CTwipsY(Me.lblText.Height)
         rHeight = CTwipsY(Me.Height)
-        If t + h > h - 200 Then
+        If t + h > w - 200 Then
             ' For example, t 390, h 1200 and a form height of 2000 give l = 790 more height. Zero
             ' or less leaves the height alone.
             l = t + h + 1200 - rHeight
