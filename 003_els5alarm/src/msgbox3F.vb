@@ -52,10 +52,10 @@ Friend Class msgbox3F
             Me.Width = CPixelsX(w1)
         End If
         dy = CTwipsY(lblText.Top)
-        CTwipsY(cmdYes.Top)
+        Dim btnTop As Integer = CTwipsY(cmdYes.Top)
         dh = CTwipsY(lblText.Height)
         formh = CTwipsY(Me.Height)
-        If dy + dh > dh - 200 Then
+        If dy + dh > btnTop - 200 Then
             dh = dy + dh + 1200 - formh
             If dh > 0 Then Me.Height = CPixelsY(CTwipsY(Me.Height) + dh)
         End If
