@@ -1767,9 +1767,9 @@ uSendO:
                                 End If
 
                                 domcom.Set_EpromAddr(1, -1)
-                                domcom.Set_EpromHexBuf("01")
+                                domcom.Set_EpromHexBuf(ipc)
                                 If Send_DomCom(DeviceX, cmd1, -1, 2, rc, False) Then ' ELS2
-                                    s2 = s4 & "01"
+                                    s2 = s4 & ipc
                                     If rc <> s2 Then
                                         s7 = DeviceX.DeviceDesc & " - " & Format2(lg(48), rc)
                                         onlineF.AddToText(s7, 13, False, False)
