@@ -161,7 +161,7 @@ Module DECLARES
         Dim tmpVal As String
         Dim KeyValSize As Integer
         KeyVal = ""
-        rc = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_ALL_ACCESS, hKey)
+        rc = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_QUERY_VALUE, hKey)
         If (rc = ERROR_SUCCESS) Then
             ' The buffer holds 1024 bytes and KeyValSize says so on the way in. A longer value
             ' makes RegQueryValueEx return something other than ERROR_SUCCESS, so the function
@@ -174,7 +174,7 @@ Module DECLARES
                     ' A REG_SZ size usually counts its terminating null. For example "abc" gives
                     ' KeyValSize 4 with Chr(0) at position 4, so 3 characters are kept. A value
                     ' stored without the null keeps all KeyValSize characters.
-                    If (Asc(Mid(tmpVal, KeyValSize, 1)) = 0) Then
+                    If (KeyValSize > 0 AndAlso Asc(Mid(tmpVal, KeyValSize, 1)) = 0) Then
                         tmpVal = Left(tmpVal, KeyValSize - 1)
                     Else
                         tmpVal = Left(tmpVal, KeyValSize)
