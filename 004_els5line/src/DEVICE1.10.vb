@@ -158,9 +158,9 @@ EndeFerien:
             Case -1
                 ' alle programmierern markierte Leser
                 For i = 1 To ActiveDevices
-                    ' The marked-readers mode applies no type filter. Every marked reader,
-                    ' including type "17", gets the holiday calendar.
-                    If ProgDeviceX(i) Then
+                    ' The marked-readers mode skips only type "17" (Anzeigegeraet). Every other
+                    ' marked reader gets the holiday calendar.
+                    If ProgDeviceX(i) AndAlso xDevice(i).DeviceTyp1.Value <> "17" Then
                         s1 = LeserNameX50(xDevice(i))
                         ' The progress text includes the reader's holiday calendar number, so the
                         ' log shows which calendar was sent.
@@ -255,7 +255,7 @@ EndeFerien:
                     If isALH = False Then
                         If s2 <> "17" Then ' nicht wenn Leser-Typ "Anzeigegeraet"
                             s1 = Get_LeserName50(DeviceNr)
-                            ONLINEF.AddToText(using2S(ONLINE1.lg(97), CStr(xDevice(i).FTagKalenderNr), s1), 9, False, False)
+                            ONLINEF.AddToText(using2S(ONLINE1.lg(97), String.Empty, s1), 9, False, False)
                             s1 = Get_LeserName(DeviceNr)
                             If Display_NotOnline(s2, s1) Then
                                 ' Eintrag in DEVONL-Datei
