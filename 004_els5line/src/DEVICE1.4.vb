@@ -178,6 +178,7 @@ A1:
                                 DevCntX1 = 0
                                 desDev1 = -1
                                 desDevser0 = -1
+                                Exit For
                             End If
                         Else
                             ' vorhandenen Leser gefunden ----
@@ -279,7 +280,7 @@ A1:
                         TuerStat1 = ""
                         ' Type 42 takes its real type from other device data: DeviceTyp2 holds the
                         ' resolved type and DeviceTyp1 the raw one. A failed lookup returns False.
-                        If Not Get_DeviceOtherData(xDevice(DevCnt).DeviceNr, 300, "DeviceTyp", TuerStat1) Then Exit Function
+                        If Not Get_DeviceOtherData(xDevice(DevCnt).DeviceNr, 300, "DeviceTyp", TuerStat1) Then err1 = True : Exit For
                     Else
                         TuerStat1 = xDevice(DevCnt).DeviceTyp1.Value
                     End If
@@ -287,10 +288,10 @@ A1:
                     Select Case TuerStat1
                         Case "12", "15", "32", "34", "36", "3C", "3E", "3F"
                             xDevice(DevCnt).SPS_ConfigNr = Get_SPS_ConfigNr(xDevice(DevCnt).DeviceTyp2.Value, xDevice(DevCnt).DeviceNr, err1)
-                            If err1 Then da2 = Nothing : Exit Function
+                            If err1 Then Exit For
                         Case "17"
                             XXX_KDS_DEVICES = True
-                            If Not KDS_MIO.Get_KDS_IO_ZE_Zuordnung(xDevice(DevCnt)) Then da2 = Nothing : Exit Function
+                            If Not KDS_MIO.Get_KDS_IO_ZE_Zuordnung(xDevice(DevCnt)) Then err1 = True : Exit For
                         Case "18"
                             ' The last type 18 device read sets these line-wide values.
                             XXX_PTG_DEVICES = PTG_AVAILABLE
@@ -324,7 +325,7 @@ A1:
                             ' This selects the shared key branch instead of the AES key branch.
                             DatenGeschrieben = True
                             xDevice(DevCnt).EventCounterMF_DB = Get_LastEventCounterMF_DB(xDevice(DevCnt).DeviceNr, err1)
-                            If err1 Then Exit Function
+                            If err1 Then Exit For
                         Case Else
                             xDevice(DevCnt).UdpMFIndex = -1
                             xDevice(DevCnt).IsUdp56Device = False
