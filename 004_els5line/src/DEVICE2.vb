@@ -495,6 +495,7 @@ JS_Exit:
 		Exit Sub
 Fehler: 
 		MsgBox1(AreaTrspTxt & vbCrLf & vbCrLf & lg(145) & ": " & CStr(Err.Number) & vbCrLf & Err.Description, MsgBoxStyle.Exclamation, "")
+		FileClose(xF)
 		Resume JS_Exit
 Fehler2: 
 		MsgBox1(using2S(lg(4), CStr(Err.Number), "Notepad.exe") & vbCrLf & "(" & Err.Description & ")", MsgBoxStyle.Exclamation, "")
@@ -970,7 +971,7 @@ Update_Count:
 									' Minutes since 03:00: a start at 02:05 gives 5 + (2-3)*60 =
 									' -55, and 03:10 gives 10. A value below the area limit raises
 									' the warning that results for that area may be wrong.
-									Min = Min + ((Hour - 3) * 60)
+									Min = valI(Mid(VorPaU_ZutZeit, 4, 2)) + ((Hour - 3) * 60)
 									If Min < AreaCtrl_Minutes(xarea1) Then
 										If xLG_PG = 1 Then
 											dum = using2S("Startzeit: # kann falsche Resultate bei Kontroll-Bereich: # erzeugen. <!>", VorPaU_ZutZeit, AreaCtrl_AreaDesc(xarea1))
