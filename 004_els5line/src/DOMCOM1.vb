@@ -270,6 +270,7 @@ Module DOMCOM1
                     rechte = valI(TransponderNr)   ' mmm
                 End If
                 ZoneMissing = Not IsValidZeitzonenNr(rechte, DbError)
+                If DbError Then Exit Function 'Sql error
                 If IsZoneCmd Then
                     repeatCmd = ZoneMissing
                 Else
@@ -551,15 +552,15 @@ Module DOMCOM1
                 'Pad Reader-No with 0's or with Blanks
                 If SendDevice.FormatReaderLeft Then
                     If SendDevice.FormatReaderZero Then
-                        sFeldLeser = str0SLeft(LeserNr, 20)
+                        sFeldLeser = str0SLeft(LeserNr, SendDevice.SendReaderLength)
                     Else
-                        sFeldLeser = strSpaceSLeft(LeserNr, 20)
+                        sFeldLeser = strSpaceSLeft(LeserNr, SendDevice.SendReaderLength)
                     End If
                 Else
                     If SendDevice.FormatReaderZero Then
-                        sFeldLeser = str0S(LeserNr, 20)
+                        sFeldLeser = str0S(LeserNr, SendDevice.SendReaderLength)
                     Else
-                        sFeldLeser = strSpaceS(LeserNr, 20)
+                        sFeldLeser = strSpaceS(LeserNr, SendDevice.SendReaderLength)
                     End If
                 End If
             Else
@@ -1076,7 +1077,7 @@ Send_DomCom_Error:
                     If Not SOCKET1.xsock4_UDP.PortOpen Then
                         Threading.Thread.Sleep(5)
                     End If
-                ElseIf Not SOCKET1.xsock4_TCP(xsIdx).PortOpen Then
+                ElseIf Not SOCKET1.xsock4_TCP(SOCKET1.LastXSIndex).PortOpen Then
                     Threading.Thread.Sleep(5)
                 End If
             End If
@@ -1449,7 +1450,7 @@ Send_DomCom_Error:
                     ' Example: with RetryCnt 5, a no-answer timeout leads to up to 6 sends. When
                     ' the reply is "[0]", each of the 3 PLen_Failed rounds resets TimeoutRetry,
                     ' giving up to 4 x 6 = 24 sends.
-                    If TimeoutRetry <= RetryCnt Then
+                    If TimeoutRetry <= RetryCnt AndAlso Not DC_CancelRequest Then
                         If Not DC_CancelRequest Then
                             If DataRequestFlag Then
                                 ' Retries after a no-answer timeout are sent without the data
@@ -1991,7 +1992,7 @@ EndFunc_Send_DomComX:
                 pktCnt = xBroadcastData._06_CNT_SM_DL
             End If
             MIFARE1.Set_CryptedService(devTyp2, devSNr, keyRest, useNonce, pktCnt)
-            LastDevTyp = devTyp1
+            LastDevTyp = devTyp2
             LastDevSNr = devSNr
             Return True
         End If
