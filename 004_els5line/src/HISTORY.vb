@@ -429,7 +429,7 @@ Module HISTORY
                 ' their lengths must not change.
                 values1 = values1 & .datum.Value & .zeit.Value & .karte.Value & .leser.Value & .aktion.Value & Replace(RTrim(.nameA.Value), "'", "''") & "'"
                 insSql = "insert into quadalin.ZE_TransferDaten values (" & values1 & ")"
-                SQL_ExecInsertStatement("ZE_TransferDaten", "", insSql, 0, False, "", -1, DoCommit)
+                If Not SQL_ExecInsertStatement("ZE_TransferDaten", "", insSql, 0, False, "", -1, DoCommit) Then Exit Function
             End With
         Else
             x = Len(komgehRec)
@@ -2443,7 +2443,7 @@ LOKAL_ERR:
                         If kartenSNrType <> "08" And kartenSNrType <> "09" Then Exit Select
 
                         OldLogNr = 280
-                        If sSNr <> "00" Then Exit Select
+                        If Mid(sSNr, 1, 2) <> "00" Then Exit Select
 
                         xSPS_IO_Info = using2S("#.# <PC>", kartenSNrType, sSNr)
 
@@ -2839,7 +2839,9 @@ out1:
         Dim s1 As String
 
         s1 = "update quadalin.Ereignis_LockNr set LockNr = LockNr + 1"
-        If SQL_ExecUpdateStatement("quadalin.Ereignis_LockNr", "", s1, 0, False, "", -1, False) Then LockThreadResult = 1234
+        Dim r As Integer = -1
+        If SQL_ExecUpdateStatement("quadalin.Ereignis_LockNr", "", s1, 0, False, "", -1, False) Then r = 1234
+        If System.Threading.Thread.CurrentThread Is EventLockThread Then LockThreadResult = r
 
     End Sub
 
@@ -3222,6 +3224,8 @@ check00:
                     If total_events <> 4 Then
                         GoTo check00
                     End If
+                Else
+                    GoTo check00
                 End If
             End If
         End If
