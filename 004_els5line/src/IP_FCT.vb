@@ -81,7 +81,8 @@ err_IpToString4Hex:
 		For i = 0 To 3
 			vK = Vk1(i)
 			If Len(vK) = 0 Or Len(vK) > 3 Then Exit Function
-			If Not IsNumeric(vK) Then Exit Function
+			If vK Like "*[!0-9]*" Then Exit Function
+			If Val(vK) > 255 Then Exit Function
 		Next i
 		IsIpAddr = True
 	End Function
