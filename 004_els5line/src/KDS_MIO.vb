@@ -119,7 +119,7 @@ Module KDS_MIO
                         ' zeros is an unused timeline.
                         stime = valI(Mid(afield, 1, 2)) * 60 + valI(Mid(afield, 3, 2))  '= Start (0..1440min)
                         etime = valI(Mid(afield, 5, 2)) * 60 + valI(Mid(afield, 7, 2))  '= Ende (0..1440min)
-                        For minuten = stime To etime
+                        For minuten = stime To Math.Min(etime, 1439)
                             ' Example: minute 605 (10:05) goes to byte 76 and, since 605 Mod 8 =
                             ' 5, to BIT_2. Bits are ORed, so overlapping timelines simply merge.
                             Select Case minuten Mod 8
@@ -686,9 +686,10 @@ Module KDS_MIO
             ' ausgZeit 0 means no timer is running on this output.
             If o_xdev.ausgZeit(output) <> 0 Then
                 ' if the actual time is smaller, then it has been wrapped around midnight. Time to add
-                If SekundenTagJetzt < o_xdev.TagesSek(output) Then SekundenTagJetzt += 86400
+                Dim sekJetzt As Integer = SekundenTagJetzt
+                If sekJetzt < o_xdev.TagesSek(output) Then sekJetzt += 86400
 
-                If SekundenTagJetzt - o_xdev.TagesSek(output) >= o_xdev.ausgZeit(output) Then
+                If sekJetzt - o_xdev.TagesSek(output) >= o_xdev.ausgZeit(output) Then
                     ' Aktion anzeigen und ausführen
                     blank = lg(177) & ": " & CStr(o_xdev.ausgZeit(output)) & " " & lg(107) & " --> [--] --> "    ' Time
                     LeserName = LeserNameX50(o_xdev)
