@@ -335,7 +335,7 @@ Module MF_EVENTS1
                     Case "76" : ext = "Events mit Motordaten beim Dauertest für die Kupplung"
                     Case "80" : ext = "Event, Update/Reset der FW-Datenbank"
                     Case "81" : ext = "E_SERVICE_FW_REFLASH"
-                    Case Else : ext = ""
+                    Case Else : If valHexStrI(StammTyp) >= 16 Then ext = ""
                 End Select
                 If DebugOn Then
                     st = StringMaxChars(Format2(FwNr, ext), 80)
@@ -441,13 +441,16 @@ Module MF_EVENTS1
 
             Case &H76
 
-                ' Even info values give event 177 and odd values give 184. Info value 1 has no
-                ' case of its own and falls to Case Else, which keeps event number 256 and log
-                ' class -1.
+                ' Even info values give event 177 and odd values give 184. Each pair (0/1, 2/3,
+                ' 4/5, 6/7) shares the same text.
                 Select Case infV1
 
                     Case &H0
                         EreignisNrELS = 177
+                        LogNrELS = 0
+                        st = "(" & lg(337) & ")"
+                    Case &H1
+                        EreignisNrELS = 184
                         LogNrELS = 0
                         st = "(" & lg(337) & ")"
                     Case &H2
