@@ -85,7 +85,7 @@ Module MIFARE1
             End If
         Next indx
 
-        If xdevIdx > DEVICE1.ActiveDevices Then Exit Sub
+        If xdevIdx < 1 OrElse xdevIdx > DEVICE1.ActiveDevices Then Exit Sub
 
 
         '======================================================
@@ -887,7 +887,7 @@ L52:
                         Case &H80
                             b1 = &H8F
                         Case Else
-                            If th = 1 Then b1 = &H5F Else b1 = &H1F
+                            If zzo = 32 Then b1 = &H5F Else b1 = &H1F
                     End Select
 
                     ' Zone byte: 0 stays 0, 32 becomes 1, and any other zone n is sent as n+1.
@@ -3064,6 +3064,8 @@ abc:
                 If bcData._02_DEVICE_TYP_SNR = "" Then
 
                     RestoreSendData(bDLen, bData)
+
+                    DOMCOM1.domcom5e.ACM_RFNM_SharedKeyIndex = 0
 
                     Exit Function
                 End If
