@@ -382,6 +382,7 @@ Module DB_SERVICE
             SP_FindInstalledService = S.Status
         End If
 L0:
+        If S IsNot Nothing Then S.Dispose()
         S = Nothing
         Exit Function
 
