@@ -538,6 +538,7 @@ Module PROTECTOR
             ResultField = "BuzzerActive"
             Condition = WhereDeviceNr(dev.DeviceNr)
             Dim BuzzerActive As Integer = Get_Result("quadalin.Devices", ResultField, Condition, DbError)
+            If DbError = True Then Return False
 
             Select Case DeviceTyp1
                 ' Bit 0 of the byte at characters 11-12 is cleared when BuzzerActive is 1 and set
