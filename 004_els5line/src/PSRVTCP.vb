@@ -375,6 +375,8 @@ errExit:
     Dim MAX_ER As Integer
     Dim MAX_ER1 As Integer
     Dim MAX_ER2 As Integer
+    ' Set by GetFromTcpEventDat and CommitGetFromTcpEventDat when their file access completed.
+    Dim TcpEventFileOk As Boolean
     ''' <summary>
     ''' Pending events in the shared ring file. Record MAX_ER2 (the last 32-byte record) holds the
     ''' done pointer and MAX_ER1 holds the in pointer; records 1 to MAX_ER carry events. 0 means
@@ -444,11 +446,13 @@ errExit:
         Msg0 = PServEventFile & vbCrLf & vbCrLf
         Msg0 = Msg0 & ONLINE1.lg(145) & ": " & CStr(Err.Number) & vbCrLf & Err.Description
         MsgBoxDbg(Msg0, MsgBoxStyle.Exclamation)
+        If F1 <> 0 Then FileClose(F1)
         Resume exitF
     End Function
 
     Private Sub GetFromTcpEventDat()
         On Error GoTo errExit
+        TcpEventFileOk = False
 
         Dim F1 As Integer = FreeFile()
 
@@ -466,6 +470,7 @@ errExit:
 
         FileGet_TE(F1, TcpEvent, TempPtr)
         FileClose(F1)
+        TcpEventFileOk = True
 exitF:
         Exit Sub
 
@@ -473,6 +478,7 @@ errExit:
         Dim ErrText As String = PServEventFile & vbCrLf & vbCrLf
         ErrText = ErrText & ONLINE1.lg(145) & ": " & CStr(Err.Number) & vbCrLf & Err.Description
         MsgBoxDbg(ErrText, MsgBoxStyle.Exclamation)
+        FileClose(F1)
         Resume exitF
     End Sub
 
@@ -483,6 +489,7 @@ errExit:
     ''' </summary>
     Private Sub CommitGetFromTcpEventDat()
         On Error GoTo errExit
+        TcpEventFileOk = False
 
         'inc ptr_rcved
         Dim F1 As Integer = FreeFile()
@@ -497,6 +504,7 @@ errExit:
         TcpEvent2Ptr.ptrDONE = TempPtr
         FilePut(F1, TcpEvent2Ptr, MAX_ER2)
         FileClose(F1)
+        TcpEventFileOk = True
 exitF:
         Exit Sub
 
@@ -505,6 +513,7 @@ errExit:
         ErrText = PServEventFile & vbCrLf & vbCrLf
         ErrText = ErrText & ONLINE1.lg(145) & ": " & CStr(Err.Number) & vbCrLf & Err.Description
         MsgBoxDbg(ErrText, MsgBoxStyle.Exclamation)
+        FileClose(F1)
         Resume exitF
     End Sub
 
@@ -1411,10 +1420,12 @@ errExit:
             ' transaction.
             For i = 1 To ONLINE1.MinI(8, MaxRecNo)
                 GetFromTcpEventDat()
+                If Not TcpEventFileOk Then Exit For
                 ok_SRVTCP = WriteTcpEvent()
                 ' The record is committed even when WriteTcpEvent returned False. A failing event
                 ' is therefore consumed and not retried.
                 CommitGetFromTcpEventDat()
+                If Not TcpEventFileOk Then Exit For
                 MaxRecNo = MaxRecNo - 1
                 If CancelProgram Or Not ok_SRVTCP Then Exit For
             Next i
