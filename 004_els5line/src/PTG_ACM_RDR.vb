@@ -263,9 +263,9 @@ Module PTG_ACM_RDR
 				If AcmUmCard.SetCardFree = False Then
 					
 					mode = 0
-					For di = 1 To ActiveDevices
+					For di = 1 To MinI(ActiveDevices, 254)
 						If xxxFoLeser(dIdx).FoLeser(di) = 1 Then
-							For i = 1 To ActiveDevices
+							For i = 1 To MinI(ActiveDevices, 254)
 								If xxxFoLeser(di).FoLeser(i) = 1 Then
 									umsperren(i) = True 'Leser Benutzer
 								End If
@@ -287,17 +287,17 @@ Module PTG_ACM_RDR
 					Next di
 					
 					' Leser wieder sperren
-					For di = 1 To ActiveDevices
+					For di = 1 To MinI(ActiveDevices, 254)
 						' Readers that list dIdx as a follower come before it. They are marked to
 						' be blocked, together with all their own followers. Marks on readers
 						' already in umgemeldet have no effect in the loop below.
 						If xDevice(di).UmStatus > 0 Then
 							If Not umgemeldet(di) Then
-								For i = 1 To ActiveDevices
+								For i = 1 To MinI(ActiveDevices, 254)
 									If xxxFoLeser(di).FoLeser(i) = 1 Then
 										If i = dIdx Then
 											umsperren(di) = True
-											For idx = 1 To ActiveDevices
+											For idx = 1 To MinI(ActiveDevices, 254)
 												If xxxFoLeser(di).FoLeser(idx) = 1 Then
 													umsperren(idx) = True
 												End If
@@ -311,7 +311,7 @@ Module PTG_ACM_RDR
 					' Leser wieder sperren Ende
 					
 					mode = 1
-					For di = 1 To ActiveDevices
+					For di = 1 To MinI(ActiveDevices, 254)
 						' Only readers not already sent a command are blocked, so a follower that
 						' was just freed is not blocked again.
 						If umsperren(di) = True And umgemeldet(di) = False Then
