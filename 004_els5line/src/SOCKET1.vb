@@ -277,6 +277,7 @@ L1:
         Buf(1) = valHexStrB(Mid(rtfLenString, 3, 2))
         Buf(2) = valHexStrB(Mid(rtfLenString, 5, 2))
         Buf(3) = valHexStrB(Mid(rtfLenString, 7, 2))
+        Try
         Sock.Send(Buf, 4, SocketFlags.None)
         'Warten auf "ACK!"-Antwort des Servers:
         xTimer3(4000, 1)
@@ -296,8 +297,10 @@ L1:
             'ACK erhalten:
             Sock.SendFile(rtfFile)
         End If
-        Sock.Close()
-        Sock = Nothing
+        Finally
+            Sock.Close()
+            Sock = Nothing
+        End Try
     End Sub
 
 #End Region
