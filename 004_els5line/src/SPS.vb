@@ -1001,6 +1001,12 @@ Module SPS
                                         If Not Config_SPS_MFS(xDevice(i).DeviceNr, i, DoJournal) Then Exit Sub
                                     Case "15", "32", "34", "36", "3C", "3E", "3F" '' OEM oder ACM
                                         If Not Config_SPS_OEM_ACM(xDevice(i).DeviceNr, i, DoJournal) Then Exit Sub
+                                        Select Case xDevice(i).DeviceTyp2.Value
+                                            Case "36", "3E", "3F"
+                                                If Not Config_ACM3(i) Then Exit Sub
+                                            Case "3C"
+                                                If Not Config_ACM3C(i) Then Exit Sub
+                                        End Select
                                     Case "22", "47", "4B", "4F" '' Bridge mit und ohne Serial, Bestelliste
                                         If Not Config_PRO_IO(i) Then Exit Sub
                                     Case "26", "2E", "2F", "48", "28"
@@ -1041,7 +1047,14 @@ Module SPS
                             Case "18"
                                 Call Config_PTG_IO(i)
                             Case "15", "32", "34", "36", "3C", "3E", "3F"
-                                Call Config_SPS_OEM_ACM(DeviceNr, i, DoJournal)
+                                If Config_SPS_OEM_ACM(DeviceNr, i, DoJournal) Then
+                                    Select Case xDevice(i).DeviceTyp2.Value
+                                        Case "36", "3E", "3F"
+                                            Call Config_ACM3(i)
+                                        Case "3C"
+                                            Call Config_ACM3C(i)
+                                    End Select
+                                End If
                             Case "22", "47", "4B", "4F"  '' Bridge mit und ohne Serial, Bestelliste
                                 Call Config_PRO_IO(i)
                             Case "26", "2E", "2F", "48", "28"
