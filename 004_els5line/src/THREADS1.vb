@@ -344,10 +344,13 @@ Continue_i:
                 End If
                 If xDevice(DeviceIndex).IP_Adresse <> "" Then
                     If dcSendStruc(DeviceIndex).cmd <> "" Then
+                        dcSendStruc(DeviceIndex).result = THREAD_RESULT_NONE
                         SendThreads(DeviceIndex) = New Threading.Thread(AddressOf DCSendThread)
                         SendThreads(DeviceIndex).IsBackground = True
+                        SyncLock DCSyncLock2
+                            SetThreadCount(True)
+                        End SyncLock
                         SendThreads(DeviceIndex).Start(DeviceIndex)
-                        SetThreadCount(True)
                         System.Threading.Thread.Sleep(3)
                     End If
                 End If
@@ -374,6 +377,16 @@ Continue_i:
                 For DeviceIndex = 1 To ActiveDevices
                     If SendThreads(DeviceIndex) IsNot Nothing AndAlso SendThreads(DeviceIndex).ThreadState <> Threading.ThreadState.Stopped Then
                         SendThreads(DeviceIndex).Abort()
+                        SendThreads(DeviceIndex).Join()
+                        If SendSocks(DeviceIndex) IsNot Nothing Then
+                            SendSocks(DeviceIndex).Close()
+                            SendSocks(DeviceIndex) = Nothing
+                        End If
+                        If dcSendStruc(DeviceIndex).result = THREAD_RESULT_NONE Then
+                            dcSendStruc(DeviceIndex).result = -5
+                            dcSendStruc(DeviceIndex).ErrNumber = WSAETIMEDOUT
+                            dcSendStruc(DeviceIndex).ErrDesc = "<recv() timed out>"
+                        End If
                     End If
                 Next
             End If
