@@ -109,13 +109,14 @@ Module USINGX
             If j <> X Then Exit For
             len1 = len1 + 1
         Next X
+        If X > Len(u) Then j = 0
         X = Len(LTrim$(Str(p1)))
         If X > len1 Then
             Dim k As Integer
             k = X - len1
             ' Moves the second run's start by the spaces inserted before the first. Example: "##
             ' #", 12345, 7 gives "12345 7".
-            j = j + k
+            If j > 0 Then j = j + k
             t0 = s : s = Mid$(t0, 1, i - 1) & Space(k) & Mid$(t0, i)
             len1 = X
         End If
@@ -165,11 +166,12 @@ Module USINGX
             If j <> X Then Exit For
             len1 = len1 + 1
         Next X
+        If X > Len(u) Then j = 0
         X = Len(p1)
         If X > len1 Then
             Dim k As Integer
             k = X - len1
-            j = j + k
+            If j > 0 Then j = j + k
             t0 = s : s = Mid$(t0, 1, i - 1) & Space(k) & Mid$(t0, i)
             len1 = X
         End If
