@@ -594,7 +594,7 @@ Err_Hndl:
                 Case "4B", "4F", "50", "53", "58", "5C"
                     i = ICON_ZYL_PRO
                 Case "71"
-
+                    i = ICON_UNDEF
                 Case Else
                     i = ICON_UNDEF
             End Select
@@ -1256,6 +1256,7 @@ err_exit:
         End If
 
         If Not TimeInfoToRefresh Then GoTo err_cmd
+        StopStartLineInfo = True
 
         ' Must run before ReadAreaInOutDevices, because the reload resets this area's reader list
         ' and description once the INI is cleared. The journal therefore still gets the old
@@ -1282,13 +1283,11 @@ err_exit:
         End If
 
         cbArea_SelectedIndexChanged(cbArea, New System.EventArgs())
-        StopStartLineInfo = True
 
 err_cmd:
         Do Until xTimer1(0, 2)
             System.Windows.Forms.Application.DoEvents()
         Loop
-        StopStartLineInfo = True
 err_exit:
         xMousePointer = 0
     End Sub
