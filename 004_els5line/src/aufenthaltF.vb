@@ -749,8 +749,8 @@ bye_on_error:
     End Sub
 
     Private Sub cmStrip_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cmStrip.Opening
-        ' This sets the main menu Remove item.
-        mEdit_Remove.Enabled = (lvStamms.SelectCount > 0)
+        ' This sets the context menu Remove item.
+        mEdit2_Remove.Enabled = (lvStamms.SelectCount > 0)
     End Sub
 
     Private Sub mEdit2_Refresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mEdit2_Refresh.Click
