@@ -129,6 +129,7 @@ Friend Class findlvF
          Do
             pCount = pCount + 1
             ' Rows are 1-based here and wrap to 1. The scan ends on returning to lvSearchRow.
+            If .ListItems.Count = 0 Then Exit Do
             If pCount > .ListItems.Count Then pCount = 1
 
             For pI = 1 To .ColumnHeaders.Count
