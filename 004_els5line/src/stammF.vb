@@ -127,6 +127,7 @@ L0:     Exit Function
 L1:
         Dim s As String = lg(145) & ": " & BD & " - <" & Err.Description & ">"
         onlineF.AddToText(s, 12, False, False)
+        If BDauf <> 0 Then FileClose(BDauf)
         Resume L0
     End Function
     ''' <summary>
