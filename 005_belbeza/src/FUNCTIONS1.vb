@@ -744,7 +744,7 @@ ErrorHandler:
 		If i < 0 Then
 			Set_DateTimeS_1970 = 0
 		Else
-			Set_DateTimeS_1970 = CInt(i And &HFFFFFFFF)
+			Set_DateTimeS_1970 = CInt(((i And &HFFFFFFFFL) Xor &H80000000L) - &H80000000L)
 		End If
 	End Function
 	
