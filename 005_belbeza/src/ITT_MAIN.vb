@@ -186,6 +186,10 @@ L0:
         failedOp = "(close)"
         FileClose(xHdl)
 L1:
+        If failedOp = "(print)" Then
+            failedOp = "(close)"
+            FileClose(xHdl)
+        End If
         Exit Sub
 Err_WriteLogfile:
         xErrNr = Err.Number
@@ -212,7 +216,7 @@ Err_WriteLogfile:
                 Resume L0
         End Select
         If failedOp = "(open)" Then
-            using2S(lg(39), xMsg, ISrvLogXFile)
+            WriteErrorFile(using2S(lg(39), xMsg, ISrvLogXFile))
         Else
             MsgBox1(lg(38) & ": " & xMsg & vbCrLf & failedOp & vbCrLf & ISrvLogXFile, MsgBoxStyle.Critical, "")
             CancelProgram = True
