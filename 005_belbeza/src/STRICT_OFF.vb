@@ -72,6 +72,7 @@ Module STRICT_OFF
             tMsgText = using2I(lg(44), AkCount, nAkAk)
             belbezaF.stb1.Items.Item(0).Text = tMsgText
             belbezaF.AddToRtb2("  " & tMsgText, Color.DarkGreen, False)
+            FileClose(hp19)
             Return True
         End If
         ' The file length must be a whole number of records. With 200-byte records, 1000 bytes
@@ -79,7 +80,7 @@ Module STRICT_OFF
         If (nSrec19 Mod Len(rec19)) <> 0 Then
             tMsgText = using2S("FileLen-Error (# Bytes) in file #.", CStr(nSrec19), mfp19)
             MsgBoxDbg(tMsgText, MsgBoxStyle.Exclamation)
-            Exit Function
+            GoTo L_myexit
         End If
 
         ak18 = New AES128
@@ -273,6 +274,7 @@ Module STRICT_OFF
             End If
         Next re19 'satzprozess
         FileClose(hp19)
+        hp19 = 0
         ' A loop that ran to completion leaves re19 at zahl + 1. Reaching this point therefore
         ' means no all-zero end record was found.
         If re19 > zahl Then
@@ -287,7 +289,7 @@ Module STRICT_OFF
         belbezaF.AddToRtb2("  " & tMsgText, Color.DarkGreen, False)
         '\rtb
         '============================================================= Select item in listview
-        For j1 = 1 To AkCount
+        For j1 = 1 To ITTDeviceCount
             If xDevice(j1).DeviceTyp = "2F" Then
                 vAktAkt = xDevice(j1).IPAddr
                 vAktAkt = vAktAkt & vbTab
@@ -327,6 +329,7 @@ L_myexit:
         ' Every exit, including the error path, passes here; the result stays False unless it was
         ' set just above.
         ak18 = Nothing
+        If hp19 <> 0 Then FileClose(hp19)
 
         Exit Function
 
