@@ -123,7 +123,7 @@ Module USINGX
             Dim diff As Integer
             diff = newln - ln
             ' The spaces inserted before the first run move the second placeholder right by diff.
-            xn = xn + diff
+            If xn > 0 Then xn = xn + diff
             sx = du
             du = Mid$(sx, 1, x - 1) & Space(diff) & Mid$(sx, x)
             ln = newln
@@ -133,7 +133,7 @@ Module USINGX
         Dim ln2, x2, nx2 As Integer
         x2 = xn
         ln2 = 1
-        If x2 >= x Then
+        If x2 >= x + ln Then
             For nx2 = x2 + 1 To Len(du)
                 ' Searches du, where the first value and any widening are already in place.
                 xn = InStr(nx2, du, "#")
@@ -177,7 +177,7 @@ Module USINGX
             Dim diff As Integer
             diff = newln - ln
             ' The spaces inserted before the first run move the second placeholder right by diff.
-            xn = xn + diff
+            If xn > 0 Then xn = xn + diff
             sx = du
             du = Mid$(sx, 1, x - 1) & Space(diff) & Mid$(sx, x)
             ln = newln
@@ -187,7 +187,7 @@ Module USINGX
         Dim ln2, x2, nx2 As Integer
         x2 = xn
         ln2 = 1
-        If x2 >= x Then
+        If x2 >= x + ln Then
             For nx2 = x2 + 1 To Len(du)
                 xn = InStr(nx2, du, "#")
                 If xn <> nx2 Then Exit For
