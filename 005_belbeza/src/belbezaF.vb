@@ -53,7 +53,18 @@ Public Class belbezaF
     ''' variable, so a second call with it writes nothing. The lock keeps the lines of one message
     ''' together against other DisplayDebugMsg calls.
     ''' </summary>
+    Private Delegate Sub DisplayDebugMsgCallback(ByRef DebugMsg As String, ByVal WriteRtbAnyway As Boolean)
+
     Private Sub DisplayDebugMsg(ByRef DebugMsg As String, ByVal WriteRtbAnyway As Boolean)
+
+        ' Calls from other threads run on the UI thread, so the lock is never held while waiting
+        ' for it.
+        If Me.InvokeRequired Then
+            Dim args As Object() = New Object() {DebugMsg, WriteRtbAnyway}
+            Me.Invoke(New DisplayDebugMsgCallback(AddressOf DisplayDebugMsg), args)
+            DebugMsg = CStr(args(0))
+            Exit Sub
+        End If
 
         SyncLock DisplayDebugMsgLock
             If Trim(DebugMsg) <> "" Then
@@ -180,6 +191,20 @@ Public Class belbezaF
 
         Dim DebugMsg As String = ""
 
+        If listThread IsNot Nothing Then
+            If listThread.IsAlive Then
+                ' The listener is blocked in Receive, and closing the socket is what wakes it. The
+                ' thread is a foreground thread, so the process would not end while it waits.
+                listSocket.Close()
+                ' A packet still in work uses the database and xsock, so they are released only
+                ' after the thread has ended. Its window output is served meanwhile.
+                While listThread.IsAlive
+                    System.Windows.Forms.Application.DoEvents()
+                    listThread.Join(100)
+                End While
+            End If
+        End If
+
         '######### Database
         If els5db1 IsNot Nothing Then
             Call els5db1.els5_DisconnectQuadalin(DebugMsg)
@@ -195,15 +220,6 @@ Public Class belbezaF
 
         udpTimer.Enabled = False
         Call DoEvents(False)
-
-        If listThread IsNot Nothing Then
-            If listThread.IsAlive Then
-                ' The listener is blocked in Receive, and closing the socket is what wakes it. The
-                ' thread is a foreground thread, so the process would not end while it waits.
-                listSocket.Close()
-                pause(100)
-            End If
-        End If
 
         AES = Nothing
         IPF = Nothing
@@ -1662,7 +1678,7 @@ label1:
                     ' 16 hex digits made of transponder type, device serial and six zeros.
                     ' SR_Build_BlockData puts this into every block header.
                     Dim TrsTypSNr14 As String = tTyp & dSNr & StringS("0", 6)
-                    Dim DLCounter2 As Integer = CInt(DLCounter And &HFFFFFFFF) 'DLCounter als Integer
+                    Dim DLCounter2 As Integer = BitConverter.ToInt32(BitConverter.GetBytes(DLCounter), 0) 'DLCounter als Integer
 
                     ' The terminal is acknowledged with DF00 before the database lookup starts.
                     ' With the database down it gets DF02 and nothing is programmed.
@@ -1715,6 +1731,7 @@ label1:
                         TrsOk = SR_Send_TrsProgData(dIdx, DLCounter2, SrcIPAddr, SrcIPPort, TrsTypSNr14, TrsProgDataArray, ErrorMsg3)
                         If Not TrsOk Then
                             AddToRtb2(ErrorMsg3, Color.Red, True)
+                            ITT_TrsProgFailedCounter += 1
                         End If
 
                         'Updatevalidto
