@@ -855,6 +855,7 @@ CheckSingleDevice:
                 DeviceTyp = "'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E', '2F'"
                 xwhere = using2S("where HandheldNr=# and DeviceTyp in (#)", CStr(DeviceNr), DeviceTyp)
                 Records = OdbcConELS.ODBC_Get_Count("quadalin.VDevice_Zuordnung", xwhere, 0, DbError, DebugMsg)
+                If (DbError) Then Return 0
                 ' A handheld without intelligent devices loses its group ID so the ID can be
                 ' reused.
                 If (Records = 0) Then
@@ -1839,7 +1840,7 @@ Finished:
 
         ' A full batch means more rows may exist, so the pass is not finished and LastDate
         ' stays.
-        If (ActRecord >= MaxRecords) Then
+        If (ActRecord >= MaxRecords) Or ((TrsNr_done = False) And (ix < ActRecord)) Then
             Return True
         End If
         If (TrsNr_done = False) Then
