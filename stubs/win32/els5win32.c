@@ -5,7 +5,8 @@
  * Only the calls that jobs make are here.
  *  - ini files, global atoms (one table for all processes of this user on this machine, in
  *    /dev/shm), GetTickCount, GetComputerName, GetUserName, Sleep, FormatMessage, RtlMoveMemory,
- *    GetDriveType, VarPtr, the CRC-16 of the devices and the DIALOGS packet framing do their work.
+ *    GetDriveType, VarPtr, the CRC-16 of the devices and the DIALOGS packet framing do their work;
+ *    DestroyIcon frees the icon that Mono's Bitmap.GetHicon made (a libgdiplus image).
  *  - The Windows desktop, the service manager, the registry and network browsing are not rebuilt:
  *    a window search finds no window, a service is not installed, a registry key is not there,
  *    a network browse finds nothing.
@@ -14,6 +15,7 @@
 #define _GNU_SOURCE
 #include <ctype.h>
 #include <dirent.h>
+#include <dlfcn.h>
 #include <errno.h>
 #include <fcntl.h>
 #include <pwd.h>
@@ -653,3 +655,14 @@ EXPORT int MessageBoxA(int hwnd, const char *text, const char *caption, int type
 }
 /* the taskbar is there when an X display is */
 EXPORT int SHAppBarMessage(int msg, void *data) { (void)msg; (void)data; return getenv("DISPLAY") ? 1 : 0; }
+
+/* ---------------------------------------------------------------- icons */
+
+EXPORT int DestroyIcon(intptr_t icon)
+{
+    static int (*dispose)(intptr_t);
+    void *gdiplus;
+    if (!dispose && (gdiplus = dlopen("libgdiplus.so.0", RTLD_LAZY | RTLD_NOLOAD)) != NULL)
+        dispose = (int (*)(intptr_t))dlsym(gdiplus, "GdipDisposeImage");
+    return icon && dispose && dispose(icon) == 0;
+}
