@@ -105,7 +105,7 @@ Module USINGX
         If l2 > l1 Then
             dl = l2 - l1
             ' The inserted spaces moved the second run right by dl.
-            pn = pn + dl
+            If pn > 0 Then pn = pn + dl
             ua = Mid$(ua, 1, p - 1) + Space(dl) + Mid$(ua, p)
             l1 = l2
         End If
@@ -114,7 +114,7 @@ Module USINGX
 
         ip1 = pn
         ip2 = 1
-        If ip1 < p Then
+        If ip1 < p + l1 Then
             using2I = ua
             Exit Function
         End If
@@ -161,7 +161,7 @@ Module USINGX
         l2 = Len(p1)
         If l2 > l1 Then
             dl = l2 - l1
-            pn = pn + dl
+            If pn > 0 Then pn = pn + dl
             ua = Mid$(ua, 1, p - 1) + Space(dl) + Mid$(ua, p)
             l1 = l2
         End If
@@ -170,7 +170,7 @@ Module USINGX
 
         ip1 = pn 'position 1.
         ip2 = 1  'laenge  1.
-        If ip1 < p Then
+        If ip1 < p + l1 Then
             using2S = ua
             Exit Function
         End If

@@ -126,7 +126,7 @@ Module USINGX
                 aend1 = dsz1 - ksz1
                 ' The inserted spaces shift all later text right, so upos2 moves by the same
                 ' amount to keep pointing at the second run in us.
-                upos2 = upos2 + aend1
+                If upos2 > 0 Then upos2 = upos2 + aend1
                 us = Mid$(us, 1, upos1 - 1) & Space(aend1) & Mid$(us, upos1)
                 ksz1 = dsz1
             End If
@@ -137,7 +137,7 @@ Module USINGX
             ksz2 = 1
             ' upos2 = 0 means no second placeholder, so the text is returned with only p1 filled
             ' in.
-            If upos3 < upos1 Then
+            If upos3 < upos1 + ksz1 Then
                 using2I = us
                 Exit Function
             End If
@@ -201,7 +201,7 @@ Module USINGX
                 aend1 = dsz1 - ksz1
                 ' The same shift as in using2I keeps upos2 valid in us after the first field
                 ' grows.
-                upos2 = upos2 + aend1
+                If upos2 > 0 Then upos2 = upos2 + aend1
                 us = Mid$(us, 1, upos1 - 1) & Space(aend1) & Mid$(us, upos1)
                 ksz1 = dsz1
             End If
@@ -210,7 +210,7 @@ Module USINGX
             ' 2. Teil
             upos3 = upos2
             ksz2 = 1
-            If upos3 < upos1 Then
+            If upos3 < upos1 + ksz1 Then
                 using2S = us
                 Exit Function
             End If

@@ -105,7 +105,7 @@ Module USINGX
 
                 ' The spaces inserted before the first run shift the second '#' by the same
                 ' amount.
-                spos2 = spos2 + anz
+                If spos2 > 0 Then spos2 = spos2 + anz
 
                 uu = s1
                 s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
@@ -118,7 +118,7 @@ Module USINGX
             ' in the already widened text, so the first value must be filled first.
             enp1 = spos2
             stp2 = 1
-            If enp1 < so Then
+            If enp1 < so + slen Then
                 using2I = s1
                 Exit Function
             End If
@@ -168,7 +168,7 @@ Module USINGX
             If slen1 > slen Then
                 anz = slen1 - slen
 
-                spos2 = spos2 + anz
+                If spos2 > 0 Then spos2 = spos2 + anz
 
                 uu = s1
                 s1 = Mid(uu, 1, so - 1) & Microsoft.VisualBasic.Strings.Space(anz) & Mid(uu, so)
@@ -178,7 +178,7 @@ Module USINGX
             Mid(s1, so, slen) = p1
             enp1 = spos2
             stp2 = 1
-            If enp1 < so Then
+            If enp1 < so + slen Then
                 using2S = s1
                 Exit Function
             End If

@@ -112,7 +112,7 @@ Module USINGX
 				k = a - poLen
 				' Spaces inserted before the first field push the second field right by the
 				' same amount.
-				pos2 = pos2 + k
+				If pos2 > 0 Then pos2 = pos2 + k
 				s = Sstring
 				Sstring = Mid(s, 1, pos - 1) & Space(k) & Mid(s, pos)
 				poLen = a
@@ -121,7 +121,7 @@ Module USINGX
 			f = pos2
 			poLen2 = 1
 			' Without a second # run only p1 is filled in and p2 is ignored.
-			If f < pos Then
+			If f < pos + poLen Then
 				Return Sstring
 			Else
 				For a = f + 1 To Len(Sstring)
@@ -167,7 +167,7 @@ Module USINGX
 			a = Len(p1)
 			If a > poLen Then
 				k = a - poLen
-				pos2 = pos2 + k
+				If pos2 > 0 Then pos2 = pos2 + k
 				s = Sstring
 				Sstring = Mid(s, 1, pos - 1) & Space(k) & Mid(s, pos)
 				poLen = a
@@ -175,7 +175,7 @@ Module USINGX
 			Mid(Sstring, pos, poLen) = p1
 			f = pos2
 			poLen2 = 1
-			If f < pos Then
+			If f < pos + poLen Then
 				Return Sstring
 			Else
 				For a = f + 1 To Len(Sstring)

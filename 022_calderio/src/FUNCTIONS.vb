@@ -389,7 +389,7 @@ ERR1:
         i = Len(LTrim(Str(p1)))
         If i > posh Then
             d = i - posh
-            pos2 = pos2 + d
+            If pos2 > 0 Then pos2 = pos2 + d
             srcstr = r
             r = Mid(srcstr, 1, pos1 - 1) & Space(d) & Mid(srcstr, pos1)
             posh = i
@@ -399,7 +399,7 @@ ERR1:
         ' 2) sequence of "#" after "#"*? = "0.3.18.###"
         posg = pos2   ' pos/3 +- <d>
         posh2 = 1
-        If posg < pos1 Then GoTo exitfct
+        If posg < pos1 + posh Then GoTo exitfct
         pos3 = posg + 1
         For i = pos3 To Len(r)
             pos2 = InStr(i, r, "#")
@@ -453,7 +453,7 @@ exitfct:
         i = Len(p1)
         If i > posh Then
             d = i - posh
-            pos2 = pos2 + d
+            If pos2 > 0 Then pos2 = pos2 + d
             srcstr = r
             r = Mid(srcstr, 1, pos1 - 1) & Space(d) & Mid(srcstr, pos1)
             posh = i
@@ -463,7 +463,7 @@ exitfct:
         ' 2) sequence of "#" after "#"*? = "0.3.18.###"
         posg = pos2   ' pos/3 +- <d>
         posh2 = 1
-        If posg < pos1 Then GoTo exitfct
+        If posg < pos1 + posh Then GoTo exitfct
         pos3 = posg + 1
         For i = pos3 To Len(r)
             pos2 = InStr(i, r, "#")

@@ -128,7 +128,7 @@ Function using2I(ByVal u As String, ByVal p1 As Integer, ByVal p2 As Integer) As
     If lTxt > infAnz Then
         k = lTxt - infAnz
         ' Spaces inserted before the first run move the second run right by the same k characters.
-        m = m + k
+        If m > 0 Then m = m + k
         s0b_Neu = s0b_Old     ' auf vorgegebene Laenge auffuellen und Spaces einfuegen
         s0b_Old = Mid(s0b_Neu, 1, uxNr - 1) & Space(k) & Mid(s0b_Neu, uxNr)
         infAnz = lTxt
@@ -138,7 +138,7 @@ Function using2I(ByVal u As String, ByVal p1 As Integer, ByVal p2 As Integer) As
     uxNr12 = m
     uxNr2 = 1
     ' m = 0 means there is no second placeholder.
-    If uxNr12 < uxNr Then
+    If uxNr12 < uxNr + infAnz Then
         using2I = s0b_Old
         Exit Function
     End If
@@ -185,7 +185,7 @@ Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As S
     lTxt = Len(p1)
     If lTxt > infAnz Then
         k = lTxt - infAnz
-        m = m + k
+        If m > 0 Then m = m + k
         s0b_Neu = s0b_Old     ' auf vorgegebene Laenge auffuellen und Spaces einfuegen
         s0b_Old = Mid(s0b_Neu, 1, uxNr - 1) & Space(k) & Mid(s0b_Neu, uxNr)
         infAnz = lTxt
@@ -194,7 +194,7 @@ Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As S
 
     uxNr12 = m
     uxNr2 = 1
-    If uxNr12 < uxNr Then
+    If uxNr12 < uxNr + infAnz Then
         using2S = s0b_Old
         Exit Function
     End If

@@ -125,7 +125,7 @@ Module USINGX
             l = anz3 - anz2                 ' unterschied
             ' The inserted spaces push the second run right by l, so its position moves by the
             ' same amount.
-            a = a + l                         'pos
+            If a > 0 Then a = a + l                         'pos
             b = r                           ' einfügen von ein paar Spaces
             r = Mid(b, 1, sp - 1) & Space(l) & Mid(b, sp)
             anz2 = anz3                     ' anzahl korrigieren
@@ -138,7 +138,7 @@ Module USINGX
         i = a
         j = 1
         ' If no second "#" was found, only p1 is filled in.
-        If i < sp Then
+        If i < sp + anz2 Then
             Return r  ' kein zweiter "#" mehr gefunden
         End If
         ' The second run is measured in r, after the first replacement, so the positions match the
@@ -190,7 +190,7 @@ Module USINGX
         If anz3 > anz2 Then ' string ist größer?
             l = anz3 - anz2                 ' unterschied
             ' The second run moves right by the number of spaces inserted.
-            a = a + l                         'pos
+            If a > 0 Then a = a + l                         'pos
             b = r                           ' einfügen von ein paar Spaces
             r = Mid(b, 1, sp - 1) & Space(l) & Mid(b, sp)
             anz2 = anz3                     ' anzahl korrigieren
@@ -201,7 +201,7 @@ Module USINGX
         ' zweiten "#" suchen
         i = a
         j = 1
-        If i < sp Then
+        If i < sp + anz2 Then
             Return r  ' kein zweiter "#" mehr gefunden
         End If
         For nr = i + 1 To Len(r)

@@ -180,7 +180,7 @@ Module USINGX
 				i6 = i3 - i2
 				' Spaces inserted for the first value push the second run right by the same
 				' amount, e.g. i5=12 and i6=3 make it 15.
-				i5 = i5 + i6 ' Verschiebung gilt auch für den 2. Platzhalter !
+				If i5 > 0 Then i5 = i5 + i6 ' Verschiebung gilt auch für den 2. Platzhalter !
 				xx = x
 				x = Mid(xx, 1, i1 - 1) & Space(i6) & Mid(xx, i1) ' fügt die Differenz
 				i2 = i3 ' setzt i2 auf die neue Stellenanzahl...
@@ -193,7 +193,7 @@ Module USINGX
 			i3 = 1
 			' i7 below i1 means no second "#" was found, because InStr gave 0, so only p1 is
 			' filled.
-			If (i7 >= i1) Then
+			If (i7 >= i1 + i2) Then
 				' Der zweite Platzhalter existiert
 				For i5 = i7 + 1 To Len(x) ' hier die Länge der schon ermittelten "#"-Sequenz
 					i4 = InStr(i5, x, "#") ' ermittelt ohne rückweise, ob die Reihe "#" noch andauert
@@ -270,7 +270,7 @@ Module USINGX
 				' Die Platzhalterstelle ist zu klein.
 				' Sie muß noch um die Differenz vergrößert werden...
 				i6 = i3 - i2
-				i5 = i5 + i6 ' Verschiebung gilt auch für den 2. Platzhalter !
+				If i5 > 0 Then i5 = i5 + i6 ' Verschiebung gilt auch für den 2. Platzhalter !
 				xx = x
 				x = Mid(xx, 1, i1 - 1) & Space(i6) & Mid(xx, i1) ' fügt die Differenz
 				i2 = i3 ' setzt i2 auf die neue Stellenanzahl...
@@ -284,7 +284,7 @@ Module USINGX
 			' Ermittlung des 2. Platzhalters
 			i7 = i5
 			i3 = 1
-			If (i7 >= i1) Then
+			If (i7 >= i1 + i2) Then
 				' Der zweite Platzhalter existiert
 				For i5 = i7 + 1 To Len(x) ' hier die Länge der schon ermittelten "#"-Sequenz
 					i4 = InStr(i5, x, "#") ' ermittelt ohne rückweise, ob die Reihe "#" noch andauert

@@ -1273,7 +1273,7 @@ Imports Microsoft.VisualBasic.Compatibility
         len2 = Len(LTrim(Str(p1)))
         If len2 > len1 Then
             len_x1 = len2 - len1
-            pos1_end = pos1_end + len_x1
+            If pos1_end > 0 Then pos1_end = pos1_end + len_x1
             tmpx = c
             c = Mid(tmpx, 1, pos1 - 1) + Space(len_x1) + Mid(tmpx, pos1)
             len1 = len2
@@ -1285,7 +1285,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
         pos2 = pos2_end
         len2 = 1
-        If pos2 < pos1 Then
+        If pos2 < pos1 + len1 Then
             using2I = c
             Exit Function
         End If
@@ -1339,7 +1339,7 @@ Imports Microsoft.VisualBasic.Compatibility
         len2 = Len(p1)
         If len2 > len1 Then
             len_x1 = len2 - len1
-            pos1_end = pos1_end + len_x1
+            If pos1_end > 0 Then pos1_end = pos1_end + len_x1
             tmpx = c
             c = Mid(tmpx, 1, pos1 - 1) + Space(len_x1) + Mid(tmpx, pos1)
             len1 = len2
@@ -1350,7 +1350,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
         pos2 = pos2_end
         len2 = 1
-        If pos2 < pos1 Then
+        If pos2 < pos1 + len1 Then
             using2S = c
             Exit Function
         End If

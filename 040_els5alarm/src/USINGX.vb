@@ -128,7 +128,7 @@ Module USINGX
             i = nm - n
             ' z points at the second "#" and shifts by the inserted spaces, from 7 to 8 in the
             ' example above.
-            z = z + i
+            If z > 0 Then z = z + i
             ds = ds
             ds = Mid(ds, 1, s - 1) & Space(i) & Mid(Ds$, s)
             n = nm
@@ -141,7 +141,7 @@ Module USINGX
 
         n2 = 1
         ' z is 0 when no "#" follows the first run, which skips p2.
-        If p3 >= s Then
+        If p3 >= s + n Then
 
             For j = p3 + 1 To Len(ds)
                 z = InStr(j, ds, "#") ' keine Doppelraute erlaubt !
@@ -194,7 +194,7 @@ Module USINGX
         If nm > n Then
             ' Zahl komplett einbinden
             i = nm - n
-            z = z + i
+            If z > 0 Then z = z + i
             ds = ds
             ds = Mid(ds, 1, s - 1) & Space(i) & Mid(Ds$, s)
             n = nm
@@ -206,7 +206,7 @@ Module USINGX
         p3 = z
 
         n2 = 1
-        If p3 >= s Then
+        If p3 >= s + n Then
 
             For j = p3 + 1 To Len(ds)
                 z = InStr(j, ds, "#") ' keine Doppelraute erlaubt !

@@ -42,7 +42,7 @@ Module REGISTRY1
         Dim tmpVal As String
 
         KeyVal = ""
-        rc = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_ALL_ACCESS, hKey) ' Open Reg Key
+        rc = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_QUERY_VALUE, hKey) ' Open Reg Key
         If (rc = ERROR_SUCCESS) Then
 
             tmpVal = New String(Chr(0), 1024)             ' Allocate Variable Space
@@ -55,7 +55,7 @@ Module REGISTRY1
                 If (KeyValType = REG_SZ) Then                  ' Win32 Unicode String
                     ' With the ANSI entry point KeyValSize is a byte count that includes the
                     ' terminating NUL, so that last character is dropped here.
-                    If (Asc(Mid$(tmpVal, KeyValSize, 1)) = 0) Then   ' Nul Found, Agjust KeyValSize
+                    If (KeyValSize > 0 AndAlso Asc(Mid$(tmpVal, KeyValSize, 1)) = 0) Then   ' Nul Found, Agjust KeyValSize
                         tmpVal = Left(tmpVal, KeyValSize - 1)
                     Else                                   ' Nul Not Found, Return Truncated String (Win95/98)
                         tmpVal = Left(tmpVal, KeyValSize)
@@ -219,18 +219,18 @@ Module USINGX
         w1 = Len(LTrim(Str(p1)))
         If w1 > HashLen Then
             n2 = w1 - HashLen
-            n += n2
+            If n > 0 Then n += n2
             Heap = using2I
             using2I = Mid(Heap, 1, HashPos - 1) + Space(n2) + Mid(Heap, HashPos)
             HashLen = w1
         End If
         Mid(using2I, HashPos, HashLen) = VB6.Format(p1, StringS("@", HashLen))
         n1 = n
-        HashLen = 1
         ' n is 0 here when no further '#' follows the first run, and p2 is then dropped.
-        If n1 < HashPos Then
+        If n1 < HashPos + HashLen Then
             Exit Function
         End If
+        HashLen = 1
 
         For i = n1 + 1 To Len(using2I)
             n = InStr(i, using2I, "#")
@@ -278,17 +278,17 @@ Module USINGX
         w1 = Len(p1)
         If w1 > HashLen Then
             n2 = w1 - HashLen
-            n += n2
+            If n > 0 Then n += n2
             Heap = using2S
             using2S = Mid(Heap, 1, HashPos - 1) + Space(n2) + Mid(Heap, HashPos)
             HashLen = w1
         End If
         Mid(using2S, HashPos, HashLen) = p1
         n1 = n
-        HashLen = 1
-        If n1 < HashPos Then
+        If n1 < HashPos + HashLen Then
             Exit Function
         End If
+        HashLen = 1
 
         For i = n1 + 1 To Len(using2S)
             n = InStr(i, using2S, "#")

@@ -119,7 +119,7 @@ Module USINGX
             posd = LenD - lenT
             ' The inserted spaces shift the second run right, so its start moves by the same
             ' amount.
-            zu = zu + posd
+            If zu > 0 Then zu = zu + posd
             temp = retU
             retU = Mid(temp, 1, posStart - 1) & Space(posd) & Mid(temp, posStart)
             lenT = LenD
@@ -130,7 +130,7 @@ Module USINGX
         preLen = zu
         posd11 = 1
         ' A position before the first run means no second run was found, so only p1 is filled.
-        If preLen < posStart Then
+        If preLen < posStart + lenT Then
             using2I = retU
             Exit Function
         End If
@@ -178,7 +178,7 @@ Module USINGX
         LenD = Len(p1)
         If LenD > lenT Then
             posd = LenD - lenT
-            zu = zu + posd
+            If zu > 0 Then zu = zu + posd
             temp = retU
             retU = Mid(temp, 1, posStart - 1) & Space(posd) & Mid(temp, posStart)
             lenT = LenD
@@ -188,7 +188,7 @@ Module USINGX
 
         preLen = zu
         posd11 = 1
-        If preLen < posStart Then
+        If preLen < posStart + lenT Then
             using2S = retU
             Exit Function
         End If
