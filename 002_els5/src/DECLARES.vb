@@ -272,7 +272,7 @@ Module DECLARES
                 If lValueType = REG_SZ Then
                     ' A REG_SZ size counts the terminating null. "abc" comes back as 4, so the
                     ' fourth character is checked and dropped.
-                    If Asc(Mid(sBuffer, lDataBufSize, 1)) = 0 Then
+                    If lDataBufSize > 0 AndAlso Asc(Mid(sBuffer, lDataBufSize, 1)) = 0 Then
                         sBuffer = Left(sBuffer, lDataBufSize - 1)
                     Else
                         sBuffer = Left(sBuffer, lDataBufSize)
