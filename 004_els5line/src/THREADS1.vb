@@ -982,7 +982,7 @@ end_runDCThreads:
                 Case 0, Is > 3
                     Exit Function
                 Case Else
-                    If Not IsNumeric(elem(i)) Then
+                    If elem(i) Like "*[!0-9]*" OrElse Val(elem(i)) > 255 Then
                         Exit Function
                     End If
             End Select

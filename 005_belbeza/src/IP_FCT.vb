@@ -99,7 +99,7 @@ err_IpToString4Hex:
 					part = a(ii)
 					If (Len(part) = 0 Or Len(part) > 3) Then
 						Exit Function
-					ElseIf Not IsNumeric(part) Then
+					ElseIf part Like "*[!0-9]*" OrElse Val(part) > 255 Then
 						Exit Function
 					End If
 				Next ii

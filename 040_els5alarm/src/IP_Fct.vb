@@ -82,15 +82,14 @@ PunktNotFound:
         Dim sElem As String
         Dim astrIP() As String
 
-        ' This only checks shape: four parts of one to three numeric characters each, at most 15
-        ' characters in all.
+        ' Four parts of one to three digits each, none above 255, at most 15 characters in all.
         If (Len(ip) > 15) Then Exit Function              ' zu lang fuer xxx.xxx.xxx.xxx
         astrIP = Split(ip, ".")
         If (UBound(astrIP) <> 3) Then Exit Function   ' wenn nicht genau 3 Punkte
 
         For Each sElem In astrIP
             If (Len(sElem) = 0 Or Len(sElem) > 3) Then Exit Function
-            If (Not IsNumeric(sElem)) Then Exit Function
+            If (sElem Like "*[!0-9]*" OrElse Val(sElem) > 255) Then Exit Function
         Next
         IsIpAddr = True  ' Wenn es keine Fehler gab
     End Function
