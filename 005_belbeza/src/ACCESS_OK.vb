@@ -108,9 +108,8 @@ Module ACCESS_OK
                     Dim sm As Integer = valI(Mid$(ZeitString, 7, 2))
                     von = sh2 * 60 + sm2
                     bis = sh * 60 + sm
-                    ' The "to" time must be at most 23:59 (1439). A value of 24:00 gives byte 181,
-                    ' which is beyond the array.
-                    For iby = von To bis
+                    ' A "to" time of 24:00 (1440) ends at minute 1439, the last bit of byte 180.
+                    For iby = von To Math.Min(bis, 1439)
                         ' Bits are filled from the high bit down. For minute 605: byte 605\8+1 =
                         ' 76, and 605 Mod 8 = 5 selects BIT_2.
                         Dim ibyM As Integer = CInt(iby \ 8) + 1
