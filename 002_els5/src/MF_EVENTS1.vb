@@ -437,7 +437,7 @@ Module MF_EVENTS1
                         SLM = "E_SERVICE_FW_REFLASH"
 
                     Case Else
-                        SLM = ""
+                        If valHexStrI(CardTyp) >= 16 Then SLM = ""
                 End Select
 
                 If (DO_DEBUGMODE) Then
