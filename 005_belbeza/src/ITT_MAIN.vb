@@ -233,6 +233,7 @@ Err_WriteLogfile:
             SP_FindInstalledService = CType(xController.Status, Integer)
         End If
 L0:
+        If xController IsNot Nothing Then xController.Dispose()
         xController = Nothing
         Exit Function
 Err_SP_FindInstalledService:

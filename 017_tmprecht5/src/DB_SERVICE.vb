@@ -34,6 +34,7 @@ Module DB_SERVICE
             End If
         End With
 L0:
+        If SrvController IsNot Nothing Then SrvController.Dispose()
         Exit Function
 L1:
         ErrCode = Err.Number

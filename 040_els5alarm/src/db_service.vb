@@ -53,8 +53,9 @@ Module DB_SERVICE
             SP_FindInstalledService = sc.Status
         End If
 
-        sc = Nothing
 L0:
+        If sc IsNot Nothing Then sc.Dispose()
+        sc = Nothing
         Exit Function
 
 L1:
