@@ -903,7 +903,7 @@ S1:   '25.08.10
     dberror = SendWsqlExec(WSQL_C3_DECL, ret, IGNORE_NOTHING, IgnoreRetDone)
     If Not dberror Then Exit Function
     dberror = SendWsqlExec(WSQL_C3_OPEN, ret, IGNORE_NOTHING, IgnoreRetDone, wsqlcmd)
-    If Not dberror Then Exit Function
+    If Not dberror Then Call SendWsqlExec(WSQL_C3_DROP, ret, -180, dberror) : Exit Function
     If BinFetchSqlDb(dest, WSQL_C3, datalen, IgnoreRet, IgnoreRetDone) Then
       Read_BinData = True
     Else
