@@ -1288,6 +1288,8 @@ disconnect_error:
             .ListItems.RemoveAt(itmX.Index)
             itmX = Nothing
             Deleted = True
+          Else
+            itmX.Selected = False
           End If
         Loop
         ' One commit covers all deletions; on failure everything is rolled back and the form
