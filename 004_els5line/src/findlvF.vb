@@ -102,7 +102,7 @@ Friend Class findlvF
                End If
                xEnd = xLen + 1
             End While
-            If pIx = 0 Then pIx = 1 '--- no text in this string
+            If pIx = 0 Then pIx = 1 : vP(1) = "" '--- no text in this string
             With cbFind
                For i = 0 To .Items.Count - 1
                   If GetItemString(cbFind, i) = ssearchV Then Exit For

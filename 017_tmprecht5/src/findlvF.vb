@@ -58,7 +58,7 @@ Friend Class findlvF
                 End If
                 tmpZ = tmpLL + 1
             Loop
-            If tmpAnz = 0 Then tmpAnz = 1
+            If tmpAnz = 0 Then tmpAnz = 1 : v(1) = ""
             With cbFind
                 For tmpA = 0 To .Items.Count - 1
                     If VB6.GetItemString(cbFind, tmpA) = lFindOld Then Exit For
