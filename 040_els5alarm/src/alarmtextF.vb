@@ -76,7 +76,7 @@ Partial Friend Class alarmtextF
 
     Private Function cmdOk_Action() As Boolean
         Dim Y As Integer = valI(lblAlarm(5).Text)
-        If IsNumeric(Y) = False Then
+        If IsNumeric(lblAlarm(5).Text) = False Then
             Beep()
             Exit Function
         End If

@@ -152,6 +152,7 @@ Partial Friend Class alarmviewF
         uFieldCount = 11
         ReDim tbl_Xr(f_anz, uFieldCount)
         If ReadXRowsXFields(db_FName, db_xForm, SelWhere, SelOrder, uFieldCount, f_anz, tbl_Xr, 100, uRows, MsgNoData) = False Then
+            If ErLfdNr_Init Then Lfd_Nr = 0
             GoTo Exit_Refresh_List
         End If
 
@@ -436,7 +437,6 @@ Exit_Refresh_List:
         If Error_Found Then GoTo Error_in_Load
         Dim s1 As String = ""
         If USE_MSSQL Then s1 = "MSSQL - "
-        s1 = ""
         If USE_FBSQL Then s1 = "FBSQL - "
         Me.Text = Me.Tag.ToString & " - " & s1 & Kunden_Name
         karte = Read_VarConfig("C1", Error_Found)

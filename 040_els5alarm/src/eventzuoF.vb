@@ -87,6 +87,7 @@ Friend Class eventzuoF
                     Icon = 13
                 Case "42"
                     DeviceTyp_Desc = ""
+                    DeviceType = valI(DeviceDaten(ix, 1))
                     If Get_DeviceOtherData(DeviceType, 300, "DeviceTyp", DeviceTyp_Desc) Then
                         Select Case DeviceTyp_Desc
                             Case "22"

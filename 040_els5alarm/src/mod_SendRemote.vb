@@ -397,6 +397,8 @@ L1:
         Call Connect_MKC_IONet(tcpClient, False)
         If DOutNo < 0 OrElse DOutNo >= D_OUT_cnt Then
             TcpErrMsg = USINGX.using1I("<D-OUT: # not available>", DOutNo)
+            tcpClient.Close()
+            tcpClient = Nothing
             Return False
         End If
         ValueOfs = D_OUT_data(DOutNo).ValueOfs

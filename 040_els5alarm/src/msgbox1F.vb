@@ -69,7 +69,7 @@ Friend Class msgbox1F
         cmdTop = CTwipsY(Me.cmdOk.Top)
         lineHeight = CTwipsY(Me.lblText.Height)
         formHeight = CTwipsY(Me.Height)
-        If labTop + lineHeight > lineHeight - 200 Then
+        If labTop + lineHeight > cmdTop - 200 Then
             ' Buttons are anchored to the bottom, so they follow the added height.
             labHeight = labTop + lineHeight + 1200
             deltaH = labHeight - formHeight

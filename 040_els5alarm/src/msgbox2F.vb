@@ -82,7 +82,7 @@ Friend Class msgbox2F
         cmdTop = CTwipsY(Me.cmdYes.Top)
         lineHeight = CTwipsY(Me.lblText.Height)
         formHeight = CTwipsY(Me.Height)
-        If labTop + lineHeight > lineHeight - 200 Then
+        If labTop + lineHeight > cmdTop - 200 Then
             labHeight = labTop + lineHeight + 1200
             deltaH = labHeight - formHeight
             If deltaH > 0 Then

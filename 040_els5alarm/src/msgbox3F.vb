@@ -84,7 +84,7 @@ Friend Class msgbox3F
 		' get height of lbltext
 		pixY = CTwipsY(Me.Height)
 		
-		If opto + hoehe > hoehe - 200 Then
+		If opto + hoehe > diffo - 200 Then
 			x1 = opto + hoehe + 1200
 			' add grap under the label
 			loop_Renamed = x1 - pixY
