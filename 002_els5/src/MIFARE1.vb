@@ -2062,7 +2062,7 @@ valHexVeryHex:
         Dim df As Long = DateDiff(DateInterval.Second, dt_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         If df < 0 Then Return 0 'Not Minus years
 
-        Return CInt(df And &HFFFFFFFF)
+        Return CInt(((df And &HFFFFFFFFL) Xor &H80000000L) - &H80000000L)
     End Function
 
 #End Region

@@ -2218,7 +2218,7 @@ abc:
 
         If i < 0 Then Return 0
 
-        Return CInt(i And &HFFFFFFFF)
+        Return CInt(((i And &HFFFFFFFFL) Xor &H80000000L) - &H80000000L)
 
     End Function
 

@@ -524,7 +524,7 @@ l_error:
         If l < 0 Then
             Set_DateTimeS_1970 = 0
         Else
-            Set_DateTimeS_1970 = CInt(l And &HFFFFFFFF)
+            Set_DateTimeS_1970 = CInt(((l And &HFFFFFFFFL) Xor &H80000000L) - &H80000000L)
         End If
     End Function
 
