@@ -195,8 +195,8 @@ Error_Handler:
 		For idx As Integer = 1 To Len(s)
 			iAsc = Asc(Mid(s, idx, 1))
 			' Codes below 32 and above 122 are written as \' escapes, so {, |, } and ~ are escaped
-			' along with non-ASCII letters. Codes 32 to 122 pass through unchanged.
-			If iAsc < 32 Or iAsc > 122 Then
+			' along with non-ASCII letters and the backslash. Other codes pass through unchanged.
+			If iAsc < 32 Or iAsc > 122 Or iAsc = 92 Then
 				sx = sx & "\'" & LCase(hex0(iAsc, 2))
 			Else
 				sx = sx & Chr(iAsc)
