@@ -2794,6 +2794,8 @@ ExitOk:
                                 lv2.ImageIndex = 63
                             Case 70
                                 lv2.ImageIndex = 69
+                            Case 76
+                                lv2.ImageIndex = 75
                             Case Else
                                 lv2.ImageIndex = 7
                         End Select
@@ -2944,6 +2946,8 @@ ExitError:
                                     lv2.ImageIndex = 64
                                 Case 69
                                     lv2.ImageIndex = 70
+                                Case 75
+                                    lv2.ImageIndex = 76
                                 Case Else
                                     lv2.ImageIndex = 8
                             End Select
