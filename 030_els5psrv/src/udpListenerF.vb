@@ -1529,6 +1529,7 @@ L2:
             listSocket.Client.Bind(RemoteEndPoint)
             RemoteIpEndPoint = New IPEndPoint(IPAddress.Any, 0)
         Catch ex As SocketException
+            If listSocket IsNot Nothing Then listSocket.Close()
             If ex.ErrorCode = 10048 Then
                 hostinfo = "UDP Listener_Thread - Error: Port " + CStr(UDP_PortAddr) + " could not be openend - " + ex.Message
             Else
@@ -1538,6 +1539,7 @@ L2:
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red, True)
             Exit Sub
         Catch ex As Exception
+            If listSocket IsNot Nothing Then listSocket.Close()
             AddToRtb("UDP Listener_Thread - Error: " + CStr(Err.Number) + " - " + ex.Message, Color.DarkViolet, True)
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red, True)
             Exit Sub
