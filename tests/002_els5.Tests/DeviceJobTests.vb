@@ -56,6 +56,27 @@ Public Class DeviceJobTests
         Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
     End Sub
 
+    ' Device > Properties: OK with the name cleared refuses it and gives no OK result, so the
+    ' dialog stays open with the user's input; the stored name stays.
+    <Fact>
+    Public Sub DeviceProperties_RefuseAnEmptyName()
+        StartEls5()
+        Dim name As String = Sql("select Beschreibung from Devices where DeviceNr=95001;"), result As String = ""
+        WithDialog("deviceF", Sub(f)
+                                  Dim d = CType(f, els5.deviceF)
+                                  d.txtEdit(1).Text = ""
+                                  d.cmdOk.PerformClick()
+                                  result = d.DialogResult.ToString()
+                                  d.cmdEsc.PerformClick()
+                              End Sub,
+                   Sub()
+                       els5.ELS_5.SelectedKey = "ge11_95001"
+                       DeviceProperties()
+                   End Sub)
+        Assert.Equal("None", result)
+        Assert.Equal(name, Sql("select Beschreibung from Devices where DeviceNr=95001;"))
+    End Sub
+
     ' Device > Read events (Handle_Devices 11, eventF; els5 reads the device itself when the
     ' licence has no line online option) at the lock where the key of a person with a right on it
     ' was shown (the lock keeps the key, as Write data leaves it; the person's history row as the
@@ -149,6 +170,21 @@ Public Class DeviceJobTests
         els5.ELS_5.ELSLINE_ONLINE2 = True
         Assert.True(devices.NetManager.Find(&H11, &H950001UI).Zones.ContainsKey(31))
         Assert.Contains(devices.NetManager.Find(&H11, &H950001UI).Keys, Function(k) k.SequenceEqual(New Byte() {0, 0, &H95, 0, &H77, 31}))
+    End Sub
+
+    ' Device > Write data at a PRO lock of type 48 (Handle_Devices 10 passes the device itself,
+    ' no selection list): the options dialog offers the holidays of the PRO locks, as it does
+    ' when the lock is picked from the selection list.
+    <Fact>
+    Public Sub WriteData_OffersTheProLockHolidaysForAType48Lock()
+        StartEls5()
+        Dim shown As String = ""
+        WithDialog("progselF", Sub(f)
+                                   shown = CType(f, els5.progselF).chkSelect(2).Text
+                                   CType(f, els5.progselF).cmdEsc.PerformClick()
+                               End Sub,
+                   Sub() els5.DEVICE1.Execute_Progdev("95048", "48", "<Lock 95048>"))
+        Assert.Equal(els5.ELS_5.LG(335) & "/" & els5.ELS_5.LG(1224), shown)
     End Sub
 
     ' Write data, then Read events, at an ACM reader (32): the reader keeps the key of the person

@@ -41,4 +41,15 @@ Public Class HandheldEventTests
         Assert.False(hh.Logged.ContainsKey("11-00-96-30-01"))
     End Sub
 
+    ' An MF handheld's event record as the readout translates it (TranslateFromMifareEvent):
+    ' InfoTyp 118 with info 1 (top bits of byte 2) is relay 2's automatic disable, event 184 at
+    ' log level 0.
+    <Fact>
+    Public Sub MfEvent_Relay2AutomaticDisable_IsEvent184()
+        Dim buf(15) As Byte, logNr As Integer, info As String = ""
+        buf(1) = 118 : buf(2) = &H20
+        Assert.Equal(184, els5.MIFARE1.TranslateFromMifareEvent(buf, logNr, "26", info, ""))
+        Assert.Equal(0, logNr)
+    End Sub
+
 End Class

@@ -197,4 +197,28 @@ Public Class PersonWindowTests
         Assert.Equal("", Sql("select StammNr from stamm_picdata where StammNr=93501;"))
     End Sub
 
+    ' A picture file of 32768 bytes, the most the window takes from a file, fills the eight parts
+    ' of the row exactly and is stored whole.
+    <Fact>
+    Public Sub Picture_OfTheLargestSize_IsSaved()
+        NewPerson()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "t935big.png")
+        Using b As New Drawing.Bitmap(20, 30)
+            b.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Dim bytes = IO.File.ReadAllBytes(file)
+        Array.Resize(bytes, 32768) ' zeros after the image's end
+        IO.File.WriteAllBytes(file, bytes)
+        Edit(Sub(s)
+                 s.cmdPicUser.PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub,
+             ("DialogForm", Sub(d)
+                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                d.AcceptButton.PerformClick()
+                            End Sub))
+        Assert.Equal("32768 " & BitConverter.ToString(bytes).Replace("-", ""),
+                     Sql("select PicFile_Len, concat(PicData_01, PicData_02, PicData_03, PicData_04, PicData_05, PicData_06, PicData_07, PicData_08) from stamm_picdata where StammNr=93501;"))
+    End Sub
+
 End Class

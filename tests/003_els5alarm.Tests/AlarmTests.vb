@@ -163,4 +163,24 @@ Public Class AlarmTests
         f.Dispose()
     End Sub
 
+    ' A device of type 42 keeps its kind in Device_OtherData (LeserIdx 300): the event setup lists
+    ' it with that kind's icon, 14 for a 47.
+    <Fact>
+    Public Sub TheEventSetupShowsADeviceOfType42WithTheIconOfItsKind()
+        Exec("delete from quadalin.Device_OtherData where DeviceNr = 93042")
+        Exec("delete from quadalin.Devices where DeviceNr = 93042")
+        Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, LeserNr, Beschreibung, LineNr) values (93042, '42', '1', 'Actor 93042', 1)")
+        Exec("insert into quadalin.Device_OtherData (DeviceNr, LeserIdx, DeviceTyp) values (93042, 300, '47')")
+        Dim f As New eventzuoF
+        Try
+            f.Show()
+            Pump(200)
+            Assert.Equal(14, f.lvDevices.ListItems("DX-42-93042").ImageIndex)
+        Finally
+            f.Dispose()
+            Exec("delete from quadalin.Device_OtherData where DeviceNr = 93042")
+            Exec("delete from quadalin.Devices where DeviceNr = 93042")
+        End Try
+    End Sub
+
 End Class

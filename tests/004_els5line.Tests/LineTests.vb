@@ -108,6 +108,19 @@ Public Class LineTests
         Assert.False(d2.Zones.ContainsKey(27) OrElse d2.Keys.Count > 0)
     End Sub
 
+    ' els5 queues for the whole line a time zone that runs to midnight (00:00-24:00 every day):
+    ' the row is deleted and the line keeps the zone up to the last minute of Sunday.
+    <Fact>
+    Public Sub AZoneToMidnightIsKeptForTheWholeWeek()
+        Exec("delete from quadalin.OnlineCmd where LfdNr=90406")
+        Exec("delete from quadalin.Zeitzonen where ZeitzonenNr=28")
+        Exec("insert into quadalin.Zeitzonen (ZeitzonenNr, ZeitenString) values (28, '" & Replace(Space(7), " ", "000024000000000000000000") & "')")
+        Exec("insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Parameter, Datum) values (90406, 9, 'ZE', 0, 0, 1, '28', now())")
+        Execute_OnlineCmd("90406", "", "ZE", 0, 0, "28")
+        Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr=90406"))
+        Assert.True(IsZZoneActive(28, 7, 1439))
+    End Sub
+
     ' A command for a device that is not polled on this line is deleted and logged as failed: for
     ' one that stands on the line (an offline type) it is queued in OnlineCmd_Failed, for one that
     ' no line holds it is only logged.

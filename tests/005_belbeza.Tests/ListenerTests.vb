@@ -106,10 +106,10 @@ Public Class ListenerTests
     Private Shared ReadOnly Self() As Byte = {&H26, 0, 0, &H12, &H34}
 
     ' the reader's event for card 0C/<snr>, as the PSRV forwards it from the reader's port
-    Private Shared Sub SendEvent(ByVal reader As UdpClient, ByVal snr As Byte)
+    Private Shared Sub SendEvent(ByVal reader As UdpClient, ByVal snr As Byte, Optional ByVal dlHigh As Byte = 0)
         Dim port As Integer = CType(reader.Client.LocalEndPoint, IPEndPoint).Port
         Dim data(33) As Byte
-        data(0) = &HDF : data(1) = 32 : data(2) = &HC : data(6) = snr : data(30) = 10
+        data(0) = &HDF : data(1) = 32 : data(2) = &HC : data(6) = snr : data(30) = 10 : data(33) = dlHigh
         Dim pkt(255) As Byte
         Dim n As Integer = ITT_MAIN.DIALOGS_packPacket4(pkt(0), pkt.Length, Dst(0), 1000L, 3, 4, 20, 5, data(0), data.Length, Self(0))
         Dim dgram As New List(Of Byte)(Text.Encoding.ASCII.GetBytes("SDATA"))
@@ -185,6 +185,17 @@ Public Class ListenerTests
         End Using
         Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
             SendEvent(reader, &H55)
+            Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
+        End Using
+    End Sub
+
+    ' A transponder whose download counter (bytes 28-31 of the event, low byte first) has its high
+    ' bit set, as an erased one reads FF, is answered like any other: the listener goes on.
+    <Fact>
+    Public Sub EventWithHighDownloadCounterIsAnswered()
+        Start()
+        Using reader As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            SendEvent(reader, &H66, &HFF)
             Assert.Equal(New Byte() {&HDF, 1, 0}, Answer(reader))
         End Using
     End Sub
