@@ -642,7 +642,7 @@ L1:
       s = sa(ix)
       If (Len(s) = 0) Then GoTo L0
       If (Len(s) > 3) Then GoTo L0
-      If (Not IsNumeric(s)) Then GoTo L0
+      If (s Like "*[!0-9]*" OrElse Val(s) > 255) Then GoTo L0
     Next ix
     IsIpAddr = True
 L0:

@@ -60,7 +60,7 @@ Public Class udpListenerF
 
     Private Function IsIpAddr(ByVal ip As String) As Boolean
         ' Determines if an ip address is of the format X.X.X.X with up to
-        ' three numeric characters in each position and has no trailing data
+        ' three digits in each position, none above 255, and has no trailing data
 
         If Len(ip) > 15 Then Exit Function
         Dim b() As String
@@ -69,7 +69,7 @@ Public Class udpListenerF
         Dim s As String
         For Each s In b
             If Len(s) = 0 Or Len(s) > 3 Then Exit Function
-            If Not IsNumeric(s) Then Exit Function
+            If s Like "*[!0-9]*" OrElse Val(s) > 255 Then Exit Function
         Next
         IsIpAddr = True
     End Function

@@ -72,7 +72,7 @@ Error1:
         For i = 0 To 3
             ipP = ipX(i)
             If Len(ipP) = 0 Or Len(ipP) > 3 Then GoTo err2
-            If IsNumeric(ipP) = False Then GoTo err2
+            If ipP Like "*[!0-9]*" OrElse Val(ipP) > 255 Then GoTo err2
         Next i
 
         IsIpAddr = True

@@ -62,15 +62,14 @@ err_IpToString4Hex:
         Dim Parts() As String
         Dim i As Integer
 
-        ' Only the form is checked: at most 15 characters in four dot-separated parts of 1 to 3
-        ' numeric characters.
+        ' At most 15 characters in four dot-separated parts of 1 to 3 digits, none above 255.
         If Len(ip) > 15 Then Exit Function
         Parts = Split(ip, ".")
         If UBound(Parts) <> 3 Then Exit Function
         For i = 0 To 3
             Part = Parts(i)
             If Len(Part) = 0 Or Len(Part) > 3 Then Exit Function
-            If Not IsNumeric(Part) Then Exit Function
+            If Part Like "*[!0-9]*" OrElse Val(Part) > 255 Then Exit Function
         Next i
         IsIpAddr = True
     End Function

@@ -56,13 +56,13 @@ Module Module1
 
         If Len(ip) > 15 Then Exit Function
         Dim arrtemp() As String = Split(ip, ".", , CompareMethod.Text)
-        ' Exactly four parts are required; each must be 1 to 3 characters that IsNumeric accepts.
+        ' Exactly four parts are required; each must be 1 to 3 digits, none above 255.
         ' Exit Function returns False.
         If UBound(arrtemp) <> 3 Then Exit Function
         For i = 0 To 3
             s = arrtemp(i)
             If Len(s) = 0 Or Len(s) > 3 Then Exit Function
-            If Not IsNumeric(s) Then Exit Function
+            If s Like "*[!0-9]*" OrElse Val(s) > 255 Then Exit Function
         Next
         IsIpAddr = True
     End Function

@@ -12,7 +12,7 @@ Module PSRV_FCT
         For i As Integer = 0 To 3
             sp = p(i)
             If Len(sp) = 0 Or Len(sp) > 3 Then Exit Function
-            If Not IsNumeric(sp) Then Exit Function
+            If sp Like "*[!0-9]*" OrElse Val(sp) > 255 Then Exit Function
         Next
         IsIpAddr = True
     End Function
