@@ -8,6 +8,18 @@ Module DECLARES
     ''' statements below load on first call.
     ''' </summary>
     Declare Function SetDllDirectory Lib "kernel32" Alias "SetDllDirectoryA" (ByVal lpBuffer As String) As Integer
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+    ''' <summary>
+    ''' A window icon of its own made from a bitmap; the icon handle that GetHicon made is given
+    ''' back at once.
+    ''' </summary>
+    Function IconOfBitmap(ByVal bmp As System.Drawing.Bitmap) As System.Drawing.Icon
+        Dim hIcon As IntPtr = bmp.GetHicon
+        Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
+            IconOfBitmap = CType(tmpIcon.Clone(), System.Drawing.Icon)
+        End Using
+        DestroyIcon(hIcon)
+    End Function
     'API function definitions
     'Window APIs
 

@@ -4,8 +4,6 @@ Option Explicit On
 
 Partial Module DEVICE1
 
-    Private Declare Function DestroyIconHandle Lib "user32.dll" Alias "DestroyIcon" (ByVal hIcon As IntPtr) As Boolean
-
     Public Function Build_xxDev(ByVal TaggedDevices As Integer) As String
         'baut eine Gerätebezeichnung mit allen angemeldeten Geräten (für FUNK-Gruppe)
         Dim lcDeviceDesc As String = ""
@@ -77,7 +75,6 @@ Partial Module DEVICE1
         Dim xtext As String
         Dim x As Integer
         Dim xres As Integer
-        Dim xhIcon As IntPtr
         ' dx needs an upper bound of at least 3. All three flags are cleared first, so a cancelled
         ' dialog leaves every flag False.
         For x = 1 To 3
@@ -87,8 +84,7 @@ Partial Module DEVICE1
         xres = 100
         xtext = LG(243) + " ..."
         With xForm
-            xhIcon = CType(deviceF.pic.Image, Bitmap).GetHicon()
-            .Icon = Icon.FromHandle(xhIcon)
+            .Icon = IconOfBitmap(CType(deviceF.pic.Image, Bitmap))
             .Text = xtext
             .lblCount.Visible = False
             .frmSelect.Text = LG(530)
@@ -130,7 +126,6 @@ Partial Module DEVICE1
         If xDlgRes <> System.Windows.Forms.DialogResult.OK Then
             xForm.Unload()
             xForm = Nothing
-            DestroyIconHandle(xhIcon)
             Exit Function
         End If
 
@@ -161,7 +156,6 @@ Partial Module DEVICE1
         End With
         xForm.Unload()
         xForm = Nothing
-        DestroyIconHandle(xhIcon)
 
         ' The result is True only if at least one option was checked.
         ChooseDeleteHhData = xcnt > 0

@@ -3,8 +3,6 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Partial Friend Class deviceF
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function deviceF_DestroyIcon Lib "user32" Alias "DestroyIcon" (ByVal hIcon As IntPtr) As Boolean
-
 #Region "Form_Shown"
     ''' <summary>
     ''' Prepares the device dialog each time it is shown. It resets every type flag, classifies the
@@ -824,9 +822,7 @@ Partial Friend Class deviceF
             pic.Image = els5F.imgLargeIcons.Images.Item(xRownbr)
             Dim icoIcon As System.Drawing.Bitmap
             icoIcon = els5F.imgSmallIcons.Images.Item(xRownbr)
-            Dim hIcon As IntPtr = icoIcon.GetHicon
-            Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-            deviceF_DestroyIcon(hIcon)
+            Me.Icon = IconOfBitmap(icoIcon)
         End If
 
         ELS_5.device.IP_Adresse = ar(6)

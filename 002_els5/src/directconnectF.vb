@@ -8,8 +8,6 @@ Partial Friend Class directconnectF
 
     Private WithEvents UnloadTimer As New Timer
 
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
     Dim xdev As DeviceType = Nothing
     Dim UnloadMode As UnloadModeEnum = UnloadModeEnum.ulUser
     Dim IRDongle2X As Integer
@@ -536,11 +534,7 @@ ErrExit:
         xdev.Initialize()
 
         Dim UserIcon As Bitmap = els5F.imgSmallIcons.Images(33)
-        Dim hUserIcon As IntPtr = UserIcon.GetHicon
-        Using tmpIcon As Icon = System.Drawing.Icon.FromHandle(hUserIcon)
-            Me.Icon = CType(tmpIcon.Clone(), Icon)
-        End Using
-        DestroyIcon(hUserIcon)
+        Me.Icon = IconOfBitmap(UserIcon)
         UserIcon.Dispose()
 
         Me.Text = ELS5_INFO & LG(1281)

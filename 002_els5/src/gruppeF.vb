@@ -13,8 +13,6 @@ Friend Class gruppeF
 	
 	Const MAX_EDIT As Short = 2
 	
-	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-	
 	Dim WithEvents UnloadTimer As New System.Windows.Forms.Timer
 	
 	Dim itmDx As System.Windows.Forms.ListViewItem
@@ -1035,9 +1033,7 @@ Friend Class gruppeF
 		
 		Dim ImgX As System.Drawing.Bitmap
 		ImgX = els5F.imgSmallIcons.Images(18)
-		Dim hIcon As IntPtr = ImgX.GetHicon
-		Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-		Call DestroyIcon(hIcon)
+		Me.Icon = IconOfBitmap(ImgX)
 		
 		pic1.Image = els5F.imgLargeIcons.Images(18)
 		

@@ -8,9 +8,6 @@ Friend Class gruppezuoF
 
 	Private UnloadMode As CONSTS.UnloadModeEnum = UnloadModeEnum.ulUser
 	Private FormLoaded As Boolean
-	Private hIcoForm As IntPtr = IntPtr.Zero
-
-	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
 	Public Sub Unload()
 		If FormLoaded Then
@@ -68,8 +65,7 @@ Friend Class gruppezuoF
 
 		bm = els5F.imgSmallIcons.Images(18) 'gruppe
 		' Icon-Handle holen
-		hIcoForm = bm.GetHicon
-		icoX = System.Drawing.Icon.FromHandle(hIcoForm)
+		icoX = IconOfBitmap(bm)
 		Me.Icon = icoX
 		pic(1).Image = els5F.imgLargeIcons.Images(2)
 		pic(2).Image = els5F.imgLargeIcons.Images(18)
@@ -119,10 +115,6 @@ Friend Class gruppezuoF
 
 	Private Sub gruppezuoF_Disposed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Disposed
 		FormLoaded = False 'nur wenn verdeckt, oder in Sub_Main
-		If hIcoForm <> IntPtr.Zero Then
-			DestroyIcon(hIcoForm)
-			hIcoForm = IntPtr.Zero
-		End If
 	End Sub
 
     Private Sub lvZeitzonen_xStartFind1(ByVal FindNext As Boolean, ByRef findlvF_loaded As Boolean) Handles lvZeitzonen.xStartFind

@@ -3,8 +3,6 @@ Friend Class languageF
 	Private UnloadMode As CONSTS.UnloadModeEnum = CONSTS.UnloadModeEnum.ulUser
 	Private FormLoaded As Boolean
 	
-	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-	
 	Public Sub Unload()
 		UnloadMode = CONSTS.UnloadModeEnum.ulUnload
 		Me.Close()
@@ -81,9 +79,7 @@ Friend Class languageF
 			' Image 0 of imgFlags is not a flag, so flags sit at 1 to 6 and the language number
 			' indexes them directly.
 			Dim bmp As System.Drawing.Bitmap = imgFlags.Images.Item(xLG_PG)
-			Dim hIcon As IntPtr = bmp.GetHicon
-			Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-			DestroyIcon(hIcon)
+			Me.Icon = IconOfBitmap(bmp)
 			picFlag.Image = imgFlags.Images.Item(xLG_PG)
 			
 			Dim txt As String

@@ -5,8 +5,6 @@ Friend Class xxxhistoryF
 
    Private f1 As findlvF
 
-   Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
    Private UnloadMode As CONSTS.UnloadModeEnum = CONSTS.UnloadModeEnum.ulUser
    Public Sub Unload()
       UnloadMode = CONSTS.UnloadModeEnum.ulUnload
@@ -57,11 +55,7 @@ Friend Class xxxhistoryF
       If Me.Tag = "1" Then
          Dim index As Integer = STAMM1.Select_Trsp_Icon("", False)
          Dim MapIcon As Bitmap = CType(els5F.imgSmallIcons.Images.Item(index), Bitmap)
-         Dim hIcon As IntPtr = MapIcon.GetHicon
-         Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
-            Me.Icon = CType(tmpIcon.Clone(), System.Drawing.Icon)
-         End Using
-         DestroyIcon(hIcon)
+         Me.Icon = IconOfBitmap(MapIcon)
          Me.Text = ELS5_FCT.Format2(ELS_5.LG(523), ELS_5.LG(1017)) '###### BENUTZER IM ZEITPARAMETER (HISTORY) #####
          With Me.lvHist.ColumnHeaders
             .Add(ELS_5.LG(150), 103) 'Datum
