@@ -26,19 +26,28 @@ Public Class PersonWindowTests
             "insert into stamms (StammNr,StammTyp,TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,Gesperrt,Gueltig_von,Gueltig_bis) values (93501,'00','00','9350AA01','93501','T935','Tom',0,'2000-01-01','2099-12-31');")
     End Sub
 
-    ' Persons > Edit on the person: act gets the window once it has loaded the person (its Shown
-    ' has read the person's key type, which Edit_Stamm sets to "?", and its picture or the button to
-    ' choose one shows) and ends with OK; more answers the dialogs it opens.
+    ' Persons > Edit on the person: act gets the window after its Timer1 has read the picture (the
+    ' picture or the button to choose one shows), which it starts as the last step of its Shown. So
+    ' act never runs within the DoEvents of Shown that an open Rights tab brings, before the person
+    ' has loaded. It ends with OK; more answers the dialogs it opens.
     Private Shared Sub Edit(act As Action(Of els5.stammF), ParamArray more As (Form As String, Act As Action(Of Form))())
         Dim f = AdminJobTests.Main()
         AdminJobTests.Run(f.mStamm_Typen(0))
         AdminJobTests.SelectItem(AdminJobTests.KeyOf("T935"))
-        Dim window As Action(Of Form) = Sub(w)
-                                            Dim s = CType(w, els5.stammF)
-                                            WaitFor(Function() els5.ELS_5.stamm.TransponderTyp.Value <> "?" AndAlso (s.picUser.Visible OrElse s.cmdPicUser.Visible))
-                                            act(s)
-                                        End Sub
-        AdminJobTests.Run(f.mEdit_EditMode_Edit, more.Prepend(("stammF", window)).ToArray())
+        Dim s = els5.My.MyProject.Forms.stammF
+        Dim loaded As EventHandler = Sub() Post(s, Sub()
+                                                       Try
+                                                           act(s)
+                                                       Catch ex As Exception
+                                                           AdminJobTests.Messages.Add(ex.ToString())
+                                                       End Try
+                                                   End Sub)
+        AddHandler s.Timer1.Tick, loaded
+        Try
+            AdminJobTests.Run(f.mEdit_EditMode_Edit, more)
+        Finally
+            RemoveHandler s.Timer1.Tick, loaded
+        End Try
     End Sub
 
     Private Shared Function Row(lv As ListView, text As String) As ListViewItem
