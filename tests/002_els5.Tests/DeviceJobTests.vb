@@ -32,6 +32,18 @@ Public Class DeviceJobTests
         Application.DoEvents()
     End Sub
 
+    ' Device > Properties of lock 95001: act gets the dialog, which Esc then closes.
+    Private Shared Sub Properties95001(act As Action(Of els5.deviceF))
+        WithDialog("deviceF", Sub(f)
+                                  act(CType(f, els5.deviceF))
+                                  CType(f, els5.deviceF).cmdEsc.PerformClick()
+                              End Sub,
+                   Sub()
+                       els5.ELS_5.SelectedKey = "ge11_95001"
+                       DeviceProperties()
+                   End Sub)
+    End Sub
+
     ' Device > Properties (Handle_Devices 1, deviceF): the dialog shows the stored address and
     ' port; OK refuses an address that is no IP address and leaves the dialog open; the stored
     ' address stays.
@@ -39,18 +51,12 @@ Public Class DeviceJobTests
     Public Sub DeviceProperties_RefuseAMalformedAddress()
         StartEls5()
         Dim shown As String = "", shownIp As String = ""
-        WithDialog("deviceF", Sub(f)
-                                  Dim d = CType(f, els5.deviceF)
-                                  shownIp = d.txtEdit(5).Text & ":" & d.txtEdit(6).Text
-                                  d.txtEdit(5).Text = "127.0.0"
-                                  d.cmdOk.PerformClick()
-                                  shown = CStr(d.Visible)
-                                  d.cmdEsc.PerformClick()
-                              End Sub,
-                   Sub()
-                       els5.ELS_5.SelectedKey = "ge11_95001"
-                       DeviceProperties()
-                   End Sub)
+        Properties95001(Sub(d)
+                            shownIp = d.txtEdit(5).Text & ":" & d.txtEdit(6).Text
+                            d.txtEdit(5).Text = "127.0.0"
+                            d.cmdOk.PerformClick()
+                            shown = CStr(d.Visible)
+                        End Sub)
         Assert.Equal("127.0.0.1:" & Port, shownIp)
         Assert.Equal("True", shown)
         Assert.Equal("127.0.0.1", Sql("select TCP_HostAdresse from Devices where DeviceNr=95001;"))
@@ -62,17 +68,11 @@ Public Class DeviceJobTests
     Public Sub DeviceProperties_RefuseAnEmptyName()
         StartEls5()
         Dim name As String = Sql("select Beschreibung from Devices where DeviceNr=95001;"), result As String = ""
-        WithDialog("deviceF", Sub(f)
-                                  Dim d = CType(f, els5.deviceF)
-                                  d.txtEdit(1).Text = ""
-                                  d.cmdOk.PerformClick()
-                                  result = d.DialogResult.ToString()
-                                  d.cmdEsc.PerformClick()
-                              End Sub,
-                   Sub()
-                       els5.ELS_5.SelectedKey = "ge11_95001"
-                       DeviceProperties()
-                   End Sub)
+        Properties95001(Sub(d)
+                            d.txtEdit(1).Text = ""
+                            d.cmdOk.PerformClick()
+                            result = d.DialogResult.ToString()
+                        End Sub)
         Assert.Equal("None", result)
         Assert.Equal(name, Sql("select Beschreibung from Devices where DeviceNr=95001;"))
     End Sub

@@ -176,28 +176,38 @@ Public Class PersonWindowTests
         End Try
     End Sub
 
+    ' A picture of 20 x 30 pixels, saved as a PNG file of that name in the temp folder.
+    Private Shared Function PictureFile(name As String) As String
+        PictureFile = IO.Path.Combine(IO.Path.GetTempPath(), name)
+        Using b As New Drawing.Bitmap(20, 30)
+            b.Save(PictureFile, Drawing.Imaging.ImageFormat.Png)
+        End Using
+    End Function
+
+    ' Edit: the picture button opens the file dialog, where the file's name is typed and Enter
+    ' pressed; then OK.
+    Private Shared Sub ChoosePicture(file As String)
+        Edit(Sub(s)
+                 s.cmdPicUser.PerformClick()
+                 s.cmdOk.PerformClick()
+             End Sub,
+             ("DialogForm", Sub(d)
+                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                d.AcceptButton.PerformClick()
+                            End Sub))
+    End Sub
+
     ' The picture button opens the file dialog; the picture chosen there is stored by OK (its bytes
     ' as hex). The next opening shows it; its menu's Delete and OK remove it.
     <Fact>
     Public Sub Picture_IsSavedShownAgainAndDeleted()
         NewPerson()
-        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "t935.png")
-        Using b As New Drawing.Bitmap(20, 30)
-            b.Save(file, Drawing.Imaging.ImageFormat.Png)
-        End Using
-        Edit(Sub(s)
-                 s.cmdPicUser.PerformClick()
-                 s.cmdOk.PerformClick()
-             End Sub,
-             ("DialogForm", Sub(d) ' the file dialog: the file's name typed, Enter
-                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                d.AcceptButton.PerformClick()
-                            End Sub))
+        Dim file = PictureFile("t935.png")
+        ChoosePicture(file)
         Dim bytes = IO.File.ReadAllBytes(file)
         Assert.Equal(bytes.Length & " " & BitConverter.ToString(bytes).Replace("-", ""), Sql("select PicFile_Len, PicData_01 from stamm_picdata where StammNr=93501;"))
         Dim shown As String = ""
         Edit(Sub(s)
-                 WaitFor(Function() s.picUser.Visible)     ' stammF reads the picture on a timer after it shows
                  shown = s.picUser.Visible & " " & s.picUser.Image.Size.ToString()
                  s.picUser.ContextMenuStrip.Items("cmsPicUser_Delete").PerformClick()
                  s.cmdOk.PerformClick()
@@ -211,21 +221,11 @@ Public Class PersonWindowTests
     <Fact>
     Public Sub Picture_OfTheLargestSize_IsSaved()
         NewPerson()
-        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "t935big.png")
-        Using b As New Drawing.Bitmap(20, 30)
-            b.Save(file, Drawing.Imaging.ImageFormat.Png)
-        End Using
+        Dim file = PictureFile("t935big.png")
         Dim bytes = IO.File.ReadAllBytes(file)
         Array.Resize(bytes, 32768) ' zeros after the image's end
         IO.File.WriteAllBytes(file, bytes)
-        Edit(Sub(s)
-                 s.cmdPicUser.PerformClick()
-                 s.cmdOk.PerformClick()
-             End Sub,
-             ("DialogForm", Sub(d)
-                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                d.AcceptButton.PerformClick()
-                            End Sub))
+        ChoosePicture(file)
         Assert.Equal("32768 " & BitConverter.ToString(bytes).Replace("-", ""),
                      Sql("select PicFile_Len, concat(PicData_01, PicData_02, PicData_03, PicData_04, PicData_05, PicData_06, PicData_07, PicData_08) from stamm_picdata where StammNr=93501;"))
     End Sub
