@@ -185,15 +185,27 @@ Public Class PersonWindowTests
     End Function
 
     ' Edit: the picture button opens the file dialog, where the file's name is typed and Enter
-    ' pressed; then OK.
+    ' pressed; then OK. Mono's file view makes thumbnails of the folder's pictures on a thread that
+    ' holds its lock while the window takes each one, and Open stops that thread under the same
+    ' lock: Open during a hand-over waited for ever. So the step takes the lock first, with the
+    ' messages served meanwhile, and keeps it over Open.
     Private Shared Sub ChoosePicture(file As String)
         Edit(Sub(s)
                  s.cmdPicUser.PerformClick()
                  s.cmdOk.PerformClick()
              End Sub,
              ("DialogForm", Sub(d)
-                                d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                                d.AcceptButton.PerformClick()
+                                Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+                                Dim view = d.Controls.Cast(Of Control).Single(Function(c) c.GetType().Name = "MWFFileView")
+                                Dim creator = view.GetType().GetField("thumbCreator", flags).GetValue(view)
+                                Dim gate = If(creator Is Nothing, New Object(), creator.GetType().GetField("lockobject", flags).GetValue(creator))
+                                WaitFor(Function() Threading.Monitor.TryEnter(gate))
+                                Try
+                                    d.Controls.OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                                    d.AcceptButton.PerformClick()
+                                Finally
+                                    If Threading.Monitor.IsEntered(gate) Then Threading.Monitor.Exit(gate)
+                                End Try
                             End Sub))
     End Sub
 
