@@ -743,6 +743,7 @@ L1:
             reader.Close()
 
         Catch odbcEx As OdbcException
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
             Dim x As OdbcException = odbcEx
             Dim errcode As Integer = x.ErrorCode
             outmsg = x.Message
@@ -790,11 +791,13 @@ exitpoint:
         If SqlMaxRows > 0 Then
             If USE_FBSQL Then
                 xsql = xsql & "first " & SqlMaxRows & " " & xfield
+                xfield = "first " & SqlMaxRows & " " & xfield
             Else
                 xsql = xsql & "top " & SqlMaxRows & " " & xfield
                 ' With SqlMaxRows set on a non-Firebird database and no order given, the read is
                 ' ordered by the field list.
                 If xorder = "" Then xorder = "order by " & xfield
+                xfield = "top " & SqlMaxRows & " " & xfield
             End If
         Else
             xsql = xsql & xfield
@@ -803,10 +806,13 @@ exitpoint:
         If xwhere <> "" Then xsql = xsql & " " & xwhere
         If xorder <> "" Then xsql = xsql & " " & xorder
 
-        If ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, dest, IgnoreRet, recfound, moredata, DebugMsg) Then
-            ODBC_ReadXRowsXFields = True
-        End If
-        Entered = False
+        Try
+            If ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, dest, IgnoreRet, recfound, moredata, DebugMsg) Then
+                ODBC_ReadXRowsXFields = True
+            End If
+        Finally
+            Entered = False
+        End Try
     End Function
 
     Private Function ReadXRowsXFields(ByVal xtable As String, ByVal xfield As String, ByVal xwhere As String, _
@@ -904,9 +910,10 @@ exitpoint:
         If xorder <> "" Then xsql = xsql & " " & xorder
         cmd.CommandText = xsql
 
+        Dim reader As OdbcDataReader = Nothing
         Try
             cmd.Prepare()
-            Dim reader As OdbcDataReader = cmd.ExecuteReader
+            reader = cmd.ExecuteReader
             ' No rows is not an error: the result is True, recfound 0 and dest all "".
             If Not reader.HasRows Then
                 reader.Close()
@@ -956,6 +963,7 @@ exitpoint:
             ' dest may already hold some rows.
             recfound = i + 1
         Catch odbcEx As OdbcException
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
             Dim oex As OdbcException = odbcEx
             ErrCode = oex.ErrorCode
             outmsg = oex.Message
