@@ -43,8 +43,8 @@ Module CAPTCLISRV1
       MsgBox("Fehler im Aufruf von capt4clisrv.exe." & Chr(13) & "Als Parameter wird <dateiname.rtf> erwartet.", MsgBoxStyle.Critical)
       Return (False)
     End If
-    ' The whole argument string, unsplit, is the file name.
-    CaptCliSrv_LogFile = Command()
+    ' The whole argument string, unsplit and without quotes, is the file name.
+    CaptCliSrv_LogFile = Replace(Command(), Chr(34), "")
 
     Return (True)
   End Function
