@@ -21,8 +21,8 @@ Friend Class captclisrvF
 
   Private Sub captclisrvF_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
     Me.Text = AppTitle
-    Me.Left = My.Computer.Screen.WorkingArea.Top + 250
-    Me.Top = My.Computer.Screen.WorkingArea.Left + 50
+    Me.Left = My.Computer.Screen.WorkingArea.Left + 250
+    Me.Top = My.Computer.Screen.WorkingArea.Top + 50
     Me.Width = 500
     ' Keeps 100 px below full working-area height.
     Me.Height = My.Computer.Screen.WorkingArea.Height - 100
