@@ -203,6 +203,7 @@ ErrorHandler:
 
         '        u-statement: udir holen , programmverzeichnis holen, drive wechsel auf programmverzeichnis
         udir = " " & UCase(Command()) & " "
+        p = InStr(udir, " /NET2ELS5 ")
         If p > 0 Then
             ChDir(My.Application.Info.DirectoryPath)
             ChDir("..\..\..")
