@@ -18,6 +18,9 @@ Public Class elspdaF
     Private elsConnected, elsDisconnected As Boolean
     Private pdaConnected, pdaDisconnected As Boolean
     Private SetNotifyIcon As Boolean
+    Private trayHIcon As IntPtr = IntPtr.Zero
+
+    Private Declare Function DestroyIcon Lib "user32" (hIcon As IntPtr) As Boolean
 
     Public Delegate Sub AddListCallback(s As String)
 
@@ -85,7 +88,10 @@ oops:
         If pdaConnected Then idx = idx Or 2
 
         bmp = ImageList1.Images(idx)
-        NotifyIcon1.Icon = Icon.FromHandle(bmp.GetHicon)
+        Dim oldHIcon As IntPtr = trayHIcon
+        trayHIcon = bmp.GetHicon
+        NotifyIcon1.Icon = Icon.FromHandle(trayHIcon)
+        If oldHIcon <> IntPtr.Zero Then DestroyIcon(oldHIcon)
     End Sub
 
     Private Sub NotifyIcon()
