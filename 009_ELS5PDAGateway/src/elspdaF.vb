@@ -71,15 +71,23 @@ Err:    DisplayErrMsg(
         Resume Ex
     End Function
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
     Private Sub HandleTrayIcon()
         Dim bm As Bitmap
         Dim idx As Integer
+        Dim hIcon As IntPtr
+        Dim oldIcon As Icon
         ' Bit 0 means ELS connected and bit 1 means PDA connected, giving ImageList1 indexes 0 to
         ' 3. For example, both connected gives 1 Or 2 = 3.
         If elsConnected Then idx = 1
         If pdaConnected Then idx = idx Or 2
         bm = CType(ImageList1.Images(idx), Bitmap)
-        NotifyIcon1.Icon = Icon.FromHandle(bm.GetHicon)
+        hIcon = bm.GetHicon
+        oldIcon = NotifyIcon1.Icon
+        NotifyIcon1.Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
+        DestroyIcon(hIcon)
+        If oldIcon IsNot Nothing Then oldIcon.Dispose()
     End Sub
 
     Private Sub NotifyIcon()
