@@ -133,9 +133,9 @@ errhandler:
         s1 = ""
         For i = 1 To Len(sxx)
             s = Mid(sxx, i, 1)
-            ' Cuts at the first digit "0" anywhere in the text, not at vbNullChar: "AB0C0" gives
-            ' "AB", and text starting with "0" gives "".
-            If s = "0" Then Exit For
+            ' Cuts at the first NUL character (vbNullChar): "AB" & vbNullChar & "C" gives
+            ' "AB", and text starting with NUL gives "".
+            If s = vbNullChar Then Exit For
             s1 = s1 & s
         Next i
         RemoveEndingNull = s1
@@ -160,17 +160,20 @@ errhandler:
     Public Sub pause(ByVal msec As Integer)
         ' Waits msec milliseconds while still processing window messages, so timers and event
         ' handlers can run, and re-enter callers, during the wait.
+        Dim pStart As Integer = Get_TickCount()
+        Dim t As Integer = pStart
         Call PauseTimer(msec, 1)
-        Do While PauseTimer(0, 2) = False
+        Do While t >= pStart AndAlso t - pStart < msec
             System.Windows.Forms.Application.DoEvents()
+            t = Get_TickCount()
         Loop
     End Sub
 
 
     Private Function PauseTimer(ByVal msec As Integer, ByVal mode As Integer) As Boolean
-        ' Start and duration are static and shared by every caller. A pause begun from an event
-        ' handled inside another pause's DoEvents loop overwrites them, and the outer pause then
-        ' ends as soon as the inner one does.
+        ' Start and duration are static and shared by every caller. pause keeps its own start and
+        ' duration, so a pause begun from an event handled inside another pause's DoEvents loop
+        ' does not end the outer pause early.
         Static PauseStart As Integer
         Static PauseDur As Integer
         Dim t As Integer
@@ -320,6 +323,7 @@ errEnd:
 errhandler:
         errNr = Err.Number
         adef = Format2(CStr(errNr), Err.Description)
+        If xstep <> "(open)" Then CloseLogFile(f)
         Select Case errNr
             Case 70
                 If xstep = "(open)" Then
@@ -338,8 +342,10 @@ errhandler:
             ' MkDirX.
             Case 76
                 'path not found -> create log-dir
-                If Not MkDirX(AppDir & fm, errDesc) Then Resume errEnd
-                If Not MkDirX(AppDir & fm & fy, errDesc) Then Resume errEnd
+                fy = System.IO.Path.GetDirectoryName(CliSrvLogFile)
+                fm = System.IO.Path.GetDirectoryName(fy)
+                If Not MkDirX(fm, errDesc) Then Resume errEnd
+                If Not MkDirX(fy, errDesc) Then Resume errEnd
                 Resume Startfunc
         End Select
 
@@ -354,6 +360,11 @@ errhandler:
         End If
         Resume errEnd
     End Function
+
+    Private Sub CloseLogFile(ByVal f As Integer)
+        On Error Resume Next
+        FileClose(f)
+    End Sub
 
     '**************************************************
     '* Function  : Message_Box
