@@ -227,7 +227,7 @@ Public Class HLIFCT4
 
         If Not USE_ODBC Then
             ' No native counterpart, so native mode reports -134.
-            wsqlgetfields = wsqllasterror("", 0, -134)
+            wsqlgetfields = -134
             Exit Function
         End If
         If xCon = 0 Then
@@ -319,7 +319,7 @@ Public Class HLIFCT4
     End Function
     Public Function odbc32_SQLGetInfo(ByVal fInfoType As Short, ByRef InfoData As String) As Integer
         If Not USE_ODBC Then
-            odbc32_SQLGetInfo = wsqllasterror("", 0, -400)
+            odbc32_SQLGetInfo = -400
             Exit Function
         ElseIf xCon = 0 Then
             odbc32_SQLGetInfo = wsqllasterror("", 0, -74)
