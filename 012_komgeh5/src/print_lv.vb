@@ -325,9 +325,13 @@ Exitprn:
         On Error Resume Next
         FileClose(PrintInfo.XF)
         Cursor.Current = Cursors.Default
+        strFmt.Dispose()
         strFmt = Nothing
+        prnPen.Dispose()
         prnPen = Nothing
+        prnFontBold.Dispose()
         prnFontBold = Nothing
+        prnFont.Dispose()
         prnFont = Nothing
         Exit Sub
 Err_Handler:
@@ -443,6 +447,7 @@ Err_Handler:
                 PrnLine = LineInput(PrintInfo.XF) ' Read line of data
             End If
             BuildArray(PrintInfo.Columns, PrintField, PrnLine, vbTab, w)
+            If w > PrintInfo.Columns Then w = PrintInfo.Columns
             ' w is 0 only for an empty data line.
             If w = 0 Then
                 line = lg(50) & PrnLine
