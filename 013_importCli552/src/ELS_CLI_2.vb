@@ -71,8 +71,9 @@ Module ELS_CLI_2
             Case Else
                 ErrMsg = LOAD_LG.LanguageTexts(37) & ": " & CStr(FctResult)
         End Select
-        ' Every message is wrapped in angle brackets, including the fallback with the raw number.
-        ErrMsg = "<" & ErrMsg & ">"
+        ' Every message ends up in angle brackets, including the fallback with the raw number.
+        ' A message that already starts with one is not wrapped again.
+        If Left(ErrMsg, 1) <> "<" Then ErrMsg = "<" & ErrMsg & ">"
 
         GetAppErrMsg = ErrMsg
     End Function
