@@ -393,6 +393,8 @@ xErr:
         ErrNr = Err.Number
         txt = Err.Description
         MsgBox(USINGX.using2S(LOAD_LG.LanguageTexts(39), Hex(ErrNr), ErrNr) & vbNewLine & txt, MsgBoxStyle.Exclamation, AppContext.AppTitle)
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume xExit
 
     End Sub
