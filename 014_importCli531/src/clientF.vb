@@ -316,6 +316,8 @@ Errex:
 
         s = USINGX.using2S(lg(37), Hex(xerr), CStr(xerr)) & vbCrLf & emsg
         MsgBox1(s, MsgBoxStyle.Exclamation, "")
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume Errex0
     End Sub
     Private Function IsValidLength(ByRef xx As String) As Boolean
