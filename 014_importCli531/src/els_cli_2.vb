@@ -196,7 +196,10 @@ ErrCatch:
 			End If
 		Next
 		Dim stResult As System.Windows.Forms.DialogResult = f.ShowDialog()
-		If stResult <> DialogResult.OK Then Return CByte(&HFFS)
+		If stResult <> DialogResult.OK Then
+			f.Unload()
+			Return CByte(&HFFS)
+		End If
 		On Error Resume Next
 		stnum = CByte(Mid(CStr(f.lvSelect.SelectedItem.Name), 6, 1))
 		On Error GoTo 0
