@@ -60,6 +60,7 @@ Public Class winsock
     Private cbRecv As Integer
     Private BindIP As Boolean
     Private Finalizing As Boolean
+    Private listSockTaken As Boolean
 
     Public Sub New()
         Call Initialize_Class()
@@ -252,6 +253,7 @@ Bind_Failed:
         ' running.
         If Not (listSock Is Nothing) AndAlso (Handle = CInt(listSock.Handle)) Then
             Accept = listSock
+            listSockTaken = True
         Else
             RaiseEvent xError(WSAENOTCONN, "<connection not available>", "Accept")
             Accept = Nothing
@@ -277,7 +279,9 @@ Bind_Failed:
             ' It is cleared right after, so a later Accept call gets WSAENOTCONN. The handler
             ' takes over the socket, typically by assigning it to another winsock's
             ' AcceptedSocket.
+            listSockTaken = False
             RaiseEvent ConnectionRequest(CInt(listSock.Handle))
+            If Not listSockTaken AndAlso Not listSock Is Nothing Then listSock.Close()
             listSock = Nothing
         Loop
 
@@ -484,6 +488,7 @@ Bind_Failed:
         Dim c, i, imax As Integer
         Dim buf() As Byte
         Dim ipaddrstr As String
+        Dim sock As Socket
 
         If xdata = "" Then
             RaiseEvent xError(WSAEINVAL, "<send data required>", "SendData")
@@ -507,7 +512,8 @@ Bind_Failed:
         ' A socket is reused only while its receive thread is alive. For UDP, any known remote IP
         ' counts as connected, and the reply goes to xRemoteEP. In every other case the socket is
         ' closed and a new one is created, resolved and connected.
-        If Not (wsock Is Nothing) Then
+        sock = wsock
+        If Not (sock Is Nothing) Then
             If Not recvThread Is Nothing Then
                 If recvThread.IsAlive Then
                     If xProtocolType = ProtocolType.Udp Then
@@ -518,14 +524,14 @@ Bind_Failed:
                             Connected = True
                         End If
                     Else    'ProtocolType.Tcp
-                        Connected = wsock.Connected
+                        Connected = sock.Connected
                     End If
                     If Connected = True Then
                         Try
-                            If wsock.ProtocolType = ProtocolType.Udp Then
-                                wsock.SendTo(buf, SocketFlags.None, xRemoteEP)
+                            If sock.ProtocolType = ProtocolType.Udp Then
+                                sock.SendTo(buf, SocketFlags.None, xRemoteEP)
                             Else
-                                wsock.Send(buf, SocketFlags.None)
+                                sock.Send(buf, SocketFlags.None)
                             End If
                         Catch se As SocketException
                             RaiseEvent xError(se.ErrorCode, se.Message, "SendData")
