@@ -236,13 +236,8 @@ Public Class xsock
                         DisconnectIP()
                     ElseIf xRead = True Then
                         ' Readable with nothing available means the peer closed the connection.
-                        ' Otherwise one read of up to InBufferSize bytes is taken, and its text is
-                        ' not returned to the caller.
-                        If InBufferCount > 0 Then
-                            If xInput = "" Then
-                                DisconnectIP()
-                            End If
-                        Else
+                        ' Otherwise the waiting data stays queued for the caller.
+                        If InBufferCount = 0 Then
                             DisconnectIP()
                         End If
                     End If
@@ -600,6 +595,11 @@ Public Class xsock
                 WS_ErrDesc = winsockex.Message
                 CloseSocket()
                 GoTo ConnectIP_Exit
+            Catch ex As FormatException
+                WS_ErrNumber = WSABASEERR
+                WS_ErrDesc = ex.Message & " (" & LocalIP2 & ")"
+                CloseSocket()
+                GoTo ConnectIP_Exit
             End Try
         End If
 
@@ -659,6 +659,12 @@ Public Class xsock
                 CloseSocket()
                 GoTo ConnectIP_Exit
             End If
+        Catch ex As FormatException
+            WS_ErrNumber = WSABASEERR
+            WS_ErrDesc = ex.Message & " (" & RemoteIP & ")"
+            ConnectInProgress = False
+            CloseSocket()
+            GoTo ConnectIP_Exit
         End Try
         ConnectInProgress = False
         WaitInProgress = True
@@ -949,11 +955,12 @@ sendIP_Exit:
 #End Region
 
     ''' <summary>
-    ''' Always closes the socket, marks the port closed and returns True.
+    ''' Unless Check_Free(True) fails, closes the socket, marks the port closed and returns True.
     ''' </summary>
     Private Function DisconnectIP() As Boolean
 
         DisconnectIP = Check_Free(True)
+        If Not DisconnectIP Then Exit Function
 
         CloseSocket()
 
