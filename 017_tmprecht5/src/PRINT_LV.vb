@@ -564,6 +564,7 @@ ErrorHandler:
                 lin = LineInput(PrintInfo.XF)
             End If
             BuildArray(PrintInfo.Columns, ParseArray, lin, vbTab, ArrayCount)
+            If ArrayCount > PrintInfo.Columns Then ArrayCount = PrintInfo.Columns
 
             ' BuildArray gives 0 fields only for an empty line, which is then printed in bold
             ' after the lg(76) prefix.
