@@ -84,6 +84,7 @@ Friend Class findlvF
             End If
         End If
         Do
+            If .ListItems.Count = 0 Then Exit Do
             tmpNOW = tmpNOW + 1
             If tmpNOW > .ListItems.Count Then tmpNOW = 1
             For j = 1 To .ColumnHeaders.Count
@@ -156,13 +157,16 @@ Friend Class findlvF
         oldCursor = System.Windows.Forms.Cursor.Current
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.AppStarting
         System.Windows.Forms.Application.DoEvents()
-        cmdSearchX()
-        cbFind.SelectionStart = 0
-        cbFind.SelectionLength = Len(cbFind.Text)
-        System.Windows.Forms.Cursor.Current = oldCursor
-        cmdEsc.Enabled = True
-        cmdSearch.Enabled = True
-        CancelClosing = False
+        Try
+            cmdSearchX()
+            cbFind.SelectionStart = 0
+            cbFind.SelectionLength = Len(cbFind.Text)
+        Finally
+            System.Windows.Forms.Cursor.Current = oldCursor
+            cmdEsc.Enabled = True
+            cmdSearch.Enabled = True
+            CancelClosing = False
+        End Try
     End Sub
 
     Private Sub findlvF_Activated(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Activated
