@@ -251,11 +251,11 @@ Partial Friend Class temprechteF
                 If NwLong1 <= NwLong3 And NwLong2 >= NwLong3 Then
                     ' Transponder-ID noch gültig
                 Else
-                    ' The expired icon is the plain icon plus 7. That matches the UseZE0Icon index
-                    ' of Select_Trsp_Icon for the types up to "0C".
+                    ' The expired icon is the UseZE0Icon index of Select_Trsp_Icon for the same
+                    ' transponder type.
                     EndedColor = True
                     ' Transponder-ID nicht mehr gültig
-                    ListItm_IconIndex = ListItm_IconIndex + 7
+                    ListItm_IconIndex = Select_Trsp_Icon(wert, True)
                 End If
             End If
             '
