@@ -283,6 +283,7 @@ L1:
         End If
         Dim t1 As OpenFileDialog = dlgOpenCSV
         Dim dlgrslt As DialogResult
+        Dim bRead As Boolean = False
         With t1
             .Title = lg(4) ' "Open Client List"
             .RestoreDirectory = False
@@ -299,11 +300,11 @@ L1:
             lblCount.Text = "" 'vbNullString
             lv1.Clear(False)
             Application.DoEvents()
-            ReadCsvFile(t1.FileName)
+            bRead = ReadCsvFile(t1.FileName)
         End If
         lblCount.Text = using1I(lg(17), lv1.Count)
         If dlgrslt = System.Windows.Forms.DialogResult.OK Then
-            cmdImp.Enabled = lv1.Count > 0
+            cmdImp.Enabled = bRead AndAlso lv1.Count > 0
         End If
         MousePointer = 0
     End Sub
@@ -324,6 +325,8 @@ L1:
         s1 = Err.Description
         sx = using2S(lg(39), Hex(i1), CStr(i1)) & vbNewLine & s1
         MsgBox(sx, vbExclamation, AppTitle)
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume L0
     End Sub
 
@@ -418,6 +421,7 @@ L1:
             li = lv1.ListItems(ctr)
             iListviewsCounter(1) = True
             iListviewsCounter(2) = True
+            IsError = False
 
             sSerial = Trim(li.SubItems(ColX_SN).Text)
             If Len(sSerial) <> 8 Then iListviewsCounter(1) = False
