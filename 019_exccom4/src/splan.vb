@@ -137,6 +137,7 @@ Public Class splan
                 ReDim xStammNr(xStammNrAnz)
                 ReDim xSperrFlag(xStammNrAnz)
                 ReDimStammDone = True
+                RedimRechteDone = False
             End If
 
         End Set
@@ -171,6 +172,7 @@ Public Class splan
                 ReDim xLeserNr(xDeviceNrAnz)
                 ReDim xDeviceNr(xDeviceNrAnz)
                 ReDimDeviceDone = True
+                RedimRechteDone = False
             End If
 
         End Set
@@ -398,6 +400,10 @@ Public Class splan
         Erase xZeitzonenName
         Erase xZeitzonenNr
         Erase xZeitzonenIntv
+
+        ReDim xZeitzonenName(32)
+        ReDim xZeitzonenNr(32)
+        ReDim xZeitzonenIntv(32)
 
     End Sub
 
@@ -1409,10 +1415,26 @@ ErrNo2:
         On Error Resume Next
 
         ' Only the path that reuses a running instance hides Excel, so only then is it shown again
-        ' here. Excel itself is never closed; only the references are dropped.
+        ' here. A running Excel is never closed; only the references are dropped. A newly created
+        ' instance that is still hidden after a failure is closed.
         If xGotOK Then
 
             If Not xlApp.Visible Then xlApp.Visible = True
+
+        End If
+
+        If Not xAktOpen And Not SchliessPlanAnzeigen Then
+
+            If Not xlApp Is Nothing Then
+
+                If Not CBool(xlApp.Visible) Then
+
+                    xlApp.DisplayAlerts = False
+                    xlApp.Quit()
+
+                End If
+
+            End If
 
         End If
 
@@ -1429,7 +1451,7 @@ ErrNo1:
         xErrDescription = Err.Description
 
         ' On an error Excel is minimised if it is visible, and then the common cleanup runs.
-        If (CBool(xlApp.Visible)) Then
+        If (Not xlApp Is Nothing) AndAlso (CBool(xlApp.Visible)) Then
 
             xlApp.WindowState = xlMinimized
 
