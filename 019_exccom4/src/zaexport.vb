@@ -403,7 +403,7 @@ L1:     xErrNumber = Err.Number
         ' the next statement, so the function ends returning False and keeps only the last error.
         ' Any other error minimizes Excel and goes straight to cleanup.
         If xErrNumber = 1004 Then xerror = True : Resume Next                   'xlsheetname invalid or name too long
-        If xlApp.Visible Then xlApp.WindowState = xlMinimized           'make excel minimized
+        If xlApp IsNot Nothing AndAlso xlApp.Visible Then xlApp.WindowState = xlMinimized           'make excel minimized
         Resume L0
     End Function
 
