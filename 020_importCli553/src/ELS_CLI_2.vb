@@ -256,9 +256,13 @@ Err_:
             i += CByte(1)
         Loop While i <= 4
         If StammtypCnt = 0 Then DbError = True : Exit Function
-        ' With one defined type, 0 is returned whatever its index. With none, DbError is set and 0
+        ' With one defined type, its index is returned. With none, DbError is set and 0
         ' is returned, so callers must check DbError. Cancel returns 255.
-        If StammtypCnt = 1 Then Return 0
+        If StammtypCnt = 1 Then
+            For tIdx As Byte = 0 To 4
+                If StammTypDesc(tIdx) <> "" Then Return tIdx
+            Next
+        End If
 
         Dim sf As New selectF
         sf.Text = xtitle
@@ -280,7 +284,10 @@ Err_:
             lIt.SubItems.Add(str0(stIdx, 2))
         Next
         Dim Result As DialogResult = sf.ShowDialog()
-        If Result <> DialogResult.OK Then Return 255
+        If Result <> DialogResult.OK Then
+            sf.Unload()
+            Return 255
+        End If
 
         On Error Resume Next
         ' Relies on the item name being the "styp-#" key set above, so character 6 is the type
