@@ -299,6 +299,8 @@ err_handler:
         Dim n As Int32 = Err.Number
         Dim d As String = Err.Description
         MsgBox1(using2S(lg(44), Hex(n), n) & vbCrLf & d, MsgBoxStyle.Exclamation, "")
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume ex_
     End Sub
     '-----------------------------------------
@@ -338,6 +340,7 @@ err_handler:
             cbx7 = fX.cbTrsSNr.ListIndex - 1
             '
             fX.Close()
+            fX.Dispose()
             fX = Nothing
             '
             If GetLoggedUser() Then
@@ -378,13 +381,16 @@ err_handler:
                                 ' Answering No continues the import; any other answer ends it at
                                 ' ex_.
                                 If MsgBox1(s1, MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "") <> MsgBoxResult.No Then
+                                    dlg.Dispose()
                                     GoTo ex_
                                 End If
                             End If
                         End If
                         dlg.Close()
+                        dlg.Dispose()
                         dlg = Nothing
                     Else
+                        dlg.Dispose()
                         GoTo ex_
                     End If
                 Else
@@ -571,6 +577,7 @@ cont_k:
             End If
         End If
 ex_:
+        If fX IsNot Nothing Then fX.Dispose()
         ' When the import ends early, rows already inserted are still reported, so a partial
         ' import is never silent.
         If (bDone = False) Then
