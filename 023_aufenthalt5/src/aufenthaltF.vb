@@ -87,7 +87,10 @@ PrintSucc:
         Exit Function
 PrintErr: 
         MsgBox(AufenthaltLogFile & vbCrLf & vbCrLf & lg(34) & ": " & Err.Number & vbCrLf & Err.Description, MsgBoxStyle.Exclamation)
-        Resume PrintSucc
+        Resume PrintClose
+PrintClose:
+        On Error Resume Next
+        FileClose(intNr)
 	End Function
 
     Private Sub lst0_Click()
