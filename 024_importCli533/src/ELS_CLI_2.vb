@@ -305,6 +305,8 @@ Dim s As String
         If intResult <> DialogResult.OK Then
             ' 255 tells the caller the dialog was cancelled.
             Select_StammTypNr = 255
+            f.Unload()
+            f = Nothing
             Exit Function
         End If
 
