@@ -340,6 +340,8 @@ Exception:
         s = s & em
         '
         MsgBox1(s, vbExclamation)
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume Ende
     End Sub
     '
@@ -373,7 +375,8 @@ Exception:
         Next k
 
         '
-        With New fieldzuoF
+        Using frmZuo As New fieldzuoF
+        With frmZuo
             res = .ShowDialog
             If (res <> Windows.Forms.DialogResult.OK) Then GoTo Ende
             ' Entry 0 of lvColumns is the lg(22) entry, so ListIndex minus one is the list column
@@ -387,6 +390,7 @@ Exception:
             trsSnr_index = (.cbTrsSNr.ListIndex - 1)
             .Close()
         End With
+        End Using
         '
         If (GetLoggedUser() = False) Then GoTo Ende
         '
