@@ -67,7 +67,7 @@ Friend Class msgbox4F
 		tx = cmdYes.Top
 		th = lblText.Height
 		dy =  Me.Height
-		If ty + th > th - 13 Then
+		If ty + th > tx - 13 Then
 			my = ty + th + 90
 			dh = my - dy
 			If dh > 0 Then
