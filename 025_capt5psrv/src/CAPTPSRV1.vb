@@ -44,7 +44,7 @@ Module CAPTPSRV1
         End If
 
         'Dateinamen &(hoffentlich) kompletten Pfadnamen kopieren
-        CaptPSrv_LogFile = Command()
+        CaptPSrv_LogFile = Replace(Command(), Chr(34), "")
 
         Return True
 
