@@ -29,8 +29,8 @@ Friend Class captpsrvF
 
         'TOP, LEFT und SIZE StArbeitsbereiche
         Me.Text = AppTitle
-        Me.Left = My.Computer.Screen.WorkingArea.Top + 150
-        Me.Top = My.Computer.Screen.WorkingArea.Left + 50
+        Me.Left = My.Computer.Screen.WorkingArea.Left + 150
+        Me.Top = My.Computer.Screen.WorkingArea.Top + 50
         Me.Width = 500
         Me.Height = My.Computer.Screen.WorkingArea.Height - 100
 
