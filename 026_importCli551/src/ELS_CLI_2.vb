@@ -163,9 +163,11 @@ Problem:
         If StammtypCnt = 0 Then
             DbError = True : Exit Function
         End If
-        ' With a single master type no dialog is shown and 0 is returned.
+        ' With a single master type no dialog is shown and that type is returned.
         If StammtypCnt = 1 Then
-            Return (0)
+            For i = 0 To 4
+                If StammTypDesc(i) <> "" Then Return (i)
+            Next i
         End If
         'select aus dem Menu
 
@@ -193,10 +195,11 @@ Problem:
             Next
 
             If .ShowDialog() <> Windows.Forms.DialogResult.OK Then
+                .Unload() : Application.DoEvents()
                 Return &HFF
             End If
-            ' Without a selected item the error is skipped and i keeps 5, its value after the loop
-            ' above.
+            ' Without a selected item the error is skipped and i keeps &HFF, the cancel code.
+            i = &HFF
             On Error Resume Next
             i = CByte(Mid(.lvSelect.SelectedItem.Name, 6, 1))
             On Error GoTo 0
