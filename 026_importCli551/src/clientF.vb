@@ -381,6 +381,8 @@ ERROR1:
                 vbCrLf & s1, MsgBoxStyle.Exclamation, "")
 
 
+        cmdOpenCSV.Enabled = True
+        cmdImp.Enabled = True
         Resume EXIT_SUB1
     End Sub
 
