@@ -2110,6 +2110,7 @@ Skip_EvtHandleDevices:
 				
 				If Not DATABASE.Commit() Then
 					DATABASE.Rollback()
+					DataUndone = True
 					GoTo Exit_cmdOk_Click
 				End If
 				
