@@ -439,8 +439,8 @@ ifend:
         If xorder <> "" Then xwsql = xwsql & " " & xorder
         ' A return of 1 from PREPARE is accepted as success.
         If Not SendWsqlExec(xwsql, ret, WSQL_1, IgnoreFETCH) Then Exit Function
-        If Not SendWsqlExec(WSQL_C1_DECL, ret, IGNORE_NOTHING, IgnoreFETCH) Then Exit Function
-        If Not SendWsqlExec(WSQL_C1_OPEN, ret, IGNORE_NOTHING, IgnoreFETCH) Then Exit Function
+        If Not SendWsqlExec(WSQL_C1_DECL, ret, IGNORE_NOTHING, IgnoreFETCH) Then SendWsqlExec(WSQL_C1_DROP, ret_drop, IGNORE_NOTHING, IgnoreCANCEL) : Exit Function
+        If Not SendWsqlExec(WSQL_C1_OPEN, ret, IGNORE_NOTHING, IgnoreFETCH) Then SendWsqlExec(WSQL_C1_DROP, ret_drop, IGNORE_NOTHING, IgnoreCANCEL) : Exit Function
 
         ' Index 0 stays unused, so maxcol + 1 slots are needed.
         ReDim cntRecord(maxcol)
@@ -466,7 +466,7 @@ ifend:
                 For anz = 1 To maxcol
                     dest(FetchErrorRow, anz) = cntRecord(anz)
                 Next
-                If FetchErrorRow = MaxRec Then Exit Do
+                If BreakIfMaxRec And FetchErrorRow = MaxRec Then Exit Do
             End If
         Loop
         ' CLOSE and DROP run after every opened cursor, even after a fetch error, so the next read
