@@ -50,6 +50,7 @@ Module IMPWSQL2
 BackHere:
         Exit Function
 ErrHandler:
+        FileClose(hDatei)
         s1 = f & vbCrLf & Err.Description
         MsgBox(s1, MsgBoxStyle.Exclamation)
         Resume BackHere
@@ -107,6 +108,7 @@ ErrHandler:
         ret = hli.wsqlexec(xsql)
         If ret <> 0 Then
             ErrMsg_FB(TableName, xsql, ret)
+            ret = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
         xsql = "OPEN C1"
@@ -118,12 +120,15 @@ ErrHandler:
             Else
                 ErrMsg_FB(TableName, xsql, ret)
             End If
+            ret = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
         xsql = "DESCRIBE C1"
         ret = hli.wsqlexec(xsql)
         If ret <> 0 Then
             ErrMsg_FB(TableName, xsql, ret)
+            ret = hli.wsqlexec("CLOSE C1")
+            ret = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
 
@@ -699,12 +704,12 @@ CreateObjError:
             cmd1 = cmd1 & " " & xorder
         End If
         If Not SendWsqlExec2(cmd1, ret, 1, error_received) Then GoTo BackHere 'EXECUTE
-        If Not SendWsqlExec2("DECLARE C1 CURSOR FOR S1", ret, 0, error_received) Then GoTo BackHere 'EXECUTE
+        If Not SendWsqlExec2("DECLARE C1 CURSOR FOR S1", ret, 0, error_received) Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo BackHere 'EXECUTE
         If IgnoreRet = -143 Then '  -143 = ALREADY OPEN + NO PERMISSION
-            If Not SendWsqlExec2("OPEN C1", ret, IgnoreRet, error_received) Then GoTo BackHere 'IGNORE_RET
+            If Not SendWsqlExec2("OPEN C1", ret, IgnoreRet, error_received) Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo BackHere 'IGNORE_RET
             If error_received Then ReadXRowsXFields2 = True : GoTo BackHere
         Else ' the default
-            If Not SendWsqlExec2("OPEN C1", ret, 0, error_received) Then GoTo BackHere
+            If Not SendWsqlExec2("OPEN C1", ret, 0, error_received) Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo BackHere
         End If
         If LfdNr > 0 Then LfdNr = LfdNr - 1 : DoAbsoluteFetch = True
         ReDim Record(maxcol)
