@@ -346,7 +346,7 @@ WriteEreignisJournalError:
     xsql = "list(DeviceNr)"
     ' The lookup is by LeserNr, and any matching DeviceNr counts as existing. A False return means
     ' the query failed and EntryExists was not set.
-    f3 = using1S("where LeserNr='#'", xLeserNr) 'search for key=value
+    f3 = using1S("where LeserNr='#'", Replace(xLeserNr, "'", "''", 1, -1, CompareMethod.Text)) 'search for key=value
     ff2 = Get_Field(f2, xsql, f3, test)
     If test Then ' Aufruf
       Exit Function
@@ -363,7 +363,7 @@ WriteEreignisJournalError:
     f2 = "quadalin.Gruppen"
     xsql = "list(GruppenNr)"
     ' Groups are matched on GP_C4, not on GruppenNr.
-    f3 = using1S("where GP_C4='#'", xGruppenNr) 'search for key=value
+    f3 = using1S("where GP_C4='#'", Replace(xGruppenNr, "'", "''", 1, -1, CompareMethod.Text)) 'search for key=value
     ff2 = Get_Field(f2, xsql, f3, test)
     If test Then ' Aufruf
       Exit Function
@@ -381,7 +381,7 @@ WriteEreignisJournalError:
     f2 = "quadalin.Stamms"
     xsql = "list(StammNr)"
     ' Any person row holding this KartenNr sets EntryExists.
-    f3 = using1S("where KartenNr='#'", xKartenNr) 'search for key=value
+    f3 = using1S("where KartenNr='#'", Replace(xKartenNr, "'", "''", 1, -1, CompareMethod.Text)) 'search for key=value
     ff2 = Get_Field(f2, xsql, f3, test)
     If test Then ' Aufruf
       Exit Function
