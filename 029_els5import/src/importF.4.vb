@@ -35,6 +35,7 @@ Partial Friend Class importF
 
         Dim defaultZE_ok, OnlZeit_ok As Boolean
         Dim temp_src_connected, temp_dst_connected, takeret, file_err, exec_ret, exec_ret2 As Boolean
+        Dim temp_src_odbc As Boolean
         Dim ok_MandantenDevice, ok_MandantenStamm As Boolean
 
         Dim DO_ZEIT, DO_CREATE, COPY_OK, InsStammOpt, GOT_HANDHELD, DstAutoCommit As Boolean
@@ -125,7 +126,7 @@ Partial Friend Class importF
         sqlstr = sqlstr & lg(25)
         sqlstr = sqlstr & vbNewLine & vbNewLine
         sqlstr = sqlstr & lg(28)
-        If MsgBox(sqlstr, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question) = MsgBoxResult.No Then
+        If MsgBox(sqlstr, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical) = MsgBoxResult.No Then
             xSetFocus(cmdEsc)
             Exit Sub
         End If
@@ -183,6 +184,7 @@ SOURCE_LOGON:
                 SetSelText(txtName(0))
                 GoTo DESTINATION_DISCONNECT
             End If
+            temp_src_odbc = True
         Else
             lblElsDb(6).Text = using1S(lg(34), "source") ' SQL-Server Logon ...
             pause(200)
@@ -1752,6 +1754,9 @@ DESTINATION_DISCONNECT:
         End If
 
 SOURCE_DISCONNECT:
+        If temp_src_odbc And Not DO_ODBC2 Then
+            DisconnectUser1()
+        End If
         If temp_src_connected Then
             SetConnection("sourceCon")
             DisconnectUser("sourceCon", 0)
