@@ -132,6 +132,7 @@ Module PSTCP_ER
 Exit_:
         Exit Function
 Err_:
+        If freex <> 0 Then FileClose(freex)
         Display_ErrMsg(Err.Number, Err.Description, ModuleName, "CheckTcpEventDat", "")
         Resume Exit_
     End Function
@@ -221,6 +222,7 @@ Err_:
 Exit_:
         Exit Function
 Err_:
+        If freex <> 0 Then FileClose(freex)
         Display_ErrMsg(Err.Number, Err.Description, ModuleName, "PutIntoTcpEventDat", "")
         PutIntoTcpEventDatX = 3
         Resume Exit_
