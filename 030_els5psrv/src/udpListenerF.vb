@@ -41,6 +41,7 @@ Public Class udpListenerF
     Private ipSendto() As CONSTS._IPSendTo
     Private ObjArray() As ObjArrayType
     Private ObjItem As ObjArrayType
+    Private ObjArrayLock As New Object
     Private itemX As ListViewItem
     Private LocalHostName As String = ""
     Private LocalIP As String = ""
@@ -125,9 +126,9 @@ L1:
             + USINGX.using2S(PSRVTCP1.lg(39), _
             IPAddr, IPPort)
             MsgX += " - Device type/serialno: " + srcTypSNr
-            AddToRtb(MsgX, Color.DarkViolet, PSRVTCP1.DO_DEBUGMODE)
+            AddToRtb(MsgX, Color.DarkViolet, True)
             MsgX = vbTab + ErrMsg
-            AddToRtb(MsgX, Color.DarkViolet, PSRVTCP1.DO_DEBUGMODE)
+            AddToRtb(MsgX, Color.DarkViolet, True)
         End If
     End Sub
 
@@ -296,6 +297,7 @@ L2:
         Dim sItemObj As Object
 
         If UnloadInProgress Then Return
+        SyncLock ObjArrayLock
         If status = "CLS" Then
             ObjArray = Nothing
             Exit Sub
@@ -458,6 +460,7 @@ L2:
             ClientLvIndex = n
         End If
         ObjArray(n) = ObjItem
+        End SyncLock
     End Sub
     
     Public Delegate Sub AddToLvCallback(ByVal Hostname As String, _
@@ -631,7 +634,7 @@ L2:
         Dim s1 As String
         Dim s2 As String
 
-        If UnloadInProgress OrElse Not PSRVTCP1.DO_DEBUGMODE Then Return
+        If UnloadInProgress OrElse (Not PSRVTCP1.DO_DEBUGMODE AndAlso Not EnqueueMsg) Then Return
         If Me.rtb1.InvokeRequired Then
             Dim d As New AddRtbCallback(AddressOf AddToRtb)
             ' Through the box that takes the line, whose handle is there from Load on.
@@ -1549,6 +1552,7 @@ L2:
             If UDP_StopListenerRequest Then
                 UDP_StopListenerRequest = False
                 PSRVTCP1.StopListenerRequest = True
+                listSocket.Close()
                 Exit Sub
             End If
             If UnloadInProgress Then Exit Do
