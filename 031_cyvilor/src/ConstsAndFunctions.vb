@@ -14,6 +14,7 @@ Module ConstsAndFunctions
     Public Declare Function GetTickCount Lib "kernel32" Alias "GetTickCount" () As Integer
     Public Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As POINTAPI) As Integer
     Public Declare Function WindowFromPoint Lib "user32" (ByVal xPoint As Integer, ByVal yPoint As Integer) As Integer
+    Private Declare Function WindowFromPointPt Lib "user32" Alias "WindowFromPoint" (ByVal Point As POINTAPI) As Integer
 
     Public Declare Function GetScrollInfo Lib "user32" (ByVal hWnd As IntPtr, ByVal fnBar As Integer, ByRef SCROLLINFO_cbSize As Integer) As Boolean
     Public Declare Function SendMessageHITTESTINFO Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByRef HDHITTESTINFO_pt_x As Integer) As Integer
@@ -351,7 +352,7 @@ Module ConstsAndFunctions
 
         ' WindowFromPoint returns the deepest window under the cursor, so this is False while a
         ' child window covers that point.
-        Return WindowFromPoint(MousePos.X, MousePos.Y) = xObj_hwnd
+        Return WindowFromPointPt(MousePos) = xObj_hwnd
     End Function
     Public Sub DoEvents()
         System.Windows.Forms.Application.DoEvents()
