@@ -657,6 +657,7 @@ Public Class ctrl_lv
                 ' The order comes from the Sorting property, not from the last column click.
                 lvColumnSorter.Order = Sorting
                 lvColumnSorter.SortColumn = Value
+                lvLastSortColumn = Value
                 Sort()
                 SetColumnIcon(Value, lvColumnSorter.Order)
             End If
@@ -1604,6 +1605,19 @@ Public Class ctrl_lv
         If ctrl_lv2_loaded Then
             lvColumnHeader = Nothing
             ctrl_lv2_loaded = False
+        End If
+
+        If disposing Then
+            Timer_Keyb.Dispose()
+            Timer_Search.Dispose()
+            Timer_Init.Dispose()
+            Timer_WMMsg.Dispose()
+            ttDurationTimer.Dispose()
+            ttMouseMoveTimer.Dispose()
+            If g IsNot Nothing Then
+                g.Dispose()
+                g = Nothing
+            End If
         End If
 
         MyBase.Dispose(disposing)
