@@ -181,6 +181,7 @@ Public Class ctrl_rtb
             e.HasMorePages = True
         Else
             e.HasMorePages = False
+            SendMessage(Handle, EM_FORMATRANGE, IntPtr.Zero, IntPtr.Zero)
         End If
 
     End Sub
