@@ -199,7 +199,7 @@ Friend Class transpondernrF
         Dim keychar As String
         If MifareTrsp Then
             If KeyAscii <> System.Windows.Forms.Keys.Back Then
-                keychar = Chr(KeyAscii)
+                keychar = ChrW(KeyAscii)
                 Select Case keychar
                     Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
 

@@ -1486,7 +1486,7 @@ ExitPoint:
         txtGateway.KeyPressX
 
         ' Only backspace, dot and digits pass. Any other key is dropped with a beep.
-        Select Case Chr(KeyAscii).ToString
+        Select Case ChrW(KeyAscii).ToString
             Case Chr(8), ".", "0", "1", "2", "3", "4", _
                     "5", "6", "7", "8", "9"
             Case Else

@@ -102,9 +102,11 @@ Error0:
             Exit Function
         End If
         On Error Resume Next
-        ' The trailing & makes Val read the hex as Long. Clamping applies only when a Min/Max
+        ' The trailing & makes Val read the hex as Long; eight digits above 7FFFFFFF become the
+        ' Integer with the same bits. Clamping applies only when a Min/Max
         ' range is set: "1F" with 0..20 gives 31, clamped to 20, written as "14".
         l = Val("&H" & h & "&")
+        If l > Integer.MaxValue Then l = l - 4294967296L
         i = CInt(l)
         On Error GoTo 0
         If Not (MinValue = 0 And MaxValue = 0) Then
@@ -136,6 +138,9 @@ Error0:
                 m = CInt(a(0)) : t = CInt(a(1))
             Case 2
                 m = CInt(a(0)) : t = CInt(a(1)) : jr = CInt(a(2))
+            Case -1
+            Case Else
+                Exit Function
         End Select
         ' A two-digit year takes the current century: "5.3.24" typed in 2025 gives 20 * 100 + 24 =
         ' 2024, and the result is "05.03.2024".
@@ -587,7 +592,7 @@ Error0:
     End Sub
     Private Sub txt_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
         Dim i As Integer
-        i = Asc(e.KeyChar)
+        i = AscW(e.KeyChar)
         ' KeyPressX goes out first with the code ByRef, so a handler can change the key or set it
         ' to 0 to drop it before the type check runs.
         RaiseEvent KeyPressX(i)
@@ -600,7 +605,7 @@ Error0:
         End If
         ' Writes the key back only when Check_txt or a handler changed it, for example after
         ' upper-casing.
-        If Chr(i) <> e.KeyChar Then e.KeyChar = Chr(i)
+        If ChrW(i) <> e.KeyChar Then e.KeyChar = ChrW(i)
     End Sub
     Private Sub txt_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
         Dim sh As Integer
