@@ -1086,6 +1086,9 @@ lx1:
                     i = i + 1
                     If i > maxrec Then
                         i = i - 1
+                        ' One more fetch only tells whether more rows are left; its not-found is
+                        ' no error and leaves rc and IgnoreRetDone as the stored rows set them.
+                        moredata = FetchSqlDb(256, maxcol, xtmp, 1, rc_c, 100, sqlc)
                         Exit Do
                     End If
                     ' The loop ends when a fetch fails. If that failure was the ignored return
@@ -1099,11 +1102,6 @@ lx1:
                         Exit Do
                     End If
 
-                    If i > maxrec Then
-                        i = i - 1
-                        moredata = True
-                        Exit Do
-                    End If
                     For j = 1 To maxcol
                         dest(i, j) = xtmp(j)
                     Next
@@ -1343,6 +1341,7 @@ lx2:
                 y = 1
             Case Else
                 MsgBoxDbg("Unknown command """ & kommando & """ in function Send_OnlineCmd", MsgBoxStyle.Exclamation, "EVTEXPORT <Internal error>")
+                successful = False
                 GoTo Send_OnlineCmd_2
         End Select
 
