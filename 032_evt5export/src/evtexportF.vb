@@ -2148,6 +2148,7 @@ LoopRoundX:
 
                     If Not DATABASE.Commit() Then
                         DATABASE.Rollback()
+                        ErrBreak = True
                         GoTo FreeClosRtrn
                     End If
                 End If
