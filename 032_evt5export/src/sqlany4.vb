@@ -339,10 +339,12 @@ err1:
         End If
         If Not SendWsqlExec(WSQL_C1_DECL, ret, IGNORE_NOTHING, runok) Then
             'fehler bei declare cursor
+            SendWsqlExec(WSQL_C1_DROP, ret2, IGNORE_NOTHING, runok2)
             Exit Function
         End If
         If Not SendWsqlExec(WSQL_C1_OPEN, ret, IGNORE_NOTHING, runok) Then
             'fehler bei open cursor
+            SendWsqlExec(WSQL_C1_DROP, ret2, IGNORE_NOTHING, runok2)
             Exit Function
         End If
         Dim record() As String
@@ -369,7 +371,7 @@ readnextrec1:
         For i = 1 To maxcol
             dest(recfound, i) = record(i)
         Next i
-        If Not (recfound = MaxRec) Then GoTo readnextrec1
+        If Not (recfound = MaxRec And BreakIfMaxRec) Then GoTo readnextrec1
 exit1:
         SendWsqlExec(WSQL_C1_CLOSE, ret1, IGNORE_NOTHING, runok1)
         SendWsqlExec(WSQL_C1_DROP, ret2, IGNORE_NOTHING, runok2)
