@@ -157,6 +157,7 @@ L1:
 
         If Not Show_IP_Addresses() Then Application.Exit() : Exit Sub
         If Not Start_UDP_Listener() Then Application.Exit() : Exit Sub
+        udpTimer.Enabled = True
 
         'Start Button
         Button1.Text = "Show UDP Client"
