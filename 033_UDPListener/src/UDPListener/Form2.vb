@@ -93,6 +93,10 @@ L0:
         Exit Function
 erro:
         DisplayErrMsg(Err, "SendDialog")
+        If udpSock IsNot Nothing Then
+            udpSock.Close()
+            udpSock = Nothing
+        End If
         ExitDo = True
         Resume L0
     End Function
