@@ -597,7 +597,9 @@ valHex8ILoHi:
         If lval > 2147483647L Then
             lval = CLng(Val(hexStr))
         End If     'Overflow!!!
-        valH8ILoHi = CInt(lval And &HFFFFFFFFL)
+        lval = lval And &HFFFFFFFFL
+        If lval > 2147483647L Then lval -= 4294967296L
+        valH8ILoHi = CInt(lval)
 l_exit:
         Exit Function
 l_error:
