@@ -41,6 +41,7 @@ Public Class udpListenerF
                 Pause(100)
             End If
         End If
+        Me.UnloadInProgress = True
         Me.Close()
     End Sub
 
@@ -295,10 +296,12 @@ Public Class udpListenerF
         Catch ex As Net.Sockets.SocketException
             AddToRtb("UDP Listener_Thread - Error: " & ex.ErrorCode & " - " & ex.Message, Color.DarkViolet)
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red)
+            If listSocket IsNot Nothing Then listSocket.Close()
             Exit Sub
         Catch ex As Exception
             AddToRtb("UDP Listener_Thread - Error: " & Err.Number & " - " & ex.Message, Color.DarkViolet)
             AddToRtb("UDP Listener_Thread aborted.!", Color.Red)
+            If listSocket IsNot Nothing Then listSocket.Close()
             Exit Sub
         End Try
         Dim listenEndpoint As New System.Net.IPEndPoint(Net.IPAddress.Any, 0)
