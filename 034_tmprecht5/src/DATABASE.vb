@@ -556,9 +556,9 @@ ex_HLI2ODBC:
         If p = 0 Then
             Remove_QuadaLin = s
         ElseIf p = 1 Then
-            Remove_QuadaLin = Mid(s, 11)
+            Remove_QuadaLin = Mid(s, 10)
         Else
-            Remove_QuadaLin = Mid(s, 1, p - 1) & Mid(s, p + 10)
+            Remove_QuadaLin = Mid(s, 1, p - 1) & Mid(s, p + 9)
         End If
     End Function
     Public Function Commit() As Boolean
@@ -661,6 +661,7 @@ ex_HLI2ODBC:
                         Rollback() : Exit Function
                     End If
                 End If
+                If SQL_ExecInsertStatement = False Then Exit Function
             End If
             SQL_ExecInsertStatement = True
         End If
@@ -719,6 +720,7 @@ ex_HLI2ODBC:
                         Rollback() : Exit Function
                     End If
                 End If
+                If SQL_ExecUpdateStatement = False Then Exit Function
             End If
             SQL_ExecUpdateStatement = True
         End If
@@ -764,12 +766,16 @@ ex_HLI2ODBC:
             End If
         Else
             If IgnoreRetDone = False Then
-                Write_Journal("D", jTableX, jTypeCheck, journal, uid, MandantNr, DoCommit)
+                SQL_ExecDeleteStatement = Write_Journal("D", jTableX, jTypeCheck, journal, uid, MandantNr, DoCommit)
                 If DoCommit = True Then
+                    If SQL_ExecDeleteStatement = False Then
+                        Rollback() : Exit Function
+                    End If
                     If Commit() = False Then
                         Rollback() : Exit Function
                     End If
                 End If
+                If SQL_ExecDeleteStatement = False Then Exit Function
             End If
             SQL_ExecDeleteStatement = True
         End If
