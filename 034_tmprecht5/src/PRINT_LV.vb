@@ -303,6 +303,7 @@ PFINISH:
         On Error Resume Next
         FileClose(PrintInfo.XF)
         Cursor.Current = Cursors.Default
+        strFmt.Dispose() : prnPen.Dispose() : prnFontBold.Dispose() : prnFont.Dispose()
         strFmt = Nothing : prnPen = Nothing : prnFontBold = Nothing : prnFont = Nothing
         Exit Sub
 errprint:
