@@ -242,8 +242,8 @@ Module STDX
                 If Not SQL_ExecUpdateStatement(TBL_ZUTRITTSRECHT, "", LogText, SqlStr, 0, Success, uid, DeviceMndt, False) Then Exit Function
             End If
             ' The command is queued with DoCommit False so it joins the same transaction as the
-            ' right and is committed or rolled back with it; its return value is not checked.
-            Send_OnlineCmd("ZU", DeviceNr, StammNr, CStr(ZeitzonenNr), False)
+            ' right and is committed or rolled back with it; if queuing fails, nothing is committed.
+            If Not Send_OnlineCmd("ZU", DeviceNr, StammNr, CStr(ZeitzonenNr), False) Then Exit Function
             If DoCommit Then
                 If Not Commit() Then
                     Rollback()
@@ -303,7 +303,8 @@ Module STDX
         If DbError Then Exit Function
         ' An empty list means no group assignments are affected, so no delete is issued.
         If xGpZuo <> "" Then
-            SqlWhere = "where StammNr=" & StammNr & " and GruppenNr in (" & xGpZuo & ")"
+            SqlWhere = "where GruppenNr in (" & xGpZuo & ")"
+            If StammNr <> -1 Then SqlWhere = SqlWhere & " and StammNr=" & StammNr
             LogText = Get_KartenName20(StammNr) & " - " & lg(112) & ": " & xGpZuo
             SqlStr = using2S("DELETE FROM # #", DataTable, SqlWhere)
             If Not SQL_ExecDeleteStatement(TBL_GRUPPENZUORDNUNG, "", LogText, SqlStr, 100, Success, uid, MandantNr, False) Then
