@@ -835,7 +835,7 @@ If SendWsqlExec("DECLARE C1 CURSOR FOR S1", ret, 0, komt, "") = False Then bsy =
 ' With IgnoreRet -141, an OPEN that sets komt counts as success with zero rows.
 If IgnoreRet = -141 Then
     If SendWsqlExec("OPEN C1", ret, IgnoreRet, komt, "") = False Then bsy = False : Exit Function
-    If komt = True Then ReadXRowsXFields = True : bsy = False : Exit Function
+    If komt = True Then SendWsqlExec("DROP STATEMENT S1", ret, 0, komt, "") : ReadXRowsXFields = True : bsy = False : Exit Function
 Else
     If SendWsqlExec("OPEN C1", ret, 0, komt, cmd) = False Then bsy = False : Exit Function
 End If
@@ -848,7 +848,6 @@ ReDim d(maxcol)
 reccnt = 0
 Do
     reccnt = reccnt + 1
-    If reccnt > maxrec Then reccnt = reccnt - 1 : Exit Do
  
     If FetchSqlDb(256, maxcol, d, 1, IgnoreRet, komt) = False Then reccnt = reccnt - 1 : Exit Do
     If reccnt > maxrec Then reccnt = reccnt - 1 : moredata = True : Exit Do
