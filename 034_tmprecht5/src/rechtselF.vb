@@ -840,6 +840,7 @@ Friend Class rechtselF
                 ' temporary right for this pair is already active, that entry's own
                 ' ZeitzonenNrZuvor is carried over instead of the status just read.
                 ZuoStatus = Get_Device_Rechte(StammNrI, DeviceNr, DbError)
+                If DbError Then GoTo 2
                 If ZuoStatus <> 0 Then
                     FoundNow = Check_TempRechtNowDone(StammNrI, DeviceNr, ZeitzonenNrXX, DbError)
                     If DbError Then GoTo 2
