@@ -253,8 +253,8 @@ PROC_EXIT:
 					If (StammGueltigVon <= tmpLongJD1_Loc And StammGueltigBis >= tmpLongJD1_Loc) Then
 					Else
 						TimeNotValid = True
-						' Adds the +7 offset used for the icon pairs in Select_Trsp_Icon.
-						Icon_Loc = Icon_Loc + 7
+						' Uses the UseZE0Icon variant of the icon pair in Select_Trsp_Icon.
+						Icon_Loc = Select_Trsp_Icon(DeviceTyp, True)
 					End If
 				End If
 				
@@ -773,8 +773,8 @@ PROC_EXIT:
 		If leser = "" Then leser = lg(16)
 		
 		tmpLong = valI(Read_VarConfig("I6", ReadErr))
-		' This read error ends the load without calling Application.Exit.
-		If ReadErr Then Exit Sub
+		' This read error ends the load and calls Application.Exit.
+		If ReadErr Then GoTo PROC_EXIT
 		PTG_AVAILABLE = tmpLong > 0
 		XXX_PRO_DEISTER = PTG_AVAILABLE
 		
@@ -1094,6 +1094,6 @@ PROC_EXIT:
 	End Sub
 	
 	Private Sub cmStrip_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cmStrip.Opening
-		mEdit_Delete.Enabled = lvTempRechte.SelectCount > 0
+		mEdit_Delete.Enabled = StammTypUpdateAllOk And lvTempRechte.SelectCount > 0
 	End Sub
 End Class
