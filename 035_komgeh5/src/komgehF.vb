@@ -327,9 +327,9 @@ Partial Friend Class komgehF
 				Case Else
 					RefreshTime = 30000
 			End Select
-			' CInt(True) is -1, so Abs picks optSort(1) when it is checked and optSort(0)
-			' otherwise. This re-runs the sort handler so the new interval takes effect.
-			optSort_CheckedChanged(optSort.Item(Math.Abs(CInt(optSort.Item(1).Checked))), New System.EventArgs())
+			' SortKey holds the index of the checked sort option, so its handler is re-run
+			' here. This re-runs the sort handler so the new interval takes effect.
+			optSort_CheckedChanged(optSort.Item(SortKey), New System.EventArgs())
 			
 		End If
 	End Sub
