@@ -72,8 +72,10 @@ Friend Class ListViewItemComparer
                 If (IsNumeric(item1)) And (IsNumeric(item2)) Then
                     If (CDbl(item1) > CDbl(item2)) Then
                         Rslt = 1
-                    Else
+                    ElseIf (CDbl(item1) < CDbl(item2)) Then
                         Rslt = -1
+                    Else
+                        Rslt = 0
                     End If
                 End If
             End If
@@ -197,8 +199,10 @@ Friend Class TreeViewNodeComparer
                 If (IsNumeric(item1)) And (IsNumeric(item2)) Then
                     If (CDbl(item1) > CDbl(item2)) Then
                         intResult = 1
-                    Else
+                    ElseIf (CDbl(item1) < CDbl(item2)) Then
                         intResult = -1
+                    Else
+                        intResult = 0
                     End If
                 End If
             End If
