@@ -92,7 +92,7 @@ Public Class ctrl_rtb
             intCharactersToPrint = MyBase.TextLength
             intCurrentPosition = 0
         End If
-        m_PrintDocument.Print()
+        PrintDocument.Print()
     End Sub
 
     ''' <summary>
@@ -175,6 +175,8 @@ Public Class ctrl_rtb
             e.HasMorePages = True
         Else
             e.HasMorePages = False
+            ' A null lParam makes the control free its cached formatting data.
+            SendMessage(MyBase.Handle, EM_FORMATRANGE, IntPtr.Zero, IntPtr.Zero)
         End If
     End Sub
 
