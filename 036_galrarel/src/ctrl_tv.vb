@@ -81,7 +81,7 @@ Inherits TreeView
                 'return
                 On Error Resume Next
                 If Me.SelectedNode.IsExpanded Then
-                    Me.SelectedNode.Collapse(True)
+                    Me.SelectedNode.Collapse(False)
                 ElseIf Me.SelectedNode.Nodes.Count > 0 Then
                     Me.SelectedNode.Expand()
                 Else
@@ -472,15 +472,15 @@ SubErr1:
         xPosX = Me.Location.X
         xPosY = Me.Location.Y
         ' e.X and e.Y arrive in screen coordinates, so the offsets of the control and of each
-        ' parent are added up. For a form, its outer size minus its client size is added as well.
-        ' For example, a control at (10,20) on a form at (100,50) that is 316 wide with a 300-wide
-        ' client area gives xPosX = 10 + 100 + 16 = 126.
+        ' parent are added up. For a form, the offset of its client area from its outer edge is
+        ' added as well. For example, a control at (10,20) on a form at (100,50) whose client area
+        ' starts 8 pixels right of its outer edge gives xPosX = 10 + 100 + 8 = 118.
         While Not Parent Is Nothing
             xPosX += Parent.Left
             xPosY += Parent.Top
             If TypeOf Parent Is Form Then
-                xPosX += CType(Parent, Form).Width - CType(Parent, Form).ClientRectangle.Width
-                xPosY += CType(Parent, Form).Height - CType(Parent, Form).ClientRectangle.Height
+                xPosX += CType(Parent, Form).PointToScreen(Point.Empty).X - CType(Parent, Form).Left
+                xPosY += CType(Parent, Form).PointToScreen(Point.Empty).Y - CType(Parent, Form).Top
             End If
             Parent = Parent.Parent
         End While
@@ -525,7 +525,7 @@ SubErr1:
                 End If
             End If
         Else
-            If Not tvHighLightNode Is Nothing Then
+            If Not tvSelectedDragNode Is Nothing Then
                 tv_DragLeave(Me, New System.EventArgs)
                 tvHighLightNode = Nothing
             End If
@@ -709,11 +709,16 @@ SubErr1:
         PauseTimer(300, 1)
         ScreenMousePointer = 13
 
-        ' With a single root node, the selected node's text is copied. Otherwise all root node
+        ' With a single root node, the selected node's text is copied, or the root node's text
+        ' when nothing is selected. Otherwise all root node
         ' texts are copied, one per line with a trailing line break, so roots "A" and "B" give "A"
         ' & vbCrLf & "B" & vbCrLf. Child nodes are not included.
         If Cnt = 1 Then
-            Text = Me.SelectedNode.Text
+            If Me.SelectedNode Is Nothing Then
+                Text = Me.Nodes(0).Text
+            Else
+                Text = Me.SelectedNode.Text
+            End If
             Clipboard.Clear()
             Clipboard.SetText(Text)
         Else
@@ -838,6 +843,7 @@ SubErr1:
         If xTimer1(0, 2) Then
             Timer1.Enabled = False
             If tvMouseClicked Then
+                tvMouseClicked = False
                 tv_ClickX()
             End If
         End If
