@@ -83,6 +83,8 @@ Partial Friend Class aufenthaltF
 		
 		Print_Lists = True
 L0: 
+		On Error Resume Next
+		If FF <> 0 Then FileClose(FF)
 		Exit Function
 errorhandler: 
         MsgBox(AufenthaltLogFile & vbCrLf & vbCrLf & lg(34) & ": " & CStr(Err.Number) & vbCrLf & Err.Description, MsgBoxStyle.Exclamation) 'lg(34) = FileOpen Fehler
@@ -307,7 +309,7 @@ errorhandler:
                 End If
                 SetItemData((lst(1)), itemindex, CInt(Val(B(i, 3))))
 
-                If InStr(1, StammList, B(i, 3), CompareMethod.Text) > 0 Then
+                If InStr(1, ", " & StammList & ", ", ", " & CStr(CInt(Val(B(i, 3)))) & ", ", CompareMethod.Text) > 0 Then
                     .SetSelected(itemindex, True)
                     If FirstSelectedIndex = -1 Then
                         FirstSelectedIndex = itemindex
@@ -417,7 +419,7 @@ RefreshDone:
 	                .SuspendLayout()
 	                For i = 1 To i_Rows
 	                    Index = .Items.Add(New Microsoft.VisualBasic.Compatibility.VB6.ListBoxItem((B(i, 1) & " - " & B(i, 3)), CInt(Val(B(i, 1)))))
-	                    If InStr(1, TmpDeviceList, B(i, 1), CompareMethod.Text) > 0 Then
+	                    If InStr(1, ", " & TmpDeviceList & ", ", ", " & CStr(CInt(Val(B(i, 1)))) & ", ", CompareMethod.Text) > 0 Then
 	                        .SetSelected(Index, True)
 	                        n = n + 1
 	                        GebOid_n = Index
