@@ -142,11 +142,11 @@ ERR_GetRemoteHostIP:
         StrASCII = UCase(hostname)
         For lPos = 1 To Len(StrASCII)
             sChar = Mid(StrASCII, lPos, 1)
-            Select Case sChar
-                Case "-"
-                Case "."
-                Case "0" To "9"
-                Case "A" To "Z"
+            Select Case AscW(sChar)
+                Case AscW("-")
+                Case AscW(".")
+                Case AscW("0") To AscW("9")
+                Case AscW("A") To AscW("Z")
                 Case Else
                     Return True 'Invalid Hostname Character Enaoutered
             End Select
@@ -164,6 +164,7 @@ ERR_GetRemoteHostIP:
         If (Trim(ip) = "") Then Return False ' NICHT unvollstandig
         iPos = InStr(1, ip, ".")
         If (iPos = 0) Then Return False ' Also kein Punkt
+        If (UBound(Split(ip, ".")) > 2) Then Return False ' vier oder mehr Teile, nicht unvollstaendig
         sSign = Replace(ip, ".", "")
         If (Not IsNumeric(sSign)) Then Return False
 
