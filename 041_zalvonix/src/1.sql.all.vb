@@ -353,6 +353,7 @@ L1:
     Public Function SQL_OpenDatabase(xConName As String, ByRef ErrorMsg As String) As Boolean
         Dim ok As Boolean
         Dim i As Integer
+        Dim PrevCon As Integer = xCon
         '
         LastSqlError = Nothing
         '
@@ -396,6 +397,7 @@ L1:
         End If
         If Not ok Then
             DeInitialize()
+            xCon = PrevCon
             Return False
         End If
         ConName(xCon) = xConName
@@ -810,6 +812,10 @@ L1:
             ErrorMsg = FUNCTIONS.AddByCrLf(ErrorMsg, wc1)
             DbError = True
             '
+        Finally
+            If Not SqlRead Is Nothing Then
+                If Not SqlRead.IsClosed Then SqlRead.Close()
+            End If
         End Try
 ExitPoint:
         SqlRead = Nothing
@@ -1023,6 +1029,10 @@ ExitPoint:
             wc1 = "Error: " + CStr(ErrCode) + " - " + wc0
             ErrorMsg = FUNCTIONS.AddByCrLf(ErrorMsg, wc1)
             ReadError = True
+        Finally
+            If Not SqlRead Is Nothing Then
+                If Not SqlRead.IsClosed Then SqlRead.Close()
+            End If
         End Try
 ExitPoint:
         SqlRead = Nothing
@@ -1651,6 +1661,16 @@ ExitPoint:
                 End If
             End If
         Next
+        If i = MAX_XCON + 1 Then
+            If LG_UK Then
+                ErrorMsg = "Close database failed.!" + vbCrLf
+                ErrorMsg = ErrorMsg + USINGX.using1S("(Connection: # not found)", xConName)
+            Else
+                ErrorMsg = "Fehler beim schliessen der Datenbank.!" + vbCrLf
+                ErrorMsg = ErrorMsg + USINGX.using1S("(Verbindung: # wurde nicht gefunden)", xConName)
+            End If
+            Return False
+        End If
         '
         Try
             ReturnCode = CloseDatabase(ErrorMsg)
