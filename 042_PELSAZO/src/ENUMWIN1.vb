@@ -31,6 +31,7 @@ Module ENUMWIN1
                         Dim bMatch As Boolean = ipos = 1 And slen = slen1
                         If Not bMatch Then bMatch = Mid(sTxt, slen1 + 1, 27) = " - Adaptive Server Anywhere"
                         If Not bMatch Then bMatch = Mid(sTxt, slen1 + 1, 15) = " - SQL Anywhere"
+                        bMatch = bMatch AndAlso ipos = 1
                         If Not bMatch Then
                             GoTo ex
                         Else
