@@ -60,7 +60,7 @@ collErr:
                     If sNewIP <> sOldIP Then
                         lngReturnValueSBM = objItem.EnableStatic(arrIpAddresses, arrSubNetMasks)
                         ' Aligning sOldIP lets the test below pass after a successful change.
-                        If lngReturnValueSBM = 0 Then sOldIP = sNewIP
+                        If lngReturnValueSBM = 0 Or lngReturnValueSBM = 1 Then sOldIP = sNewIP
                     End If
                     ' The gateway is set only when the address change succeeded or none was asked
                     ' for. It is also set only on an adapter that already has a default gateway,
