@@ -48,7 +48,7 @@ Namespace My
                 PrintLine(fileNum, "start pelsazo.exe")
             End If
             FileClose(fileNum)
-            Shell(batPath, AppWinStyle.MinimizedNoFocus, False, -1)
+            Shell(Chr(34) & batPath & Chr(34), AppWinStyle.MinimizedNoFocus, False, -1)
         End Sub
 
     End Class
