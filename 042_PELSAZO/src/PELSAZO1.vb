@@ -1204,11 +1204,7 @@ Private Function Get_ITT_DbStart() As Boolean
                     If pos = 0 Then
                         s1 = Trim$(Mid$(ts, 10))
                     Else
-                        If pos - 10 < 15 Then
-                            ITT_DB_SERV = ""
-                        Else
-                            s1 = Trim$(Mid$(ts, 10, pos - 10))
-                        End If
+                        s1 = Trim$(Mid$(ts, 10, pos - 10))
                     End If
 
                     On Error Resume Next
