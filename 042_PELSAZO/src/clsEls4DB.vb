@@ -1141,6 +1141,7 @@ PRO_GetDeviceRechte_error:
                     xGroupID = valI(xValues(i, 2))
                     xwhere = using2S("where HandheldNr=# and DeviceTyp in (#)", CStr(vDevNr), "'21','22','36','3F','41','47','49','4B','4D','4F'")
                     ZuoCnt = OdbcConELS.ODBC_Get_Count("quadalin.VDevice_Zuordnung", xwhere, 0, DbError, DebugMsg)
+                    If DbError Then GoTo PRO_AssignGroupID_Error
                     If ZuoCnt = 0 Then
                         If Not ELS_UpdateX_DeviceFeldX(vDevNr, "DX_S4", "NULL", True, DebugMsg) Then
                             DbError = True
@@ -1222,12 +1223,10 @@ PRO_AssignGroupID_Error:
         End Select
 
         ' The first call always runs. After that a call runs only when at least 3 minutes have
-        ' passed since the previous call, because a skipped call also moves LetzterTest forward.
-        ' Calls every minute therefore never run the check again.
+        ' passed since the last run of the check.
         TestNow = DateTime.Now
         If TestDone Then
             If DateDiff(DateInterval.Minute, LetzterTest, TestNow) < 3 Then
-                LetzterTest = TestNow
                 Exit Sub
             End If
         Else
@@ -2132,6 +2131,7 @@ Check_ElsIttConfig_Error:
         Static LastStammNr As Integer
 
         Dim BuildFull As Boolean
+        Dim ExitedEarly As Boolean
         Dim k As Integer
         Dim CheckAll As Boolean
         Dim CheckOne As Boolean
@@ -2514,10 +2514,13 @@ Check_ElsIttConfig_Error:
             DoEvents()
             If CancelProgram Then GoTo Check_NextStammNr_Error
             ' Leaves the batch early when both flags are set; StammNr holds the last record done.
-            If HandleTrsDataActive AndAlso CheckStammNrActive Then Exit For
+            If HandleTrsDataActive AndAlso CheckStammNrActive Then
+                ExitedEarly = (i < NoRecords)
+                Exit For
+            End If
         Next
 
-        If NoRecords < 4 Then
+        If NoRecords < 4 AndAlso Not ExitedEarly Then
             If Not CheckOne Then
                 If ElsCheckAll Then
                     ' End of a full pass: ITT rows above the last ELS number are deleted.
