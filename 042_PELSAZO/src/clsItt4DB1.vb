@@ -66,7 +66,7 @@ Friend Class clsItt4DB1
             ' index into ZzoneDa.
             Dim Where2 As String = "where ZeitzonenNr < 32"
             Dim Order2 As String = "order by ZeitzonenNr"
-            Const RowsCount2 As Integer = 31
+            Const RowsCount2 As Integer = 32
             Const FieldsCount2 As Integer = 3
             Dim Data2(RowsCount2, FieldsCount2) As String
 
