@@ -373,6 +373,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsOpenRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ConnectionString
@@ -395,6 +396,7 @@ L1:
             ODBC_OpenDatabase = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             Exit Function
         End If
         ODBC_OpenDatabase = OpenDatabaseX(ConnectionString, dsn, DebugMsg)
@@ -462,6 +464,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsCountRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -490,6 +493,7 @@ L1:
             i = OdbcThreadData.recfound
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             Get_Count = i
             Exit Function
         End If
@@ -561,6 +565,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsFieldRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -591,6 +596,7 @@ L1:
             s = OdbcThreadData.dest(1, 1)
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             Get_Field = s
             Exit Function
         End If
@@ -665,6 +671,7 @@ L1:
             DbError = True
         End Try
 
+        If rec IsNot Nothing AndAlso Not rec.IsClosed Then rec.Close()
         rec = Nothing
         Cmd.Dispose()
         Cmd = Nothing
@@ -719,12 +726,15 @@ L1:
             SQLMS = SQLMS & " " & xorder
         End If
         Dim retval As Boolean
-        If Not ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec,
-                                dest, IgnoreRet, recfound, moredata, DebugMsg) Then
-        Else
-            retval = True
-        End If
-        Busy = False
+        Try
+            If Not ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec,
+                                    dest, IgnoreRet, recfound, moredata, DebugMsg) Then
+            Else
+                retval = True
+            End If
+        Finally
+            Busy = False
+        End Try
         ODBC_ReadXRowsXFields = retval
     End Function
 
@@ -739,6 +749,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsSelectRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -773,6 +784,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ReadXRowsXFields = retval
             Exit Function
         End If
@@ -882,6 +894,7 @@ L1:
             ok = True
         End Try
 
+        If rec IsNot Nothing AndAlso Not rec.IsClosed Then rec.Close()
         rec = Nothing
         Cmd.Dispose()
         Cmd = Nothing
@@ -913,6 +926,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsDeleteRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -939,6 +953,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ExecDeleteStatement = retval
             Exit Function
         End If
@@ -1035,6 +1050,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsInsertRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -1061,6 +1077,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ExecInsertStatement = retval
             Exit Function
         End If
@@ -1137,6 +1154,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsUpdateRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -1163,6 +1181,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ExecUpdateStatement = retval
             Exit Function
         End If
@@ -1265,6 +1284,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsSqlRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ""
@@ -1291,6 +1311,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ExecSqlStatement = retval
             Exit Function
         End If
@@ -1352,6 +1373,7 @@ L1:
             Do While ThreadInProgress
                 DoEvents()
             Loop
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             OdbcThreadData.IsCloseRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ""
@@ -1375,6 +1397,7 @@ L1:
             retval = OdbcThreadData.ok
             t = Nothing
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
             ODBC_CloseDatabase = retval
             Exit Function
         End If
@@ -1406,6 +1429,7 @@ L1:
             result = False
         End Try
         OdbcCon = Nothing
+        Transaction = Nothing
 
         CloseDatabaseX = result
     End Function
