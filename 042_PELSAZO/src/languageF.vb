@@ -1,5 +1,6 @@
 Friend Class languageF
 	
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
     
     Private Sub cmdEsc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEsc.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
@@ -53,7 +54,9 @@ Friend Class languageF
 	Private Sub languageF_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = using1S("# - Select language ...", XXX_ITT)
         Dim bmpFrm As System.Drawing.Bitmap = imgFlags.Images.Item(xLG_PG)
-        Me.Icon = Icon.FromHandle(bmpFrm.GetHicon)
+        Dim hIcon As IntPtr = bmpFrm.GetHicon
+        Me.Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
+        Call DestroyIcon(hIcon)
         picFlag.Image = imgFlags.Images(xLG_PG)
 		
 		Dim myTxt As String = "Wählen Sie hier die gewünschte Sprache." & vbCrLf
