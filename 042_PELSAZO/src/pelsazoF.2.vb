@@ -32,6 +32,18 @@ Partial Public Class pelsazoF
     ''' is empty or only whitespace is left unchanged.
     ''' </summary>
     Private Sub DisplayDebugMsg(ByRef DebugMsg As String, ByVal WriteLogFileAnyway As Boolean)
+        ' Other threads hand the whole message to the UI thread, so the lock below is only ever
+        ' taken there.
+        If rtb0.InvokeRequired Then
+            Dim Msg As String = DebugMsg
+            If Not CancelProgram AndAlso (DO_DEBUGMODE OrElse WriteLogFileAnyway) Then
+                Me.Invoke(New MethodInvoker(Sub() DisplayDebugMsg(Msg, WriteLogFileAnyway)))
+            ElseIf Trim(Msg) <> "" Then
+                Msg = ""
+            End If
+            DebugMsg = Msg
+            Exit Sub
+        End If
         ' Serialises callers so the lines of one message are not interleaved with those of
         ' another.
         SyncLock DisplayDebugMsgLock
