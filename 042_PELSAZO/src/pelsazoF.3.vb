@@ -419,7 +419,11 @@ ErrHandler:
             Do
                 irc = domcom.Send_Command(DeviceTyp, DeviceSNr, "Q", -1, 0, 400, 0, False, False, False, False, False, valY)
                 ErrNumber = Err.Number
-                If ErrNumber <> 0 Then Exit Do
+                If ErrNumber <> 0 Then
+                    irc = ErrNumber
+                    valX = "Device communication error: " & CStr(ErrNumber)
+                    Exit Do
+                End If
                 If DO_DEBUGMODE Then
                     valX = "Command: Q - rc: " & irc & " - data: " & AsciiStr(valY)
                     AddToRtb2(valX, Color.DarkViolet, False)
