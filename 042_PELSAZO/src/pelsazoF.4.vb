@@ -131,6 +131,7 @@ ERR_RTN:
         Dim ErrNumber As Integer
         Dim ErrText As String
         Dim ConvData1 As String = ""
+        Dim ComBusySet As Boolean = False
 
 
         On Error GoTo ERR_RTN
@@ -291,6 +292,7 @@ ERR_RTN:
                 Sn = Extract_DeviceSNr(3, Data_In01)
                 SendData = ""
                 ComSendReceiveActive = True
+                ComBusySet = True
                 DoEvents()
                 For doCnt = 1 To 4
                     rc = domcom.Send_Command(Ty, Sn, "R", -1, 0, 400, 0, False, False, False, False, False, SendData)
@@ -401,6 +403,7 @@ ERR_RTN:
             Resume Next
         End If
         AddToRtb1(using2S("Udp1HandleData - Error: # - #", ErrNumber, ErrText), Color.Red, True)
+        If ComBusySet Then ComSendReceiveActive = False
         udpSock1.xClose()
         Resume EXIT_RTN
     End Function
