@@ -364,7 +364,7 @@ ErrorFound:
         Select Case (cmdreceived)
             Case "0", "3", "D", "K", "L", "P8"
                 datalen = Asc(Mid(udp2Data, 8, 1)) + 10
-                If (Len(udp2Data) <> datalen) Then
+                If (Len(udp2Data) <> datalen) OrElse (datalen > 255) Then
                     AddToRtb2("Error datalength.!", Drawing.Color.DarkViolet, False)
                 Else
                     ReDim buf(datalen)
