@@ -276,9 +276,9 @@ ComReceiveThread2Error:
         AddToRtb2(using2S("ComReceiveThread2 - Error: # - #", CStr(Err.Number And &HFFFF), Err.Description), Color.Red, True)
         xWait0 = 1000
         RetryFlag = True
-        ' Resume jumps past the clearing of HandleTrsDataActive. RetryFlag makes the restart
+        ' Resume passes through the clearing of HandleTrsDataActive. RetryFlag makes the restart
         ' reopen xcom2 and re-arm the handler.
-        Resume RetryFromReadComError
+        Resume ExitComReceiveThread2
     End Sub
 
     Private Function TimeDiff16(ByVal tx As String) As String
