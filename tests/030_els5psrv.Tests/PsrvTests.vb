@@ -166,6 +166,25 @@ Public Class PsrvTests
         Assert.Equal("AM", Text.Encoding.ASCII.GetString(r, 30, 2))
     End Sub
 
+    ' Without debug mode, an alive from the known reader whose checksum is broken in transit is
+    ' reported in the main window; nothing is stored or answered.
+    <Fact>
+    Public Sub AliveThatCannotBeUnpackedIsReportedWithoutDebugMode()
+        Dim n As Integer = PtrIn()
+        Dim d(173) As Byte
+        d(0) = &H61 : d(1) = 172
+        d(84) = 1 : d(85) = 1 : d(86) = 1
+        Dim p() As Byte = Packet(True, d)
+        p(226) = p(226) Xor CByte(1)
+        Dim txt1 As RichTextBox = Global.els5psrv.My.MyProject.Forms.pservtcpF.txt1
+        Using dev As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            dev.Send(p, p.Length, Srv)
+            Assert.True(Wait(Function() txt1.Text.Contains("UnpackPacket error in received alive packet"), 5), txt1.Text)
+            Assert.Equal(0, dev.Available)
+        End Using
+        Assert.Equal(n, PtrIn())
+    End Sub
+
     ' els5psrv as els5line starts it when the line runs in debug mode (/min /debugmode), from a
     ' copy of its folder for line 3 (port 9603) with this device list: it listens on its port and
     ' takes the reader's event into its new event file (whose ptrIN starts at 1).
