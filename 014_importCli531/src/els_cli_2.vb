@@ -75,7 +75,8 @@ Module ELS_CLI_2
             Case Else
                 s = LOAD_LG.lg(35) & ": " & CStr(FctResult)
         End Select
-        Return ("<" & s & ">")
+        If Left(s, 1) <> "<" Then s = "<" & s & ">"
+        Return (s)
 	End Function
 	Private Function DisplayAppError(ByVal FunctionName As String, ByVal AppError As Integer, Optional ByVal IgnoreError As FunctionResult = FunctionResult.app_NoError) As Boolean
 		Dim s As String

@@ -76,7 +76,8 @@ Module ELS_CLI_2
          retVal = lg(37) & ": " & (FctResult)
       End If
 
-      Return "<" & retVal & ">"
+      If Left(retVal, 1) <> "<" Then retVal = "<" & retVal & ">"
+      Return retVal
    End Function
 
    ' Zeigt Fehlermeldung von ELS5App - Function an

@@ -83,9 +83,9 @@ Module ELS_CLI_2
             ' Unknown codes show the generic text with the numeric code appended.
             errmsg = lg(42) & ": " & CStr(FctResult)
         End If
-        ' Every message is wrapped in angle brackets. Texts that already carry them come out
-        ' doubled, e.g. "<<Datenbank wurde nicht gefunden>>".
-        errmsg = "<" & errmsg & ">"
+        ' Every message ends up in angle brackets; texts that already carry them are not wrapped
+        ' again.
+        If Left(errmsg, 1) <> "<" Then errmsg = "<" & errmsg & ">"
         GetAppErrMsg = errmsg
     End Function
 

@@ -49,9 +49,10 @@ Dim s As String
             s = LOAD_LG.lg(42) & ": " & FctResult
         End If
 
-        ' Every message is wrapped in angle brackets, including those that already carry their
-        ' own.
-        GetAppErrMsg = "<" & s & ">"
+        ' Every message ends up in angle brackets; those that already carry their own are not
+        ' wrapped again.
+        If Left(s, 1) <> "<" Then s = "<" & s & ">"
+        GetAppErrMsg = s
     End Function
 
     Private Function DisplayAppError(ByVal FunctionName As String, ByVal AppError As Integer, _

@@ -49,7 +49,8 @@ Module ELS_CLI_2
             Case Else
                 GetAppErrMsg = lg(35) & ": " & FctResult
         End Select
-        Return ("<" & GetAppErrMsg & ">")
+        If Left(GetAppErrMsg, 1) <> "<" Then GetAppErrMsg = "<" & GetAppErrMsg & ">"
+        Return (GetAppErrMsg)
 
     End Function
     ''' <summary>
