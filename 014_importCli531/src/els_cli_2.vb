@@ -140,7 +140,7 @@ ErrCatch:
         Return r
     End Function
 	''' <summary>
-	''' Lists stammtypes 0 to 4 and lets the user pick one. Returns 0 when exactly one type exists
+	''' Lists stammtypes 0 to 4 and lets the user pick one. Returns it when exactly one type exists
 	''' and &amp;HFF when the dialog is cancelled. DbError is only ever set to True here, so the
 	''' caller has to clear it.
 	''' </summary>
@@ -177,7 +177,11 @@ ErrCatch:
 			DbError = True
 			Exit Function
 		End If
-		If StammtypCnt = 1 Then Return 0
+		If StammtypCnt = 1 Then
+			For i As Byte = 0 To 4
+				If StammTyp(i) <> "" Then Return i
+			Next
+		End If
 		Dim f As selectF = New selectF
 		f.Text = xtitle
 		f.lblSelect.Text = LOAD_LG.lg(42)

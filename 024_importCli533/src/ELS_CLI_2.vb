@@ -271,12 +271,14 @@ Dim s As String
         Next i
 
         ' DbError is the only failure signal here, because the result is still 0. With exactly one
-        ' type, 0 is returned without showing the dialog.
+        ' type, that type is returned without showing the dialog.
         If StammtypCnt = 0 Then
             DbError = True
             Exit Function
         ElseIf StammtypCnt = 1 Then
-            Select_StammTypNr = 0
+            For i = 0S To 4S
+                If sBez(i) <> "" Then Select_StammTypNr = i
+            Next i
             Exit Function
         End If
 
