@@ -523,6 +523,7 @@ xErr:
 
             IsInsertPossible(1) = True
             IsInsertPossible(2) = True
+            RowError = False
 
             ' Seriennummer sollte jedenfalls 8-stellig hex sein
             ' 1. Check (Länge) der Seriennummer
@@ -771,8 +772,6 @@ xErr:
                 XS = XS + 1
             End If
 
-            ' Once any row has failed validation, RowError stays set for the rest of the loop, so
-            ' later rows no longer pump messages while importing.
             If Not RowError Then System.Windows.Forms.Application.DoEvents()
 
         Next i

@@ -396,6 +396,7 @@ Errex:
             xi1 = lv1.ListItems.Item(x_row)
             x_ok(1) = True
             x_ok(2) = True
+            f = False
             'sa = transpondernummer
             sa = Trim$(xi1.SubItems.Item(0).Text)
             ' The serial must be exactly 8 characters, and the "&H" prefix makes IsNumeric test
@@ -495,8 +496,6 @@ Errex:
                 xi1.ImageIndex = 4
                 xx_err = xx_err + 1
             End If
-            ' f is never reset inside the loop, so after the first rejected row the remaining rows
-            ' run without DoEvents.
             If Not (f) Then System.Windows.Forms.Application.DoEvents()
         Next
 

@@ -493,6 +493,7 @@ ERROR1:
 
                         trDef(1) = True ' assume valid serial number
                         trDef(2) = True ' assume valid trans-typ
+                        pFilled = False
 
                         sSn = Trim(lvi.SubItems(f2).Text)
                         ' The serial number must be exactly 8 characters and parse as hex.
@@ -572,9 +573,7 @@ ERROR1:
                         ' skip invalid items
                         If Not (trDef(1) And trDef(2)) Then
                             lvi.UseItemStyleForSubItems = False
-                            ' Once pFilled is set it stays set, so DoEvents is skipped for every
-                            ' row after the first invalid one. A crypto error colours the type
-                            ' cell.
+                            ' A crypto error colours the type cell.
                             If Not trDef(1) Then pFilled = True : lvi.SubItems(f2).BackColor = System.Drawing.Color.Red
                             If Not trDef(2) Then pFilled = True : lvi.SubItems(f3).BackColor = System.Drawing.Color.Red
                             lvi.ImageIndex = 4
