@@ -328,6 +328,7 @@ xErr:
         ' click, falling back to AppDir0 and then to AppDir if that folder is missing.
         Static DlgPath As String = ""
         Dim DlgResult As System.Windows.Forms.DialogResult
+        Dim bRead As Boolean
 
         ' Ignore clicks while a load or import is running.
         If MousePointer <> 0 Then Exit Sub
@@ -360,15 +361,16 @@ xErr:
                 FileListView.Clear(False)
                 System.Windows.Forms.Application.DoEvents()
                 If ReadCsvFile(.FileName) Then
+                    bRead = True
                 End If
             End If
         End With
 
         lblCount.Text = USINGX.using1I(LOAD_LG.LanguageTexts(17), FileListView.Count)
-        ' The import button is only re-evaluated after a file was chosen. A partly loaded list
-        ' still enables it.
+        ' The import button is only re-evaluated after a file was chosen. A list whose loading
+        ' was cancelled leaves it disabled.
         If DlgResult = Windows.Forms.DialogResult.OK Then
-            cmdImp.Enabled = (FileListView.Count > 0)
+            cmdImp.Enabled = bRead AndAlso (FileListView.Count > 0)
         End If
 
         MousePointer = 0

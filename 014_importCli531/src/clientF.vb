@@ -259,6 +259,7 @@ Errex:
     Private Sub cmdOpenCSV_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOpenCSV.Click
         Static LastDir As String = ""
         Dim dx As DialogResult
+        Dim bRead As Boolean
         ' Guards against a second click arriving through DoEvents while loading.
         If MousePointer = 0 Then
             MousePointer = 11
@@ -287,13 +288,14 @@ Errex:
                     lv1.Clear(False)
                     System.Windows.Forms.Application.DoEvents()
                     If Not (Me.ReadCsvFile(.FileName)) Then GoTo cmdOpenCSV_Click_1
+                    bRead = True
                 End If
             End With
 cmdOpenCSV_Click_1:
             lblCount.Text = USINGX.using1I(lg(15), lv1.Count)
             ' A cancelled dialog leaves the Import button as it was.
             If dx = DialogResult.OK Then
-                cmdImp.Enabled = (lv1.Count > 0)
+                cmdImp.Enabled = bRead AndAlso (lv1.Count > 0)
             End If
             MousePointer = 0
         End If

@@ -257,6 +257,7 @@ ex_:
             .Multiselect = False
             '
             Dim q As DialogResult = .ShowDialog()
+            Dim bRead As Boolean
             If q = DialogResult.OK Then
                 ' Removes the first case-insensitive match of the file name, leaving the folder
                 ' with its trailing backslash, e.g. "C:\data\x.csv" becomes "C:\data\".
@@ -271,15 +272,16 @@ ex_:
                 '
                 Application.DoEvents()
                 If ReadCsvFile(.FileName) Then
-                    '
+                    bRead = True
                 End If
             End If
             ' The count is updated even when the dialog is cancelled, but the import button is
             ' only re-evaluated after OK.
             lblCount.Text = using1I(lg(9), lv1.Count)
             If q = DialogResult.OK Then
-                ' The import button stays disabled when the file yielded no rows.
-                cmdImp.Enabled = (lv1.Count > 0)
+                ' The import button stays disabled when the file yielded no rows or its loading
+                ' was cancelled.
+                cmdImp.Enabled = bRead AndAlso (lv1.Count > 0)
             End If
         End With
         MousePointer = 0

@@ -274,6 +274,7 @@ Exception:
         '
         Static lastPath As String = ""
         Dim res As DialogResult
+        Dim bRead As Boolean
         '
         If (MousePointer <> MousePointerConstants.vbDefault) Then Exit Sub
         MousePointer = MousePointerConstants.vbHourglass
@@ -308,14 +309,15 @@ Exception:
                 System.Windows.Forms.Application.DoEvents()
                 '
                 If Not ReadCsvFile(.FileName) Then GoTo Weiter
+                bRead = True
             End If
         End With
         '
 Weiter:
         lblCount.Text = using1I(lg(9), lv1.Count)
-        ' Import is enabled only after a dialog OK and only when at least one row was loaded, even
-        ' if reading was stopped partway.
-        If (res = DialogResult.OK) Then cmdImp.Enabled = (lv1.Count > 0)
+        ' Import is enabled only after a dialog OK and only when at least one row was loaded and
+        ' reading was not stopped partway.
+        If (res = DialogResult.OK) Then cmdImp.Enabled = bRead AndAlso (lv1.Count > 0)
         MousePointer = MousePointerConstants.vbDefault
     End Sub
     '

@@ -307,6 +307,7 @@ ERROR1:
 
         If MousePointer <> 0 Then Exit Sub
         Dim m As System.Windows.Forms.DialogResult
+        Dim bRead As Boolean
 
         MousePointer = 11
 
@@ -340,6 +341,7 @@ ERROR1:
                 lv1.Clear(False)
                 Application.DoEvents()
                 If ReadCsvFile(.FileName) Then
+                    bRead = True
                 End If
             End If
 
@@ -347,9 +349,9 @@ ERROR1:
 
 
             If m = System.Windows.Forms.DialogResult.OK Then
-                ' Import is enabled only after a confirmed file that produced rows. On Cancel the
-                ' button keeps its previous state.
-                Me.cmdImp.Enabled = (lv1.Count > 0)
+                ' Import is enabled only after a confirmed file whose reading was not stopped and
+                ' that produced rows. On Cancel the button keeps its previous state.
+                Me.cmdImp.Enabled = bRead AndAlso (lv1.Count > 0)
             End If
 
             MousePointer = 0
