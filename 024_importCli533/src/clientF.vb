@@ -411,7 +411,8 @@ Exception:
         bUseTrsGrSnr = (trsSnr_index >= 0)
         If (bUseTrsGrSnr) Then
             '
-            With New trsselectF
+            Using frmTrs As New trsselectF
+            With frmTrs
                 res2 = .ShowDialog()
                 If (res2 <> Windows.Forms.DialogResult.OK) Then GoTo Ende
                 '
@@ -438,6 +439,7 @@ Exception:
                 End Select
                 .Close()
             End With
+            End Using
             '
         Else
             TrsTyp = ""
