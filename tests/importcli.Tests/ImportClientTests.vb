@@ -135,4 +135,36 @@ Public Class ImportClientTests
         Assert.Equal("2A2B3C4D 2A2B3C4F", Sql("select TransponderSNr from Stamms where TransponderSNr like '2A2B3C4_' order by 1;").Replace(vbLf, " "))
     End Sub
 
+    ' The same row answered with Cancel while the file is opened through the client's file
+    ' dialog: loading stops there, and the import of the rows read so far stays disabled.
+    <Fact>
+    Public Sub LoadingCancelledAtABadRow_LeavesTheImportDisabled()
+        Dim f = Path.Combine(Path.GetTempPath(), "importcli-cancel.csv")
+        File.WriteAllText(f, ("T.-Serien-Nr.;T.-Typ;Nummer;Crypto-Modus;Typbeschreibung;Einsatzort/Kommission;Händler" & vbLf &
+                             "3A2B3C4D;00;3001;1;Hitag-2;Halle 1;Muster" & vbLf &
+                             "3A2B3C4E;00;3002;1;Hitag-2;Halle 1" & vbLf).Replace(vbLf, vbCrLf), Encoding.GetEncoding(1252))
+        StartEls5()
+        CType(Field(els5.My.MyProject.Forms.els5F, "mFile_Import_DLLClient1"), ToolStripMenuItem).PerformClick()
+        Dim client = Application.OpenForms.Cast(Of Form).Single(Function(x) x.GetType().FullName = "importCli551.clientF")
+        Dim dlg = Field(client, "dlgOpenCSV")
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim open = CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dlg), Button)
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub()
+                                       If open.Visible Then
+                                           CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dlg), ComboBox).Text = f
+                                           open.PerformClick()
+                                       End If
+                                       For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.GetType().Name.Contains("MessageBox")).ToList()
+                                           m.DialogResult = DialogResult.Cancel
+                                       Next
+                                   End Sub
+            timer.Start()
+            CType(Field(client, "cmdOpenCSV"), Button).PerformClick()
+        End Using
+        Assert.Equal(1, CInt(CallByName(Field(client, "lv1"), "Count", CallType.Get)))
+        Assert.False(CType(Field(client, "cmdImp"), Button).Enabled)
+        client.Close()
+    End Sub
+
 End Class
