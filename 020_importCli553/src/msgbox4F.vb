@@ -58,7 +58,7 @@ Friend Class msgbox4F
 		ydeb = yorig
 		yfin = lblText.height
 		lbnew = me.height
-		If ydeb + yfin > (yfin - 13) Then
+		If ydeb + yfin > (yorig2 - 13) Then
 			' The form keeps 90 pixels below the label's bottom for the buttons; it only ever
 			' grows.
 			dy = ydeb + yfin + 90 - lbnew
