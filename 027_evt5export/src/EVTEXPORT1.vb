@@ -693,9 +693,9 @@ L0:
         ReDim fld(maxcol)
         Do While True
             rc = rc + 1
-            If rc > maxrec Then rc = rc - 1 : Exit Do
+            ' Past maxrec one more fetch only tells whether rows are left; its not-found is no error.
+            If rc > maxrec Then rc = rc - 1 : moredata = DATABASE.FetchSqlDb(256, maxcol, fld, 1, x2, 100, WsqlExec7) : Exit Do
             If DATABASE.FetchSqlDb(256, maxcol, fld, 1, x1, IgnoreRet, IgnoreRetDone) Then
-                If rc > maxrec Then rc = rc - 1 : moredata = True : Exit Do 'done, more data
                 For nc = 1 To maxcol : dest(rc, nc) = fld(nc) : Next
             Else 'EOF or Error
                 If IgnoreRetDone Then x1 = 0
@@ -842,7 +842,7 @@ L1:
             Case Else
                 MsgBoxDbg("Unknown command " + ("""" + (kommando + """")) + " in function Send_OnlineCmd", _
                 MsgBoxStyle.Exclamation, "EVTEXPORT <Internal error>")
-                GoTo L0
+                ok = True : GoTo L0
         End Select
         If Not Read_Lines() Then ok = True : GoTo L0
         If Ed1 Then xLineCount = 1 : kommando = "ED"
