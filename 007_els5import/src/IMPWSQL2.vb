@@ -84,6 +84,7 @@ Module IMPWSQL2
 L0:
         Exit Function
 L1:
+        FileClose(h)
         s = f & vbNewLine & Err.Description
         MsgBox(s, MsgBoxStyle.Exclamation)
         Resume L0
@@ -182,6 +183,7 @@ L1:
         xcount = hli.wsqlexec(xsql)
         If xcount <> 0 Then
             ErrMsg_FB(TableName, xsql, xcount)
+            xcount = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
 
@@ -191,9 +193,11 @@ L1:
             If xcount = -141 Then
                 'Table not exists
                 ErrMsg_FB("", "", 0, False)
+                xcount = hli.wsqlexec("DROP STATEMENT S1")
                 Return True
             End If
             ErrMsg_FB(TableName, xsql, xcount)
+            xcount = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
 
@@ -201,6 +205,8 @@ L1:
         xcount = hli.wsqlexec(xsql)
         If xcount <> 0 Then
             ErrMsg_FB(TableName, xsql, xcount)
+            xcount = hli.wsqlexec("CLOSE C1")
+            xcount = hli.wsqlexec("DROP STATEMENT S1")
             Exit Function
         End If
 
@@ -1010,12 +1016,12 @@ L1:
         If Not bres Then GoTo L1
 
         bres = SendWsqlExec2("DECLARE C1 CURSOR FOR S1", xret, 0, bresFetchNotExp)
-        If Not bres Then GoTo L1
+        If Not bres Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo L1
 
         If IgnoreRet = -143 Then
 
             bres = SendWsqlExec2("OPEN C1", xret, IgnoreRet, bresFetchNotExp)
-            If Not bres Then GoTo L1
+            If Not bres Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo L1
 
             If Not bresFetchNotExp Then
                 GoTo L0
@@ -1024,7 +1030,7 @@ L1:
             GoTo L1
         Else
             bres = SendWsqlExec2("OPEN C1", xret, 0, bresFetchNotExp)
-            If Not bres Then GoTo L1
+            If Not bres Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo L1
         End If
 
 L0:
