@@ -681,11 +681,11 @@ L1:
         If xwhere <> "" Then c = c + " " + xwhere
         If xorder <> "" Then c = c + " " + xorder
         WsqlExec4 = DATABASE.SendWsqlExec(c, x1, 1, IgnoreRetDone) : If Not WsqlExec4 Then GoTo L1 'prepare
-        WsqlExec5 = DATABASE.SendWsqlExec("DECLARE C1 CURSOR FOR S1", x1, 0, IgnoreRetDone) : If Not WsqlExec5 Then GoTo L1
+        WsqlExec5 = DATABASE.SendWsqlExec("DECLARE C1 CURSOR FOR S1", x1, 0, IgnoreRetDone) : If Not WsqlExec5 Then DATABASE.SendWsqlExec("DROP STATEMENT S1", x3, 0, WsqlExec8) : GoTo L1
         If IgnoreRet <> -141 Then
-            WsqlExec6 = DATABASE.SendWsqlExec("OPEN C1", x1, 0, IgnoreRetDone, c) : If Not WsqlExec6 Then GoTo L1
+            WsqlExec6 = DATABASE.SendWsqlExec("OPEN C1", x1, 0, IgnoreRetDone, c) : If Not WsqlExec6 Then DATABASE.SendWsqlExec("DROP STATEMENT S1", x3, 0, WsqlExec8) : GoTo L1
         Else
-            WsqlExec6 = DATABASE.SendWsqlExec("OPEN C1", x1, IgnoreRet, IgnoreRetDone) : If Not WsqlExec6 Then GoTo L1 'open
+            WsqlExec6 = DATABASE.SendWsqlExec("OPEN C1", x1, IgnoreRet, IgnoreRetDone) : If Not WsqlExec6 Then DATABASE.SendWsqlExec("DROP STATEMENT S1", x3, 0, WsqlExec8) : GoTo L1 'open
             If Not IgnoreRetDone Then GoTo L0
             ReadXRowsXFields = True : GoTo L1
         End If

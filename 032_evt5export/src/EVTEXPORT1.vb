@@ -1064,6 +1064,7 @@ err_:
                 ' into the fetch loop.
                 If IgnoreRet = -141 Then
                     If Not SendWsqlExec("OPEN C1", rc, IgnoreRet, IgnoreRetDone, "") Then
+                        SendWsqlExec("DROP STATEMENT S1", rc_s, 0, dropDone, "")
                         GoTo lx2
                     End If
                     If Not IgnoreRetDone Then
@@ -1073,6 +1074,7 @@ err_:
                     GoTo lx2
                 End If
                 If Not SendWsqlExec("OPEN C1", rc, 0, IgnoreRetDone, Cmd) Then
+                    SendWsqlExec("DROP STATEMENT S1", rc_s, 0, dropDone, "")
                     GoTo lx2
                 End If
 lx1:
@@ -1112,6 +1114,8 @@ lx1:
                 SendWsqlExec("DROP STATEMENT S1", rc_s, 0, dropDone, "")
                 recfound = i
                 ReadXRowsXFields = (rc = 0 And rc_c = 0 And rc_s = 0)
+            Else
+                SendWsqlExec("DROP STATEMENT S1", rc_s, 0, dropDone, "")
             End If
         End If
 lx2:
