@@ -209,8 +209,8 @@ Module IMPORT1
         If xwhere <> "" Then cmd = cmd & " " & xwhere
         If xorder <> "" Then cmd = cmd & " " & xorder
         If Not SendWsqlExec(cmd, ret, 1, e) Then Exit Function
-        If Not SendWsqlExec(WSQL_C1_DECL, ret, 0, e) Then Exit Function
-        If Not SendWsqlExec(WSQL_C1_OPEN, ret, 0, e) Then Exit Function
+        If Not SendWsqlExec(WSQL_C1_DECL, ret, 0, e) Then SendWsqlExec(WSQL_C1_DROP, ret, 0, e) : Exit Function
+        If Not SendWsqlExec(WSQL_C1_OPEN, ret, 0, e) Then SendWsqlExec(WSQL_C1_DROP, ret, 0, e) : Exit Function
         ReDim record(maxcol)
         Do
             cc = cc + 1
