@@ -1396,10 +1396,10 @@ CREATE_TABLENAME:
                                             If StrEqual(pflds(i), "timestamp") Then
                                                 sqlstr = sqlstr & Convert_DateTime(flds(i))
                                             Else
-                                                sqlstr = sqlstr & AddHk(flds(i))
+                                                sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                             End If
                                         Else
-                                            sqlstr = sqlstr & AddHk(flds(i))
+                                            sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                         End If
                                     End If
                                 Else
@@ -1407,10 +1407,10 @@ CREATE_TABLENAME:
                                         If StrEqual(pflds(i), "timestamp") Then
                                             sqlstr = sqlstr & Convert_DateTime(flds(i))
                                         Else
-                                            sqlstr = sqlstr & AddHk(flds(i))
+                                            sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                         End If
                                     Else
-                                        sqlstr = sqlstr & AddHk(flds(i))
+                                        sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                     End If
                                 End If
                             End If
@@ -1568,10 +1568,10 @@ SKIP_CHECK:
                                             If StrEqual(pflds(i), "timestamp") Then
                                                 sqlstr = sqlstr & oldFlds(i) & "=" & Convert_DateTime(flds(i))
                                             Else
-                                                sqlstr = sqlstr & oldFlds(i) & "=" & AddHk(flds(i))
+                                                sqlstr = sqlstr & oldFlds(i) & "=" & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                             End If
                                         Else
-                                            sqlstr = sqlstr & oldFlds(i) & "=" & AddHk(flds(i))
+                                            sqlstr = sqlstr & oldFlds(i) & "=" & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
                                         End If
                                     Next i
                                     sqlstr2 = "EXECUTE IMMEDIATE update " & wsqlstr & " set " & sqlstr
