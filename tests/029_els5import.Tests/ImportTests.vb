@@ -134,6 +134,22 @@ Public Class ImportTests
         Assert.Contains(Messages, Function(m) m.Contains(els5import.IMPORT1.lg(42)))
     End Sub
 
+    ' Text may hold an apostrophe: a name in the copy, a card number in the mandant import, which
+    ' also looks it up in the destination before it inserts the person.
+    <Fact>
+    Public Sub CopyAndMandantImportTakeTextWithAnApostrophe()
+        NewDatabases()
+        SourceData()
+        Sql(SrcPort, "update ELS_Config set Max_Mandanten = 2; insert into Mandanten (MandantNr, Beschreibung) values (2, 'Zweig'); update Stamms set Name = 'O''Brien' where StammNr = 3;")
+        RunImport()
+        Assert.Equal("O'Brien", Sql(DstPort, "select Name from Stamms where StammNr = 3"))
+        NewDatabase("els5import17-els5", SrcPort)
+        SourceData("1")
+        Sql(SrcPort, "update Stamms set KartenNr = '10A''1' where StammNr = 1;")
+        RunImport(config:=False, destinationCode:="1234")
+        Assert.Equal("10A'1", Sql(DstPort, "select KartenNr from Stamms where MandantNr = 2 and Name = 'Meier'"))
+    End Sub
+
     <Fact>
     Public Sub RefusesADestinationThatHoldsDevices()
         NewDatabases()
