@@ -50,8 +50,7 @@ Module USINGX
         '===================================================================================
 
         Dim pp1 As Integer
-        ' Same field logic as using1I, but p1 is written as given and its width is its plain
-        ' length.
+        ' Same field logic as using1I, but p1's width is its plain length.
         Dim upos As Integer, ksz As Integer, dsz As Integer, aend As Integer
         Dim us As String
 
@@ -71,7 +70,7 @@ Module USINGX
                 us = Mid$(us, 1, upos - 1) & Space(aend) & Mid$(us, upos)
                 ksz = dsz
             End If
-            Mid$(us, upos, ksz) = p1
+            Mid$(us, upos, ksz) = VB6.Format(p1, StringS("@", ksz))
             using1S = us
         End If
     End Function
@@ -205,7 +204,7 @@ Module USINGX
                 us = Mid$(us, 1, upos1 - 1) & Space(aend1) & Mid$(us, upos1)
                 ksz1 = dsz1
             End If
-            Mid$(us, upos1, ksz1) = p1
+            Mid$(us, upos1, ksz1) = VB6.Format(p1, StringS("@", ksz1))
 
             ' 2. Teil
             upos3 = upos2
