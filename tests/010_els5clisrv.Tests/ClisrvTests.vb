@@ -40,6 +40,29 @@ Public Class ClisrvTests
         End Try
     End Sub
 
+    ' The day's log folder removed while the server runs (the path is built again only on the next
+    ' day): the next entry makes the folders again and is written, instead of the open being
+    ' retried for ever.
+    <Fact>
+    Public Sub WriteLogFile_MakesTheFoldersAgain_WhenTheLogFolderWasRemoved()
+        Dim folder = NewFolder()
+        els5clisrv.CLISRVTCP1.AppDir = folder & Path.DirectorySeparatorChar
+        els5clisrv.CLISRVTCP1.CliSrvLogFile = ""
+        Dim errDesc As String = "", ok As Boolean
+        Try
+            Assert.True(els5clisrv.CLISRV_FCT.WriteLogFile("eins" & vbCrLf, errDesc))
+            Directory.Delete(Path.Combine(folder, "Els-CliSrv-Log-" & Now.ToString("yyyy")), True)
+            Dim t As New Threading.Thread(Sub() ok = els5clisrv.CLISRV_FCT.WriteLogFile("zwei" & vbCrLf, errDesc))
+            t.IsBackground = True
+            t.Start()
+            Assert.True(t.Join(10000), "WriteLogFile did not return")
+            Assert.True(ok)
+            Assert.Equal({"zwei"}, File.ReadAllLines(els5clisrv.CLISRVTCP1.CliSrvLogFile))
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
     ' The challenge that the helpers build (32 hex digits) and text that must be padded to a block
     ' come back from Decode32; a wrong key does not give them back.
     <Fact>
