@@ -232,15 +232,15 @@ L1:
     End Function
 
     ''' <summary>
-    ''' Stops at the first digit "0", wherever it is: "A10B" gives "A1". Without a "0" the whole
-    ''' string is returned.
+    ''' Stops at the first NUL character (vbNullChar), wherever it is: "A1" & vbNullChar & "B" gives
+    ''' "A1". Without a NUL the whole string is returned.
     ''' </summary>
     Public Function RemoveEndingNull(ByVal sxx As String) As String
         Dim s1 As String, ss As String = "", i As Integer
 
         For i = 1 To Len(sxx)
             s1 = Mid(sxx, i, 1)
-            If s1 = "0" Then Exit For
+            If s1 = vbNullChar Then Exit For
             ss = ss & s1
         Next i
 
