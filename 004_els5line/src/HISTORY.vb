@@ -2801,15 +2801,17 @@ out1:
     End Function
 
     ''' <summary>
-    ''' Waits msec milliseconds while pumping messages. LockPauseTimer keeps its start time in
-    ''' statics, so only one wait may run at a time.
+    ''' Waits msec milliseconds while pumping messages. The start is kept here, so a wait begun
+    ''' while this one pumps messages does not end it early.
     ''' </summary>
     Private Sub LockPause(ByVal msec As Integer)
 
+        Dim pStart As Integer = Get_TickCount(), t As Integer = pStart
         Call LockPauseTimer(msec, 1)
 
-        While Not LockPauseTimer(0, 2)
+        While t >= pStart AndAlso t - pStart < msec
             DoEvents(True)
+            t = Get_TickCount()
         End While
 
     End Sub

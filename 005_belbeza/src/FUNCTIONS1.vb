@@ -622,11 +622,13 @@ ErrorHandler:
 	
 	'Pausiert
 	Public Sub pause(ByVal msec As Integer)
-		' PauseTimer state is module-wide, so a pause begun from an event processed inside this
-		' loop restarts the shared start and interval.
+		' The start is kept here, so a pause begun from an event processed inside this loop does
+		' not end this one early.
+		Dim pStart As Integer = Get_TickCount(), t As Integer = pStart
 		PauseTimer(msec, 1)
-		Do Until PauseTimer(0, 2)
+		Do While t >= pStart AndAlso t - pStart < msec
 			DoEvents(True)
+			t = Get_TickCount()
 		Loop
 	End Sub
 	Dim gPauseTimer As Integer

@@ -389,9 +389,11 @@ End Function
 
 Public Sub Pause(ByVal msec As Integer)
 
+Dim pStart As Integer = Get_TickCount(), t As Integer = pStart
 PauseTimer(msec, 1)
-Do While PauseTimer(0, 2) = False
+Do While t >= pStart AndAlso t - pStart < msec
   DoEvents(true)
+  t = Get_TickCount()
 Loop
 
 End Sub

@@ -380,9 +380,11 @@ L1:
     End Function
     '
     Public Sub pause(ByVal msec As Integer)
+        Dim pStart As Integer = DateAndTime.Timer * 100, t As Integer = pStart
         PauseTimer(msec, 1)
-        While Not PauseTimer(0, 2)
+        While t >= pStart And t - pStart <= msec \ 10
             Application.DoEvents()
+            t = DateAndTime.Timer * 100
         End While
     End Sub
 

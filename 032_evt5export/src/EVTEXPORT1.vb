@@ -608,9 +608,11 @@ err_:
     ''' Messages are pumped while waiting, so event handlers can run during the pause.
     ''' </summary>
     Public Sub pause(ByVal msec As Integer)
+        Dim pStart As Integer = Microsoft.VisualBasic.DateAndTime.Timer * 100, t As Integer = pStart
         Call PauseTimer(msec, 1)
-        Do Until PauseTimer(0, 2)
+        Do While t >= pStart And t - pStart <= msec \ 10
             System.Windows.Forms.Application.DoEvents()
+            t = Microsoft.VisualBasic.DateAndTime.Timer * 100
         Loop
     End Sub
 

@@ -423,15 +423,17 @@ Extract_Pathname = ""
 End Function
 
 Public Sub pause(ByVal msec As Int32)
+Dim pStart As Int32 = DateAndTime.Timer * 100, t As Int32 = pStart
 PauseTimer(msec, 1)
-Do While PauseTimer(0, 2) = False
+Do While t >= pStart And t - pStart <= msec \ 10
     Application.DoEvents()
+    t = DateAndTime.Timer * 100
 Loop
 End Sub
 
 Private Function PauseTimer(ByVal msec As Int32, ByVal mode As Int32) As Boolean
-' These Static values are shared by every caller. A pause started from an event that runs during
-' DoEvents restarts the outer wait.
+' These Static values are shared by every caller. pause keeps its own start, so a pause started
+' from an event that runs during DoEvents does not end the outer wait.
 Static ab As Int32, ac As Int32
 Dim ad As Int32
 Select Case mode

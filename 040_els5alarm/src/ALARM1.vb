@@ -374,9 +374,11 @@ File_Error:
     Public Sub pause(ByVal msec As Integer)
         'Wartet (1 msec nicht genau, aber kurz !), ohne die Applikation
         'anzuhalten ..
+        Dim pStart As Integer = CInt(Microsoft.VisualBasic.Timer * 100), t As Integer = pStart
         PauseTimer(msec, 1)
-        While Not PauseTimer(0, 2)
+        While t >= pStart And t - pStart <= msec \ 10
             System.Windows.Forms.Application.DoEvents()
+            t = CInt(Microsoft.VisualBasic.Timer * 100)
         End While
     End Sub
     Private Function PauseTimer(ByVal msec As Integer, ByVal mode As Integer) As Boolean

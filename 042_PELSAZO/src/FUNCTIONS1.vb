@@ -220,9 +220,11 @@ Schief:
     End Function
 
     Public Sub pause(ByVal msec As Integer)
+        Dim pStart As Integer = Get_TickCount(), t As Integer = pStart
         PauseTimer(msec, 1)
-        Do While Not PauseTimer(0, 2)
+        Do While t >= pStart And t - pStart < msec
             DoEvents()
+            t = Get_TickCount()
         Loop
 
     End Sub

@@ -140,11 +140,12 @@ Module Module1
     ''' </summary>
     Sub pause(ByVal msec As Integer)
         Dim btemp As Boolean
+        Dim pStart As Integer = GetTickCount(), t As Integer = pStart
         btemp = PauseTimer(msec, 1)
         Do
-            btemp = PauseTimer(0, 2)
-            If btemp Then Exit Sub
+            If t < pStart Or t - pStart >= msec Then Exit Sub
             Application.DoEvents()
+            t = GetTickCount()
         Loop
     End Sub
     ''' <summary>
