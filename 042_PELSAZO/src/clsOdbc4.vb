@@ -707,11 +707,13 @@ L1:
         If SqlMaxRows > 0 Then
             If USE_FBSQL Then
                 SQLMS = SQLMS & "first " & SqlMaxRows & " " & xfield
+                xfield = "first " & SqlMaxRows & " " & xfield
             Else
                 SQLMS = SQLMS & "top " & SqlMaxRows & " " & xfield
                 If xorder = "" Then
                     xorder = "order by " & xfield
                 End If
+                xfield = "top " & SqlMaxRows & " " & xfield
             End If
         Else
             SQLMS = SQLMS & xfield
