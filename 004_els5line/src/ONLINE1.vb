@@ -1019,6 +1019,7 @@ L1:
                         ' Ein Fensteruntertitel ist erlaubt,
                         ' z.B. " - Adaptive Server Anywhere"
                         ' oder " - SQL Anywhere".
+                        If (RetVal <> 1) Then GoTo L1
                         If Not _
                             ((RetVal = 1) And (TextLen = WdwTextLen)) Then
                             If (Not (Microsoft.VisualBasic.Mid$(WdwText, WdwTextLen + 1, 27) _
