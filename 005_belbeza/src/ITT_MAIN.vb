@@ -290,6 +290,7 @@ Err_SP_FindInstalledService:
                         ' Strict mode accepts an exact title, or the caption followed by an SQL
                         ' Anywhere server suffix. Any other title containing the caption is
                         ' skipped and the search goes on.
+                        If xPos <> 1 Then Return 1
                         If (xPos = 1 And lenCaption = wCaptionLen) _
                             OrElse Mid$(wCaption, wCaptionLen + 1, 27) = " - Adaptive Server Anywhere" _
                             OrElse Mid$(wCaption, wCaptionLen + 1, 15) = " - SQL Anywhere" _
