@@ -454,6 +454,7 @@ L1:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsOpenRequest = True
                 .xtable = ""
@@ -482,6 +483,7 @@ L1:
             End With
             ' Clears the request flags and results so the next request starts from a clean state.
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ODBC_OpenDatabase = OpenDatabaseX(ConnectionString, dsn, DebugMsg)
         End If
@@ -547,6 +549,7 @@ L1:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsCountRequest = True
                 .xtable = xtable
@@ -580,6 +583,7 @@ L1:
                 Get_Count = .recfound
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             Get_Count = Get_CountX(xtable, xwhere, DefaultValue, DbError, DebugMsg, xfield)
         End If
@@ -651,6 +655,7 @@ L1:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsFieldRequest = True
                 .xtable = xtable
@@ -687,6 +692,7 @@ L1:
                 Get_Field = .dest(1, 1)
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             Get_Field = Get_FieldX(xtable, xfield, xwhere, xorder, DbError, DebugMsg)
         End If
@@ -826,6 +832,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsSelectRequest = True
                 .xtable = xtable
@@ -868,6 +875,7 @@ exitpoint:
                 ReadXRowsXFields = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ReadXRowsXFields = ReadXRowsXFieldsX(xtable, xfield, xwhere, xorder, maxcol, maxrec, dest, IgnoreRet, recfound, moredata, DebugMsg)
         End If
@@ -1002,6 +1010,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsDeleteRequest = True
                 .xtable = xtable
@@ -1030,6 +1039,7 @@ exitpoint:
                 ExecDeleteStatement = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ExecDeleteStatement = ExecDeleteStatementX(xtable, xsql, IgnoreRet, IgnoreRetDone, DoCommit, DebugMsg)
         End If
@@ -1132,6 +1142,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsInsertRequest = True
                 .xtable = xtable
@@ -1160,6 +1171,7 @@ exitpoint:
                 ExecInsertStatement = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ExecInsertStatement = ExecInsertStatementX(xtable, xsql, IgnoreRet, IgnoreRetDone, DoCommit, DebugMsg)
         End If
@@ -1228,6 +1240,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsUpdateRequest = True
                 .xtable = xtable
@@ -1256,6 +1269,7 @@ exitpoint:
                 ExecUpdateStatement = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ExecUpdateStatement = ExecUpdateStatementX(xtable, xsql, IgnoreRet, IgnoreRetDone, DoCommit, DebugMsg)
         End If
@@ -1357,6 +1371,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsSqlRequest = True
                 .xtable = ""
@@ -1385,6 +1400,7 @@ exitpoint:
                 ExecSqlStatement = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ExecSqlStatement = ExecSqlStatementX(xsql, IgnoreRet, IgnoreRetDone, DoCommit, DebugMsg)
         End If
@@ -1438,6 +1454,7 @@ exitpoint:
             While ThreadInProgress
                 DoEvents(False)
             End While
+            Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
             With OdbcThreadData
                 .IsCloseRequest = True
                 .xtable = ""
@@ -1463,6 +1480,7 @@ exitpoint:
                 ODBC_CloseDatabase = .ok
             End With
             OdbcThreadData.Dispose()
+            OdbcThreadData = PrevData
         Else
             ODBC_CloseDatabase = CloseDatabaseX(DebugMsg)
         End If
