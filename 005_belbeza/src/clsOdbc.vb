@@ -1510,6 +1510,7 @@ exitpoint:
         ' The connection object is dropped whether or not Close succeeded, so ODBC_Init must run
         ' again before the next open.
         OdbcCon = Nothing
+        Transaction = Nothing
 
         CloseDatabaseX = r
     End Function
