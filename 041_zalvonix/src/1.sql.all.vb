@@ -1775,6 +1775,7 @@ ExitPoint:
             ErrorMsg = FUNCTIONS.AddByCrLf(ErrorMsg, wc1)
             ReadError = False
         End Try
+        Transaction(xCon) = Nothing
         '
         Return ReadError
         '
