@@ -74,8 +74,8 @@ DoErr:
         ' The trailing "&" makes Val read the text as a Long, so "FFFF" gives 65535 and not -1.
         ' Val stops at the first character that is not a hex digit.
         temp = Val("&H" & h & "&")
-        ' A value outside Integer range fails here under Resume Next and leaves itemp at 0, which
-        ' is then clamped.
+        ' Eight digits above 7FFFFFFF become the Integer with the same bits.
+        If temp > Integer.MaxValue Then temp = temp - 4294967296L
         itemp = temp
         On Error GoTo 0
         If MinValue <> 0 Or MaxValue <> 0 Then
@@ -107,6 +107,7 @@ DoErr:
             Case 0 : tmonth = CInt(m(0))
             Case 1 : tmonth = CInt(m(0)) : tday = CInt(m(1))
             Case 2 : tmonth = CInt(m(0)) : tday = CInt(m(1)) : tyear = CInt(m(2))
+            Case Else : Exit Function
         End Select
         If tyear < 100 Then
             temp = Val(Mid(dx, 7, 2)) * 100
@@ -579,7 +580,7 @@ DoErr:
         Dim i As Integer
         ' KeyPressX is raised before the mode filter, so a handler can change the key or reject it
         ' by setting it to 0.
-        i = Asc(e.KeyChar)
+        i = AscW(e.KeyChar)
         RaiseEvent KeyPressX(i)
         ' Any key press clears an error color left from the last check.
         If System.Drawing.ColorTranslator.ToOle(Me.ForeColor) <> System.Drawing.ColorTranslator.ToOle(txt1DefForeColor) Then Me.ForeColor = txt1DefForeColor
@@ -590,7 +591,7 @@ DoErr:
         End If
         ' Writes back a character changed by a handler or by Check_txt, such as lower case turned
         ' into upper case.
-        If Chr(i) <> e.KeyChar Then e.KeyChar = Chr(i) ' changes the KeyCode
+        If ChrW(i) <> e.KeyChar Then e.KeyChar = ChrW(i) ' changes the KeyCode
     End Sub
 
     Private Sub txt_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
