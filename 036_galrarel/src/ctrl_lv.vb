@@ -398,6 +398,7 @@ BadEnd:
                     ' column count are ignored.
                     lvColumnSorter.Order = MyBase.Sorting
                     lvColumnSorter.SortColumn = value
+                    lvLastSortColumn = value
                     MyBase.Sort()
                     SetColumnIcon(value, lvColumnSorter.Order)
                 End If
