@@ -17,6 +17,7 @@ Module ConstsAndFunctions
     Declare Function GetTickCount Lib "kernel32" () As Integer
 	Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As POINTAPI) As Integer
 	Declare Function WindowFromPoint Lib "user32" (ByVal xPoint As Integer, ByVal yPoint As Integer) As Integer
+	Private Declare Function WindowFromPointPt Lib "user32" Alias "WindowFromPoint" (ByVal Point As POINTAPI) As Integer
 	Structure POINTAPI
 		Dim X As Integer
 		Dim Y As Integer
@@ -128,6 +129,6 @@ Module ConstsAndFunctions
                 GetCursorPos(MousePos)
                 ' WindowFromPoint returns the innermost window under the cursor, so a parent
                 ' handle gives False while a child control is under the mouse.
-                UnderMouse = (WindowFromPoint(MousePos.X, MousePos.Y) = xObj_hwnd)
+                UnderMouse = (WindowFromPointPt(MousePos) = xObj_hwnd)
         End Function
 End Module
