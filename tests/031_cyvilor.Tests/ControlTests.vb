@@ -17,6 +17,11 @@ Public Class ControlTests
             OnKeyPress(e)
             Return e.Handled
         End Function
+        Public Function TypeKey(ByVal c As Char) As Char
+            Dim e As New KeyPressEventArgs(c)
+            OnKeyPress(e)
+            Return e.KeyChar
+        End Function
     End Class
 
     Private Shared Function Column(ByVal lv As cyvilor.ctrl_lv, ByVal col As Integer) As String
@@ -57,6 +62,13 @@ Public Class ControlTests
             t.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcInteger
             Assert.True(t.PressKey("a"c))
             Assert.False(t.PressKey("7"c))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CtrlTxt_KeepsTypedLetterOutsideAnsiCodePage()
+        Using t As New TestTxt
+            Assert.Equal(ChrW(&H142), t.TypeKey(ChrW(&H142)))
         End Using
     End Sub
 
