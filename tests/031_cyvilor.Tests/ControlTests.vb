@@ -72,4 +72,14 @@ Public Class ControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CtrlTxt_DateWithFourPartsIsAnErrorAndKeepsText()
+        Using t As New TestTxt
+            t.KeyCheck = cyvilor.ctrl_txt.KeyCheckEnum.kcDate
+            t.Text = "24.12.2024."
+            Assert.True(t.DateError())
+            Assert.Equal("24.12.2024.", t.Text)
+        End Using
+    End Sub
+
 End Class
