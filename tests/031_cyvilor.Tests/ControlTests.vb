@@ -24,6 +24,13 @@ Public Class ControlTests
         End Function
     End Class
 
+    Private Class TestTv
+        Inherits cyvilor.ctrl_tv
+        Public Sub PressKey(ByVal k As Keys)
+            OnKeyDown(New KeyEventArgs(k))
+        End Sub
+    End Class
+
     Private Shared Function Column(ByVal lv As cyvilor.ctrl_lv, ByVal col As Integer) As String
         Dim s As String = ""
         For Each li As ListViewItem In lv.ListItems
@@ -53,6 +60,18 @@ Public Class ControlTests
 
             lv.ClickColumn(0)
             Assert.Equal("a b c", Column(lv, 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CtrlTv_CtrlCWithOneRootAndNoSelection_CopiesTheRoot()
+        Using f As New Form, tv As New TestTv
+            f.Controls.Add(tv)
+            f.Show()
+            tv.Nodes.Add("r", "Root")
+            tv.SelectedNode = Nothing
+            tv.PressKey(Keys.Control Or Keys.C)
+            Assert.Equal("Root", Clipboard.GetText())
         End Using
     End Sub
 
