@@ -151,13 +151,14 @@ Module mod_SendRemote
         Call tcpClient.Connect(SendDeviceMKC.RemoteHost, SendDeviceMKC.RemotePort)
         ReDim RxData(512 - 1)
         BentDone = False
+        RX_bytes = 0
         xTimer1(MKC_TIMEOUT, 1)
         Do
             DoEvents(False)
             RX_avail = tcpClient.Available
             If RX_avail > 0 Then
-                RX_bytes = tcpClient.Receive(RxData, 0, RxData.Length, System.Net.Sockets.SocketFlags.None)
-                Exit Do
+                RX_bytes += tcpClient.Receive(RxData, RX_bytes, RxData.Length - RX_bytes, System.Net.Sockets.SocketFlags.None)
+                If RX_bytes >= 6 AndAlso (BufToWORD(RxData, 4) <= RX_bytes OrElse RX_bytes >= RxData.Length) Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 BentDone = True
@@ -171,14 +172,15 @@ Module mod_SendRemote
         If RxData(0) <> 48 OrElse RxData(1) <> 0 OrElse wData <> RX_bytes Then
             Err.Raise(10002, , "<receive() data error>")
         End If
+        RX_bytes = 0
         xTimer1(MKC_TIMEOUT, 1)
         Do
             DoEvents(False)
             RX_avail = tcpClient.Available
             If RX_avail > 0 Then
-                ReDim bValueData(RX_avail - 1)
-                RX_bytes = tcpClient.Receive(bValueData, 0, bValueData.Length, System.Net.Sockets.SocketFlags.None)
-                Exit Do
+                ReDim Preserve bValueData(RX_bytes + RX_avail - 1)
+                RX_bytes += tcpClient.Receive(bValueData, RX_bytes, RX_avail, System.Net.Sockets.SocketFlags.None)
+                If RX_bytes >= 6 AndAlso BufToWORD(bValueData, 4) <= RX_bytes Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 BentDone = True
@@ -359,14 +361,15 @@ L1:
         Call tcpClient.Send(bValueData, 0, bValueData.Length, System.Net.Sockets.SocketFlags.None)
         RxData = Nothing
         BentDone = False
+        RX_bytes = 0
         xTimer1(MKC_TIMEOUT, 1)
         Do
             DoEvents(False)
             RX_avail = tcpClient.Available
             If RX_avail > 0 Then
-                ReDim RxData(RX_avail - 1)
-                RX_bytes = tcpClient.Receive(RxData, 0, RxData.Length, System.Net.Sockets.SocketFlags.None)
-                Exit Do
+                ReDim Preserve RxData(RX_bytes + RX_avail - 1)
+                RX_bytes += tcpClient.Receive(RxData, RX_bytes, RX_avail, System.Net.Sockets.SocketFlags.None)
+                If RX_bytes >= 6 AndAlso BufToWORD(RxData, 4) <= RX_bytes Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 BentDone = True
