@@ -175,8 +175,8 @@ Module mod_SendRemote
             DoEvents(False)
             NoOfBytesAvailable = tcpClient.Available
             If NoOfBytesAvailable > 0 Then
-                NoOfBytesReceived = tcpClient.Receive(rBuf, 0, rBuf.Length, SocketFlags.None)
-                Exit Do
+                NoOfBytesReceived += tcpClient.Receive(rBuf, NoOfBytesReceived, rBuf.Length - NoOfBytesReceived, SocketFlags.None)
+                If NoOfBytesReceived >= 6 AndAlso (BufToWORD(rBuf, &H4) <= NoOfBytesReceived OrElse NoOfBytesReceived >= rBuf.Length) Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 TimeOut = True
@@ -193,14 +193,15 @@ Module mod_SendRemote
             Err.Raise(10002, , "<receive() data error>")
         End If
 
+        NoOfBytesReceived = 0
         xTimer1(MKC_TIMEOUT, 1)
         Do
             DoEvents(False)
             NoOfBytesAvailable = tcpClient.Available
             If NoOfBytesAvailable > 0 Then
-                ReDim bValueData(NoOfBytesAvailable - 1)
-                NoOfBytesReceived = tcpClient.Receive(bValueData, 0, bValueData.Length, SocketFlags.None)
-                Exit Do
+                ReDim Preserve bValueData(NoOfBytesReceived + NoOfBytesAvailable - 1)
+                NoOfBytesReceived += tcpClient.Receive(bValueData, NoOfBytesReceived, NoOfBytesAvailable, SocketFlags.None)
+                If NoOfBytesReceived >= 6 AndAlso BufToWORD(bValueData, &H4) <= NoOfBytesReceived Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 TimeOut = True
@@ -451,9 +452,9 @@ L1:
             DoEvents(False)
             NoOfBytesAvailable = tcpClient.Available
             If NoOfBytesAvailable > 0 Then
-                ReDim rBuf(NoOfBytesAvailable - 1)
-                NoOfBytesReceived = tcpClient.Receive(rBuf, 0, rBuf.Length, SocketFlags.None)
-                Exit Do
+                ReDim Preserve rBuf(NoOfBytesReceived + NoOfBytesAvailable - 1)
+                NoOfBytesReceived += tcpClient.Receive(rBuf, NoOfBytesReceived, NoOfBytesAvailable, SocketFlags.None)
+                If NoOfBytesReceived >= 6 AndAlso BufToWORD(rBuf, &H4) <= NoOfBytesReceived Then Exit Do
             End If
             If xTimer1(0, 2) Then
                 TimeOut = True
