@@ -150,6 +150,38 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
+    Public Sub AnMkcIoNetModuleWhoseRepliesComeInTwoSegmentsIsSwitched()
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
+        devices.IONet.Start({"IONET:" & port})
+        ' between the program and the module: each piece the module sends goes on in two segments
+        Dim relay As New TcpListener(IPAddress.Loopback, 0)
+        relay.Start()
+        Dim t As New Threading.Thread(Sub()
+                                          Dim c As TcpClient = relay.AcceptTcpClient()
+                                          Dim m As New TcpClient("127.0.0.1", port)
+                                          c.NoDelay = True
+                                          c.GetStream().CopyToAsync(m.GetStream())
+                                          Dim b(1023) As Byte, n As Integer = m.GetStream().Read(b, 0, b.Length)
+                                          Do While n > 0
+                                              c.GetStream().Write(b, 0, n \ 2)
+                                              Threading.Thread.Sleep(150)
+                                              c.GetStream().Write(b, n \ 2, n - n \ 2)
+                                              n = m.GetStream().Read(b, 0, b.Length)
+                                          Loop
+                                      End Sub) With {.IsBackground = True}
+        t.Start()
+        SendDeviceMKC.RemoteHost = "127.0.0.1"
+        SendDeviceMKC.RemotePort = CType(relay.LocalEndpoint, IPEndPoint).Port
+        Dim msg As String = ""
+        Assert.True(Set_D_OUT_MKC_IONet(2, True, msg), msg)
+        Assert.Equal(1, D_OUT_data(2).IO_Value)
+        relay.Stop()
+    End Sub
+
+    <Fact>
     Public Sub TheLoginBeforeTheEventSetupChecksTheUserAndLeavesThePollRunning()
         Dim f As New loginF
         f.Show()
