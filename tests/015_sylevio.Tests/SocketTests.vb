@@ -39,6 +39,38 @@ Public Class SocketTests
         Assert.Equal(Chr(&HFE) & Chr(&H7F) & Chr(1), reply)
     End Sub
 
+    <Fact>
+    Public Sub Xsock_KeepsAGreetingWaitingWhilePortOpenIsRead()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Dim sent As New ManualResetEvent(False)
+        Dim server As New Thread(Sub()
+                                     Using c As TcpClient = listener.AcceptTcpClient()
+                                         c.GetStream().Write({&H48, &H49}, 0, 2)
+                                         sent.Set()
+                                         Thread.Sleep(1000)
+                                     End Using
+                                 End Sub)
+        server.Start()
+
+        Dim xs As New sylevio.xsock
+        xs.Settings = "127.0.0.1"
+        xs.CommPort = port
+        xs.ConnectTimeout = 5
+        xs.ReceiveTimeout = 5
+        xs.PortOpen = True
+        Assert.True(sent.WaitOne(5000))
+        Thread.Sleep(200)
+        Assert.True(xs.PortOpen)
+        Dim greeting As String = xs.xInput
+        xs.PortOpen = False
+        server.Join()
+        listener.Stop()
+
+        Assert.Equal("HI", greeting)
+    End Sub
+
     Private WithEvents udp As sylevio.winsock
     Private received As String
     Private ReadOnly arrived As New ManualResetEvent(False)
