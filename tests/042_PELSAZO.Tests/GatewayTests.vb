@@ -20,8 +20,10 @@ Public Class GatewayTests
 
     Public Sub New()
         PELSAZO1.AES = New AES128
+        ' IP_Address: the address that the gateway finds, so that its start sees no change (WMI, which
+        ' Mono lacks, would report its error in a message box)
         File.WriteAllText(Path.Combine(Dir, "pelsazo.ini"),
-            "[Settings]" & vbLf & "Language=GR" & vbLf & "ELS_SQLservername=srv" & vbLf & "DeviceComA=7" & vbLf & "DeviceComB=8" & vbLf &
+            "[Settings]" & vbLf & "Language=GR" & vbLf & "IP_Address=" & New PELSAZO.IP_FCT().Get_RemoteIP("", 0) & vbLf & "ELS_SQLservername=srv" & vbLf & "DeviceComA=7" & vbLf & "DeviceComB=8" & vbLf &
             "PELSAZO_Key=" & PELSAZO1.AES.Encrypt4_32(KeyHex, PELSAZO1.AES.ELS2Key) & vbLf &
             "[srv]" & vbLf & "SQLstart=$(ODBC)$(CLIENT)" & vbLf & "[itt4db]" & vbLf & "SQLstart=$(ODBC)$(CLIENT)" & vbLf)
         For Each n As Integer In {6, 7}
@@ -215,10 +217,6 @@ Public Class GatewayTests
     <Fact>
     Public Sub ScrollLock_LetsTheStatusBarOpenPelsazoIniInNotepad()
         Gateway.Kill() : Gateway.WaitForExit()
-        ' the address that the gateway finds, so that its start sees no change (WMI, which Mono
-        ' lacks, would report its error in a message box)
-        Dim ini As String = Path.Combine(Dir, "pelsazo.ini")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[Settings]" & vbLf, "[Settings]" & vbLf & "IP_Address=" & New PELSAZO.IP_FCT().Get_RemoteIP("", 0) & vbLf))
         Gateway = Start("/DEBUGMODE")
         ' the main window, titled in the ini's language (GR)
         Dim w As String = ""
