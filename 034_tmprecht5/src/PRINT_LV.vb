@@ -391,6 +391,7 @@ errprint:
                     txtline = LineInput(.XF)
                 End If
                 BuildArray(.Columns, tmparr, txtline, vbTab, found)
+                If found > .Columns Then found = .Columns
                 ' BuildArray gives found = 0 only for an empty line, which is printed as a bold
                 ' notice instead of cells.
                 If found = 0 Then
