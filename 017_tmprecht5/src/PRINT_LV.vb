@@ -446,9 +446,13 @@ L_19998:
 
         FileClose(PrintInfo.XF)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+        strFmt.Dispose()
         strFmt = Nothing
+        prnPen.Dispose()
         prnPen = Nothing
+        prnFontBold.Dispose()
         prnFontBold = Nothing
+        prnFont.Dispose()
         prnFont = Nothing
 
         Exit Sub
