@@ -276,7 +276,7 @@ Module STDX
         ' The reader is only told about the removal when Success is not set, the opposite of the
         ' check after the insert.
         If Not Success Then
-            Send_OnlineCmd("ZU", DeviceNr, StammNr, "0", False)
+            If Not Send_OnlineCmd("ZU", DeviceNr, StammNr, "0", False) Then Exit Function
         End If
 
         If USE_AREA_ZUO Then
