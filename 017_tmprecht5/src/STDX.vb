@@ -350,7 +350,7 @@ Module STDX
             If Not SQL_ExecUpdateStatement(TBL_ZUTRITTSRECHT, "", CmdDesc, SqlStatement, 0, Inserted, uid, DeviceMndt, False) Then Exit Function
         End If
         '
-        Call Send_OnlineCmd("ZU", DeviceNr, StammNr, CStr(ZeitzonenNr), False)
+        If Not Send_OnlineCmd("ZU", DeviceNr, StammNr, CStr(ZeitzonenNr), False) Then Exit Function
         '
         If DoCommit Then
             If Not Commit() Then
@@ -395,7 +395,7 @@ Module STDX
         '
         If Not OK Then
             '
-            Call Send_OnlineCmd("ZU", DeviceNr, StammNr, "0", False)
+            If Not Send_OnlineCmd("ZU", DeviceNr, StammNr, "0", False) Then Exit Function
             '
         End If
         '
@@ -420,7 +420,8 @@ Module STDX
         '
         If xGpNr <> "" Then
             '
-            DeleteWhere = "where StammNr=" & StammNr & " and GruppenNr in (" & xGpNr & ")"
+            DeleteWhere = "where GruppenNr in (" & xGpNr & ")"
+            If StammNr <> -1 Then DeleteWhere = DeleteWhere & " and StammNr=" & StammNr
             CmdDesc = Get_KartenName20(StammNr) & " - " & lg(112) & ": " & xGpNr
             SqlStatement = using2S("DELETE FROM # #", TBL_NAME, DeleteWhere)
             If Not SQL_ExecDeleteStatement(TBL_GRUPPENZUORDNUNG, "", CmdDesc, SqlStatement, 100, OK, uid, MandantNr, False) Then Exit Function
