@@ -863,8 +863,8 @@ Check_StammTempRechteVonErr:
             End If
 
             If (GruppenNr <> "") Then
-                selStmt = "where StammNr=" & StammNr & _
-                          " and GruppenNr in (" & GruppenNr & ")"
+                selStmt = "where GruppenNr in (" & GruppenNr & ")"
+                If (StammNr <> -1) Then selStmt = selStmt & " and StammNr=" & StammNr
                 xName = Get_KartenName50(StammNr) & " - " & lg(265) & ": " & GruppenNr
                 updStmt = using2S("DELETE FROM # #", selTable, selStmt)
 
