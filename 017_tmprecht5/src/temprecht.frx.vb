@@ -815,11 +815,7 @@ END_ERR: '========
         If leser = "" Then leser = lg(16) 'Lesername
         '
         wert = valI(Read_VarConfig("I6", Err))
-        ' Unlike the other reads, a failure here returns without calling Application.Exit. The
-        ' form stays open, and no list is loaded.
-        If Err Then
-            Exit Sub
-        End If
+        If Err Then GoTo END_ERR
         PTG_AVAILABLE = (wert > 0)
         XXX_PRO_SELTAVAN = PTG_AVAILABLE
         '
@@ -1147,6 +1143,6 @@ END_ERR: '========
     End Sub
 
     Private Sub cmStrip_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cmStrip.Opening
-        mEdit_Delete.Enabled = (lvTempRechte.SelectCount > 0)
+        mEdit_Delete.Enabled = (StammTypUpdateAllOk And lvTempRechte.SelectCount > 0)
     End Sub
 End Class
