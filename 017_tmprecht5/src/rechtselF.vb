@@ -703,6 +703,7 @@ Partial Friend Class rechtselF
 				' A nonzero result means a standard right exists. If a temporary right is active
 				' right now, its stored ZeitzonenNrZuvor is carried into the new row instead.
 				OldZeitzonenNr = Get_Device_Rechte(ll1, ll2, DbError)
+				If DbError Then GoTo Exit_Insert
 				If (OldZeitzonenNr <> 0) Then ' Standardrechte sind vorhanden
 					lobs = Not Check_TempRechtNowDone(ll1, ll2, rval_aktivierung, DbError)
 					If DbError Then
