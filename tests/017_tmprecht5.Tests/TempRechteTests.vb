@@ -144,4 +144,32 @@ Public Class TempRechteTests
         f.Close()
     End Sub
 
+    ' A user without update rights (Check_User leaves StammTypUpdateAllOk False) finds Delete
+    ' disabled in the list's context menu too, so the selected entry stays.
+    <Fact>
+    Public Sub WithoutUpdateRightsTheContextMenuDeletesNothing()
+        Dim main = Global.tmprecht5.My.MyProject.Forms.temprechteF
+        main.Show()
+        Pump(500)
+        Dim rights = StammTypUpdateAllOk
+        Exec("insert into quadalin.Stamms (StammNr, StammTyp, TransponderTyp, TransponderSNr, KartenNr, Name, Vorname, gesperrt, MandantNr) values (77102, '00', '01', '00077102', '7102', 'Kept', 'Karl', 0, 0)")
+        Exec("insert into quadalin.Device_TempRechte (StammNr, DeviceNr, ZeitzonenNrZuvor, ZeitzonenNr, Gueltig_von, Gueltig_bis, gu_von_aktivieren, gu_bis_deaktivieren) values (77102, 77101, 0, 72, now() + interval 1 day, now() + interval 2 day, 1, 1)")
+        Try
+            main.cmdRefresh.PerformClick()
+            Pump(800)
+            main.lvTempRechte.UnSelectAll()
+            main.lvTempRechte.ListItems.Cast(Of ListViewItem).Single(Function(it) it.Text.StartsWith("Kept")).Selected = True
+            StammTypUpdateAllOk = False
+            main.cmStrip.Show(main.lvTempRechte, 10, 10)
+            main.mEdit_Delete.PerformClick()
+            main.cmStrip.Close()
+            Pump(800)
+            Assert.Equal("1", Value("Device_TempRechte", "count(*)", "where StammNr=77102"))
+        Finally
+            StammTypUpdateAllOk = rights
+            Exec("delete from quadalin.Device_TempRechte where StammNr=77102")
+            Exec("delete from quadalin.Stamms where StammNr=77102")
+        End Try
+    End Sub
+
 End Class
