@@ -1002,9 +1002,9 @@ S1:   '25.08.10
     pos = InStr(1, s, lx, CompareMethod.Text)
     If pos = 0 Then Return s
     If pos = 1 Then
-      Return Mid$(s, 11)
+      Return Mid$(s, 10)
     Else
-      Return Mid$(s, 1, pos - 1) & Mid$(s, pos + 10)
+      Return Mid$(s, 1, pos - 1) & Mid$(s, pos + 9)
     End If
   End Function
   '=======================================================================================
