@@ -52,12 +52,12 @@ If SendWsqlExec("DECLARE C1 CURSOR FOR S1", ret, 0, komt, "") = False Then bsy =
 ' With IgnoreRet -141, an OPEN that sets komt counts as success with zero rows.
 If IgnoreRet = -141 Then
     If SendWsqlExec("OPEN C1", ret, IgnoreRet, komt, "") = False Then bsy = False : Exit Function
-    If komt = True Then ReadXRowsXFields = True : bsy = False : Exit Function
+    If komt = True Then SendWsqlExec("DROP STATEMENT S1", ret, 0, komt, "") : ReadXRowsXFields = True : bsy = False : Exit Function
 Else
     If IgnoreRetOpenCursor <> 0 Then
         IgnoreOpenCursorDone = False
         If SendWsqlExec("OPEN C1", ret, IgnoreRetOpenCursor, IgnoreOpenCursorDone, cmd) = False Then bsy = False : Exit Function
-        If IgnoreOpenCursorDone Then ReadXRowsXFields = True : bsy = False : Exit Function
+        If IgnoreOpenCursorDone Then SendWsqlExec("DROP STATEMENT S1", ret, 0, komt, "") : ReadXRowsXFields = True : bsy = False : Exit Function
     ElseIf SendWsqlExec("OPEN C1", ret, 0, komt, cmd) = False Then
         bsy = False : Exit Function
     End If
