@@ -1396,10 +1396,10 @@ CREATE_TABLENAME:
                                             If StrEqual(pflds(i), "timestamp") Then
                                                 sqlstr = sqlstr & Convert_DateTime(flds(i))
                                             Else
-                                                sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                                sqlstr = sqlstr & SqlText(flds(i))
                                             End If
                                         Else
-                                            sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                            sqlstr = sqlstr & SqlText(flds(i))
                                         End If
                                     End If
                                 Else
@@ -1407,10 +1407,10 @@ CREATE_TABLENAME:
                                         If StrEqual(pflds(i), "timestamp") Then
                                             sqlstr = sqlstr & Convert_DateTime(flds(i))
                                         Else
-                                            sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                            sqlstr = sqlstr & SqlText(flds(i))
                                         End If
                                     Else
-                                        sqlstr = sqlstr & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                        sqlstr = sqlstr & SqlText(flds(i))
                                     End If
                                 End If
                             End If
@@ -1568,10 +1568,10 @@ SKIP_CHECK:
                                             If StrEqual(pflds(i), "timestamp") Then
                                                 sqlstr = sqlstr & oldFlds(i) & "=" & Convert_DateTime(flds(i))
                                             Else
-                                                sqlstr = sqlstr & oldFlds(i) & "=" & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                                sqlstr = sqlstr & oldFlds(i) & "=" & SqlText(flds(i))
                                             End If
                                         Else
-                                            sqlstr = sqlstr & oldFlds(i) & "=" & "'" & Replace(flds(i), "'", "''", 1, -1, CompareMethod.Text) & "'"
+                                            sqlstr = sqlstr & oldFlds(i) & "=" & SqlText(flds(i))
                                         End If
                                     Next i
                                     sqlstr2 = "EXECUTE IMMEDIATE update " & wsqlstr & " set " & sqlstr
@@ -1815,6 +1815,11 @@ SOURCE_DISCONNECT:
 
 
     End Sub
+
+    ' A text value quoted for SQL, each ' doubled: O'Brien gives 'O''Brien'.
+    Private Shared Function SqlText(ByVal value As String) As String
+        Return "'" & Replace(value, "'", "''", 1, -1, CompareMethod.Text) & "'"
+    End Function
 
     Private Shared Function SqlNumber(ByVal value As String) As String
         Dim d As Decimal
