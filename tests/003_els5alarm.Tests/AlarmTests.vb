@@ -65,6 +65,13 @@ Public Class AlarmTests
         Pump(300)
     End Sub
 
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
     Private Shared Function NewAlarm() As Integer
         Exec("insert into quadalin.Ereignisse (SystemDatum, EreignisDatum, EreignisNr, EreignisLogNr, DeviceNr, DeviceTyp, LeserNr, DeviceDesc, KartenNr) " &
              "values (now(), '2024-05-06 07:08:09', 42, 2, 93001, '11', '1', 'Door 93001', '4711')")
@@ -127,10 +134,7 @@ Public Class AlarmTests
 
     <Fact>
     Public Sub AnOutputOfTheMkcIoNetModuleIsSwitchedAndStaysSwitched()
-        Dim free As New TcpListener(IPAddress.Loopback, 0)
-        free.Start()
-        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
-        free.Stop()
+        Dim port As Integer = FreePort()
         devices.NetManager.Start({"0", "IONET:" & port})
         SendDeviceMKC.RemoteHost = "127.0.0.1"
         SendDeviceMKC.RemotePort = port
@@ -151,10 +155,7 @@ Public Class AlarmTests
 
     <Fact>
     Public Sub AnMkcIoNetModuleWhoseRepliesComeInTwoSegmentsIsSwitched()
-        Dim free As New TcpListener(IPAddress.Loopback, 0)
-        free.Start()
-        Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
-        free.Stop()
+        Dim port As Integer = FreePort()
         devices.IONet.Start({"IONET:" & port})
         ' between the program and the module: each piece the module sends goes on in two segments
         Dim relay As New TcpListener(IPAddress.Loopback, 0)

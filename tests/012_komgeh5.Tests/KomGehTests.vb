@@ -102,12 +102,10 @@ Public Class KomGehTests
         Next
     End Function
 
-    <Fact>
-    Public Sub ThePrintedListGoesThroughThePrinterIntoItsFile()
+    ' The list printed as its button prints it, with its dialogs answered: the printer's
+    ' PostScript file as text.
+    Private Function PrintedList() As String
         Const PrintFile As String = "/tmp/els5-print.ps"
-        Exec("delete from quadalin.Aufenthalt where StammNr between 77101 and 77199")
-        Exec("delete from quadalin.Stamms where StammNr between 77101 and 77199")
-        Arrive(77101, "Druck, Dora", "P", 1, 0, 0)
         IO.File.Delete(PrintFile)
         Dim f As New komgehF
         f.Show()
@@ -124,39 +122,31 @@ Public Class KomGehTests
         Loop
         Assert.StartsWith("%!PS", IO.File.ReadAllText(PrintFile))
         Dim p = Process.Start(New ProcessStartInfo("ps2ascii", PrintFile) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim text As String = p.StandardOutput.ReadToEnd()
+        PrintedList = p.StandardOutput.ReadToEnd()
+        f.Dispose()
+    End Function
+
+    <Fact>
+    Public Sub ThePrintedListGoesThroughThePrinterIntoItsFile()
+        Exec("delete from quadalin.Aufenthalt where StammNr between 77101 and 77199")
+        Exec("delete from quadalin.Stamms where StammNr between 77101 and 77199")
+        Arrive(77101, "Druck, Dora", "P", 1, 0, 0)
+        Dim text As String = PrintedList()
         Assert.Contains("Druck, Dora", text)
         Assert.Contains(using1I(lg(51), 1), text) ' the footer stays on the page
         Assert.False(IO.File.Exists(AppDir & "komgeh_lst0.tmp"))
-        f.Dispose()
     End Sub
 
     ' A tab in a shown text gives its print line one field more than the list has columns; the
     ' page is printed all the same.
     <Fact>
     Public Sub ATabInAShownTextStillPrintsThePage()
-        Const PrintFile As String = "/tmp/els5-print.ps"
         Exec("delete from quadalin.Aufenthalt where StammNr between 77201 and 77299")
         Exec("delete from quadalin.Stamms where StammNr between 77201 and 77299")
         Arrive(77201, "Reiter, Rita", "Halle" & vbTab & "Ost", 1, 0, 0)
-        IO.File.Delete(PrintFile)
-        Dim f As New komgehF
-        f.Show()
-        Pump(1500)
-        Dim t As New Timer With {.Interval = 300}
-        AddHandler t.Tick, AddressOf AnswerDialogs
-        t.Start()
-        f._cmdList_0.PerformClick()
-        t.Stop()
-        Dim until = Now.AddSeconds(20)
-        Do Until IO.File.Exists(PrintFile) AndAlso IO.File.ReadAllText(PrintFile).Contains("%%EOF") OrElse Now > until
-            Threading.Thread.Sleep(200)
-        Loop
-        Dim p = Process.Start(New ProcessStartInfo("ps2ascii", PrintFile) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim text As String = p.StandardOutput.ReadToEnd()
+        Dim text As String = PrintedList()
         Assert.Contains("Reiter, Rita", text)
         Assert.Contains(using1I(lg(51), 1), text)
-        f.Dispose()
     End Sub
 
 End Class

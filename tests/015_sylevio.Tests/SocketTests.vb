@@ -5,6 +5,17 @@ Imports Xunit
 
 Public Class SocketTests
 
+    ' An xsock connected to the listener on this machine's port
+    Private Shared Function OpenXsock(ByVal port As Integer) As sylevio.xsock
+        Dim xs As New sylevio.xsock
+        xs.Settings = "127.0.0.1"
+        xs.CommPort = port
+        xs.ConnectTimeout = 5
+        xs.ReceiveTimeout = 5
+        xs.PortOpen = True
+        Return xs
+    End Function
+
     <Fact>
     Public Sub Xsock_ExchangesBytesWithTcpListener()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
@@ -24,12 +35,7 @@ Public Class SocketTests
                                  End Sub)
         server.Start()
 
-        Dim xs As New sylevio.xsock
-        xs.Settings = "127.0.0.1"
-        xs.CommPort = port
-        xs.ConnectTimeout = 5
-        xs.ReceiveTimeout = 5
-        xs.PortOpen = True
+        Dim xs As sylevio.xsock = OpenXsock(port)
         xs.Output = Chr(1) & Chr(&H80) & Chr(&HFE)
         Dim reply As String = xs.xInput
         xs.PortOpen = False
@@ -54,12 +60,7 @@ Public Class SocketTests
                                  End Sub)
         server.Start()
 
-        Dim xs As New sylevio.xsock
-        xs.Settings = "127.0.0.1"
-        xs.CommPort = port
-        xs.ConnectTimeout = 5
-        xs.ReceiveTimeout = 5
-        xs.PortOpen = True
+        Dim xs As sylevio.xsock = OpenXsock(port)
         Assert.True(sent.WaitOne(5000))
         Thread.Sleep(200)
         Assert.True(xs.PortOpen)

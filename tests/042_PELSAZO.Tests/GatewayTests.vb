@@ -144,40 +144,14 @@ Public Class GatewayTests
 
     ' UDP 10002, ITT command "K": the holidays are stored in the ITT database. InitProgram opens
     ' UDP 10002 only after COM A and B, which are the pty pairs here.
-    <Fact>
-    Public Sub Udp10002_HolidayFrameIsStoredInTheIttDatabase()
+    ' Sends the holiday frame of 12/<day>/2030 in calendar <calendar>, after the frame <before>
+    ' where one is given, until the ITT database holds the holiday; gives its calendar then.
+    Private Function StoredHoliday(ByVal day As Byte, ByVal calendar As Byte, ByVal before() As Byte) As Object
         Dim plain(14) As Byte
         plain(0) = 14 : plain(1) = 1 : plain(2) = &H3F
         For i As Integer = 3 To 6 : plain(i) = &HFF : Next
         plain(7) = Asc("K") : plain(8) = 4
-        plain(9) = 24 : plain(10) = 12 : plain(11) = 30 : plain(12) = 5
-        Dim wire() As Byte = Scrambled(plain, -1)
-        Dim s As New StringBuilder
-        For i As Integer = 1 To 14 : s.Append(Chr(wire(i))) : Next
-        Dim frame() As Byte = Bytes(PELSAZO1.Encode_1_15(s.ToString()))
-        Dim found As Object = Nothing
-        Using udp As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0)), db As New OdbcConnection("UID=DOMITTDBA;PWD=;DSN=itt4db-itt4")
-            db.Open()
-            Call New OdbcCommand("delete from domtronic.Feiertage", db).ExecuteNonQuery()
-            For i As Integer = 1 To 60
-                Ask(udp, 10002, frame, 500)
-                found = New OdbcCommand("select FTagKalenderNr from domtronic.Feiertage where FeiertagsNr=1 and Datum='2030-12-24'", db).ExecuteScalar()
-                If found IsNot Nothing Then Exit For
-            Next
-        End Using
-        Assert.Equal(5, CInt(found))
-    End Sub
-
-    ' UDP 10002, a holiday frame of 256 bytes whose length byte (246) plus 10 is past a byte: the
-    ' gateway drops it and stays up, so the holiday frame after it is stored.
-    <Fact>
-    Public Sub Udp10002_HolidayFrameTooLongForItsLengthByteIsDropped()
-        Dim big() As Byte = Bytes(PELSAZO1.Encode_1_15(StrDup(6, Chr(0)) & "K" & Chr(246) & StrDup(248, Chr(0))))
-        Dim plain(14) As Byte
-        plain(0) = 14 : plain(1) = 1 : plain(2) = &H3F
-        For i As Integer = 3 To 6 : plain(i) = &HFF : Next
-        plain(7) = Asc("K") : plain(8) = 4
-        plain(9) = 25 : plain(10) = 12 : plain(11) = 30 : plain(12) = 6
+        plain(9) = day : plain(10) = 12 : plain(11) = 30 : plain(12) = calendar
         Dim wire() As Byte = Scrambled(plain, -1)
         Dim frame() As Byte = Bytes(PELSAZO1.Encode_1_15(String.Concat(wire.Skip(1).Select(Function(x) Chr(x)))))
         Dim found As Object = Nothing
@@ -185,12 +159,26 @@ Public Class GatewayTests
             db.Open()
             Call New OdbcCommand("delete from domtronic.Feiertage", db).ExecuteNonQuery()
             For i As Integer = 1 To 60
-                Ask(udp, 10002, big, 500)
+                If before IsNot Nothing Then Ask(udp, 10002, before, 500)
                 Ask(udp, 10002, frame, 500)
-                found = New OdbcCommand("select FTagKalenderNr from domtronic.Feiertage where FeiertagsNr=1 and Datum='2030-12-25'", db).ExecuteScalar()
+                found = New OdbcCommand("select FTagKalenderNr from domtronic.Feiertage where FeiertagsNr=1 and Datum='2030-12-" & day & "'", db).ExecuteScalar()
                 If found IsNot Nothing OrElse Gateway.HasExited Then Exit For
             Next
         End Using
+        Return found
+    End Function
+
+    <Fact>
+    Public Sub Udp10002_HolidayFrameIsStoredInTheIttDatabase()
+        Assert.Equal(5, CInt(StoredHoliday(24, 5, Nothing)))
+    End Sub
+
+    ' UDP 10002, a holiday frame of 256 bytes whose length byte (246) plus 10 is past a byte: the
+    ' gateway drops it and stays up, so the holiday frame after it is stored.
+    <Fact>
+    Public Sub Udp10002_HolidayFrameTooLongForItsLengthByteIsDropped()
+        Dim big() As Byte = Bytes(PELSAZO1.Encode_1_15(StrDup(6, Chr(0)) & "K" & Chr(246) & StrDup(248, Chr(0))))
+        Dim found As Object = StoredHoliday(25, 6, big)
         Assert.False(Gateway.HasExited)
         Assert.Equal(6, CInt(found))
     End Sub
