@@ -372,7 +372,7 @@ CREATE TABLE IF NOT EXISTS quadalin.io_device_outputdesc (
   PRIMARY KEY (DeviceNr, Ausgang)
 );
 
--- SPS configurations: number, 22 values in the order of the update lists in 002 SPS1.5.vb,
+-- SPS configurations: number, 22 values in the order of the update lists in 002 SPS1.InsertSpsConfig.vb,
 -- change time and user.
 CREATE TABLE IF NOT EXISTS quadalin.sps_config (
   SPS_ConfigNr INT NOT NULL PRIMARY KEY,

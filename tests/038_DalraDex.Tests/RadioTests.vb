@@ -1,6 +1,6 @@
 Imports Xunit
 
-' The RF stick path of 002 (DOMCOM1.6 Send_DalraDex): 001 builds the radio packet, DalraDexDll
+' The RF stick path of 002 (DOMCOM1.DomCom5AndDalraDex Send_DalraDex): 001 builds the radio packet, DalraDexDll
 ' sends it through the stick stand-in to a PRO lock of the device stand-in and checks the answer.
 Public Class RadioTests
 
