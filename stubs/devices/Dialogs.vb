@@ -82,8 +82,7 @@ Public Module Dialogs
                         data = BitConverter.ToString(d.Execute(cmd, b, status)).Replace("-", "")
                     End SyncLock
             End Select
-            Dim r As String = s.Lib5.Pack_PacketData(p(5), peerSNr, cmd, status, data)
-            Return Bytes(r)
+            Return Bytes(s.Lib5.Pack_PacketData(p(5), peerSNr, cmd, status, data))
         End SyncLock
     End Function
 
