@@ -49,8 +49,7 @@ Public Module Support
 
     ' A plain item is replaced by a ListBoxItem of the same text; the selection and check stay.
     Public Sub SetItemData(ByVal LstBox As Control, ByVal Index As Integer, ByVal ItemData As Integer)
-        Dim Items As IList = ItemsOf(LstBox)
-        Dim o As ListBoxItem = TryCast(Items(Index), ListBoxItem)
+        Dim o As ListBoxItem = TryCast(ItemsOf(LstBox)(Index), ListBoxItem)
         If o IsNot Nothing Then
             o.ItemData = ItemData
         Else
