@@ -226,7 +226,7 @@ Partial Module SPS1
                     For i = 1 To 2
                         .txtEdit(8 + i).Tag = V(i)
                     Next
-                    .chkLPMode.Tag = V(CInt(3)) 'DXI4_LP_MODE
+                    .chkLPMode.Tag = V(3) 'DXI4_LP_MODE
                 End If
                 If Bx(4) Or Bx(5) Then
                     X1X = LG(1836) & "="
