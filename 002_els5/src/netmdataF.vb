@@ -89,7 +89,7 @@ Partial Friend Class netmdataF
         Tag = "cancel"
         frmSolnoRio.Text = ""
         Select Case device.DeviceTyp.Value
-            Case CStr("22"), CStr("47"), CStr("4B"), CStr("4F") 'RF Geraet - RF NetManager
+            Case "22", "47", "4B", "4F" 'RF Geraet - RF NetManager
                 Text = "ELS RF NetManager"
                 txtSolnoRioTyp.Text = "C1"
             Case Else

@@ -500,7 +500,7 @@ Error_Handler:
 		MousePointer = 11
 		SetCbPrinter(cbPrinter.ListIndex)
 		Dim pSource As System.Drawing.Printing.PaperSource	' <- DOESN'T WORK WITHOUT "PaperSource"+"PrintDocument"
-		Dim Per As Short = CShort(GetSetting(AppTitle, "Settings", "printform01F_PaperBin", CStr(0)))
+		Dim Per As Short = CShort(GetSetting(AppTitle, "Settings", "printform01F_PaperBin", "0"))
 		Dim xIdxFound As Boolean
 		Dim iRawKind As Integer
 		Dim xPaperBin As Integer = prnDoc.PrinterSettings.PaperSources.Count
@@ -870,9 +870,9 @@ Error_Handling:
 		txField(14) = StringToRTF(LG(452)) 'date(now(*))
 		' ---------------------------- Druck-Parameter ---------------------------------------------------------------------
 		xFileValue = CheckState.Unchecked ' if == checked feezes at checked
-		chkOrientation.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_Orientation", CStr(0)), False))
-		chkSecondCopy.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_SecondCopy", CStr(0)), False))
-		chkFileRTF.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_FileRTF", CStr(0)), False))
+		chkOrientation.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_Orientation", "0"), False))
+		chkSecondCopy.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_SecondCopy", "0"), False))
+		chkFileRTF.CheckState = CCheckBoxState(valI(GetSetting(AppTitle, "Settings", "printform01F_FileRTF", "0"), False))
 	End Sub
 
 	Private Sub printform01F_Disposed(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles Me.Disposed

@@ -125,10 +125,10 @@ Friend Class sommerzeitF
             txtEdit.Item(1).Focus()
             Exit Sub
         End If
-        txtEdit.Item(CInt(1)).Text = errtxt
+        txtEdit.Item(1).Text = errtxt
 
 
-        If DateCheck(txtEdit.Item(CInt(2)).Text, errtxt) = False Then
+        If DateCheck(txtEdit.Item(2).Text, errtxt) = False Then
             BeepZ()
             txtEdit.Item(2).Focus()
             Exit Sub
@@ -140,12 +140,12 @@ Friend Class sommerzeitF
             txtEdit.Item(2).Focus()
             Exit Sub
         End If
-        If w < Date10ToInteger(txtEdit.Item(CInt(1)).Text) Then
+        If w < Date10ToInteger(txtEdit.Item(1).Text) Then
             BeepZ()
             txtEdit.Item(2).Focus()
             Exit Sub
         End If
-        txtEdit.Item(CInt(2)).Text = errtxt
+        txtEdit.Item(2).Text = errtxt
 
 
         k = 0
