@@ -297,7 +297,7 @@ nextBlock:
                         ' The header is 1 type char, a 32-char title, four 20-char zone names,
                         ' four edit bytes and one flag byte: 118 chars before hex conversion. The
                         ' fixed-length strings pad or cut each text to exactly its width.
-                        Key_Clause = Chr(CInt(SPS_Typ))
+                        Key_Clause = Chr(SPS_Typ)
                         SPS_Titel.Value = StringMaxChars(v1(L1, 2), 32)
                         Key_Clause = Key_Clause & SPS_Titel.Value
                         For L2 = 3 To 6

@@ -298,7 +298,7 @@ Module ZEITZONE1
         ok = ReadXRowsXFields(tbl, fld, razo, raso2, u, max, da, 100, cnt, False, 0, 0)
         If Not ok Then Exit Function
         If cnt = max Then
-            MsgBox1(LG(143) & vbCrLf & using1I(LG(144), CInt(max - 1)), MsgBoxStyle.Information, "")     '"die maximale Anzahl wird überschritten."; "Insert_Zeitzone: maximale Anzahl von # Zeitzonen überschritten !"
+            MsgBox1(LG(143) & vbCrLf & using1I(LG(144), max - 1), MsgBoxStyle.Information, "")     '"die maximale Anzahl wird überschritten."; "Insert_Zeitzone: maximale Anzahl von # Zeitzonen überschritten !"
             Exit Function
         End If
         '--------------------------------------

@@ -380,7 +380,7 @@ ErrorHandler:
 
                 ' Integer division yields whole percents. For example, person 3 of 12 gives 25.
                 ' The status bar is rewritten only when this value changes.
-                Dim ProgressPercent As Integer = CInt(i * 100 \ anz_stamm)
+                Dim ProgressPercent As Integer = i * 100 \ anz_stamm
                 If ProgressPercent <> n1 Then
                     n1 = ProgressPercent
                     sb1.Text = using1I(n2, n1)

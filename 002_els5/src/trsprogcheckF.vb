@@ -56,7 +56,7 @@ Friend Class trsprogcheckF
         txsb.AppendLine(Sz2)
         txsb.AppendLine(Me.Text)
 
-        Dim Msg2 As String = LG(208) & ": " & CDate(Now).ToString
+        Dim Msg2 As String = LG(208) & ": " & Now.ToString
         txsb.AppendLine(Msg2)
 
         Msg2 = using1S(LG(188), AddHk(xTransponderDesc(6))) & " - " & using1I(LG(76), AnzI)
