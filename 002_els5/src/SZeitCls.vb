@@ -33,8 +33,8 @@ Friend Class SZeitCls
     End Sub
     Public Sub Class_Init(ByVal RootNode As System.Windows.Forms.TreeNode, ByVal NodeDesc As String)
         If Not DisplayUserOnly AndAlso (XXX_ELS_DEVICES Or XXX_PTG_DEVICES) Then
-            Dim nodeX As System.Windows.Forms.TreeNode = RootNode.Nodes.Add("tvlv-szeit", NodeDesc, 13)
-            nodeX.SelectedImageIndex = 13
+            Dim nodeX As System.Windows.Forms.TreeNode = RootNode.Nodes.Add("tvlv-szeit", NodeDesc, ICON_SOMMERZEIT)
+            nodeX.SelectedImageIndex = ICON_SOMMERZEIT
         End If
     End Sub
 End Class

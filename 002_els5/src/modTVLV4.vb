@@ -69,30 +69,30 @@ Friend Class GeraetCls
           .ColumnHeaders.Add(GeraeteDesc, CPixelsX(MaxI(1000, CTwipsX(.Width) - 360)))
 
           If Not USE_AREA_ZUO Then
-            If (OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION) Then nodeIx = 40 Else nodeIx = 4
+            If (OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION) Then nodeIx = ICON_PDA_OEMBUTACM Else nodeIx = ICON_HANDHELD
             nKey = "tvlv-geraet_HX"
             .ListItems.Add(nKey, ProgrammierGeraeteDesc, nodeIx).Selected = False
           End If
 
           If ModemOK Or ISDN_Ok Then
             nKey = "tvlv-geraet_MX"
-            .ListItems.Add(nKey, AussenstellenDesc, 17)
+            .ListItems.Add(nKey, AussenstellenDesc, ICON_MODEM)
           End If
 
           If ELSDB_ONLINE1 Then
             nKey = "tvlv-geraet_X1"
             If ELSLINE_ONLINE2 Then
-              .ListItems.Add(nKey, OnlineGeraeteDesc, 29)
+              .ListItems.Add(nKey, OnlineGeraeteDesc, ICON_ONLINEDEVICES)
             Else
-              .ListItems.Add(nKey, AktiveGeraeteDesc, 29)
+              .ListItems.Add(nKey, AktiveGeraeteDesc, ICON_ONLINEDEVICES)
             End If
           End If
 
           nKey = "tvlv-geraet_X0"
           If ELSLINE_ONLINE2 Then
-            .ListItems.Add(nKey, Format2(OfflineGeraeteDesc, OhneZuoDesc), 30)
+            .ListItems.Add(nKey, Format2(OfflineGeraeteDesc, OhneZuoDesc), ICON_OFFLINEDEVICES)
           Else
-            .ListItems.Add(nKey, Format2(InaktiveGeraeteDesc, OhneZuoDesc), 30)
+            .ListItems.Add(nKey, Format2(InaktiveGeraeteDesc, OhneZuoDesc), ICON_OFFLINEDEVICES)
           End If
 
           ' In search-list mode lKey is not set, so the next call rebuilds the list; it also stays
@@ -291,23 +291,23 @@ Show_OnOrOffOrActiveDevices:  'nur Online oder Offline
 
       If AUSSENSTELLEN Then
         UserKey = "tvlv-geraet_MX"
-        tnode = RootNode.Nodes.Add(UserKey, AussenstellenDesc, 17)
-        tnode.SelectedImageIndex = 17
+        tnode = RootNode.Nodes.Add(UserKey, AussenstellenDesc, ICON_MODEM)
+        tnode.SelectedImageIndex = ICON_MODEM
         ' A child gives the node an expand sign in the tree.
         tnode.Nodes.Add(UserKey & "_x", "-")  'dummy node
       End If
 
       If V10_VERSION Or OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION Then
-        nodeIx = 37
+        nodeIx = ICON_OFFLINEDEVICES_ELS5
       Else
-        nodeIx = 30
+        nodeIx = ICON_OFFLINEDEVICES
       End If
 
       ' X1
       If ELSLINE_ONLINE2 Then
         UserKey = "tvlv-geraet_X1"
         ' With online lines the "without assignment" text goes on the X0 node, as in the list view.
-        RootNode.Nodes.Add(UserKey, OnlineGeraeteDesc, 29).SelectedImageIndex = 29
+        RootNode.Nodes.Add(UserKey, OnlineGeraeteDesc, ICON_ONLINEDEVICES).SelectedImageIndex = ICON_ONLINEDEVICES
         ' X0
         UserKey = "tvlv-geraet_X0"
         RootNode.Nodes.Add(UserKey, Format2(OfflineGeraeteDesc, OhneZuoDesc), nodeIx).SelectedImageIndex = nodeIx
@@ -315,7 +315,7 @@ Show_OnOrOffOrActiveDevices:  'nur Online oder Offline
       Else
         ' X1
         UserKey = "tvlv-geraet_X1"
-        RootNode.Nodes.Add(UserKey, AktiveGeraeteDesc, 29).SelectedImageIndex = 29
+        RootNode.Nodes.Add(UserKey, AktiveGeraeteDesc, ICON_ONLINEDEVICES).SelectedImageIndex = ICON_ONLINEDEVICES
         ' X0
         UserKey = "tvlv-geraet_X0"
         RootNode.Nodes.Add(UserKey, Format2(InaktiveGeraeteDesc, OhneZuoDesc), nodeIx).SelectedImageIndex = nodeIx
@@ -323,8 +323,8 @@ Show_OnOrOffOrActiveDevices:  'nur Online oder Offline
 
     Else
       '!USE_AREA_ZUO
-      Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-geraet", GeraeteDesc, 31)
-      nuNode.SelectedImageIndex = 31
+      Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-geraet", GeraeteDesc, ICON_GERAETE)
+      nuNode.SelectedImageIndex = ICON_GERAETE
       nuNode.Nodes.Add("tvlv-geraet_x", "-")  'dummy node
     End If
 
@@ -457,8 +457,8 @@ Friend Class GruppeCls
     If USER1.DisplayUserOnly Then Exit Sub
 
     If XXX_GRUPPEN Then
-      Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-gruppe", NodeDesc, 18) 'ServerIndex
-      nuNode.SelectedImageIndex = 18
+      Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-gruppe", NodeDesc, ICON_GRUPPE) 'ServerIndex
+      nuNode.SelectedImageIndex = ICON_GRUPPE
       nuNode.Nodes.Add("tvlv-gruppe_x", "-")  'dummy node
     End If
 
@@ -554,7 +554,7 @@ Friend Class HheldCls
       ' set, no handheld node is added.
       If Not PentagonOnly OrElse XXX_ACM_LESER Then
         ' Image 40 is used for these versions, 4 otherwise, as in the device group list.
-        If OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION Then nodeIx = 40 Else nodeIx = 4
+        If OEM_VERSION Or BUT_VERSION Or ACM_VERSION Or PRO_VERSION Then nodeIx = ICON_PDA_OEMBUTACM Else nodeIx = ICON_HANDHELD
         Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-hheld", NodeDesc, nodeIx)
         nuNode.SelectedImageIndex = nodeIx
       End If
@@ -820,8 +820,8 @@ Friend Class LineCls
     ' edition only when clients are shown.
     If ELSLINE_ONLINE2 And LINE1.MultiLine Then
       If Not MANDANTEN_VERSION OrElse ShowMandant Then
-        Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-line", NodeDesc, 33)
-        nuNode.SelectedImageIndex = 33   '20=gris / 33=line
+        Dim nuNode As TreeNode = RootNode.Nodes.Add("tvlv-line", NodeDesc, ICON_LINE)
+        nuNode.SelectedImageIndex = ICON_LINE   '20=gris / 33=line
       End If
     End If
 
