@@ -127,16 +127,16 @@ Friend Class ummeldF
             ' Icon indexes into els5F.imgSmallIcons. ICON_UM_RDR marks a reader with follow-on
             ' readers, ICON_UM_RDR_ZE0 one without, and SEL_ICON_UM_RDR is used in the selection
             ' dialog.
-            ICON_UM_RDR = 57
-            ICON_UM_RDR_ZE0 = 58
-            SEL_ICON_UM_RDR = 30
+            ICON_UM_RDR = ICON_STG_ACM
+            ICON_UM_RDR_ZE0 = ICON_STG_ACM_ZE0
+            SEL_ICON_UM_RDR = SEL_ICON_STG_ACM
             ' This order is used for both reader lists and the selection dialog.
             SortOrder = "order by Beschreibung,LeserNr,DeviceNr"
         Else
             TYP_UM_RDR = "'18'"
-            ICON_UM_RDR = 48
-            ICON_UM_RDR_ZE0 = 49
-            SEL_ICON_UM_RDR = 24
+            ICON_UM_RDR = ICON_PTG_RDR
+            ICON_UM_RDR_ZE0 = ICON_PTG_RDR_ZE0
+            SEL_ICON_UM_RDR = SEL_ICON_PTG_RDR
             SortOrder = "order by LeserNr"
         End If
     End Sub
