@@ -692,7 +692,7 @@ Module LINE1
                 If DbError Then Exit Function
             End If
             If xFind Then
-                selectF.lvSelect.ListItems.Add(xTst, s2, 13).SubItems.Add(s1)
+                selectF.lvSelect.ListItems.Add(xTst, s2, SEL_ICON_LINE).SubItems.Add(s1)
             End If
         Next
         selectF.HelpContextID = 0
@@ -1229,7 +1229,7 @@ Get_LineDevices_lvX_ERR2:
             '----------------
             key3 = "tvlv-line_" & ValueArray(r1, 1)
             LnrDsc = Format2(strSpaceS(ValueArray(r1, 1), 3), ValueArray(r1, 2))
-            lvX.ListItems.Add(key3, LnrDsc, 33)
+            lvX.ListItems.Add(key3, LnrDsc, ICON_LINE)
         Next
         '-------------------------
         ValueArray = Nothing
@@ -1319,13 +1319,13 @@ Get_LineDevices_lvX_ERR2:
             '----------------
             key2 = "tvlv-line_" & ValueArray(r1, 1)
             LnrDsc = Format2(strSpaceS(ValueArray(r1, 1), 3), ValueArray(r1, 2))
-            xitx = lv1.ListItems.Add(key2, LnrDsc, 33)
+            xitx = lv1.ListItems.Add(key2, LnrDsc, ICON_LINE)
             xitx.SubItems.Add(ValueArray(r1, 3))
             xitx.SubItems.Add(s2)
             '-------------------------- lvDisp
             s1 = "LINE-" & str0S(ValueArray(r1, 1), 3)
             LnrDsc = Format2(strSpaceS(ValueArray(r1, 1), 3), ValueArray(r1, 2))
-            xitx = lv2.ListItems.Add(s1, LnrDsc, 33)
+            xitx = lv2.ListItems.Add(s1, LnrDsc, ICON_LINE)
             xitx.SubItems.Add(ValueArray(r1, 3))
             xitx.SubItems.Add(ValueArray(r1, 5))
             xitx.SubItems.Add(ValueArray(r1, 4))

@@ -190,7 +190,7 @@ Public Function Select_Mandant(ByVal ShowMandant0 As Boolean, ByRef MandantNr As
                 ix = valI(Mid(VB6.GetItemString(selectF.lstSort, i - 1), 3, 4), False)
                 s = Mid(VB6.GetItemString(selectF.lstSort, i - 1), 1, 6)
                 s1 = Mid(VB6.GetItemString(selectF.lstSort, i - 1), 7)
-                .ListItems.Add(s, s1, 8).Selected = (ix = MandantNr)
+                .ListItems.Add(s, s1, SEL_ICON_MANDANT).Selected = (ix = MandantNr)
             Next i
         End With
         ' lstSort only stages the texts for the list view and is emptied again before the dialog

@@ -1239,7 +1239,7 @@ out1:
                     ' These keys are "tvlv-user_" plus the UserNr, unlike the "U-" keys of the lv2
                     ' list.
                     Key = "tvlv-user_" & info(1)
-                    rcfill = lv1.ListItems.Add(Key, xFields(i, 1), 5)
+                    rcfill = lv1.ListItems.Add(Key, xFields(i, 1), ICON_USER)
                     rcfill.SubItems.Add(info(2)) 'Beschreibung
                     If ShowMandant Then rcfill.SubItems.Add(Format2(info(5), info(6)))
                     ' Sub-items follow the headers set above: description, then mandant only with
@@ -1402,7 +1402,7 @@ out0:
                     ' Delete_User, Insert_User and Handle_Users read the UserNr back from the
                     ' third character of this key.
                     Key = "U-" & str0S(info(1), 3) '3 Zeichen -> 999 Benutzer
-                    rcfill = lv2.ListItems.Add(Key, xFields(i, 1), 5)
+                    rcfill = lv2.ListItems.Add(Key, xFields(i, 1), ICON_USER)
                     rcfill.SubItems.Add(info(1))
                     rcfill.SubItems.Add(info(2)) 'Beschreibung
                     ' Sub-item order must match the headers above: number, description, DBA,

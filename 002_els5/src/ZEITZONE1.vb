@@ -585,7 +585,7 @@ Module ZEITZONE1
             '--- lv1
             key2 = "tvlv-zzone_" & da(w, 1)
             fs1 = Format2(strSpaceS(da(w, 1), 3), da(w, 2))
-            lv1.ListItems.Add(key2, fs1, 2)
+            lv1.ListItems.Add(key2, fs1, ICON_ZEITZONE)
             '--- lv2
             key1 = "Z-" & str0S(da(w, 1), 3)
             fs1 = Format2(strSpaceS(da(w, 1), 3), da(w, 2))
@@ -600,7 +600,7 @@ Module ZEITZONE1
                     Next y
                 Next x
             Next z1
-            li = lv2.ListItems.Add(key1, fs1, 2)
+            li = lv2.ListItems.Add(key1, fs1, ICON_ZEITZONE)
             'die Zeitenstrings ergeben eine Spalte
             For z1 = 1 To 7
                 'Zeitstring besteht aus drei Zeiten "06:00-13:00, 13:00-20:00, 00:00-24:00"

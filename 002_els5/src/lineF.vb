@@ -1637,7 +1637,7 @@ GetOutGetAndSetLineStatus:
                 '
                 If IsOk Then
 
-                    selectF.lvSelect.ListItems.Add(z, o, 13).SubItems.Add(n)
+                    selectF.lvSelect.ListItems.Add(z, o, SEL_ICON_LINE).SubItems.Add(n)
                     '
                 End If
             End If

@@ -49,7 +49,7 @@ Partial Friend Class stammF
 
         With _lvGroup_1
             For cnt = 1 To NumberOfSelRows
-                itmGr = .ListItems.Add(DATA(cnt, 2), 18)
+                itmGr = .ListItems.Add(DATA(cnt, 2), ICON_GRUPPE)
                 itmGr.SubItems.Add(DATA(cnt, 1))
                 itmGr.SubItems.Add(DATA(cnt, 3))
                 itmGr.Tag = "1"
@@ -94,7 +94,7 @@ Partial Friend Class stammF
                     Exit Function
                 End If
                 If ZugriffOk = True Then
-                    itmGr = .ListItems.Add(DATA(cnt, 2), 19)
+                    itmGr = .ListItems.Add(DATA(cnt, 2), ICON_GRUPPE_NZUO)
                     itmGr.SubItems.Add(DATA(cnt, 1))
                     itmGr.SubItems.Add(DATA(cnt, 3))
                     itmGr.Tag = "0"
