@@ -197,86 +197,86 @@ CheckAndUpdateTrspMode_Ende:
         If TrspTyp = "" Then
             If BUT_VERSION Then
                 If UseZE0Icon Then
-                    retval = 47
+                    retval = ICON_TRSP_BUTLER_ZE0
                 Else
-                    retval = 32
+                    retval = ICON_TRSP_BUTLER
                 End If
             Else
                 If UseZE0Icon Then
-                    retval = 22
+                    retval = ICON_TRSP_HITAG_ZE0
                 Else
-                    retval = 11
+                    retval = ICON_TRSP_HITAG
                 End If
             End If
         ElseIf TrspTyp = TTYP_HITAG_2 Then
             If UseZE0Icon Then
-                retval = 22
+                retval = ICON_TRSP_HITAG_ZE0
             Else
-                retval = 54
+                retval = ICON_TRSP_HITAG_2
             End If
         ElseIf TrspTyp = TTYP_HITAG_1 Then
             If UseZE0Icon Then
-                retval = 22
+                retval = ICON_TRSP_HITAG_ZE0
             Else
-                retval = 55
+                retval = ICON_TRSP_HITAG_1
             End If
         ElseIf TrspTyp = TTYP_DEISTER_ALT Then
             If UseZE0Icon Then
-                retval = 51 : ' Deister ZU0
+                retval = ICON_TRSP_DEISTER_ZE0 : ' Deister ZU0
             Else
-                retval = 50
+                retval = ICON_TRSP_DEISTER
             End If
         ElseIf TrspTyp = TTYP_DEISTER_NEU Then
             If UseZE0Icon Then
-                retval = 53 : ' SecuProx ZU0
+                retval = ICON_TRSP_DEISTER2_ZE0 : ' SecuProx ZU0
             Else
-                retval = 52
+                retval = ICON_TRSP_DEISTER2
             End If
         ElseIf TrspTyp = TTYP_BUTLER Then
             If UseZE0Icon Then
-                retval = 47 : ' Universal ZU0
+                retval = ICON_TRSP_BUTLER_ZE0 : ' Universal ZU0
             Else
-                retval = 32
+                retval = ICON_TRSP_BUTLER
             End If
         ElseIf TrspTyp = TTYP_HITAG_S Then
             If UseZE0Icon Then
-                retval = 22
+                retval = ICON_TRSP_HITAG_ZE0
             Else
-                retval = 56
+                retval = ICON_TRSP_HITAG_S
             End If
         ElseIf TrspTyp = TTYP_EM_1 Then
             If UseZE0Icon Then
-                retval = 60 : ' EM-Icon, ZU0
+                retval = ICON_TRSP_EM_1_ZE0 : ' EM-Icon, ZU0
             Else
-                retval = 59
+                retval = ICON_TRSP_EM_1
             End If
         ElseIf TrspTyp = TTYP_EM_2 Then
             If UseZE0Icon Then
-                retval = 62 : ' EM2B-Icon, ZU0
+                retval = ICON_TRSP_EM_2_ZE0 : ' EM2B-Icon, ZU0
             Else
-                retval = 61
+                retval = ICON_TRSP_EM_2
             End If
         ElseIf TrspTyp = TTYP_MIFARE_C Then
             ' Mifare C reuses the Deister alt icons, and Mifare D below reuses the Deister neu
             ' icons.
             If UseZE0Icon Then
-                retval = 51 : ' Deister ZU0
+                retval = ICON_TRSP_DEISTER_ZE0 : ' Deister ZU0
             Else
-                retval = 50
+                retval = ICON_TRSP_DEISTER
             End If
 
         ElseIf TrspTyp = TTYP_MIFARE_D Then
             If UseZE0Icon Then
-                retval = 53 : ' SecuProx ZU0
+                retval = ICON_TRSP_DEISTER2_ZE0 : ' SecuProx ZU0
             Else
-                retval = 52
+                retval = ICON_TRSP_DEISTER2
             End If
 
         Else
             If UseZE0Icon Then
-                retval = 22
+                retval = ICON_TRSP_HITAG_ZE0
             Else
-                retval = 11
+                retval = ICON_TRSP_HITAG
             End If
 
         End If
