@@ -125,7 +125,7 @@ Module LINE1
         End With
         '-----------------------------------
         For f1 = 0 To NetCardCnt - 1
-            selectF.lvSelect.ListItems.Add(xIP(f1), 28).Selected = (xIP(f1) = RecentIP)
+            selectF.lvSelect.ListItems.Add(xIP(f1), SEL_ICON_PC).Selected = (xIP(f1) = RecentIP)
         Next
 
         selectF.HelpContextID = 0

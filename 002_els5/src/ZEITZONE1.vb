@@ -320,7 +320,7 @@ Module ZEITZONE1
             Next
             If Not found Then
                 dev = using1S("Z-#", str0(x, 2))
-                selectF.lvSelect.ListItems.Add(dev, LG(119) & ": " & x, 14)       '"ZeitzonenNr"
+                selectF.lvSelect.ListItems.Add(dev, LG(119) & ": " & x, SEL_ICON_ZEITZONE)       '"ZeitzonenNr"
             End If
         Next
         da = Nothing
