@@ -225,7 +225,7 @@ REIN:
 
     '--------------------------------------------------------------------------------
     Private Sub cmdLogin_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdLogin.Click
-        Dim Retricted, Connected As Boolean
+        Dim IgnoreRetDone, Connected As Boolean
 
         ' A name of only blanks is cleared, so the field shows empty when it gets focus.
         If Trim(txtUsername.Text) = "" Then
@@ -257,7 +257,7 @@ REIN:
         End If
 
         MousePointer = 11 ' hourglass
-        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, Retricted) AndAlso Get_ELS_Config() AndAlso Check_User(ELS_5.bediener)
+        Connected = ConnectAsUser(ELS_5.bediener, ELS_5.kennwort, 0, IgnoreRetDone) AndAlso Get_ELS_Config() AndAlso Check_User(ELS_5.bediener)
         MousePointer = 0 ' default
         If Connected Then
             txtUsername.Text = ""
