@@ -808,7 +808,7 @@ RET_ERR:
     Private Sub txtHhmm_LostFocus(ByVal idx As Integer)
 
         Dim ByteValidAfter(4)   As Byte
-        Dim uhrzeit             As String
+        Dim datum               As String
         Dim eingabe             As String
         Dim modus               As String
         Dim tt                  As String
@@ -819,15 +819,15 @@ RET_ERR:
         Dim wert                As Double
 
 
-        uhrzeit = DateString
+        datum = DateString
         eingabe = txtHhmm(idx).Text
 
         If Len(eingabe) = 5 Then
             ' DateString is MM-dd-yyyy, so characters 4-5 are the day, 1-2 the month and 9-10 the
             ' two-digit year.
-            tt = Mid(uhrzeit, 4, 2)
-            mm = Mid(uhrzeit, 1, 2)
-            jj = Mid(uhrzeit, 9, 2)
+            tt = Mid(datum, 4, 2)
+            mm = Mid(datum, 1, 2)
+            jj = Mid(datum, 9, 2)
             hh = Mid(eingabe, 1, 2)
             ii = Mid(eingabe, 4, 2)
             wert = valD(tt & mm & jj & hh & ii)            ' TTMMJJHHII

@@ -1066,7 +1066,7 @@ Friend Class validconfig3F
         Dim b(4) As Byte
         ' DateString is MM-dd-yyyy, so the digits passed on are day, month, two-digit year, hours
         ' and minutes, in that order.
-        Dim TimeString As String = DateString
+        Dim DateText As String = DateString
         Dim cfg As String
 
         Dim hhmm As String
@@ -1085,12 +1085,12 @@ Friend Class validconfig3F
         If Len(hhmm) <> 5 Then
             Exit Sub
         End If
-        m = Mid(TimeString, 4, 2)
-        d = Mid(TimeString, 1, 2)
-        y = Mid(TimeString, 9, 2)
+        d = Mid(DateText, 4, 2)
+        m = Mid(DateText, 1, 2)
+        y = Mid(DateText, 9, 2)
         hours = Mid(hhmm, 1, 2)
         minutes = Mid(hhmm, 4, 2)
-        z0 = valD(m & d & y & hours & minutes)
+        z0 = valD(d & m & y & hours & minutes)
         DOMCOM1.dalvobex.PRO_Insert_Gueltig(z0, False, 0, b)
         cfg = str0(b(0), 2)
         For i As Integer = 1 To 4

@@ -329,14 +329,14 @@ Failed:
 
         ' DateString is month-day-year, so the pieces below give day, month and the last two
         ' digits of the year, followed by hours and minutes, as one number.
-        Dim axyz As String = DateString
-        Dim axyz1, axyz2, axzz3, axstunden, axminuten As String
-        axyz1 = Mid$(axyz, 4, 2) : axyz2 = Mid$(axyz, 1, 2) : axzz3 = Mid$(axyz, 9, 2)
+        Dim axDatum As String = DateString
+        Dim axTag, axMonat, axJahr, axstunden, axminuten As String
+        axTag = Mid$(axDatum, 4, 2) : axMonat = Mid$(axDatum, 1, 2) : axJahr = Mid$(axDatum, 9, 2)
         axstunden = Mid$(axx, 1, 2) : axminuten = Mid$(axx, 4, 2)
-        Dim bvvm As Double = valD(axyz1 + axyz2 + axzz3 + axstunden + axminuten)
+        Dim axDatumZeit As Double = valD(axTag + axMonat + axJahr + axstunden + axminuten)
 
         Dim bb As String
-        dalvobex.PRO_Insert_Gueltig(bvvm, False, 0, aa)
+        dalvobex.PRO_Insert_Gueltig(axDatumZeit, False, 0, aa)
         bb = str0(aa(0), 2)
         Dim ii As Integer
         For ii = 1 To 4
