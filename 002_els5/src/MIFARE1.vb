@@ -427,7 +427,7 @@ Module MIFARE1
         Dim mByte1 As Integer
         Dim zzone As Integer
         Dim MaxKeys2 As Integer
-        Dim h123 As Integer
+        Dim FtagCount As Integer
 
         ' The payload is reset to zero length first, so codes without payload do not send data
         ' left over from an earlier command.
@@ -555,11 +555,11 @@ Module MIFARE1
                 Dim ftDay, ftMonth, ftCentury, ftYear As Byte
                 Dim ftVon, ftBis As DateTime
                 MaxKeys2 = 30
-                h123 = DOMCOM1.dalvobex.FtagCount
-                If h123 > MaxKeys2 Then
-                    h123 = MaxKeys2
+                FtagCount = DOMCOM1.dalvobex.FtagCount
+                If FtagCount > MaxKeys2 Then
+                    FtagCount = MaxKeys2
                 End If
-                If h123 < 1 Then
+                If FtagCount < 1 Then
                     IgnoreCmd = True
                     TranslateToMifareCmd = ""
                     Exit Function
@@ -571,7 +571,7 @@ Module MIFARE1
                 ' last day of one range. Up to 15 ranges come from 30 entries, and each range ends
                 ' at 23:55 on its last day.
                 For i = 1 To MaxKeys2 Step 2 'Ft-Von
-                    If i > h123 Then Exit For
+                    If i > FtagCount Then Exit For
                     Call DOMCOM1.dalvobex.Get_FTagBuf(i, ftDay, ftMonth, ftCentury, ftYear)
                     ftVon = DateSerial(ftCentury * 100 + ftYear, ftMonth, ftDay)
                     Call DOMCOM1.dalvobex.Get_FTagBuf(i + 1, ftDay, ftMonth, ftCentury, ftYear)
@@ -1153,12 +1153,12 @@ Module MIFARE1
         'ohne PPass85, Tegimat84
 
         Dim cRet As Integer
-        Dim clEf As String
+        Dim DevTyp As String
 
         For mdidx As Integer = 1 To TaggedDevices
-            clEf = xdevice(mdidx).DeviceTyp2.Value
-            If Trim(clEf) = "" Then clEf = xdevice(mdidx).DeviceTyp.Value
-            If IsMifareDevice(clEf, True) = True Then cRet += 1
+            DevTyp = xdevice(mdidx).DeviceTyp2.Value
+            If Trim(DevTyp) = "" Then DevTyp = xdevice(mdidx).DeviceTyp.Value
+            If IsMifareDevice(DevTyp, True) = True Then cRet += 1
         Next
 
         MifareDevicesInTaggedDevices = cRet
