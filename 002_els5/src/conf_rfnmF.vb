@@ -81,12 +81,12 @@ Friend Class conf_rfnmF
 
             ' Chars 55 to 134 of the reply are 8 slots of 10 hex chars each: 2 type chars, then 8
             ' serial chars, with no dot.
-            Dim Database As String = VB.Mid$(sRead, 55, 80) : Dim DatalistView As String = "" : Dim s_180 As String
+            Dim Database As String = VB.Mid$(sRead, 55, 80) : Dim DatalistView As String = "" : Dim TypSNr As String
             Dim i As Integer, l As Byte
             For i = 0 To lvDevices.Count - 1
-                s_180 = CheckForVDX(lvDevices.Items(i).SubItems(3).Text, lvDevices.Items(i).SubItems(4).Text)
+                TypSNr = CheckForVDX(lvDevices.Items(i).SubItems(3).Text, lvDevices.Items(i).SubItems(4).Text)
                 ' Chars 1-2 and 4-11 of "TT.SSSSSSSS" drop the dot, giving a 10-char slot.
-                DatalistView = DatalistView & VB.Mid$(s_180, 1, 2) & VB.Mid$(s_180, 4, 8)
+                DatalistView = DatalistView & VB.Mid$(TypSNr, 1, 2) & VB.Mid$(TypSNr, 4, 8)
             Next i
             ' i continues from the list count, so unused slots up to 8 are filled with
             ' "0000000000". A list with 8 or more entries adds no padding.
@@ -116,17 +116,17 @@ Friend Class conf_rfnmF
     ''' returns True, so these warnings never stop the check chain in cmdDX_Click.
     ''' </summary>
     Private Function Compare_DatabaseDevices(ByVal RoutingsFound As Integer) As Boolean
-        Dim kk As Integer, i As Integer, SNr As String, TNr As String, s_180 As String, Found As Boolean
+        Dim kk As Integer, i As Integer, SNr As String, TNr As String, TypSNr As String, Found As Boolean
         For kk = 0 To lvDevices.Count - 1
-            s_180 = CheckForVDX(lvDevices.Items(kk).SubItems(3).Text, lvDevices.Items(kk).SubItems(4).Text)
+            TypSNr = CheckForVDX(lvDevices.Items(kk).SubItems(3).Text, lvDevices.Items(kk).SubItems(4).Text)
             TNr = lvDevices.Items(kk).SubItems(1).Text
             For i = 1 To RoutingsFound
                 SNr = VB.Mid$(RoutingData(i), 3, 2)
                 SNr = SNr & "." & VB.Mid$(RoutingData(i), 5, 8)
-                Found = (SNr = s_180)
+                Found = (SNr = TypSNr)
                 If Found Then Exit For
             Next i
-            If Not Found Then MsgBox1(Using1S(LG(1806), Format2(s_180, TNr)) & vbCrLf _
+            If Not Found Then MsgBox1(Using1S(LG(1806), Format2(TypSNr, TNr)) & vbCrLf _
                & LG(1807) & vbCrLf & vbCrLf & LG(1808), MsgBoxStyle.Exclamation, "")
         Next kk
         Return True
@@ -174,9 +174,9 @@ Friend Class conf_rfnmF
                     sSend = "M2*"
                     ' "03" plus 2 type chars plus 8 serial chars makes 12 hex chars, which is the
                     ' 6 bytes set as the data length below.
-                    Dim _3_M222 As String = "03" & TeilNr & SerienNr
+                    Dim M222Data As String = "03" & TeilNr & SerienNr
                     domcom5e.Set_DataAddr(6, -1)
-                    domcom5e.Set_DataHexBuf(_3_M222)
+                    domcom5e.Set_DataHexBuf(M222Data)
                     If Not Send_DomCom(lvIP, lvPort, lvDeviceTyp, lvSerienNr, lvAddrDesc, sSend, -2, 2 _
                        , False, sRead) Then Exit Function
                 End If
@@ -349,7 +349,7 @@ Friend Class conf_rfnmF
     End Sub
 
     Private Sub conf_rfnmF_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        Dim s_1300 As String = "", s_842 As String, s_1400 As String, ip As String
+        Dim LeserNamen As String = "", LeserName As String, InfoText As String, ip As String
         Dim ItemX As ListViewItem
         Dim RowCount As Integer, SpaceCount As Integer, IconIdx As Integer
         Dim RowsFound As Integer, NoData As Boolean, NoData1 As Boolean, ErrFound As Boolean
@@ -451,8 +451,8 @@ Friend Class conf_rfnmF
                         Exit For
                     End If
                 Next DataIdx
-                SpaceCount += 1 : s_842 = DEVICE1.LeserName50(DeviceNr, "", LeserDesc, TNr)
-                s_1300 = AddByComma(s_1300, AddChr34(s_842))
+                SpaceCount += 1 : LeserName = DEVICE1.LeserName50(DeviceNr, "", LeserDesc, TNr)
+                LeserNamen = AddByComma(LeserNamen, AddChr34(LeserName))
             Else
                 Found = False
                 For DataIdx As Integer = 1 To RowsFound
@@ -473,15 +473,15 @@ Friend Class conf_rfnmF
         Next RowIdx
         If SpaceCount > 0 Then
             If SpaceCount = 1 Then
-                s_1400 = LG(1813)
-                s_1400 = Format2(s_1400, s_1300) & vbCrLf & vbCrLf
-                s_1400 &= LG(1814)
+                InfoText = LG(1813)
+                InfoText = Format2(InfoText, LeserNamen) & vbCrLf & vbCrLf
+                InfoText &= LG(1814)
             Else
-                s_1400 = using1I(LG(1815), SpaceCount)
-                s_1400 = Format2(s_1400, s_1300) & vbCrLf & vbCrLf
-                s_1400 &= LG(1816)
+                InfoText = using1I(LG(1815), SpaceCount)
+                InfoText = Format2(InfoText, LeserNamen) & vbCrLf & vbCrLf
+                InfoText &= LG(1816)
             End If
-            MsgBox1(s_1400, MsgBoxStyle.Information, "")
+            MsgBox1(InfoText, MsgBoxStyle.Information, "")
         End If
 
 Finish:
