@@ -2118,7 +2118,7 @@ X1:
     ''' </summary>
     Sub PRO_CheckTrsConfig_All(ByRef DbError As Boolean)
 
-        Dim xezp2, xezp3, xezp4, _21, xezp5, xezp6, xezp7 As String
+        Dim xezp2, xezp3, xezp4, xWhereS1, xezp5, xezp6, xezp7 As String
         Dim xbAnz, yAnz As Integer
         Dim dbCheck As Boolean
 
@@ -2160,11 +2160,11 @@ X1:
         Dim aAnz As Integer = Get_Count("quadalin.Stamms", xezp4, 0, DbError)
         If DbError Then Exit Sub
         If PRO_TRSMODE_INTELLIGENT OrElse PRO_TRSMODE_INDIZIERT Then
-            _21 = using1S("where TransponderTyp='#' and ST_S1=255", "0C")
-            xbAnz = Get_Count("quadalin.Stamms", _21, 0, DbError)
+            xWhereS1 = using1S("where TransponderTyp='#' and ST_S1=255", "0C")
+            xbAnz = Get_Count("quadalin.Stamms", xWhereS1, 0, DbError)
             If DbError Then Exit Sub
         Else
-            _21 = ""
+            xWhereS1 = ""
             xbAnz = 0
         End If
         ' In intelligent mode, records with ST_S1 = 1 and no ST_S2 are marked -1.
@@ -2216,7 +2216,7 @@ X1:
             End If
 
             If xbAnz > 0 Then
-                xezp6 = using1S("update # set ST_S1=1 ", "quadalin.Stamms") & _21
+                xezp6 = using1S("update # set ST_S1=1 ", "quadalin.Stamms") & xWhereS1
                 If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
@@ -2439,7 +2439,7 @@ X1:
         Dim g(,) As String
         Dim rRow() As Integer
         Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2, cat As String
-        Dim xvCnt, dioI, azT, NFE, h, e, aT, reserved, ofx, gi, ok, _99 As Integer
+        Dim xvCnt, dioI, azT, NFE, h, e, aT, reserved, ofx, gi, ok, tNum As Integer
         Dim caz As Boolean
         Dim idx As Boolean = True
         Dim xK As Byte
@@ -2540,8 +2540,8 @@ X1:
                 dKZ0 = Mid(g(dioI, 1), 1, 2)
                 xay = Mid(g(dioI, 1), 3, 8)
                 xK = valHexStrB(dKZ0)
-                _99 = valHexStrI(xay)
-                dalvobex.Set_KeyBuf(1, xvCnt, xK, _99, dFlag)
+                tNum = valHexStrI(xay)
+                dalvobex.Set_KeyBuf(1, xvCnt, xK, tNum, dFlag)
             Next
         End If
         Erase g
@@ -2578,7 +2578,7 @@ X1:
         Dim g(,) As String
         Dim rRow() As Integer
         Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2, cat As String
-        Dim ix, xvCnt, dioI, azT, NFE, h, e, aT, reserved, ezt, gi, ok, _99 As Integer
+        Dim ix, xvCnt, dioI, azT, NFE, h, e, aT, reserved, ezt, gi, ok, tNum As Integer
         Dim ReadErr As Boolean
         Dim caz As Boolean
         Dim idx As Boolean = False
@@ -2682,8 +2682,8 @@ X1:
                 dKZ0 = Mid(g(dioI, 1), 1, 2)
                 xay = Mid(g(dioI, 1), 3, 8)
                 xK = valHexStrB(dKZ0)
-                _99 = valHexStrI(xay)
-                dalvobex.Set_KeyBuf(1, xvCnt, xK, _99, dFlag)
+                tNum = valHexStrI(xay)
+                dalvobex.Set_KeyBuf(1, xvCnt, xK, tNum, dFlag)
             Next
         End If
         Erase g
@@ -2726,7 +2726,7 @@ X1:
         Dim g(,) As String
         Dim rRow() As Integer
         Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2 As String
-        Dim _99 As Long
+        Dim tNumL As Long
         Dim ix, xvCnt, dioI, azT, NFE, ok, h, e, aT As Integer
         Dim caz As Boolean
         Dim xK As Byte
@@ -2776,8 +2776,8 @@ X1:
                 ' The serial is padded with six zeros to 14 hex characters for valHexStrL.
                 xay = Mid(g(dioI, 1), 3, 8) & StringS("0", 6)
                 xK = valHexStrB(dKZ0)
-                _99 = MIFARE1.valHexStrL(xay)
-                MIFARE1.Set_KeyBuf(1, xvCnt, xK, _99, dFlag)
+                tNumL = MIFARE1.valHexStrL(xay)
+                MIFARE1.Set_KeyBuf(1, xvCnt, xK, tNumL, dFlag)
                 MIFARE1.Set_KeyBuf_EXT(1, xvCnt, 0, 101002345, 101002350, 0, 0)
             Next
         End If
