@@ -117,7 +117,7 @@ Partial Friend Class blacklistF
             lvBlackList.ColumnHeaders.Add((LG(1418)), 113)
             lvBlackList.ColumnHeaders.Add((LG(65)), 113)
             If ShowMandant Then
-                lvBlackList.ColumnHeaders.Add(CStr(LG(873)), 48)
+                lvBlackList.ColumnHeaders.Add(LG(873), 48)
             End If
             lvBlackList.FitColumnWidth0(0, 160)
         End If

@@ -46,7 +46,7 @@ Friend Class findlvF
         Static ItemStartFind As Integer
         Static FindstrUBound As Integer
         ' Go
-        FindWhat = CStr(cbFind.Text)
+        FindWhat = cbFind.Text
         If FindWhat = "" Then
             If Me.Visible Then
                 Call BeepZ()

@@ -861,7 +861,7 @@ labelErr:
                                     Exit Function
                                 End If
                                 If (InsertFields <> FeiertagDesc) Or (tsDB <> FTagNextYearOk) Then
-                                    ausgabeFeiertagTxt = CStr(Datum) & " : "
+                                    ausgabeFeiertagTxt = Datum & " : "
                                     TableFieldValue = ""
                                     If InsertFields <> FeiertagDesc Then
                                         TableFieldValue = "Beschreibung='" & FeiertagDesc & "',"

@@ -589,7 +589,7 @@ Get_DeviceData_Exit:
             tKarte = Mid(cmdpara, 11)
             s1 = tTyp & "." & tSNr
             If tKarte <> "" Then
-                s = CStr(karte) & ": " & tKarte
+                s = karte & ": " & tKarte
                 AddToText(using2S(LG(362), s, s1), COL_D_ROT)             'Transponder gelöscht: #1 (#2)
             Else
                 AddToText(using1S(LG(363), s1), COL_D_ROT)             'Transponder gelöscht: #1
