@@ -532,7 +532,7 @@ L1:
         Dim xStr As String = ""
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckStammTypNr(sTypNr, sTyp2, xErr) Then Exit Function
-        If Not AccessCheck(10 + sTypNr, 1, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + sTypNr, ACCESS_SELECT, xErr) Then Exit Function
         If app_Get_Field("quadalin.Stamms", "count(StammNr)", "where StammTyp = '" & sTyp2 & "'", "", True, xStr, xErr) Then
             Stamm_CountI = valI(xStr) : Exit Function
         End If
@@ -547,7 +547,7 @@ L1:
         Dim sTyp2 As String = ""
         If Not CheckConnect2(xErr) Then Get_NextStammDataI = "" : Exit Function
         If Not CheckStammTypNr(sTypNr, sTyp2, xErr) Then Get_NextStammDataI = "" : Exit Function
-        If Not AccessCheck(10 + sTypNr, 1, xErr) Then Get_NextStammDataI = "" : Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + sTypNr, ACCESS_SELECT, xErr) Then Get_NextStammDataI = "" : Exit Function
 
         If Trim(xfield) = "" Then xfield = "StammNr"
         Dim xwhere As String = "where StammTyp = '" & sTyp2 & "' and StammNr >" & StammNr
@@ -615,7 +615,7 @@ L1:
         Else
             If Not Get_StammTyp(StammNr, xStr, xErr) Then Get_StammFeldXI = "" : Exit Function
             Dim StammType As Integer = valI(xStr)
-            If Not AccessCheck(10 + StammType, 1, xErr) Then Get_StammFeldXI = "" : Exit Function
+            If Not AccessCheck(ZGR_STAMMTYP_0 + StammType, ACCESS_SELECT, xErr) Then Get_StammFeldXI = "" : Exit Function
             xwhere = "where StammNr=" + CStr(StammNr)
         End If
 
@@ -645,7 +645,7 @@ L1:
         If Not CheckFeldX(xfield, xErr) Then Exit Function
         If Not Get_StammTyp(StammNr, xStr, xErr) Then Exit Function
         StammType = valI(xStr)
-        If Not (ZUGRIFFSRECHT(10 + StammType) And 4) > 0 Then
+        If Not (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + StammType) And ACCESS_UPDATE) > 0 Then
             enumAppErr = FunctionResult.app_NoPermission : xErr = enumAppErr : Exit Function
         End If
 
@@ -764,7 +764,7 @@ L1:
         If Not CheckActiveForm(xErr) Then Exit Function
         If Not Get_StammTyp(StammNr, sTypStr, xErr) Then Exit Function
         StammType = valI(sTypStr)
-        If Not AccessCheck(10 + StammType, 8, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + StammType, ACCESS_DELETE, xErr) Then Exit Function
         If Not app_Get_Field("quadalin.Stamms", "TransponderTyp", _
                              "where StammNr=" & CStr(StammNr), "", False, TsnrStr, xErr) Then Exit Function
 
@@ -823,7 +823,7 @@ L1:
         If Not CheckActiveForm(xErr) Then Exit Function
         If Not CheckStammTypNr(sTypNr, sTyp, xErr) Then Exit Function
 
-        If Not AccessCheck(10 + sTypNr, 2, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + sTypNr, ACCESS_INSERT, xErr) Then Exit Function
 
         Dim MinimizedForm As Boolean
         If abfragen Then
@@ -1002,7 +1002,7 @@ L0:
         If Not CheckConnect2(xErr) Then Get_NextZutrittDataI = "" : Exit Function
         If Not Get_StammTyp(StammNr, sTyp, xErr) Then Get_NextZutrittDataI = "" : Exit Function
         Dim StammType As Integer = valI(sTyp)
-        If Not AccessCheck(10 + StammType, 1, xErr) Then Get_NextZutrittDataI = "" : Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + StammType, ACCESS_SELECT, xErr) Then Get_NextZutrittDataI = "" : Exit Function
 
         If Trim(xfield) = "" Then xfield = "DeviceNr" + vbTab + "ZeitzonenNr"
         xwhere = "where StammNr=" + CStr(StammNr) + " and DeviceNr >" + CStr(DeviceNr)
@@ -1032,7 +1032,7 @@ L0:
         If Not Get_StammTyp(StammNr, sTyp, xErr) Then Exit Function
 
         Dim StammType As Integer = valI(sTyp)
-        If Not AccessCheck(10 + StammType, 1, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_STAMMTYP_0 + StammType, ACCESS_SELECT, xErr) Then Exit Function
         If Not app_Get_Field("quadalin.Device_Rechte", "ZeitzonenNr", _
                              "where StammNr=" + CStr(StammNr) + " and DeviceNr=" + CStr(DeviceNr), "", False, xStr, xErr) Then
             enumAppErr = xErr
@@ -1065,7 +1065,7 @@ L0:
                               "where StammNr=" + CStr(StammNr), "", False, TsnrStr, xErr) Then
 
             If TsnrStr = "FF" Then enumAppErr = FunctionResult.app_NotAllowed : xErr = enumAppErr : Exit Function
-            If Not (ZUGRIFFSRECHT(10 + StammType) And 4) > 0 Then
+            If Not (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + StammType) And ACCESS_UPDATE) > 0 Then
                 enumAppErr = FunctionResult.app_NoPermission : xErr = enumAppErr : Exit Function
             End If
 
@@ -1254,7 +1254,7 @@ L0:
         StammType = valI(sTyp)
 
         If Not Get_TransponderTyp(StammNr, TsnrStr, xErr) Then Exit Function
-        If Not (ZUGRIFFSRECHT(10 + StammType) And 4) > 0 Then
+        If Not (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + StammType) And ACCESS_UPDATE) > 0 Then
             enumAppErr = FunctionResult.app_NoPermission : xErr = enumAppErr : Exit Function
         End If
 
@@ -1435,7 +1435,7 @@ L0:
         Dim xwhere As String = ""
         If Not CheckConnect2(xErr) Then Get_DeviceFeldXI = "" : Exit Function
         If DeviceNr = -1 Then
-            If Not AccessCheck(2, 1, xErr) Then Get_DeviceFeldXI = "" : Exit Function
+            If Not AccessCheck(ZGR_GERAETE, ACCESS_SELECT, xErr) Then Get_DeviceFeldXI = "" : Exit Function
             Dim i As Integer
             i = InStr(xfield, " where ", CompareMethod.Text)
             If i = 0 Then xwhere = "" Else xwhere = Mid$(xfield, i + 1) : xfield = Mid$(xfield, 1, i - 1)
@@ -1444,7 +1444,7 @@ L0:
             If Len(xStr) <> 2 Then
                 enumAppErr = FunctionResult.app_NotFound : xErr = enumAppErr : Get_DeviceFeldXI = "" : Exit Function
             End If
-            If Not AccessCheck(2, 1, xErr) Then Get_DeviceFeldXI = "" : Exit Function
+            If Not AccessCheck(ZGR_GERAETE, ACCESS_SELECT, xErr) Then Get_DeviceFeldXI = "" : Exit Function
             xwhere = "where DeviceNr=" + CStr(DeviceNr)
         End If
         If Not app_Get_Field("quadalin.Devices", xfield, xwhere, "", False, DeviceFeldX, xErr) Then  'nur werte aus string
@@ -1467,7 +1467,7 @@ L0:
 
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not CheckFeldX(xfield, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
 
@@ -1661,7 +1661,7 @@ L0:
         Dim Ausl As String
 
         If Not CheckConnect2(xErr) Then Exit Function
-        If Not AccessCheck(2, 1, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_SELECT, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
         xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         DeviceIpParameter = "TCP_HostAdresse" + vbTab + _
@@ -1760,7 +1760,7 @@ L0:
         OtherErrorCode = 0
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
 
         If Not Device_IsOnline2Device(xStr, DeviceNr, False) Then
@@ -1982,7 +1982,7 @@ L0:
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
-        If Not AccessCheck(2, 8, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_DELETE, xErr) Then Exit Function
 
         Dim slvKey As String
         slvKey = using2S("D-#-#", xStr, CStr(DeviceNr))
@@ -2055,7 +2055,7 @@ L0:
 
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 2, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_INSERT, xErr) Then Exit Function
 
         Dim MinimizedForm As Boolean
         If abfragen Then
@@ -2342,7 +2342,7 @@ L0:
 
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
         If Not app_Get_Field("quadalin.Devices", "Beschreibung", _
                              "where DeviceNr=" + CStr(DeviceNr), "", False, xsnr, xErr) Then Exit Function
@@ -2472,7 +2472,7 @@ L0:
         AliveStatus = 0 : OtherErrorCode = 0
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
 
         xwhere = DATABASE.WhereDeviceNr(DeviceNr)
@@ -2550,7 +2550,7 @@ L0:
         OtherErrorCode = 0
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
         xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         dpsstr = "DeviceSerienNr" + vbTab + _
@@ -2710,7 +2710,7 @@ L0:
         Dim xStr As String = ""
 
         If Not CheckConnect2(xErr) Then Exit Function
-        If Not AccessCheck(2, 1, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_SELECT, xErr) Then Exit Function
         If Not Get_DeviceTyp(DeviceNr, xStr, xErr) Then Exit Function
         xwhere = DATABASE.WhereDeviceNr(DeviceNr)
         Para = "Datum" + vbTab + "Status" + vbTab + "Version"
@@ -2754,8 +2754,8 @@ L0:
 
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(2, 2, xErr) Then Exit Function
-        If Not AccessCheck(2, 4, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_INSERT, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_GERAETE, ACCESS_UPDATE, xErr) Then Exit Function
         If Not Get_DeviceTyp(ZuoDeviceNr, xStr, xErr) Then Exit Function
 
         Dim Given As Boolean
@@ -2910,7 +2910,7 @@ L0:
     Private Function ZZoneDeleteI(ByVal ZZoneNr As Byte, ByVal abfragen As Boolean, ByRef xErr As Integer) As Boolean
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(1, 8, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_ZEITZONEN, ACCESS_DELETE, xErr) Then Exit Function
 
         Dim slvKey As String
         slvKey = "Z-" & str0(ZZoneNr, 3)
@@ -2966,7 +2966,7 @@ L0:
 
         If Not CheckConnect2(xErr) Then Exit Function
         If Not CheckActiveForm(xErr) Then Exit Function
-        If Not AccessCheck(1, 2, xErr) Then Exit Function
+        If Not AccessCheck(ZGR_ZEITZONEN, ACCESS_INSERT, xErr) Then Exit Function
 
         Dim MinimizedForm As Boolean
         If abfragen Then

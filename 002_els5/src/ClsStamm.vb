@@ -46,7 +46,7 @@ Friend Class TrspndrCls
                 For Index = 0 To 4
                     ' The type at index n is listed only with access right 10+n, so index 3 needs
                     ' right 13.
-                    If USER1.ZUGRIFFSRECHT(10 + Index) Then
+                    If USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + Index) Then
                         sTyp = str0(Index, 2)
                         OK = StammTyp_Exists(sTyp, DbError)
                         ' Leaves lv1 partly filled and lKey unchanged, so the next call rebuilds

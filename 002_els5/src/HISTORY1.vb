@@ -530,7 +530,7 @@ Module HISTORY1
 
             ' Without right 26, access events (log class 1) are hidden unless a log class or event
             ' number is chosen.
-            If ZUGRIFFSRECHT(26) = 0 Then
+            If ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = 0 Then
                 If where(3) = "" Then
                     WhereOrAnd(wherestring)
                     wherestring = wherestring & "not (EreignisLogNr=1)"

@@ -737,8 +737,8 @@ Friend Class cardshowF
       End If
       If V10_VERSION Then
         ' Delete is enabled only when bit 8 of access right 10 is set.
-        mGrants_Delete.Enabled = ((USER1.ZUGRIFFSRECHT(10) And 8) = 8)
-        cmsGrants_Delete.Enabled = ((USER1.ZUGRIFFSRECHT(10) And 8) = 8)
+        mGrants_Delete.Enabled = ((USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0) And ACCESS_DELETE) = ACCESS_DELETE)
+        cmsGrants_Delete.Enabled = ((USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0) And ACCESS_DELETE) = ACCESS_DELETE)
 
       End If
       ' ShowAll is used only when DoShowAll was set to "6".

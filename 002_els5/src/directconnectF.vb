@@ -605,9 +605,9 @@ ErrExit:
         cmdAction(3).Text = LG(309)
         cmdAction(4).Text = RemoveShortCut(LG(1169))
         ' An action is enabled only when its access right equals 15.
-        cmdAction(2).Enabled = USER1.ZUGRIFFSRECHT(20) = 15
-        cmdAction(3).Enabled = USER1.ZUGRIFFSRECHT(21) = 15
-        cmdAction(4).Enabled = USER1.ZUGRIFFSRECHT(23) = 15
+        cmdAction(2).Enabled = USER1.ZUGRIFFSRECHT(ZGR_PROGDEV) = ACCESS_ALL
+        cmdAction(3).Enabled = USER1.ZUGRIFFSRECHT(ZGR_EVENTDEV) = ACCESS_ALL
+        cmdAction(4).Enabled = USER1.ZUGRIFFSRECHT(ZGR_CARDDEV) = ACCESS_ALL
 
         cmdEsc.Text = RemoveShortCut(LG(6))
 

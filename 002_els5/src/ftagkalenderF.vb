@@ -262,7 +262,7 @@ labelErr:
             'with time
             lblLastChanged.Text = DateTimeDbToGr(ar(11)) & vbNewLine & ar(12)
             ' A value of 1 for right 4 makes the calendar read-only here.
-            If USER1.ZUGRIFFSRECHT(4) = 1 Then
+            If USER1.ZUGRIFFSRECHT(ZGR_FEIERTAGE) = 1 Then
                 txtEdit(1).Enabled = False
                 txtEdit(1).BackColor = System.Drawing.ColorTranslator.FromOle(&HC0FFFF)
                 lvFTag.Enabled = False
@@ -1509,8 +1509,8 @@ labelErr:
             Me.lvFerien.Columns.Add(LG(120), 228)
 
             ' Bit 2 of right 4 allows inserts and bit 8 allows deletes; the write step needs both.
-            InsertOk = ((USER1.ZUGRIFFSRECHT(4) And 2) <> 0)
-            DeleteOk = ((USER1.ZUGRIFFSRECHT(4) And 8) <> 0)
+            InsertOk = ((USER1.ZUGRIFFSRECHT(ZGR_FEIERTAGE) And ACCESS_INSERT) <> 0)
+            DeleteOk = ((USER1.ZUGRIFFSRECHT(ZGR_FEIERTAGE) And ACCESS_DELETE) <> 0)
 
             Me.cmdWrite.Enabled = False
 			Me.cmdOk.Enabled = False

@@ -264,10 +264,10 @@ Exit1:
         cmdEsc.Text = LG(6)
         Dim stammtyp As Integer, indx As Integer
         stammtyp = valI(stamm.StammTyp.Value, False)
-        indx = 10 + stammtyp
+        indx = ZGR_STAMMTYP_0 + stammtyp
         ' Bit 4 of the right at index 10 plus StammTyp allows adding and deleting. Delete is also
         ' gated by this value in lvGUX_ClickX.
-        UpdateOk = (ZUGRIFFSRECHT(indx) And 4) > 0
+        UpdateOk = (ZUGRIFFSRECHT(indx) And ACCESS_UPDATE) > 0
         cmdNew.Enabled = UpdateOk
         If Not UpdateOk Then
             ' Without that right, the list gets a different background.
