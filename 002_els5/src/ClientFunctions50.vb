@@ -266,7 +266,7 @@ Public Class ClientFunctions50
                     RemoteUserConnectCnt += 1
                     RemoteUserConnected = True
                     Dim xcnt As Integer
-                    For xcnt = 1 To 8
+                    For xcnt = 1 To MAX_CON
                         If ConnectionInfo(xcnt, 0) = "" Then
                             ConnectionInfo(xcnt, 0) = xcon
                             ConnectionInfo(xcnt, 1) = pn
@@ -303,7 +303,7 @@ Public Class ClientFunctions50
         RemoteConnectionName = ""
 
         Dim xcnt As Integer
-        For xcnt = 1 To 8
+        For xcnt = 1 To MAX_CON
             If ConnectionInfo(xcnt, 0) = xcon Then
                 ConnectionInfo(xcnt, 0) = ""
                 ConnectionInfo(xcnt, 1) = ""
@@ -321,7 +321,7 @@ Public Class ClientFunctions50
         If Not ELS_NoVisible AndAlso Not DO_DEBUGMODE Then
             ELS_Login = 8 : Exit Function
         End If
-        If RemoteUserConnectCnt = 8 Then
+        If RemoteUserConnectCnt = MAX_CON Then
             ELS_Login = 16 : Exit Function
         End If
         IsRemoteApplication = True
@@ -403,7 +403,7 @@ Public Class ClientFunctions50
         If Not DATABASE.SetConnection(ConName) Then
             ELS_SetConnection = 5 : Exit Function
         End If
-        For xcnt = 1 To 8
+        For xcnt = 1 To MAX_CON
             If ConnectionInfo(xcnt, 0) = ConName Then
                 bediener = ConnectionInfo(xcnt, 1)
                 kennwort = ConnectionInfo(xcnt, 2)
