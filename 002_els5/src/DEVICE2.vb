@@ -2436,13 +2436,13 @@ X1:
     Sub PRO_PDA_BlacklistProg(ByRef hdev As CONSTS.DeviceType, ByVal lblProgdevInfo As System.Windows.Forms.Label, ByVal pbProgdev As System.Windows.Forms.ProgressBar, ByRef DbError As Boolean)
 
         Dim ReturnData As String = ""
-        Dim g(,) As String
-        Dim rRow() As Integer
-        Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2, cat As String
-        Dim xvCnt, dioI, azT, NFE, h, e, aT, reserved, ofx, gi, ok, tNum As Integer
-        Dim caz As Boolean
-        Dim idx As Boolean = True
-        Dim xK As Byte
+        Dim xarray(,) As String
+        Dim IndexArray() As Integer
+        Dim TblName, FldNames, Where, Order, TypHex, xCmd, xay, StepText, ReservedIni As String
+        Dim xvCnt, KeyRow, xrows, xcols, PacketSize, PacketCnt, PacketNr, reserved, MaxKeys, CutCnt, RowsRead, tNum As Integer
+        Dim MoreRows As Boolean
+        Dim IsHandheld As Boolean = True
+        Dim TrsTyp As Byte
         Dim dFlag As Byte
 
         Select Case hdev.DeviceTyp.Value
@@ -2453,16 +2453,16 @@ X1:
         If hdev.ProgFlag < 30 Then Exit Sub
 
         xay = "<" & hdev.DeviceDesc & ">" & vbCrLf
-        dev2 = LG(1425) & " .........." & vbCrLf _
+        StepText = LG(1425) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xay & dev2
+        lblProgdevInfo.Text = xay & StepText
         pbProgdev.Value = 0 : pbProgdev.Maximum = 1
         'Zeit warten
         xTimer2(800, 1)
-        xy = "C8"
+        xCmd = "C8"
         dalvobex.Set_EpromAddr(1, -1)
         dalvobex.Set_EpromHexBuf("08")
-        If Send_DomCom(hdev.IP_Adresse, hdev.IP_Port, hdev.DeviceTyp.Value, hdev.DeviceSNr.Value, hdev.DeviceDesc, xy, -1, 2, idx, ReturnData) = False Then
+        If Send_DomCom(hdev.IP_Adresse, hdev.IP_Port, hdev.DeviceTyp.Value, hdev.DeviceSNr.Value, hdev.DeviceDesc, xCmd, -1, 2, IsHandheld, ReturnData) = False Then
             hdev.DeviceTypDesc = "error" : Exit Sub
         End If
         pbProgdev.Value = 1
@@ -2472,89 +2472,89 @@ X1:
         Loop
 
         'PART2
-        cat = SearchIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", "")
-        If cat = "" Then
+        ReservedIni = SearchIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", "")
+        If ReservedIni = "" Then
             'default is 200
             reserved = 200
         Else
-            reserved = valI(cat, False)
+            reserved = valI(ReservedIni, False)
             reserved = MaxI(30, reserved)
             reserved = MinI(600, reserved)
         End If
-        ofx = 2600 - reserved
-        dev2 = LG(1426) & " .........." & vbCrLf _
+        MaxKeys = 2600 - reserved
+        StepText = LG(1426) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xay & dev2
+        lblProgdevInfo.Text = xay & StepText
         pbProgdev.Value = 0
         DoEvents(False)
 
         TblName = "quadalin.Stamm_Blacklist"
         Where = "where DeInitialisiert=0 and Prog_Gueltig_bis > now(*)"
-        azT = Get_Count(TblName, Where, 1, DbError)
+        xrows = Get_Count(TblName, Where, 1, DbError)
         If DbError Then Exit Sub
-        ' Over capacity, only the newest ofx entries are read, because the rows are ordered by
-        ' LetzteAenderung_am DESC. gi counts the entries left out.
-        If azT > ofx Then
-            gi = azT - ofx : azT = ofx
+        ' Over capacity, only the newest MaxKeys entries are read, because the rows are ordered by
+        ' LetzteAenderung_am DESC. CutCnt counts the entries left out.
+        If xrows > MaxKeys Then
+            CutCnt = xrows - MaxKeys : xrows = MaxKeys
         End If
 
         FldNames = "TransponderTypSNr"
         Order = "order by LetzteAenderung_am DESC"
-        NFE = 1
-        ReDim g(azT, NFE)
-        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, azT, g, 100, ok, caz, 0, 0) = False Then
-            Erase g
+        xcols = 1
+        ReDim xarray(xrows, xcols)
+        If ReadXRowsXFields(TblName, FldNames, Where, Order, xcols, xrows, xarray, 100, RowsRead, MoreRows, 0, 0) = False Then
+            Erase xarray
             Exit Sub
         End If
         dalvobex.DeviceCount = 1
-        dalvobex.KeyCount = MaxI(1, ok)
-        If ok > 0 Then
-            If gi > 0 Then
+        dalvobex.KeyCount = MaxI(1, RowsRead)
+        If RowsRead > 0 Then
+            If CutCnt > 0 Then
                 FldNames = "LetzteAenderung_am"
-                ' g(ok, 1) is the oldest entry still sent; its date is shown as the cut-off.
-                Where = "where TransponderTypSNr=" & AddHk(g(ok, 1))
+                ' xarray(RowsRead, 1) is the oldest entry still sent; its date is shown as the cut-off.
+                Where = "where TransponderTypSNr=" & AddHk(xarray(RowsRead, 1))
                 Dim LastDate As String = Get_Field(TblName, FldNames, Where, DbError, False)
-                If DbError Then Erase g : Exit Sub
+                If DbError Then Erase xarray : Exit Sub
 
-                MsgBoxDbg(using1I(LG(1428), ofx + gi) & vbCrLf & vbCrLf _
-                          & using2I(LG(1429), reserved, ofx) & vbCrLf _
+                MsgBoxDbg(using1I(LG(1428), MaxKeys + CutCnt) & vbCrLf & vbCrLf _
+                          & using2I(LG(1429), reserved, MaxKeys) & vbCrLf _
                           & using1S(LG(1430), DateTimeDbToGr(LastDate)) _
                           , MsgBoxStyle.Exclamation, "")
                 ' The default is written to the ini file only when the key was absent.
-                If cat = "" Then
+                If ReservedIni = "" Then
                     WriteIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", reserved)
                 End If
             End If
 
             'Insert new blacklist items
-            ReDim rRow(ok)
+            ReDim IndexArray(RowsRead)
             ' Entries go to the key buffer sorted by TransponderTypSNr, not in date order.
-            SortStringArray(1, ok, g, rRow, False)
+            SortStringArray(1, RowsRead, xarray, IndexArray, False)
 
             dFlag = 0
 
-            dalvobex.Set_DevKeyCntBuf(1, ok)
-            For xvCnt = 1 To ok
-                dioI = rRow(xvCnt)
+            dalvobex.Set_DevKeyCntBuf(1, RowsRead)
+            For xvCnt = 1 To RowsRead
+                KeyRow = IndexArray(xvCnt)
                 ' Each entry holds 2 characters of type and 8 of serial, both read as hex.
-                dKZ0 = Mid(g(dioI, 1), 1, 2)
-                xay = Mid(g(dioI, 1), 3, 8)
-                xK = valHexStrB(dKZ0)
+                TypHex = Mid(xarray(KeyRow, 1), 1, 2)
+                xay = Mid(xarray(KeyRow, 1), 3, 8)
+                TrsTyp = valHexStrB(TypHex)
                 tNum = valHexStrI(xay)
-                dalvobex.Set_KeyBuf(1, xvCnt, xK, tNum, dFlag)
+                dalvobex.Set_KeyBuf(1, xvCnt, TrsTyp, tNum, dFlag)
             Next
         End If
-        Erase g
+        Erase xarray
 
-        h = 20
+        PacketSize = 20
         ' Example: 2400 entries make 120 packets.
-        e = (ok \ h) + Math.Abs(CInt(ok Mod h <> 0))
-        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, e)
-        xy = "M8"
+        PacketCnt = (RowsRead \ PacketSize) + Math.Abs(CInt(RowsRead Mod PacketSize <> 0))
+        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, PacketCnt)
+        xCmd = "M8"
         xTimer2(800, 1) 'max.wait time
         dalvobex.KeyDevice = 1
-        For aT = 1 To e
-            If Send_DomCom(hdev.IP_Adresse, hdev.IP_Port, hdev.DeviceTyp.Value, hdev.DeviceSNr.Value, hdev.DeviceDesc, xy, aT, 2, idx, ReturnData) = False Then
+        For PacketNr = 1 To PacketCnt
+            If Send_DomCom(hdev.IP_Adresse, hdev.IP_Port, hdev.DeviceTyp.Value, hdev.DeviceSNr.Value, hdev.DeviceDesc, xCmd, PacketNr, 2, IsHandheld, ReturnData) = False Then
                 hdev.DeviceTypDesc = "error" : Exit Sub
             End If
             pbProgdev.Value += 1
@@ -2575,19 +2575,19 @@ X1:
     Sub PRO_ACM3_BlacklistProg(ByVal dIdx As Integer, ByVal lblProgdevInfo As System.Windows.Forms.Label, ByVal pbProgdev As System.Windows.Forms.ProgressBar, ByRef DbError As Boolean)
 
         Dim ReturnData As String = ""
-        Dim g(,) As String
-        Dim rRow() As Integer
-        Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2, cat As String
-        Dim ix, xvCnt, dioI, azT, NFE, h, e, aT, reserved, ezt, gi, ok, tNum As Integer
-        Dim ReadErr As Boolean
-        Dim caz As Boolean
-        Dim idx As Boolean = False
-        Dim xK As Byte
+        Dim xarray(,) As String
+        Dim IndexArray() As Integer
+        Dim TblName, FldNames, Where, Order, TypHex, xCmd, xay, StepText, ReservedIni As String
+        Dim ix, xvCnt, KeyRow, xrows, xcols, PacketSize, PacketCnt, PacketNr, reserved, MaxKeys, CutCnt, RowsRead, tNum As Integer
+        Dim MoreRows As Boolean
+        Dim IsTyp36 As Boolean
+        Dim IsHandheld As Boolean = False
+        Dim TrsTyp As Byte
         Dim dFlag As Byte
 
         Select Case DEVICE1.xdevice(dIdx).DeviceTyp.Value
             Case "36"
-                caz = True
+                IsTyp36 = True
                 ix = dIdx
             Case "21", "22", "41", "47", "49", "4B", "4D", "4F"
                 ix = dIdx
@@ -2598,19 +2598,19 @@ X1:
         End Select
 
         xay = LeserName(DEVICE1.xdevice(ix).DeviceNr, DEVICE1.xdevice(ix).LeserNr, DEVICE1.xdevice(ix).DeviceDesc, DEVICE1.xdevice(ix).DeviceTyp.Value) & vbCrLf
-        dev2 = LG(1425) & " .........." & vbCrLf _
+        StepText = LG(1425) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xay & dev2
+        lblProgdevInfo.Text = xay & StepText
         pbProgdev.Value = 0 : pbProgdev.Maximum = 1
 
-        If caz Then
-            xy = "C8³"
+        If IsTyp36 Then
+            xCmd = "C8³"
         Else
-            xy = "W°"
+            xCmd = "W°"
         End If
         xTimer2(800, 1)
         With DEVICE1.xdevice(ix)
-            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xy, -1, 2, idx, ReturnData) = False Then
+            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xCmd, -1, 2, IsHandheld, ReturnData) = False Then
                 .DeviceTypDesc = "error" : Exit Sub
             End If
         End With
@@ -2620,88 +2620,88 @@ X1:
             DoEvents(True)
         Loop
 
-        cat = SearchIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", "")
-        If cat = "" Then
+        ReservedIni = SearchIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", "")
+        If ReservedIni = "" Then
             'default is 200
             reserved = 200
         Else
-            reserved = valI(cat, False)
+            reserved = valI(ReservedIni, False)
             reserved = MaxI(30, reserved)
             reserved = MinI(600, reserved)
         End If
-        ezt = 2600 - reserved
+        MaxKeys = 2600 - reserved
         xay = LeserName(DEVICE1.xdevice(ix).DeviceNr, DEVICE1.xdevice(ix).LeserNr, DEVICE1.xdevice(ix).DeviceDesc, DEVICE1.xdevice(ix).DeviceTyp.Value) & vbCrLf
-        dev2 = LG(1426) & " .........." & vbCrLf _
+        StepText = LG(1426) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xay & dev2
+        lblProgdevInfo.Text = xay & StepText
         pbProgdev.Value = 0
         DoEvents(False)
 
         TblName = "quadalin.Stamm_Blacklist"
         Where = "where DeInitialisiert=0 and Prog_Gueltig_bis > now(*)"
-        azT = Get_Count(TblName, Where, 1, DbError)
+        xrows = Get_Count(TblName, Where, 1, DbError)
         If DbError Then Exit Sub
-        If azT > ezt Then
-            gi = azT - ezt : azT = ezt
+        If xrows > MaxKeys Then
+            CutCnt = xrows - MaxKeys : xrows = MaxKeys
         End If
         FldNames = "TransponderTypSNr"
         Order = "order by LetzteAenderung_am DESC"
-        NFE = 1
-        ReDim g(azT, NFE)
-        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, azT, g, 100, ok, ReadErr, 0, 0) = False Then Erase g : Exit Sub
+        xcols = 1
+        ReDim xarray(xrows, xcols)
+        If ReadXRowsXFields(TblName, FldNames, Where, Order, xcols, xrows, xarray, 100, RowsRead, MoreRows, 0, 0) = False Then Erase xarray : Exit Sub
 
         dalvobex.DeviceCount = 1
 
-        dalvobex.KeyCount = MaxI(1, ok)
-        If ok > 0 Then
+        dalvobex.KeyCount = MaxI(1, RowsRead)
+        If RowsRead > 0 Then
 
-            If gi > 0 Then
+            If CutCnt > 0 Then
                 FldNames = "LetzteAenderung_am"
-                Where = "where TransponderTypSNr=" & AddHk(g(ok, 1))
+                Where = "where TransponderTypSNr=" & AddHk(xarray(RowsRead, 1))
                 Dim LastDate As String = Get_Field(TblName, FldNames, Where, DbError, False)
-                If DbError Then Erase g : Exit Sub
+                If DbError Then Erase xarray : Exit Sub
 
-                MsgBoxDbg(using1I(LG(1428), ezt + gi) & vbCrLf & vbCrLf _
-                          & using2I(LG(1429), reserved, ezt) & vbCrLf _
+                MsgBoxDbg(using1I(LG(1428), MaxKeys + CutCnt) & vbCrLf & vbCrLf _
+                          & using2I(LG(1429), reserved, MaxKeys) & vbCrLf _
                           & using1S(LG(1430), DateTimeDbToGr(LastDate)) _
                           , MsgBoxStyle.Exclamation, "")
-                If cat = "" Then
+                If ReservedIni = "" Then
                     WriteIniString(ELS5_Inifile, "Settings", "Blacklist_Reserved", reserved)
                 End If
             End If
 
             'Insert new blacklist items
-            ReDim rRow(ok)
-            SortStringArray(1, ok, g, rRow, False)
+            ReDim IndexArray(RowsRead)
+            SortStringArray(1, RowsRead, xarray, IndexArray, False)
 
             dFlag = 0
 
-            dalvobex.Set_DevKeyCntBuf(1, ok)
-            For xvCnt = 1 To ok
-                dioI = rRow(xvCnt)
-                dKZ0 = Mid(g(dioI, 1), 1, 2)
-                xay = Mid(g(dioI, 1), 3, 8)
-                xK = valHexStrB(dKZ0)
+            dalvobex.Set_DevKeyCntBuf(1, RowsRead)
+            For xvCnt = 1 To RowsRead
+                KeyRow = IndexArray(xvCnt)
+                TypHex = Mid(xarray(KeyRow, 1), 1, 2)
+                xay = Mid(xarray(KeyRow, 1), 3, 8)
+                TrsTyp = valHexStrB(TypHex)
                 tNum = valHexStrI(xay)
-                dalvobex.Set_KeyBuf(1, xvCnt, xK, tNum, dFlag)
+                dalvobex.Set_KeyBuf(1, xvCnt, TrsTyp, tNum, dFlag)
             Next
         End If
-        Erase g
+        Erase xarray
 
-        h = 20
-        e = (ok \ h) + Math.Abs(CInt(ok Mod h <> 0))
-        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, e)
+        PacketSize = 20
+        PacketCnt = (RowsRead \ PacketSize) + Math.Abs(CInt(RowsRead Mod PacketSize <> 0))
+        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, PacketCnt)
 
-        If caz Then
-            xy = "B8³"
+        If IsTyp36 Then
+            xCmd = "B8³"
         Else
-            xy = "V°"
+            xCmd = "V°"
         End If
         xTimer2(800, 1)
         dalvobex.KeyDevice = 1
-        For aT = 1 To e
+        For PacketNr = 1 To PacketCnt
             With DEVICE1.xdevice(ix)
-                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xy, aT, 2, idx, ReturnData) = False Then
+                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xCmd, PacketNr, 2, IsHandheld, ReturnData) = False Then
                     .DeviceTypDesc = "error" : Exit Sub
                 End If
             End With
@@ -2723,13 +2723,13 @@ X1:
     Sub PRO_ELS_TW_BlacklistProg(ByVal dIdx As Integer, ByVal lblProgdevInfo As System.Windows.Forms.Label, ByVal pbProgdev As System.Windows.Forms.ProgressBar, ByRef DbError As Boolean)
 
         Dim ReturnData As String = ""
-        Dim g(,) As String
-        Dim rRow() As Integer
-        Dim TblName, FldNames, Where, Order, dKZ0, xy, xay, dev2 As String
+        Dim xarray(,) As String
+        Dim IndexArray() As Integer
+        Dim TblName, FldNames, Where, Order, TypHex, xCmd, xay, StepText As String
         Dim tNumL As Long
-        Dim ix, xvCnt, dioI, azT, NFE, ok, h, e, aT As Integer
-        Dim caz As Boolean
-        Dim xK As Byte
+        Dim ix, xvCnt, KeyRow, xrows, xcols, RowsRead, PacketSize, PacketCnt, PacketNr As Integer
+        Dim MoreRows As Boolean
+        Dim TrsTyp As Byte
         Dim dFlag As Byte
         Dim devPush As CONSTS.DeviceType
 
@@ -2742,57 +2742,57 @@ X1:
         ix = dIdx
         devPush = DEVICE1.xdevice(ix)
         xay = LeserName(devPush.DeviceNr, devPush.LeserNr, devPush.DeviceDesc, devPush.DeviceTyp.Value) & vbCrLf
-        dev2 = LG(1426) & " .........." & vbCrLf _
+        StepText = LG(1426) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xay & dev2
+        lblProgdevInfo.Text = xay & StepText
         pbProgdev.Value = 0
         DoEvents(False)
 
         TblName = "quadalin.Stamm_Blacklist"
         Where = "where DeInitialisiert=0 and Prog_Gueltig_bis > now(*)"
-        azT = Get_Count(TblName, Where, 1, DbError)
+        xrows = Get_Count(TblName, Where, 1, DbError)
         If DbError Then Exit Sub
         FldNames = "TransponderTypSNr"
         Order = "order by LetzteAenderung_am DESC"
-        NFE = 1
-        ReDim g(azT, NFE)
-        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, azT, g, 100, ok, caz, 0, 0) = False Then Erase g : Exit Sub
+        xcols = 1
+        ReDim xarray(xrows, xcols)
+        If ReadXRowsXFields(TblName, FldNames, Where, Order, xcols, xrows, xarray, 100, RowsRead, MoreRows, 0, 0) = False Then Erase xarray : Exit Sub
         ' The cap applies after all active rows were read; since rows come newest first, the
         ' newest 2700 remain.
-        If ok > 2700 Then ok = 2700 'blacklist up to 2700 transponders only
+        If RowsRead > 2700 Then RowsRead = 2700 'blacklist up to 2700 transponders only
         MIFARE1.DeviceCount = 1
-        MIFARE1.KeyCount = MaxI(1, ok)
-        If ok > 0 Then
+        MIFARE1.KeyCount = MaxI(1, RowsRead)
+        If RowsRead > 0 Then
             'Insert new blacklist items
-            ReDim rRow(ok)
-            SortStringArray(1, ok, g, rRow, False)
+            ReDim IndexArray(RowsRead)
+            SortStringArray(1, RowsRead, xarray, IndexArray, False)
 
             dFlag = 0
 
-            MIFARE1.Set_DevKeyCntBuf(1, ok)
-            For xvCnt = 1 To ok
-                dioI = rRow(xvCnt)
-                dKZ0 = Mid(g(dioI, 1), 1, 2)
+            MIFARE1.Set_DevKeyCntBuf(1, RowsRead)
+            For xvCnt = 1 To RowsRead
+                KeyRow = IndexArray(xvCnt)
+                TypHex = Mid(xarray(KeyRow, 1), 1, 2)
                 ' The serial is padded with six zeros to 14 hex characters for valHexStrL.
-                xay = Mid(g(dioI, 1), 3, 8) & StringS("0", 6)
-                xK = valHexStrB(dKZ0)
+                xay = Mid(xarray(KeyRow, 1), 3, 8) & StringS("0", 6)
+                TrsTyp = valHexStrB(TypHex)
                 tNumL = MIFARE1.valHexStrL(xay)
-                MIFARE1.Set_KeyBuf(1, xvCnt, xK, tNumL, dFlag)
+                MIFARE1.Set_KeyBuf(1, xvCnt, TrsTyp, tNumL, dFlag)
                 MIFARE1.Set_KeyBuf_EXT(1, xvCnt, 0, 101002345, 101002350, 0, 0)
             Next
         End If
-        Erase g
+        Erase xarray
 
-        h = 10
+        PacketSize = 10
         ' Example: 2700 entries give 270 packets.
-        e = (ok \ h) + Math.Abs(CInt(ok Mod h <> 0))
-        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, e)
+        PacketCnt = (RowsRead \ PacketSize) + Math.Abs(CInt(RowsRead Mod PacketSize <> 0))
+        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, PacketCnt)
 
-        xy = "V°"
+        xCmd = "V°"
         xTimer2(800, 1)
         MIFARE1.KeyDevice = 1
-        For aT = 1 To e
-            If Send_DomCom(devPush.IP_Adresse, devPush.IP_Port, devPush.DeviceTyp.Value, devPush.DeviceSNr.Value, devPush.DeviceDesc, xy, aT, 2, False, ReturnData) = False Then
+        For PacketNr = 1 To PacketCnt
+            If Send_DomCom(devPush.IP_Adresse, devPush.IP_Port, devPush.DeviceTyp.Value, devPush.DeviceSNr.Value, devPush.DeviceDesc, xCmd, PacketNr, 2, False, ReturnData) = False Then
                 DEVICE1.xdevice(ix).DeviceTypDesc = "error" : Exit Sub
             End If
             pbProgdev.Value += 1
