@@ -1192,11 +1192,11 @@ L0:
 
     Private Function Get_Group_ByShortDescI(ByVal ShortDesc As String, ByRef xErr As Integer) As Integer
         Dim xStr As String = "" 'NVL
-        Dim xdph1 As String
+        Dim xShortDesc As String
         If Not CheckConnect2(xErr) Then Exit Function
-        xdph1 = AddHk(DATABASE.CheckSql(ShortDesc, True))
+        xShortDesc = AddHk(DATABASE.CheckSql(ShortDesc, True))
         If app_Get_Field("quadalin.Gruppen", "GruppenNr", _
-                         "where GP_C4=" + xdph1, "", True, xStr, xErr) Then
+                         "where GP_C4=" + xShortDesc, "", True, xStr, xErr) Then
             Get_Group_ByShortDescI = valI(xStr)
         End If
     End Function
@@ -2001,8 +2001,8 @@ L0:
                 End If
         End Select
 
-        Dim cii As Integer
-        cii = Get_LineNr(DeviceNr, Selected)
+        Dim LineNr As Integer
+        LineNr = Get_LineNr(DeviceNr, Selected)
         IsRemoteApplication = True
         StckResult = Delete_Device(slvKey, abfragen, True, Jobdone)
         IsRemoteApplication = ELS_NoVisible
@@ -2020,9 +2020,9 @@ L0:
         If Not StckResult OrElse Not Jobdone Then
             enumAppErr = FunctionResult.app_OtherError : xErr = enumAppErr : Exit Function
         Else
-            If cii > 0 AndAlso Device_IsOnline2Device(xStr, DeviceNr, True) Then
+            If LineNr > 0 AndAlso Device_IsOnline2Device(xStr, DeviceNr, True) Then
                 IsRemoteApplication = True
-                StckResult = Send_OnlineCmd("RD", DeviceNr, 0, "null", True, cii, False)
+                StckResult = Send_OnlineCmd("RD", DeviceNr, 0, "null", True, LineNr, False)
                 IsRemoteApplication = ELS_NoVisible
                 If Not StckResult Then
                     enumAppErr = FunctionResult.app_DatabaseError : xErr = enumAppErr : Exit Function

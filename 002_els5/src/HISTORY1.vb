@@ -294,8 +294,8 @@ Module HISTORY1
 
     Public Function Write_DeviceHistory_X(ByVal DeviceNr As Integer, ByVal uid As String, ByVal DoCommit As Boolean) As Boolean
 
-        Dim tab1, fields, xert, xwhere As String
-        Dim dTypSNrX, SNrX As String
+        Dim tab1, fields, xDeviceDesc, xwhere As String
+        Dim dTypSNrX, xLeserNr As String
         Dim ret As Boolean
         Dim xData(,) As String
         Dim anz, cols, zeincount As Integer
@@ -316,12 +316,12 @@ Module HISTORY1
         If ReadXRowsXFields(tab1, fields, xwhere, "", cols, anz, xData, 100, zeincount, dbError) Then
             If zeincount > 0 Then
                 dTypSNrX = xData(1, 1) & xData(1, 2)
-                SNrX = xData(1, 3)
-                xert = xData(1, 4)
+                xLeserNr = xData(1, 3)
+                xDeviceDesc = xData(1, 4)
                 xZE_Buchung = xData(1, 5)
                 DeviceMndt = valI(xData(1, 6))
 
-                ret = Write_DeviceHistory(dTypSNrX, SNrX, xert, DeviceNr, xZE_Buchung,
+                ret = Write_DeviceHistory(dTypSNrX, xLeserNr, xDeviceDesc, DeviceNr, xZE_Buchung,
                                      uid, DeviceMndt, DoCommit)
             End If
         End If
@@ -974,7 +974,7 @@ read_devicenr:
         Dim rInt As Integer
         Dim i, zeincount As Integer
         Dim dblError As Boolean
-        Dim xrf As Boolean
+        Dim MoreRows As Boolean
 
         Array.Clear(xLogNr, 0, xLogNr.Length)
 
@@ -998,7 +998,7 @@ read_devicenr:
         cols = 3
         ReDim xdata(anz, cols)
 
-        If Not ReadXRowsXFields(tab1, xfields, wherestring, bedingung, cols, anz, xdata, 0, zeincount, xrf) Then
+        If Not ReadXRowsXFields(tab1, xfields, wherestring, bedingung, cols, anz, xdata, 0, zeincount, MoreRows) Then
             xdata = Nothing
             Exit Function
         End If

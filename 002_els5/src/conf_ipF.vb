@@ -2157,16 +2157,16 @@ SearchDallevexError:
 		TypeSNr = TypeSNr & "(Virgin ?)"
 		AddList(TypeSNr)
 		TypeSNr = "V_"
-		Dim ket As String
+		Dim DevTyp As String
 		If RFNetManager Then
-			ket = "C1"
+			DevTyp = "C1"
 		ElseIf ITTNetManager Then
-			ket = "CF"
+			DevTyp = "CF"
 		Else
-			ket = "C0"
+			DevTyp = "C0"
 		End If
 		
-		If Not Send_DomCom("", "", ket, "FFFFFFFF", dallevex.Description, TypeSNr, -1, 2, False, retinfo) Then
+		If Not Send_DomCom("", "", DevTyp, "FFFFFFFF", dallevex.Description, TypeSNr, -1, 2, False, retinfo) Then
 			' An empty retinfo means no answer; LG(1312) is shown instead of an error line.
 			If retinfo <> "" Then
 				'Error
