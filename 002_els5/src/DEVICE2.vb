@@ -2118,16 +2118,16 @@ X1:
     ''' </summary>
     Sub PRO_CheckTrsConfig_All(ByRef DbError As Boolean)
 
-        Dim xezp2, xezp3, xezp4, xWhereS1, xezp5, xezp6, xezp7 As String
+        Dim xTypList, xWhereMaxTrs, xWhereS2, xWhereS1, xWhereS2Null, xUpdate, xWhereDXS4 As String
         Dim xbAnz, yAnz As Integer
         Dim dbCheck As Boolean
 
         ' Outside intelligent mode this is 0, so any set DX_S4 counts. Those are cleared only in
         ' intelligent mode or with Scroll Lock on, see below.
         Dim DX_S4_Max As Integer = Get_MaxGroupIDs()
-        xezp2 = AddHk("FF")
-        xezp7 = using2S("where DeviceTyp in (#) and (DX_S4 > #)", xezp2, DX_S4_Max)
-        Dim vwAnz As Integer = Get_Count("quadalin.Devices", xezp7, 0, DbError)
+        xTypList = AddHk("FF")
+        xWhereDXS4 = using2S("where DeviceTyp in (#) and (DX_S4 > #)", xTypList, DX_S4_Max)
+        Dim vwAnz As Integer = Get_Count("quadalin.Devices", xWhereDXS4, 0, DbError)
         If DbError Then Exit Sub
 
         Dim xMax As Integer
@@ -2140,24 +2140,24 @@ X1:
         End If
         ' The reader list without '3F', '2F' and '2E'; each Replace removes only the first
         ' occurrence.
-        xezp2 = Replace("'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E','2F'", ",'3F'", "", 1, 1, CompareMethod.Text)
-        xezp2 = Replace(xezp2, ",'2F'", "", 1, 1, CompareMethod.Text)
-        xezp2 = Replace(xezp2, ",'2E'", "", 1, 1, CompareMethod.Text)
-        xezp3 = using2S("where DeviceTyp in (#) and (Max_Transponder <> #)", xezp2, xMax)
-        Dim vAnz As Integer = Get_Count("quadalin.Devices", xezp3, 0, DbError)
+        xTypList = Replace("'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E','2F'", ",'3F'", "", 1, 1, CompareMethod.Text)
+        xTypList = Replace(xTypList, ",'2F'", "", 1, 1, CompareMethod.Text)
+        xTypList = Replace(xTypList, ",'2E'", "", 1, 1, CompareMethod.Text)
+        xWhereMaxTrs = using2S("where DeviceTyp in (#) and (Max_Transponder <> #)", xTypList, xMax)
+        Dim vAnz As Integer = Get_Count("quadalin.Devices", xWhereMaxTrs, 0, DbError)
         If DbError Then Exit Sub
 
         ' ST_S2 is -1 on intelligent-mode records and 0 or more on indexed ones. Records carrying
         ' the other mode's value get ST_S2, ST_T1 and ST_T2 cleared. Outside both modes every set
         ' ST_S2 is cleared.
         If PRO_TRSMODE_INTELLIGENT Then
-            xezp4 = using1S("where TransponderTyp='#' and ST_S2 >=0", "0C")
+            xWhereS2 = using1S("where TransponderTyp='#' and ST_S2 >=0", "0C")
         ElseIf PRO_TRSMODE_INDIZIERT Then
-            xezp4 = using1S("where TransponderTyp='#' and ST_S2 = -1", "0C")
+            xWhereS2 = using1S("where TransponderTyp='#' and ST_S2 = -1", "0C")
         Else
-            xezp4 = using1S("where TransponderTyp='#' and ST_S2 is not null", "0C")
+            xWhereS2 = using1S("where TransponderTyp='#' and ST_S2 is not null", "0C")
         End If
-        Dim aAnz As Integer = Get_Count("quadalin.Stamms", xezp4, 0, DbError)
+        Dim aAnz As Integer = Get_Count("quadalin.Stamms", xWhereS2, 0, DbError)
         If DbError Then Exit Sub
         If PRO_TRSMODE_INTELLIGENT OrElse PRO_TRSMODE_INDIZIERT Then
             xWhereS1 = using1S("where TransponderTyp='#' and ST_S1=255", "0C")
@@ -2169,11 +2169,11 @@ X1:
         End If
         ' In intelligent mode, records with ST_S1 = 1 and no ST_S2 are marked -1.
         If PRO_TRSMODE_INTELLIGENT Then
-            xezp5 = using1S("where TransponderTyp='#' and ST_S1=1 and ST_S2 is null", "0C")
-            yAnz = Get_Count("quadalin.Stamms", xezp5, 0, DbError)
+            xWhereS2Null = using1S("where TransponderTyp='#' and ST_S1=1 and ST_S2 is null", "0C")
+            yAnz = Get_Count("quadalin.Stamms", xWhereS2Null, 0, DbError)
             If DbError Then Exit Sub
         Else
-            xezp5 = ""
+            xWhereS2Null = ""
             yAnz = 0
         End If
 
@@ -2192,40 +2192,40 @@ X1:
             If ConnectAsQuadalin() = False Then DbError = True : Exit Sub
 
             If vwAnz > 0 Then
-                xezp6 = using1S("update # set DX_S4=null ", "quadalin.Devices") & xezp7
-                If SQL_ExecUpdateStatement(TBL_LESER, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
+                xUpdate = using1S("update # set DX_S4=null ", "quadalin.Devices") & xWhereDXS4
+                If SQL_ExecUpdateStatement(TBL_LESER, "", "", xUpdate, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
                 End If
             End If
 
             If vAnz > 0 Then
-                xezp6 = using2S("update # set Max_Transponder=# ", "quadalin.Devices", xMax) & xezp3
-                If SQL_ExecUpdateStatement(TBL_LESER, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
+                xUpdate = using2S("update # set Max_Transponder=# ", "quadalin.Devices", xMax) & xWhereMaxTrs
+                If SQL_ExecUpdateStatement(TBL_LESER, "", "", xUpdate, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
                 End If
             End If
 
             If aAnz > 0 Then
-                xezp6 = using1S("update # set ST_S2=null, ST_T1=null, ST_T2=null ", "quadalin.Stamms") & xezp4
-                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
+                xUpdate = using1S("update # set ST_S2=null, ST_T1=null, ST_T2=null ", "quadalin.Stamms") & xWhereS2
+                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xUpdate, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
                 End If
             End If
 
             If xbAnz > 0 Then
-                xezp6 = using1S("update # set ST_S1=1 ", "quadalin.Stamms") & xWhereS1
-                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
+                xUpdate = using1S("update # set ST_S1=1 ", "quadalin.Stamms") & xWhereS1
+                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xUpdate, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
                 End If
             End If
 
             If yAnz > 0 Then
-                xezp6 = using1S("update # set ST_S2=-1, ST_T1=null, ST_T2=null ", "quadalin.Stamms") & xezp5
-                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xezp6, 0, dbCheck, "", -1, True) = False Then
+                xUpdate = using1S("update # set ST_S2=-1, ST_T1=null, ST_T2=null ", "quadalin.Stamms") & xWhereS2Null
+                If SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", "", xUpdate, 0, dbCheck, "", -1, True) = False Then
                     DisconnectQuadalin()
                     DbError = True : Exit Sub
                 End If
@@ -2238,13 +2238,13 @@ X1:
             If vwAnz > 0 Then
 
                 If xLG_PG = 1 Then
-                    xezp2 = using1I("INFO: # Bereich-Indexnummer(n) wurde(n) gelöscht.", vwAnz) & vbCrLf
-                    xezp2 = Format2(xezp2, using1I("Nummern > # sind nicht mehr verfügbar.!", DX_S4_Max))
+                    xTypList = using1I("INFO: # Bereich-Indexnummer(n) wurde(n) gelöscht.", vwAnz) & vbCrLf
+                    xTypList = Format2(xTypList, using1I("Nummern > # sind nicht mehr verfügbar.!", DX_S4_Max))
                 Else
-                    xezp2 = using1I("INFO: # area index number(s) deleted.", vwAnz) & vbCrLf
-                    xezp2 = Format2(xezp2, using1I("Numbers > # are no more available.!", DX_S4_Max))
+                    xTypList = using1I("INFO: # area index number(s) deleted.", vwAnz) & vbCrLf
+                    xTypList = Format2(xTypList, using1I("Numbers > # are no more available.!", DX_S4_Max))
                 End If
-                MsgBoxDbg(xezp2, MsgBoxStyle.Information, "")
+                MsgBoxDbg(xTypList, MsgBoxStyle.Information, "")
             End If
 
         End If
