@@ -2265,13 +2265,12 @@ X1:
         End Select
 
         Dim a8(,) As String
-        Dim TblName, Where, FldNames, Order, XX2 As String
+        Dim TblName, Where, FldNames, Order As String
         Dim MaxCount, NFE, h8, i8, g8, k8 As Integer
         Dim h3, hcHasNoGroupIDError As Boolean
 
         TblName = "quadalin.Devices"
-        XX2 = AddHk("FF")
-        Where = using1S("where DeviceTyp in (#) and (DX_S4 is null)", XX2)
+        Where = using1S("where DeviceTyp in (#) and (DX_S4 is null)", AddHk("FF"))
         MaxCount = Get_Count(TblName, Where, 0, DbError)
         If DbError Or MaxCount = 0 Then GoTo X1
 

@@ -444,15 +444,14 @@ Module FEIERTAG1
     ''' is the text recorded with the deletion. Afterwards sends "SZ" online.
     ''' </summary>
     Private Function Delete_Sommerzeit(journal As String) As Boolean
-        Dim tbl$, non$, stmt$
+        Dim tbl$, stmt$
         Dim w As Boolean
 
         If MsgBox1(LG(464), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "") <> vbYes Then Return False
 
         tbl = "quadalin.Sommerzeit"
 
-        non = "DELETE FROM " & tbl
-        stmt = non
+        stmt = "DELETE FROM " & tbl
         If SQL_ExecDeleteStatement(TBL_SOMMERZEIT, "", journal, stmt, 100, w, bediener, 0, True) = False Then Return False
 
         Send_OnlineCmd("SZ", 0, 0, "null", True, 0, False)
