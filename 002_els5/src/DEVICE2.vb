@@ -2264,10 +2264,10 @@ X1:
             Case Else : Exit Sub
         End Select
 
-        Dim a8(,) As String
+        Dim xarray(,) As String
         Dim TblName, Where, FldNames, Order As String
-        Dim MaxCount, NFE, h8, i8, g8, k8 As Integer
-        Dim h3, hcHasNoGroupIDError As Boolean
+        Dim MaxCount, xcols, RowsRead, RowIdx, GrpDeviceNr, GroupID As Integer
+        Dim MoreRows, hcHasNoGroupIDError As Boolean
 
         TblName = "quadalin.Devices"
         Where = using1S("where DeviceTyp in (#) and (DX_S4 is null)", AddHk("FF"))
@@ -2276,19 +2276,19 @@ X1:
 
         FldNames = "DeviceNr"
         Order = ""
-        NFE = 1
-        ReDim a8(MaxCount, NFE)
-        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, MaxCount, a8, 0, h8, h3, 0, 0) = False Then
+        xcols = 1
+        ReDim xarray(MaxCount, xcols)
+        If ReadXRowsXFields(TblName, FldNames, Where, Order, xcols, MaxCount, xarray, 0, RowsRead, MoreRows, 0, 0) = False Then
             DbError = True : GoTo X1
         End If
 
-        For i8 = 1 To h8
-            g8 = valI(a8(i8, 1), False)
-            Where = using2S("where HandheldNr=# and DeviceTyp in (#)", g8, "'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E','2F'")
+        For RowIdx = 1 To RowsRead
+            GrpDeviceNr = valI(xarray(RowIdx, 1), False)
+            Where = using2S("where HandheldNr=# and DeviceTyp in (#)", GrpDeviceNr, "'21','22','26','36','3F','41','47','48','28','49','4B','4D','4F','2E','2F'")
             If Get_Count("quadalin.VDevice_Zuordnung", Where, 0, DbError) > 0 Then
-                k8 = PRO_AssignGroupID(g8, DbError, False)
+                GroupID = PRO_AssignGroupID(GrpDeviceNr, DbError, False)
                 If DbError Then GoTo X1
-                If k8 = 0 Then hcHasNoGroupIDError = True
+                If GroupID = 0 Then hcHasNoGroupIDError = True
             End If
         Next
         If hcHasNoGroupIDError AndAlso GroupErrorMsgDisabled = False Then
@@ -2307,19 +2307,19 @@ X1:
 
         Dim ReturnData As String = ""
         Dim Rechte(,) As String
-        Dim TblName, FldNames, Where, Order, kTr0, xy, dev2 As String
+        Dim TblName, FldNames, Where, Order, xCmd, xy, StepText As String
         Dim dLogo As Double
         Dim dDelta As Double
-        Dim ix, xvCnt, Count, NFE, xB3, xB4, dKZ, dStNr, dQS1, dQS2 As Integer
+        Dim ix, xvCnt, Count, NFE, PacketSize, PacketCnt, PacketNr, dStNr, dQS1, dQS2 As Integer
         Dim RowCount As Integer
-        Dim ReadErr As Boolean
-        Dim aJ As Boolean
-        Dim aH As Boolean = False
+        Dim MoreRows As Boolean
+        Dim IsTyp36 As Boolean
+        Dim IsHandheld As Boolean = False
         Dim dIndex, dTZ, dS1 As Byte
 
         Select Case DEVICE1.xdevice(dIdx).DeviceTyp.Value
             Case "36"
-                aJ = True
+                IsTyp36 = True
                 ix = dIdx
             Case "21", "22", "41", "47", "49", "4B", "4D", "4F"
                 ix = dIdx
@@ -2330,19 +2330,19 @@ X1:
         End Select
 
         xy = LeserName(DEVICE1.xdevice(ix).DeviceNr, DEVICE1.xdevice(ix).LeserNr, DEVICE1.xdevice(ix).DeviceDesc, DEVICE1.xdevice(ix).DeviceTyp.Value) & vbCrLf
-        dev2 = Format2(LG(613), LG(1372)) & " .........." & vbCrLf _
+        StepText = Format2(LG(613), LG(1372)) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xy & dev2
+        lblProgdevInfo.Text = xy & StepText
         pbProgdev.Value = 0 : pbProgdev.Maximum = 1
-        If aJ Then
-            kTr0 = "G8³"
+        If IsTyp36 Then
+            xCmd = "G8³"
         Else
-            kTr0 = "F8°"
+            xCmd = "F8°"
         End If
         ' The loop below waits until this timer expires and keeps the UI running through DoEvents.
         xTimer2(800, 1)
         With DEVICE1.xdevice(ix)
-            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, kTr0, -1, 2, aH, ReturnData) = False Then
+            If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xCmd, -1, 2, IsHandheld, ReturnData) = False Then
                 .DeviceTypDesc = "error" : Exit Sub
             End If
         End With
@@ -2353,9 +2353,9 @@ X1:
         Loop
         'PART2
         xy = LeserName(DEVICE1.xdevice(ix).DeviceNr, DEVICE1.xdevice(ix).LeserNr, DEVICE1.xdevice(ix).DeviceDesc, DEVICE1.xdevice(ix).DeviceTyp.Value) & vbCrLf
-        dev2 = Format2(LG(615), LG(1372)) & " .........." & vbCrLf _
+        StepText = Format2(LG(615), LG(1372)) & " .........." & vbCrLf _
             & LG(611)
-        lblProgdevInfo.Text = xy & dev2
+        lblProgdevInfo.Text = xy & StepText
         pbProgdev.Value = 0
         DoEvents(False)
 
@@ -2376,12 +2376,12 @@ X1:
         NFE = 8
         Order = "order by ST_S2"
         ReDim Rechte(Count, NFE)
-        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, Count, Rechte, 100, RowCount, ReadErr, 0, 0) = False Then
+        If ReadXRowsXFields(TblName, FldNames, Where, Order, NFE, Count, Rechte, 100, RowCount, MoreRows, 0, 0) = False Then
             Erase Rechte : Exit Sub
         End If
 
         dalvobex.DeviceCount = 1
-        ' KeyCount is at least 1 even without rows. No packets are sent then, since xB4 is 0.
+        ' KeyCount is at least 1 even without rows. No packets are sent then, since PacketCnt is 0.
         dalvobex.KeyCount = MaxI(1, RowCount)
         If RowCount > 0 Then
             dalvobex.Set_DevKeyCntBuf(1, RowCount)
@@ -2400,21 +2400,21 @@ X1:
         End If
         Erase Rechte
 
-        xB3 = 20
+        PacketSize = 20
         ' Packets of 20, rounded up: 45 rows give 2 + 1 = 3.
-        xB4 = RowCount \ xB3 + Math.Abs(CInt(RowCount Mod xB3 <> 0))
-        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, xB4)
+        PacketCnt = RowCount \ PacketSize + Math.Abs(CInt(RowCount Mod PacketSize <> 0))
+        pbProgdev.Value = 0 : pbProgdev.Maximum = MaxI(1, PacketCnt)
 
-        If aJ Then
-            kTr0 = "O8³"
+        If IsTyp36 Then
+            xCmd = "O8³"
         Else
-            kTr0 = "M°"
+            xCmd = "M°"
         End If
         xTimer2(800, 1) 'max. wait time
         dalvobex.KeyDevice = 1
-        For dKZ = 1 To xB4
+        For PacketNr = 1 To PacketCnt
             With DEVICE1.xdevice(ix)
-                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, kTr0, dKZ, 2, aH, ReturnData) = False Then
+                If Send_DomCom(.IP_Adresse, .IP_Port, .DeviceTyp.Value, .DeviceSNr.Value, .DeviceDesc, xCmd, PacketNr, 2, IsHandheld, ReturnData) = False Then
                     .DeviceTypDesc = "error" : Exit Sub
                 End If
             End With
