@@ -74,13 +74,13 @@ Partial Module DOMCOM1
 		' sets bit 7, so "D8" goes out as Chr(68 Or 128) = Chr(196). R6, U6, V6 and W6 have fixed
 		' codes, and one-character commands pass through unchanged.
 		If cmd2.Length >= 2 Then
-			If CStr(cmd2) = "R6" Then
+			If cmd2 = "R6" Then
 				SendCmd = Chr(178)
-			ElseIf CStr(cmd2) = "U6" Then 
+			ElseIf cmd2 = "U6" Then 
 				SendCmd = Chr(181)
-			ElseIf CStr(cmd2) = "V6" Then 
+			ElseIf cmd2 = "V6" Then 
 				SendCmd = Chr(182)
-			ElseIf CStr(cmd2) = "W6" Then 
+			ElseIf cmd2 = "W6" Then 
 				SendCmd = Chr(183)
 			Else
 				SendCmd = Mid(cmd2, 1, 1)

@@ -82,7 +82,7 @@ Partial Friend Class stammF
                         ' stay in the assigned list.
                         If GRUPPE1.Insert_Gruppen_Rechte_f(valI(itmGr.SubItems(1).Text, False)) = False Then _
                          Exit While
-                        lviNew = _lvGroup_1.ListItems.Add(itmGr.Text, 18)
+                        lviNew = _lvGroup_1.ListItems.Add(itmGr.Text, ICON_GRUPPE)
                         With lviNew
                             .SubItems.Add(itmGr.SubItems(1).Text)
                             .SubItems.Add(itmGr.SubItems(2).Text)
@@ -112,7 +112,7 @@ Partial Friend Class stammF
                         ' back stay in the available list.
                         If GRUPPE1.Delete_Gruppen_Rechte_f(StammNr, valI(itmGr.SubItems(1).Text, False)) = False Then _
                          Exit While
-                        lviNew = _lvGroup_0.ListItems.Add(itmGr.Text, 19)
+                        lviNew = _lvGroup_0.ListItems.Add(itmGr.Text, ICON_GRUPPE_NZUO)
                         With lviNew
                             .SubItems.Add(itmGr.SubItems(1).Text)
                             .SubItems.Add(itmGr.SubItems(2).Text)
