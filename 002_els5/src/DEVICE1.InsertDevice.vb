@@ -412,10 +412,10 @@ Partial Module DEVICE1
             device.OnlineStatus = 0
          End If
 
-         Dim aaa As DialogResult = geraetenrF.ShowDialog()
+         Dim DlgResult As DialogResult = geraetenrF.ShowDialog()
          DoEvents(False)
          geraetenrF.Unload()
-         If aaa <> DialogResult.OK Then
+         If DlgResult <> DialogResult.OK Then
             Exit Function
          End If
 

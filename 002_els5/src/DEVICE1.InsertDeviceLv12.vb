@@ -176,9 +176,9 @@ Partial Module DEVICE1
                 ' A failure in either write returns False although the device row is already
                 ' inserted.
                 If tmpDevTyp = "42" Then
-                    Dim ddd As String
-                    ddd = device.DeviceTyp2.Value 'z.b. 52 oder 51
-                    If Not Write_DeviceOtherData(DeviceNr, 300, "DeviceTyp", ddd) Then Exit Function
+                    Dim DevTyp2 As String
+                    DevTyp2 = device.DeviceTyp2.Value 'z.b. 52 oder 51
+                    If Not Write_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DevTyp2) Then Exit Function
                     If Not Write_DeviceOtherData(DeviceNr, 300, "DeviceSerienNr", tmpSnr) Then Exit Function
                 End If
                 retval = True 'OK

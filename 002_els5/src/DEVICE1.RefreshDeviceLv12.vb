@@ -171,10 +171,10 @@ Partial Module DEVICE1
                 ' Only xError stops the refresh here.
                 readOK = AreaHasValidGroupID(ID, xError)
                 If xError Then Exit Function
-                Dim grw As String
+                Dim BIdText As String
                 ' Area 0 shows three spaces so the column keeps its width.
-                If b_id = 0 Then grw = "   " Else grw = strSpace(b_id, 3)
-                lv12_SetColumnText("b_id", grw, els5F.lv1, els5F.lv2, ItmLv1, ItmLv2)
+                If b_id = 0 Then BIdText = "   " Else BIdText = strSpace(b_id, 3)
+                lv12_SetColumnText("b_id", BIdText, els5F.lv1, els5F.lv2, ItmLv1, ItmLv2)
             End If
         End If
         lv12_SetColumnText("lesr", strSpaceS(xdata(1, 5), LeserNrLen), els5F.lv1, els5F.lv2, ItmLv1, ItmLv2)

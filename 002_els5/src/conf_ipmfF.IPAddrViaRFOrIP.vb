@@ -38,7 +38,7 @@ Partial Friend Class conf_ipmfF
         Dim Retour As String = ""
         On Error GoTo ErrorHandler
 
-        Dim uipa As String, uipport As String, pt As String, uap As String
+        Dim uipa As String, uipport As String, pt As String, RoutePrefix As String
         ' The first 2 characters are the type and the next 8 are the serial number. Example:
         ' "2D12345678" gives "2D" and "12345678".
         Dim p2 As String = Mid(DallevexPara, 1, 2)
@@ -64,18 +64,18 @@ Partial Friend Class conf_ipmfF
             ' ACM-RFNM REDIRECTED:   USE RF
             If IsRFIPConfig Then
                 pt = "RF:"
-                uap = ""
+                RoutePrefix = ""
                 uipa = ""
                 uipport = ""
             Else
                 pt = "UDP:"
                 uipa = IPDevice.IP_Addr
                 uipport = UDP_DevicePort
-                uap = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
+                RoutePrefix = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
             End If
 
             s1 = using1S("(# Get <ACM-RFNM> alive data)", pt)
-            s = uap & s1
+            s = RoutePrefix & s1
             AddList(s, False)
 
             Dim xwtOnline As Boolean = Not IsRFIPConfig
@@ -108,9 +108,9 @@ Partial Friend Class conf_ipmfF
             If IsRFIPConfig Then                                                                ' ACM-RFNM AS IP: GET ALIVE-DATA VIA IP-NET
                 If Not RF_Init_STKCom2() Then Exit Function
                 If RF_OnlineChannel <> 0 Then xBroadcastData._11_RF_CHANNEL = RF_OnlineChannel
-                pt = "RF:" : uap = "" : uipa = "" : uipport = ""
+                pt = "RF:" : RoutePrefix = "" : uipa = "" : uipport = ""
                 s1 = using1S("(# Get <ACM-RFNM> alive data)", pt)
-                s = uap & s1
+                s = RoutePrefix & s1
                 AddList(s, False)
 
                 Dim xseqNr As String = StringS("0", 24)
@@ -143,13 +143,13 @@ Partial Friend Class conf_ipmfF
 
             ' SEND GET #Version TO GET THE VERSION BEFORE THE LABELNR IS BUILD (@ IP-BY-RF-C)
             If IsRFIPConfig Then                                                                ' ACM-RFNM AS IP: GET ALIVE-DATA VIA IP-NET
-                pt = "RF:" : uap = "" : uipa = "" : uipport = ""
+                pt = "RF:" : RoutePrefix = "" : uipa = "" : uipport = ""
             Else                                                                                ' ACM-RFNM AS RF, REDIRECTED: GET ALIVE-DATA VIA IP-NET
                 pt = "UDP:" : uipa = IPDevice.IP_Addr : uipport = UDP_DevicePort
-                uap = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
+                RoutePrefix = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
             End If
             s1 = using1S("(# Get <ACM-RFNM> version data)", pt)
-            s = uap & s1
+            s = RoutePrefix & s1
             AddList(s, False)
             s2 = "U*"
             ' Address 0 with no payload buffer is used for plain read requests such as U* and FA*.
@@ -203,7 +203,7 @@ Partial Friend Class conf_ipmfF
 
             ' ##### SET DATE/TIME TO <ACM-RFNM> #####
             s1 = using1S("(# Set <ACM-RFNM> date/time)", pt)
-            s = uap & s1
+            s = RoutePrefix & s1
             AddList(s, False)
             s2 = "C4*"
             ' Sends seconds since 1970 in UTC plus one, as 8 hex digits, written at data address
@@ -223,7 +223,7 @@ Partial Friend Class conf_ipmfF
 
             ' ##### GET ALIVE DEVICE-CONFIG FOR IP-DEVICE (2000ms ONLINE TIMEOUT: ALIVE DATA SENDED DIRECTLY TO SOCKET AND NOT BUFFERED!) #####
             s1 = using1S("(# Get <ACM-RFNM> alive config)", pt)
-            s = uap & s1
+            s = RoutePrefix & s1
             AddList(s, False)
             s2 = "FA*"
             domcom5e.Set_DataAddr(0, -1)
@@ -271,7 +271,7 @@ Partial Friend Class conf_ipmfF
                     Mid(Retour, ixa + 8, 8) = MIFARE1.hex0LoHi(ax2, 8)                          ' MERGE
 
                     s1 = using1S("(# Set <ACM-RFNM> alive config)", pt)
-                    s = uap & s1
+                    s = RoutePrefix & s1
                     AddList(s, False)
                     s2 = "EA*"
                     ' \ binds tighter than And, so this is the byte count of the hex block: 174 \
@@ -332,9 +332,9 @@ Partial Friend Class conf_ipmfF
 
         Dim rfIpErr As Boolean = True           ' SET PRESET AS NEW ALIVE HAS BEEN SENDED ALREADY
         Dim xrateDev As Boolean
-        If IsRFIPConfig Then pt = "RF:" : uipa = "" : uipport = "" : uap = "" Else pt = "UDP:" : uipa = IPDevice.IP_Addr : uipport = UDP_DevicePort : uap = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
+        If IsRFIPConfig Then pt = "RF:" : uipa = "" : uipport = "" : RoutePrefix = "" Else pt = "UDP:" : uipa = IPDevice.IP_Addr : uipport = UDP_DevicePort : RoutePrefix = LocalHostIP & " -> " & uipa & ":" & uipport & " - "
         s1 = using2S("(# Get <#> version data)", pt, DeviceDesc)
-        s = uap & s1
+        s = RoutePrefix & s1
         AddList(s, False)
         s2 = "U*"
         domcom5e.Set_DataAddr(0, -1)
@@ -423,7 +423,7 @@ Partial Friend Class conf_ipmfF
 
                 '##### INIT NEW ALIVE-TIME (ALIVE-INIT-CONFIG) WITH DEVICE (2000ms ONLINE TIMEOUT: ALIVE DATA SENDED DIRECTLY TO SOCKET AND NOT BUFFERED!) #####
                 s1 = using2S("(# Get <#> alive config)", pt, DeviceDesc)
-                s = uap & s1
+                s = RoutePrefix & s1
                 AddList(s, False)
                 s2 = "FA*"
                 domcom5e.Set_DataAddr(0, -1)
@@ -462,7 +462,7 @@ Partial Friend Class conf_ipmfF
                         Mid(Retour, ixa + 8, 8) = MIFARE1.hex0LoHi(ax2, 8)                          ' MERGE
 
                         s1 = using2S("(# Set <#> alive config)", pt, DeviceDesc)
-                        s = uap & s1
+                        s = RoutePrefix & s1
                         AddList(s, False)
                         s2 = "EA*"
                         Dim ix As Byte = CByte(Retour.Length \ 2 And 255)   ' // = BACK TO BYTE
@@ -496,7 +496,7 @@ Partial Friend Class conf_ipmfF
             ' text.
             If AcmRFNM_Assigned AndAlso DallevexPara.Length = 74 Then s1 = using1S("(# Get <ACM-RFNM> online config)", pt) _
             Else s1 = using2S("(# Get <#> online config)", pt, DeviceDesc)
-            s = uap & s1
+            s = RoutePrefix & s1
             AddList(s, False)
             Dim Tx1 = New TReq : Tx1.Initialize()
             s2 = "J6*"                                                                                              ' 1.ONLINE CONFIG
@@ -562,7 +562,7 @@ Partial Friend Class conf_ipmfF
                     Tx1.T01_Update = 5                                                      ' IP CONFIG CHANGED
                     Tx1.T02_Config.C01_Disable = 14                                         ' DHCP = 1 (ENABLED)
                     s1 = using1S("(# Set device online config)", pt)
-                    s = uap & s1
+                    s = RoutePrefix & s1
                     AddList(s, False)
                     s2 = "J6*"
                     st = Build_Online_AA_Config(Tx1)
@@ -604,7 +604,7 @@ Partial Friend Class conf_ipmfF
                         Tx1.T02_Config.C04_Dev_SNM = IPF.IpToLong(device.IP_SubnetMask)
                         Tx1.T02_Config.C05_Dev_Gateway = IPF.IpToLong(device.IP_Gateway)
                         s1 = using1S("(# Set device online config)", pt)
-                        s = uap & s1
+                        s = RoutePrefix & s1
                         AddList(s, False)
                         s2 = "J6*"
                         st = Build_Online_AA_Config(Tx1)

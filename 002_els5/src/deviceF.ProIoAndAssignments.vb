@@ -313,7 +313,7 @@ Partial Friend Class deviceF
 
         '####################################################################
 
-        Dim zqp As String
+        Dim TypList As String
         Dim rc As Boolean
 
         Call HANDHELD1.Get_Device_Zuordnung(device.DeviceNr, ZuoDev, rc)
@@ -321,9 +321,9 @@ Partial Friend Class deviceF
 
         '# Zuord gibt es nur für Hh-Geräte, zum Parametrieren
         If deviceX.IsModemDevice Then
-            ' zqp is a list of quoted type codes. The modem check wins over USE_AREA_ZUO, and
+            ' TypList is a list of quoted type codes. The modem check wins over USE_AREA_ZUO, and
             ' among device types the first match wins.
-            zqp = "'0A','0B'"
+            TypList = "'0A','0B'"
         Else
 
             ' ELS_5.USE_AREA_ZUO = True
@@ -336,23 +336,23 @@ Partial Friend Class deviceF
             ' ohne Zuordnung ist vielleicht/keine Ahnung doofer
 
             If ELS_5.USE_AREA_ZUO Then
-                zqp = AddHk("FF")
+                TypList = AddHk("FF")
             Else
                 If IsV10Device Then
-                    zqp = "'06','07'"
+                    TypList = "'06','07'"
                 ElseIf IsOemDevice Or IsButDevice Or IsAcmDevice Or IsProDevice Then
-                    zqp = "'08','09'"
+                    TypList = "'08','09'"
                 ElseIf IsPtgDevice Then
-                    zqp = "''"
+                    TypList = "''"
                 Else
-                    zqp = "'04','05'"
+                    TypList = "'04','05'"
                 End If
             End If
         End If
 
         '############################################################################
 
-        Call HANDHELD1.Get_ZuoDevs_cb(MANDANT1.Get_MandantNr_cb(cbMandant), DeviceMandant, ZuoDev.DeviceNr, zqp, cbHandheld)
+        Call HANDHELD1.Get_ZuoDevs_cb(MANDANT1.Get_MandantNr_cb(cbMandant), DeviceMandant, ZuoDev.DeviceNr, TypList, cbHandheld)
 
 
     End Sub
