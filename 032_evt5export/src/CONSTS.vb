@@ -4,42 +4,42 @@ Option Explicit On
 Module CONSTS
 
     ' tables, views  ' contents
-    Public Const XX_EVT5_DB = CStr("evt5.db")
-    Public Const XX_EVT5_DB0 = CStr("evt5.db0")
-    Public Const XX_EVT5_FDB = CStr("evt5.fdb")
-    Public Const XX_EVT5x0_FDB = CStr("evt5!0.fdb")
+    Public Const XX_EVT5_DB = "evt5.db"
+    Public Const XX_EVT5_DB0 = "evt5.db0"
+    Public Const XX_EVT5_FDB = "evt5.fdb"
+    Public Const XX_EVT5x0_FDB = "evt5!0.fdb"
 
 
     ''' <summary>
     ''' This is the Firebird system table that always holds exactly one row, so selecting an
     ''' expression from it returns a single value.
     ''' </summary>
-    Public Const RDB_DATABASE = CStr("rdb$database")
+    Public Const RDB_DATABASE = "rdb$database"
 
-    Public Const ELS5_CON = CStr("Els4ExportCon")
+    Public Const ELS5_CON = "Els4ExportCon"
 
     Public Const QUADALIN = "quadalin"
     Public Const PELROFEN = "PELROFEN"
 
-    Public Const DEBUGstr = CStr("DEBUG")
+    Public Const DEBUGstr = "DEBUG"
 
     ''' <summary>
     ''' These names already carry the quadalin qualifier, so prefixing QUADALIN again would give an
     ''' invalid name.
     ''' </summary>
-    Public Const TABLE_EREIGNISSE = CStr("quadalin.Ereignisse")
-    Public Const VIEW_vEREIGNISSE = CStr("quadalin.VEreignisse")
-    Public Const TABLE_EREIGNIS_INFOS = CStr("quadalin.Ereignis_Infos")
-    Public Const TABLE_EREIGNIS_INFO_DEVICES = CStr("quadalin.Ereignis_Info_Devices")
-    Public Const TABLE_EREIGNIS_LOCKNR = CStr("quadalin.Ereignis_LockNr")
-    Public Const TABLE_EREIGNIS_NUMMERN = CStr("quadalin.Ereignis_Nummern")
-    Public Const TABLE_MANDANTEN = CStr("quadalin.Mandanten")
-    Public Const TABLE_DEVICES = CStr("quadalin.Devices")
-    Public Const VIEW_USERS = CStr("quadalin.VUsers")
-    Public Const TABLE_LINES = CStr("quadalin.Lines")
-    Public Const TABLE_ONLINECMD = CStr("quadalin.OnlineCmd")
+    Public Const TABLE_EREIGNISSE = "quadalin.Ereignisse"
+    Public Const VIEW_vEREIGNISSE = "quadalin.VEreignisse"
+    Public Const TABLE_EREIGNIS_INFOS = "quadalin.Ereignis_Infos"
+    Public Const TABLE_EREIGNIS_INFO_DEVICES = "quadalin.Ereignis_Info_Devices"
+    Public Const TABLE_EREIGNIS_LOCKNR = "quadalin.Ereignis_LockNr"
+    Public Const TABLE_EREIGNIS_NUMMERN = "quadalin.Ereignis_Nummern"
+    Public Const TABLE_MANDANTEN = "quadalin.Mandanten"
+    Public Const TABLE_DEVICES = "quadalin.Devices"
+    Public Const VIEW_USERS = "quadalin.VUsers"
+    Public Const TABLE_LINES = "quadalin.Lines"
+    Public Const TABLE_ONLINECMD = "quadalin.OnlineCmd"
 
-    Public Const VIEW_DATABASE_USER = CStr("quadalin.VBediener2")
+    Public Const VIEW_DATABASE_USER = "quadalin.VBediener2"
 
 
     ' Message Box Styles
@@ -132,8 +132,8 @@ Module CONSTS
 
     Public Const NEW_OBJECT_ID = "I3"
 
-    Public Const SQL_servername = CStr("SQLservername")
-    Public Const SQL_start = CStr("SQLstart")
+    Public Const SQL_servername = "SQLservername"
+    Public Const SQL_start = "SQLstart"
 
 
     ' WSQL Statements and messages regarding SQL
@@ -158,74 +158,74 @@ Module CONSTS
     ''' </summary>
     Public Const MAX_CURSORS = 2
 
-    Public Const ELS5_INFO = CStr("ELS5 ")
+    Public Const ELS5_INFO = "ELS5 "
 
     Public Const AppSettings = "Settings"
 
     ' ------- String constants: numbers and characters
-    Public Const sp_0 As String = CStr("")
-    Public Const sp_1 As String = CStr(" ")
-    Public Const sp_2 As String = CStr("  ")
-    Public Const dp_1 As String = CStr(":")
-    Public Const dp_2l As String = CStr(": ")
-    Public Const dp_2r As String = CStr(" :")
-    Public Const tr_1 As String = CStr("-")
-    Public Const tr_3 As String = CStr(" - ")
-    Public Const tr_3x As String = CStr("---")
-    Public Const pkt_2 As String = CStr("..")
-    Public Const pkt_3 As String = CStr("...")
-    Public Const pkt_5 As String = CStr(".....")
-    Public Const pkt_10 As String = CStr("..........")
-    Public Const kl_l As String = CStr("(")
-    Public Const kl_r As String = CStr(")")
-    Public Const pkt_1 As String = CStr(".")
-    Public Const dp_3m As String = CStr(" : ")
-    Public Const ko_1 As String = CStr(",")
-    Public Const ko_2l As String = CStr(", ")
-    Public Const hk_1 As String = CStr("'")
+    Public Const sp_0 As String = ""
+    Public Const sp_1 As String = " "
+    Public Const sp_2 As String = "  "
+    Public Const dp_1 As String = ":"
+    Public Const dp_2l As String = ": "
+    Public Const dp_2r As String = " :"
+    Public Const tr_1 As String = "-"
+    Public Const tr_3 As String = " - "
+    Public Const tr_3x As String = "---"
+    Public Const pkt_2 As String = ".."
+    Public Const pkt_3 As String = "..."
+    Public Const pkt_5 As String = "....."
+    Public Const pkt_10 As String = ".........."
+    Public Const kl_l As String = "("
+    Public Const kl_r As String = ")"
+    Public Const pkt_1 As String = "."
+    Public Const dp_3m As String = " : "
+    Public Const ko_1 As String = ","
+    Public Const ko_2l As String = ", "
+    Public Const hk_1 As String = "'"
     Public Const ekl_l As String = "["
     Public Const ekl_r As String = "]"
     Public Const und_1 As String = "&"
-    Public Const hd_1l As String = CStr("<")
-    Public Const hd_1r As String = CStr(">")
-    Public Const star_1 As String = CStr("*")
-    Public Const tr2_hdr As String = CStr(" --> ")
-    Public Const bs_1 As String = CStr("\")
+    Public Const hd_1l As String = "<"
+    Public Const hd_1r As String = ">"
+    Public Const star_1 As String = "*"
+    Public Const tr2_hdr As String = " --> "
+    Public Const bs_1 As String = "\"
 
-    Public Const char_0 As String = CStr("0")
-    Public Const char_1 As String = CStr("1")
-    Public Const char_2 As String = CStr("2")
-    Public Const char_3 As String = CStr("3")
-    Public Const char_4 As String = CStr("4")
-    Public Const char_5 As String = CStr("5")
-    Public Const char_6 As String = CStr("6")
-    Public Const char_7     As String = CStr("7")
-    Public Const char_8     As String = CStr("8")
-    Public Const char_9     As String = CStr("9")
-    Public Const char_a     As String = CStr("a")
-    Public Const char_b     As String = CStr("b")
-    Public Const char_c     As String = CStr("c")
-    Public Const char_d     As String = CStr("d")
-    Public Const char_e     As String = CStr("e")
-    Public Const char_i     As String = CStr("i")
-    Public Const char_k     As String = CStr("k")
-    Public Const char_l     As String = CStr("l")
-    Public Const char_m     As String = CStr("m")
-    Public Const char_n     As String = CStr("n")
-    Public Const char_o     As String = CStr("o")
-    Public Const char_p     As String = CStr("p")
-    Public Const char_r     As String = CStr("r")
-    Public Const char_s     As String = CStr("s")
-    Public Const char_t     As String = CStr("t")
-    Public Const char_x     As String = CStr("x")
-    Public Const char_z     As String = CStr("z")
+    Public Const char_0 As String = "0"
+    Public Const char_1 As String = "1"
+    Public Const char_2 As String = "2"
+    Public Const char_3 As String = "3"
+    Public Const char_4 As String = "4"
+    Public Const char_5 As String = "5"
+    Public Const char_6 As String = "6"
+    Public Const char_7     As String = "7"
+    Public Const char_8     As String = "8"
+    Public Const char_9     As String = "9"
+    Public Const char_a     As String = "a"
+    Public Const char_b     As String = "b"
+    Public Const char_c     As String = "c"
+    Public Const char_d     As String = "d"
+    Public Const char_e     As String = "e"
+    Public Const char_i     As String = "i"
+    Public Const char_k     As String = "k"
+    Public Const char_l     As String = "l"
+    Public Const char_m     As String = "m"
+    Public Const char_n     As String = "n"
+    Public Const char_o     As String = "o"
+    Public Const char_p     As String = "p"
+    Public Const char_r     As String = "r"
+    Public Const char_s     As String = "s"
+    Public Const char_t     As String = "t"
+    Public Const char_x     As String = "x"
+    Public Const char_z     As String = "z"
 
     ' ------- String constants: SQL separator constants
-    Public Const x_where_x          As String = CStr(" where ")
-    Public Const x_and_x            As String = CStr(" and ")
+    Public Const x_where_x          As String = " where "
+    Public Const x_and_x            As String = " and "
 
     ' ------- String constants: PROFILE Files constants
-    Public Const xSETTINGS          As String = CStr("Settings")
+    Public Const xSETTINGS          As String = "Settings"
 
 
     ' API functions -----------------------------
