@@ -806,7 +806,7 @@ L2:
         pkt_cur_dt = Set_DateTimeS_1970(DateTime.UtcNow)
         packet_len = DECLARES.DIALOGS_packPacket4 _
             (buf(0), buf.Length, routing_info(0), _
-             pkt_cur_dt, CInt(pkt_counter), pkt_subcounter, pkt_ratime, pkt_type, _
+             pkt_cur_dt, pkt_counter, pkt_subcounter, pkt_ratime, pkt_type, _
              packet(0), packet.Length, dst(0))
         If packet_len > 0 Then
             Dim pkt_dts As String = Get_CurrentDateTimeS_1970(pkt_cur_dt)
@@ -860,12 +860,12 @@ L2:
             For i = 11 To 8 Step -1
                 sv += hex0(usr_passwd(i), 2)
             Next
-            pkt_counter = valHexStrI(CStr(sv))
+            pkt_counter = valHexStrI(sv)
             sv = ""
             For i = 15 To 12 Step -1
                 sv += hex0(usr_passwd(i), 2)
             Next
-            pkt_subcounter = valHexStrI(CStr(sv))
+            pkt_subcounter = valHexStrI(sv)
             Me.AddToRtb("pkt_cur_dt = " + sDT + " / pkt_counter = " _
             + CStr(pkt_counter) + " / pkt_subcounter = " _
             + CStr(pkt_subcounter), Color.DarkGreen, False)
