@@ -146,7 +146,7 @@ Problem:
 
         ReDim StammTypDesc(4) : StammtypCnt = 0
         For i = 0 To 4
-            StammTypDesc(i) = "" : FctResInt = ELS5App.Get_StammtypDesc(CByte(i), StammTypDesc(i))
+            StammTypDesc(i) = "" : FctResInt = ELS5App.Get_StammtypDesc(i, StammTypDesc(i))
             ' app_NotFound means this type number is not used; any other error aborts the
             ' selection.
             If FctResInt = 0 OrElse FctResInt = FunctionResult.app_NotFound Then
