@@ -56,7 +56,7 @@ Public Class Form3
             If t2 > t1 Or (t1 - t2) >= xwait Then Exit Do
             If udpSock.Available > 0 Then
                 Dim datareceive() As Byte = udpSock.Receive(remEP)
-                AddToRtb("RemoteHostIP / Port: " & CStr(remEP.Address.ToString & " / " & remEP.Port.ToString), Color.Black)
+                AddToRtb("RemoteHostIP / Port: " & remEP.Address.ToString & " / " & remEP.Port.ToString, Color.Black)
                 ' "(2)" marks packets received while listening, and "(1)" marks replies to a sent
                 ' packet.
                 recvtxt = "(2) " & Encoding.Default.GetString(datareceive)
@@ -110,7 +110,7 @@ erro:
                 If t2 > t1 Or (t1 - t2) >= 2000 Then Exit Do
                 If udpSock.Available > 0 Then
                     Dim datareceive() As Byte = udpSock.Receive(remEP)
-                    AddToRtb("RemoteHostIP / Port: " & CStr(remEP.Address.ToString & " / " & remEP.Port.ToString), Color.Black)
+                    AddToRtb("RemoteHostIP / Port: " & remEP.Address.ToString & " / " & remEP.Port.ToString, Color.Black)
                     recvtxt = "(1) " & Encoding.Default.GetString(datareceive)
                     AddToRtb(recvtxt, Color.DarkBlue)
                     wait4answer = False
