@@ -315,14 +315,14 @@ Module ACCESS_OK
     ''' <summary>
     ''' Bit order is most significant first: minute 0 of a byte is BIT_7 and minute 7 is BIT_0.
     ''' </summary>
-    Private Const BIT_0 As Byte = CByte(1)
-    Private Const BIT_1 As Byte = CByte(2)
-    Private Const BIT_2 As Byte = CByte(4)
-    Private Const BIT_3 As Byte = CByte(8)
-    Private Const BIT_4 As Byte = CByte(16)
-    Private Const BIT_5 As Byte = CByte(32)
-    Private Const BIT_6 As Byte = CByte(64)
-    Private Const BIT_7 As Byte = CByte(128)
+    Private Const BIT_0 As Byte = 1
+    Private Const BIT_1 As Byte = 2
+    Private Const BIT_2 As Byte = 4
+    Private Const BIT_3 As Byte = 8
+    Private Const BIT_4 As Byte = 16
+    Private Const BIT_5 As Byte = 32
+    Private Const BIT_6 As Byte = 64
+    Private Const BIT_7 As Byte = 128
 
     'Zeitliche Steuerung
     '1 - Tag = Mo.
