@@ -7,9 +7,7 @@ Module USINGX
 ''' Integer overload.
 ''' </summary>
 Function using1I16(ByVal u As String, ByVal p1 As Short) As String
-Dim x As Integer = p1
-Dim res As String = using1I(u, x)
-Return res
+Return using1I(u, p1)
 End Function
 
 ''' <summary>
@@ -91,10 +89,7 @@ End Function
 
 
 Function using2I16(ByVal u As String, ByVal p1 As Short, ByVal p2 As Short) As String
-Dim x As Integer = p1
-Dim y As Integer = p2
-Dim res As String = using2I(u, x, y)
-Return res
+Return using2I(u, p1, p2)
 End Function
 
 ''' <summary>
