@@ -261,7 +261,7 @@ Friend Class evtexportF
                     End Select
                     log = log + 1
                 Loop
-                EventExportOk(319) = True
+                EventExportOk(EV319) = True
                 EventExportOk(318) = True
                 EventExportOk(317) = True
             Else
@@ -278,7 +278,7 @@ Friend Class evtexportF
             End If
 
             ' erLogOk(1..5) mirrors flags 319..315. cmdOk_Click checks only these five.
-            erLogOk(1) = EventExportOk(319)                 'n83309W
+            erLogOk(1) = EventExportOk(EV319)                 'n83309W
             erLogOk(2) = EventExportOk(318)
             erLogOk(3) = EventExportOk(317)
             erLogOk(4) = EventExportOk(316)
@@ -1461,7 +1461,7 @@ GoOnAutoModeOff:
                     End If
 
                     System.Array.Clear(EventExportOk, 0, EventExportOk.Length)
-                    EventExportOk(319) = (.chkEventGroup(0).CheckState = CheckState.Checked)
+                    EventExportOk(EV319) = (.chkEventGroup(0).CheckState = CheckState.Checked)
                     EventExportOk(318) = (.chkEventGroup(1).CheckState = CheckState.Checked)
                     EventExportOk(317) = (.chkEventGroup(2).CheckState = CheckState.Checked)
                     EventExportOk(316) = (.chkEventGroup(3).CheckState = CheckState.Checked)
@@ -1472,7 +1472,7 @@ GoOnAutoModeOff:
                 ' to 315.
                 For i = 0 To 299
                     Select Case EVT.xLogNr(i)
-                        Case 0 : EventExportOk(i) = EventExportOk(319)
+                        Case 0 : EventExportOk(i) = EventExportOk(EV319)
                         Case 1 : EventExportOk(i) = EventExportOk(318)
                         Case 2 : EventExportOk(i) = EventExportOk(317)
                         Case 3 : EventExportOk(i) = EventExportOk(316)
