@@ -41,8 +41,8 @@ Module EVTEXPORT1
     ''' <summary>
     ''' Indexed by event number 0 to 299, filled by Read_EventDesc.
     ''' </summary>
-    Public xEventDesc(299) As String
-    Public xLogNr(299) As Integer
+    Public xEventDesc(MAX_EREIGNISNR) As String
+    Public xLogNr(MAX_EREIGNISNR) As Integer
     Public SQLANY1201_OEM As Boolean
 
     ''' <summary>
@@ -2038,14 +2038,14 @@ err_:
         'Ereignisbeschreibungen inkl "&" lesen
         ErrStr = CheckSql(lg(68))
         ' -1 marks event numbers without a row.
-        For n = 0 To 299
+        For n = 0 To MAX_EREIGNISNR
             xLogNr(n) = -1
         Next
 
         For n = 1 To rc
             logno = valI(A1(n, 1))
             Select Case logno
-                Case 0 To 299
+                Case 0 To MAX_EREIGNISNR
                     s1 = "$(MID)"
                     ' Only the first "$(MID)" is replaced by lg(68).
                     If InStr(1, A1(n, 2), s1, CompareMethod.Text) > 0 Then

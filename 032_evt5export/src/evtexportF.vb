@@ -254,7 +254,7 @@ Friend Class evtexportF
             If Len(xdata) <> 80 Then
                 'There is no stored filter data: init to default values
                 log = 0
-                Do While log <= 299
+                Do While log <= MAX_EREIGNISNR
                     Select Case EVT.xLogNr(log)
                         Case 0, 1, 2
                             EventExportOk(log) = True
@@ -1470,7 +1470,7 @@ GoOnAutoModeOff:
 
                 ' Each event log whose xLogNr is 0..4 takes the new state of group flag 319 down
                 ' to 315.
-                For i = 0 To 299
+                For i = 0 To MAX_EREIGNISNR
                     Select Case EVT.xLogNr(i)
                         Case 0 : EventExportOk(i) = EventExportOk(EV319)
                         Case 1 : EventExportOk(i) = EventExportOk(318)
