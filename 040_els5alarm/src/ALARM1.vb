@@ -16,7 +16,7 @@ Module ALARM1
     Public Const MAX_SZ As Integer = 78
     Public DB_SERV, DB_START, AppDir, AppTitle As String
     Public bediener, ELS5_IniFile, Alarm_IniFile As String
-    Public xEventDesc(299), lg(78) As String
+    Public xEventDesc(MAX_EREIGNISNR), lg(78) As String
     Public xZEBucDesc(4), xEventGroupDesc(4) As String
     Public xDeviceTypen(113) As String
     Public SybaseWin32Dir As String
@@ -27,7 +27,7 @@ Module ALARM1
     Public SQLCLIENT, Do_DbStop, CancelRequest, DO_DEBUGMODE As Boolean
     Public ConnectInProgress, LoginOk, LogAlarmData, PassControlOk As Boolean
     Public PRO_TRSMODE_INTELLIGENT, SetForegroundWindowIfOnOrOff As Boolean
-    Public xLogNr(299) As Integer
+    Public xLogNr(MAX_EREIGNISNR) As Integer
     Private WindowCaption As String
     Private Alarm_IniFound As Boolean
     Private WindowHWnd As Integer
@@ -821,12 +821,12 @@ retry:
         End If
         Array.Clear(xEventDesc, 0, xEventDesc.Length)
         MID_DESC = CheckSql(lg(48))
-        For i = 0 To 299 : xLogNr(i) = -1 : Next
+        For i = 0 To MAX_EREIGNISNR : xLogNr(i) = -1 : Next
         For recnr = 1 To recfound
             LogNr = ValI16(dest(recnr, 1))
 
             Select Case LogNr
-                Case 0 To 299
+                Case 0 To MAX_EREIGNISNR
                     MID_Field = "$(MID)"
                     ord = dest(recnr, 2)
                     If InStr(1, dest(recnr, 2), MID_Field, CompareMethod.Text) > 0 Then

@@ -174,7 +174,7 @@ Friend Class eventxdevF
 
         ' Events 256-281 never set flag, so xC4 is only indexed below 256 at the Checked
         ' assignment.
-        For i = 0 To 299
+        For i = 0 To MAX_EREIGNISNR
             If (xEventDesc(i) <> "") Then
                 flag = False
                 Select Case i
