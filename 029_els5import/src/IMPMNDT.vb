@@ -67,7 +67,7 @@ Module IMPMNDT
 		For i = 1 To reccount
 			xdevicenr = recarray(i, 1)
 			' Every device is linked to client 1.
-			If SendWsqlExec(sqlcmd & xdevicenr & ", " & "1)", xcmd_numb, -193, valid) = False Then
+			If SendWsqlExec(sqlcmd & xdevicenr & ", " & "1)", xcmd_numb, IGNORE_PRIMARYKEY_ERROR, valid) = False Then
 				Exit Function
 			End If
 			
@@ -132,7 +132,7 @@ Module IMPMNDT
 		For i = 1 To reccount
 			xstatus = recarray(i, 1)
 			' Every person is linked to client 1.
-			If SendWsqlExec(sqlcmd & xstatus & ", " & "1)", xcmd_numb, -193, valid) = False Then
+			If SendWsqlExec(sqlcmd & xstatus & ", " & "1)", xcmd_numb, IGNORE_PRIMARYKEY_ERROR, valid) = False Then
 				Exit Function
 			End If
 		Next 
@@ -320,7 +320,7 @@ Module IMPMNDT
 					If mResult = True Then
 						If OPT_HAENDLER = True Then
 							xstr2 = NewDeviceNr & "," & xstr1
-							mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenDevice" & " values (" & xstr2 & ")", returncode, -193, valid)
+							mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenDevice" & " values (" & xstr2 & ")", returncode, IGNORE_PRIMARYKEY_ERROR, valid)
 						End If
 					End If
 				End If
@@ -328,7 +328,7 @@ Module IMPMNDT
 				If mResult = True Then
 					If OPT_HAENDLER = True Then
 						xstr2 = NewDeviceNr & "," & CStr(MandantNr)
-						mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenDevice" & " values (" & xstr2 & ")", returncode, -193, valid)
+						mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenDevice" & " values (" & xstr2 & ")", returncode, IGNORE_PRIMARYKEY_ERROR, valid)
 					End If
 				End If
 				NullOk = True
@@ -742,7 +742,7 @@ Module IMPMNDT
                     If mResult = True Then
                         If OPT_HAENDLER = True Then
                             xstr2 = NewStammNr & "," & xstr1
-                            mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenStamm" & " values (" & xstr2 & ")", returncode, -193, valid)
+                            mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenStamm" & " values (" & xstr2 & ")", returncode, IGNORE_PRIMARYKEY_ERROR, valid)
                         End If
                     End If
                 End If
@@ -750,7 +750,7 @@ Module IMPMNDT
                 If mResult = True Then
                     If OPT_HAENDLER = True Then
                         xstr2 = NewStammNr & "," & CStr(MandantNr)
-                        mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenStamm" & " values (" & xstr2 & ")", returncode, -193, valid)
+                        mResult = SendWsqlExec("EXECUTE IMMEDIATE insert into quadalin.MandantenStamm" & " values (" & xstr2 & ")", returncode, IGNORE_PRIMARYKEY_ERROR, valid)
                     End If
                 End If
                 NullOk = True

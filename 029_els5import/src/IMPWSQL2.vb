@@ -475,8 +475,8 @@ CreateObjError:
             SendWsqlExec2 = True : Exit Function
         End If
         If ret <> IgnoreRet Then
-            If IgnoreRet = -193 Then
-                If ret = -198 Or ret = -196 Or ret = -194 Then ret = -193
+            If IgnoreRet = IGNORE_PRIMARYKEY_ERROR Then
+                If ret = IGNORE_REFERENZ_ERROR Or ret = IGNORE_UNIQUE_ERROR Or ret = IGNORE_FOREIGNKEY_ERROR Then ret = IGNORE_PRIMARYKEY_ERROR
             End If
         End If
         If ret = IgnoreRet Then
