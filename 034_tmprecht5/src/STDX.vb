@@ -231,7 +231,7 @@ Module STDX
         ' When Success comes back set, the row for this StammNr/DeviceNr pair is updated with the
         ' new ZeitzonenNr and change stamp instead, so both outcomes leave exactly one right for
         ' the pair.
-        If SQL_ExecInsertStatement(TBL_ZUTRITTSRECHT, "", LogText, SqlStr, -193, Success, uid, DeviceMndt, False) Then
+        If SQL_ExecInsertStatement(TBL_ZUTRITTSRECHT, "", LogText, SqlStr, IGNORE_PRIMARYKEY_ERROR, Success, uid, DeviceMndt, False) Then
 
             If Success Then
                 SqlValues = "ZeitzonenNr=" & ZeitzonenNr & ","
@@ -270,7 +270,7 @@ Module STDX
             LogText = Get_KartenName20(StammNr) & " - " & Get_LeserName20(DeviceNr)
         End If
         SqlStr = using2S("DELETE FROM # #", SqlStr, SqlWhere)
-        If Not SQL_ExecDeleteStatement(TBL_ZUTRITTSRECHT, "", LogText, SqlStr, 100100, Success, uid, MandantNr, False) Then
+        If Not SQL_ExecDeleteStatement(TBL_ZUTRITTSRECHT, "", LogText, SqlStr, CHECK_ROWNOTFOUND, Success, uid, MandantNr, False) Then
             Exit Function
         End If
         ' The reader is only told about the removal when Success is not set, the opposite of the

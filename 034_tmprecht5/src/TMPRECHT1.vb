@@ -835,7 +835,7 @@ Dim ret As Int32, ret2 As Int32, msg As String, tabelle As String, komt As Boole
 If SendWsqlExec(cmd, ret, 1, komt, "") = False Then bsy = False : Exit Function
 If SendWsqlExec("DECLARE C1 CURSOR FOR S1", ret, 0, komt, "") = False Then bsy = False : Exit Function
 ' With IgnoreRet -141, an OPEN that sets komt counts as success with zero rows.
-If IgnoreRet = -141 Then
+If IgnoreRet = IGNORE_TABLE_NOT_FOUND Then
     If SendWsqlExec("OPEN C1", ret, IgnoreRet, komt, "") = False Then bsy = False : Exit Function
     If komt = True Then SendWsqlExec("DROP STATEMENT S1", ret, 0, komt, "") : ReadXRowsXFields = True : bsy = False : Exit Function
 Else
