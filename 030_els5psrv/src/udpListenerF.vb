@@ -641,11 +641,11 @@ L2:
             Me.rtb1.Invoke(d, New Object() {txt, SelCol, EnqueueMsg})
         Else
             sLen = Len(rtb1.Text)
-            If sLen > 60000 Then
+            If sLen > MAX_TEXTLEN Then
                 rtb1.Visible = False
                 rtb1.ReadOnly = False
                 s = rtb1.Text
-                iPos = InStr(6000, s, vbLf, CompareMethod.Text)
+                iPos = InStr(CLR_TEXTLEN, s, vbLf, CompareMethod.Text)
                 If iPos > 0 Then
                     rtb1.SelectionStart = 0
                     rtb1.SelectionLength = iPos

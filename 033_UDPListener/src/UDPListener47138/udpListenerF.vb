@@ -248,13 +248,13 @@ Public Class udpListenerF
             ' Above 60000 characters, text is cut up to and including the first line feed at or
             ' after position 6000. For example, with the line feed at 6042, the first 6042
             ' characters go. With no such line feed, everything is cleared.
-            If RtbLen > 60000 Then
+            If RtbLen > MAX_TEXTLEN Then
                 rtb1.Visible = False
                 ' The box is read-only, so editing is allowed only while trimming; hiding it
                 ' avoids redrawing during the cut.
                 rtb1.ReadOnly = False
                 sTxt = rtb1.Text
-                i = InStr(6000, sTxt, Chr(10), vbTextCompare)
+                i = InStr(CLR_TEXTLEN, sTxt, Chr(10), vbTextCompare)
                 If i > 0 Then
                     rtb1.SelectionStart = 0
                     rtb1.SelectionLength = i
