@@ -1706,9 +1706,9 @@ err_:
             '-----Programm schon aktiv-----------
             If Not DO_AUTOMODE Then
                 If IsIconic(StartHwnd) Then
-                    Result = ShowWindow(StartHwnd, 9)
+                    Result = ShowWindow(StartHwnd, SW_RESTORE)
                 Else
-                    Result = ShowWindow(StartHwnd, 5)
+                    Result = ShowWindow(StartHwnd, SW_SHOW)
                 End If
                 If Result <> Nothing Then                       ' Window was active
                     Call SetForegroundWindow(StartHwnd)         ' Activate Window
