@@ -600,9 +600,9 @@ AppTitle = "ELS5PSRV-MAIN"
 If FindWindowByEnum(X2, K, False) Then		'bereits gestartet
     If Not StartMinimized Then			'anstarten
         If CBool(IsIconic(K)) Then		'minimiert !
-            nx = CInt(ShowWindow(K, 9))          'SW_RESTORE, aus minimizer holen
+            nx = CInt(ShowWindow(K, SW_RESTORE))          'SW_RESTORE, aus minimizer holen
         Else		'NICHT minimiert
-            nx = CInt(ShowWindow(K, 5))          'SW_SHOW
+            nx = CInt(ShowWindow(K, SW_SHOW))          'SW_SHOW
         End If
         If nx <> 0 Then		'erfolgreich angestartet/aktiviert
             SetForegroundWindow(K)

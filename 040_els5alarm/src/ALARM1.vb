@@ -1195,9 +1195,9 @@ Exit2:
         If InStr(1, new_Atomname, " /NOCHECK ", CompareMethod.Binary) = 0 Then
             If FindWindowByEnum(Windowtitel, Sheet, False) Then
                 If IsIconic(Sheet) <> 0 Then
-                    w = ShowWindow(Sheet, 9)
+                    w = ShowWindow(Sheet, SW_RESTORE)
                 Else
-                    w = ShowWindow(Sheet, 5)
+                    w = ShowWindow(Sheet, SW_SHOW)
                 End If
                 If w <> 0 Then
                     SetForegroundWindow(Sheet)
