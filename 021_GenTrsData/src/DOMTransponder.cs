@@ -132,8 +132,7 @@ namespace GenTrsData
             {
                 get
                 {
-                    string version = "1.0";
-                    return version;
+                    return "1.0";
                 }
             }
 
