@@ -907,10 +907,10 @@ namespace GenTrsData
                 pcBlockBuffer[15] = Crc(pcBlockBuffer, 120);
 
                 /* scramble transponder UID */
-                pcBlockBuffer[0] ^= (byte)cTransponderUID[0];
-                pcBlockBuffer[1] ^= (byte)cTransponderUID[1];
-                pcBlockBuffer[2] ^= (byte)cTransponderUID[2];
-                pcBlockBuffer[3] ^= (byte)cTransponderUID[3];
+                pcBlockBuffer[0] ^= cTransponderUID[0];
+                pcBlockBuffer[1] ^= cTransponderUID[1];
+                pcBlockBuffer[2] ^= cTransponderUID[2];
+                pcBlockBuffer[3] ^= cTransponderUID[3];
 
                 /* scramble block Number */
                 pcBlockBuffer[15] ^= cBlockNum;
@@ -928,7 +928,7 @@ namespace GenTrsData
                 byte	Data, ubCrc, ubMask;
                 byte    i;
 
-                Data = (byte)Buf[0];
+                Data = Buf[0];
 	            ubCrc = 0xFF;
 
                 for (i = 1; i <= Len; i++) 
