@@ -837,13 +837,13 @@ namespace STKCom2
 		{
 			byte regAdr = 4;
 			byte regValueH = (byte)((SyncWord >> 8) & 0xFF);  // hi
-			dwRes = STK_setRegisterCC1101((byte)regAdr, (byte)regValueH);
+			dwRes = STK_setRegisterCC1101(regAdr, regValueH);
 			if (dwRes != 0)
 				return false;
 
 			regAdr = 5;
 			byte regValueL = (byte)(SyncWord & 0xFF);  // low
-			dwRes = STK_setRegisterCC1101((byte)regAdr, (byte)regValueL);
+			dwRes = STK_setRegisterCC1101(regAdr, regValueL);
 			if (dwRes != 0)
 				return false;
 
