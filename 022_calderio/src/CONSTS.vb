@@ -177,7 +177,7 @@ Module CONSTS
             '### 5.6.2.3651
 
             ip = IP_NONE
-            port = CInt(0)
+            port = 0
         End Sub
 
     End Structure
