@@ -199,12 +199,7 @@ L2:
     End Function
 
     Private Function GetHostName(ByVal ipAddr As String) As String
-        Dim xIpAddr As String
-
-
-        xIpAddr = ipAddr
-
-        Return xIpAddr
+        Return ipAddr
     End Function
 
     Private Function GetLocalIP() As String
