@@ -1547,7 +1547,7 @@ Exit2:
         Dim RLgt As Integer
 
         SysMsg = Space(512)
-        RLgt = FormatMessage(4096, _
+        RLgt = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, _
                               0, _
                               ErrCode, _
                               0, _
