@@ -1664,18 +1664,18 @@ err_:
         ls.Value = SearchIniString(ELS5_IniFile, "Settings", "Language", "@@")
         Select Case ls.Value
             Case "UK"
-                xLG_PG = 2
+                xLG_PG = LG_UK
             Case "NL"
-                xLG_PG = 3
+                xLG_PG = LG_NL
             Case "FR"
-                xLG_PG = 4
+                xLG_PG = LG_FR
             Case "SP"
-                xLG_PG = 5
+                xLG_PG = LG_SP
             Case "IT"
-                xLG_PG = 6
+                xLG_PG = LG_IT
             Case Else
                 ls.Value = "GR"
-                xLG_PG = 1
+                xLG_PG = LG_GR
         End Select
         Dim curlang As String
         curlang = AppDir & "evt5-export.lg"
