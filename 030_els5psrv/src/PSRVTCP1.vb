@@ -544,18 +544,18 @@ If X1 = "" Then X1 = SearchIniString(LINE_IniFile, "Settings", "Language", "")  
 ' Any unknown or empty language falls back to GR with xLG_PG 1.
 Select Case UCase$(X1)
 Case "UK"         '1
-    xLG_PG = 2
+    xLG_PG = LG_UK
 Case "NL"         '2
-    xLG_PG = 3
+    xLG_PG = LG_NL
 Case "FR"         '3
-    xLG_PG = 4
+    xLG_PG = LG_FR
 Case "SP"         '4
-    xLG_PG = 5
+    xLG_PG = LG_SP
 Case "IT"         '5
-    xLG_PG = 6
+    xLG_PG = LG_IT
 Case Else       'gr
     X1 = "GR"
-    xLG_PG = 1
+    xLG_PG = LG_GR
 End Select
 
 'LANGUAGE-FILE laden:
