@@ -1306,22 +1306,22 @@ Public Function MainInit() As Boolean
     ' An unknown language code is reset to GR and written back, so xLG_PG always ends in 1..6.
     Select Case UCase(cmd)
         Case "GR"
-            xLG_PG = 1
+            xLG_PG = LG_GR
 
         Case "UK"
-            xLG_PG = 2
+            xLG_PG = LG_UK
 
         Case "NL"
-            xLG_PG = 3
+            xLG_PG = LG_NL
 
         Case "FR"
-            xLG_PG = 4
+            xLG_PG = LG_FR
 
         Case "SP"
-            xLG_PG = 5
+            xLG_PG = LG_SP
 
         Case "IT"
-            xLG_PG = 6
+            xLG_PG = LG_IT
 
 
         Case Else
