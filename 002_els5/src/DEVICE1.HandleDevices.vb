@@ -21,7 +21,7 @@ Partial Module DEVICE1
         Flag_TypemodeIndiziert = PRO_TRSMODE_INTELLIGENT Or PRO_TRSMODE_INDIZIERT
         Select Case IdxMode
             Case 0  'INSERT
-                If Not Check_Access(2, 2) Then Exit Sub 'USER
+                If Not Check_Access(ZGR_GERAETE, ACCESS_INSERT) Then Exit Sub 'USER
                 ' Area design: name segment 2 is the parent area. An empty segment means the root
                 ' is selected.
                 If IsAreaTv = True Then
@@ -322,7 +322,7 @@ Partial Module DEVICE1
                 End If
 
             Case 1   'options
-                If Not Check_Access(2, 1) Then Exit Sub 'USER
+                If Not Check_Access(ZGR_GERAETE, ACCESS_SELECT) Then Exit Sub 'USER
                 Select Case SelectedKey
                     Case ""
                         BeepZ()
@@ -380,7 +380,7 @@ Partial Module DEVICE1
 
                 End Select  'deviceNr
             Case 5  'DELETE
-                If Not Check_Access(2, 8) Then Exit Sub 'USER
+                If Not Check_Access(ZGR_GERAETE, ACCESS_DELETE) Then Exit Sub 'USER
                 Delete_Devices_lv2(tv1, lv1, lv2)
 
             Case 7  'CONNECT

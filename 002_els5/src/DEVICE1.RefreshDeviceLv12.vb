@@ -289,8 +289,8 @@ Partial Module DEVICE1
 
         If xLfdNr <> -1 Then
             ' Both access rights must equal 15.
-            If ZUGRIFFSRECHT(22) = 15 Then
-                If ZUGRIFFSRECHT(26) = 15 Then
+            If ZUGRIFFSRECHT(ZGR_HISTORY) = ACCESS_ALL Then
+                If ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then
                     ' Any open history window is closed before a new one replaces it.
                     If historyFX_loaded(1) Then historyFX(1).Close()
                     historyFX(1) = New historyF

@@ -472,7 +472,7 @@ Partial Friend Class deviceF
                 If (Me.cbSPSConfig.SelectedIndex >= 0) And (Me.SPS_ConfigNr > 0) Then
                     Me.tsmZuo_Insert.Visible = (False)
                     ' Delete needs a saved device and bit &H8 of access right 2.
-                    Me.tsmZuo_Delete.Enabled = (device.DeviceNr > 0) And ((USER1.ZUGRIFFSRECHT(2) And &H8) > 0)
+                    Me.tsmZuo_Delete.Enabled = (device.DeviceNr > 0) And ((USER1.ZUGRIFFSRECHT(ZGR_GERAETE) And ACCESS_DELETE) > 0)
                     ' The menu choice is only recorded here. The timer tick runs after this key
                     ' event has returned.
                     Me.menuSEL.Value = "2"

@@ -468,7 +468,7 @@ Partial Friend Class deviceF
                         If My.Forms.els5F.mStamm_Typen.Item(i).Enabled Then
                             ' Rights 10 to 14 match the five master types, bit 2 each (i=0 checks
                             ' right 10). The first type with the right decides through Exit For.
-                            If (USER1.ZUGRIFFSRECHT(MTRA_IDX + i) And 2) > 0 Then
+                            If (USER1.ZUGRIFFSRECHT(MTRA_IDX + i) And ACCESS_INSERT) > 0 Then
                                 '########################################################################
                                 'wenn LinkOk, versteckt -> IncludeCmdGetCard = False
                                 If deviceX.IsProgramer Or IsButlerReader Or IsOemDevice Or IsButDevice Then
@@ -491,7 +491,7 @@ Partial Friend Class deviceF
         cmdTrsProg.Enabled = LinkOk
 
         'GetDevices:
-        cmdGetDevices.Enabled = LinkOk And (USER1.ZUGRIFFSRECHT(2) And 2) > 0
+        cmdGetDevices.Enabled = LinkOk And (USER1.ZUGRIFFSRECHT(ZGR_GERAETE) And ACCESS_INSERT) > 0
         cmdSetHhNull.Enabled = LinkOk
 
         ' In ONLINE2 mode the device must have been active on load. Otherwise modem devices are

@@ -112,7 +112,7 @@ Partial Friend Class deviceF
 
         ' Write access is bit value 4 of the third rights entry. For example, rights 6 gives 6 And
         ' 4 = 4 (write allowed), while rights 3 gives 0 (read only).
-        Dim xWriteAllowed As Boolean = (USER1.ZUGRIFFSRECHT(2) And 4) > 0
+        Dim xWriteAllowed As Boolean = (USER1.ZUGRIFFSRECHT(ZGR_GERAETE) And ACCESS_UPDATE) > 0
 
         cmdConfigIPDevice.Enabled = True
         chkRS232IPConfig.Enabled = True
