@@ -332,9 +332,9 @@ ErrExit:
             Next
             ' Imports 1 and 3 also need bit value 2 in access right 10, and import 2 needs it in
             ' access right 2. Import 4 has no rights check.
-            mFile_Import_DLLClient1.Enabled = isnotAS(4) And (ZUGRIFFSRECHT(10) And 2) > 0
-            mFile_Import_DLLClient2.Enabled = isnotAS(5) And (ZUGRIFFSRECHT(2) And 2) > 0
-            mFile_Import_DLLClient3.Enabled = isnotAS(6) And (ZUGRIFFSRECHT(10) And 2) > 0
+            mFile_Import_DLLClient1.Enabled = isnotAS(4) And (ZUGRIFFSRECHT(ZGR_STAMMTYP_0) And ACCESS_INSERT) > 0
+            mFile_Import_DLLClient2.Enabled = isnotAS(5) And (ZUGRIFFSRECHT(ZGR_GERAETE) And ACCESS_INSERT) > 0
+            mFile_Import_DLLClient3.Enabled = isnotAS(6) And (ZUGRIFFSRECHT(ZGR_STAMMTYP_0) And ACCESS_INSERT) > 0
             mFile_Import_DLLClient4.Enabled = isnotAS(7)
             mFile_ELS_Client1.Enabled = isnotAS(0)
             mFile_ELS_Client2.Enabled = isnotAS(1)

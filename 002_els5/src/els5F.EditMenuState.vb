@@ -515,12 +515,12 @@ Partial Friend Class els5F
                              mStamm_TempRechte.Visible)
 
         ' Needs access right 26 to be exactly 15, so all four bits 1, 2, 4 and 8 must be set.
-        mStamm_Aufenthalt.Enabled = (USER1.ZUGRIFFSRECHT(26) = 15)
+        mStamm_Aufenthalt.Enabled = (USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL)
         mStamm_KomGeh.Enabled = mStamm_Aufenthalt.Enabled
 
         mDomCom_Alarm.Visible = (mymandant And FileExists(AppDir & "els5-alarm.exe", False))
         mDomCom_x6.Visible = mDomCom_Alarm.Visible
-        mDomCom_Alarm.Enabled = (USER1.ZUGRIFFSRECHT(26) = 15)
+        mDomCom_Alarm.Enabled = (USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL)
 
         ' The port caption gets LG(11) appended unless line start is shown and there is a single
         ' line.

@@ -308,7 +308,7 @@ ErrorHandler:
         mConfig_x1.Visible = showEntry
         mConfig_MasterCard.Visible = showEntry
         ' Enabled depends only on access right 24 being 15, independent of visibility.
-        mConfig_MasterCard.Enabled = (USER1.ZUGRIFFSRECHT(24) = 15)
+        mConfig_MasterCard.Enabled = (USER1.ZUGRIFFSRECHT(ZGR_CARDSHOW) = ACCESS_ALL)
 
     End Sub
 

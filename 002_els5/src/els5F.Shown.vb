@@ -26,7 +26,7 @@ Partial Friend Class els5F
         For Each m As ToolStripItem In {mStamm, mStamm_x3, mStamm_TrsProgCheck, mStamm_Blacklist, mStamm_x4, mStamm_MastercardDelete}
             m.Visible = True
         Next
-        mStamm_MastercardDelete.Enabled = (USER1.ZUGRIFFSRECHT(24) = 15)
+        mStamm_MastercardDelete.Enabled = (USER1.ZUGRIFFSRECHT(ZGR_CARDSHOW) = ACCESS_ALL)
         mZeitausw.Visible = (USER1.ZUGRIFFSRECHT(USER1.ZGR_ZEITAUSW) <> 0)
         ' A password to be changed at this login, or expired, is changed once the window is up.
         Dim PwdRules, PwdExpires, PwdChangeNextLogin, DbError As Boolean, ExpireDays, PwdLen As Integer, PwdChanged As Date

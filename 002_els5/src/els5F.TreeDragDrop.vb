@@ -59,9 +59,9 @@ Partial Friend Class els5F
             xLevel = valI(tvlv_SplitX(Item1, 1), False)
             ' The required right is derived from the item's level, e.g. level 2 needs
             ' Check_Access(12, 4).
-            If Not Check_Access(10 + xLevel, 4) Then Exit Sub
+            If Not Check_Access(ZGR_STAMMTYP_0 + xLevel, ACCESS_UPDATE) Then Exit Sub
         Else
-            If Not Check_Access(2, 4) Then Exit Sub
+            If Not Check_Access(ZGR_GERAETE, ACCESS_UPDATE) Then Exit Sub
         End If
 
         '== tvlv-Item splitten

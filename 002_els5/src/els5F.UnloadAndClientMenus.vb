@@ -315,7 +315,7 @@ Partial Friend Class els5F
             .mFile_x3.Visible = False
             If DEMO_VERSION Then Exit Sub
             ' Client entries are shown only when both access rights 2 and 10 equal 15.
-            If USER1.ZUGRIFFSRECHT(2) = 15 AndAlso USER1.ZUGRIFFSRECHT(10) = 15 Then
+            If USER1.ZUGRIFFSRECHT(ZGR_GERAETE) = ACCESS_ALL AndAlso USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0) = ACCESS_ALL Then
                 Dim s$, t$
                 Dim i% = 1
                 Do
