@@ -165,12 +165,12 @@ Partial Module STAMM1
         'check Zugriffsrecht
         StammTypNr = valI(xtyp, False)
         If abfragen Then
-            dirt = Check_Access(N_TTYP_BUTLER + StammTypNr, 8)
+            dirt = Check_Access(N_TTYP_BUTLER + StammTypNr, ACCESS_DELETE)
         Else
             ' Without prompting, a missing delete right returns True with DeleteDone False, so a
             ' batch caller skips the record instead of rolling back. For example, StammTypNr 3
             ' checks bit 8 of ZUGRIFFSRECHT(13).
-            dirt = (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTypNr) And 8) > 0
+            dirt = (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTypNr) And ACCESS_DELETE) > 0
             If Not dirt Then
                 Delete_Stamm = True
                 GoTo lbl_close
@@ -532,7 +532,7 @@ lbl_close:
 
         ' The view needs all four rights bits (value 15). Otherwise one placeholder item is shown
         ' and True is returned.
-        If ZUGRIFFSRECHT(26) <> 15 Then
+        If ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) <> ACCESS_ALL Then
             lvItem = lv1.ListItems.Add(LG(546))
             Get_Aufenthalt_lv1 = True
             Exit Function

@@ -61,7 +61,7 @@ Partial Module STAMM1
         For i2 = 0 To 4
             With els5F
                 If .mStamm_Typen(i2).Enabled Then
-                    If (USER1.ZUGRIFFSRECHT(N_TTYP_BUTLER + i2) And 2) > 0 Then
+                    If (USER1.ZUGRIFFSRECHT(N_TTYP_BUTLER + i2) And ACCESS_INSERT) > 0 Then
                         sfields = Space(16) & using1S(LG(552), xFeld(i2, 4))
                         StammNr = using2S("S-#-#-000000", str0(mandant.MandantNr, 3), str0(i2, 2))
 
@@ -287,12 +287,12 @@ PrintCSV_Error:
                     Select_StammTyp(StammTypNrX, cRouteIdX)
                     If StammTypNrX = -1 Then GoTo Handle_Stamms_Exit
                 End If
-                If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, 2) Then GoTo Handle_Stamms_Exit
+                If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, ACCESS_INSERT) Then GoTo Handle_Stamms_Exit
                 Insert_Stamm(StammTypNrX)
 
             Case 1 'Edit
                 If StammTypNrX <> -1 Then
-                    If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, 1) Then GoTo Handle_Stamms_Exit
+                    If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, ACCESS_SELECT) Then GoTo Handle_Stamms_Exit
                 End If
                 Select Case SelectedKey
                     Case ""
@@ -355,7 +355,7 @@ PrintCSV_Error:
 
             Case 5 'Delete
                 If StammTypNrX <> -1 Then
-                    If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, 8) Then GoTo Handle_Stamms_Exit
+                    If Not Check_Access(N_TTYP_BUTLER + StammTypNrX, ACCESS_DELETE) Then GoTo Handle_Stamms_Exit
                 End If
                 Delete_Stamms_lv(lv1, lv2)
 

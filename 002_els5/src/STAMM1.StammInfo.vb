@@ -273,7 +273,7 @@ Partial Module STAMM1
                 frm.mStamm_Typen(StammTyp).Text = xFeld(StammTyp, 0)
                 frm.mStamm_Typen(StammTyp).Checked = True
                 ' Bit 1 of the type's right allows viewing and searching.
-                If (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTyp) And 1) > 0 Then
+                If (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTyp) And ACCESS_SELECT) > 0 Then
                     If StammtypenSelect = "" Then
                         StammtypenSelect = "'" & str0(StammTyp, 2) & "'"
                     Else
@@ -282,7 +282,7 @@ Partial Module STAMM1
                     StammtypenSelectX = StammtypenSelectX + 1
                 End If
                 ' Bit 4 allows changing persons of this type.
-                If (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTyp) And 4) > 0 Then
+                If (ZUGRIFFSRECHT(N_TTYP_BUTLER + StammTyp) And ACCESS_UPDATE) > 0 Then
                     StammTypUpdOk(StammTyp) = True
                     StammtypenUpdateX = StammtypenUpdateX + 1
                 End If

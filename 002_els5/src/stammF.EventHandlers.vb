@@ -129,7 +129,7 @@ Partial Friend Class stammF
         Handle_PicUser()
     End Sub
     Private Sub cmsPicUser_Delete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmsPicUser_Delete.Click
-        If USER1.ZUGRIFFSRECHT(10 + SelStammTypNr) <= 1 Then BeepZ() : Exit Sub
+        If USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) <= 1 Then BeepZ() : Exit Sub
         ' "-": OK deletes the stored picture (Insert_PicUser).
         picUser.Image = Nothing : picUser.Tag = "-" : picUser.Visible = False : cmdPicUser.Visible = True : Valid_Picture = False
     End Sub

@@ -20,7 +20,7 @@ Partial Friend Class stammF
 
         Valid_Picture = False
         ' Users with access level 1 or lower for this record type cannot change the picture.
-        If USER1.ZUGRIFFSRECHT(10 + SelStammTypNr) <= 1 Then
+        If USER1.ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) <= 1 Then
             BeepZ()
             Exit Sub
         End If

@@ -47,7 +47,7 @@ Partial Friend Class stammF
             txtEdit(0).Text = CStr(StammNr)
             ' Bit 4 of the right for this record type decides whether the assignment lists and
             ' buttons are editable.
-            SelectRightOk = (ZUGRIFFSRECHT(10 + SelStammTypNr) And 4) > 0
+            SelectRightOk = (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) And ACCESS_UPDATE) > 0
             If V10_VERSION Then
                 If TabStammTabVisible(3) Then
                     TabStamm.TabPages.Remove(_TabStamm_TabPage3)
@@ -94,7 +94,7 @@ Partial Friend Class stammF
 
             x = NameVorname(ar(8), ar(9))
             ' A right of 0 or 1 selects the text LG(519). Any higher right selects LG(520).
-            If ZUGRIFFSRECHT(10 + SelStammTypNr) <= 1 Then
+            If ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) <= 1 Then
                 lblAction.Text = using1S(LG(519), x)
             Else
                 lblAction.Text = using1S(LG(520), x)
@@ -169,7 +169,7 @@ Partial Friend Class stammF
         ' The button needs at least one of the low four right bits, update mode, and a type other
         ' than "FF". For example, a right of 8 gives 8 And 15 = 8. The Tag stores the outcome as
         ' "1" or "0".
-        cmdGUX.Enabled = (ZUGRIFFSRECHT(10 + SelStammTypNr) And 15) > 0
+        cmdGUX.Enabled = (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) And ACCESS_ALL) > 0
         If cmdGUX.Enabled = True Then cmdGUX.Enabled = (CStr(Me.Tag) = "update")
         If cmdGUX.Enabled = True Then cmdGUX.Enabled = Not ar(4) = "FF"
         If cmdGUX.Enabled = True Then cmdGUX.Tag = "1" Else cmdGUX.Tag = "0"
@@ -495,7 +495,7 @@ Partial Friend Class stammF
 
         ' A new record is always editable. An existing one needs bit 4 of its type's right.
         If CStr(Me.Tag) = "update" Then
-            SELprofil = (ZUGRIFFSRECHT(10 + SelStammTypNr) And 4) > 0
+            SELprofil = (ZUGRIFFSRECHT(ZGR_STAMMTYP_0 + SelStammTypNr) And ACCESS_UPDATE) > 0
         Else
             SELprofil = True
         End If

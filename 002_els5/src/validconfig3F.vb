@@ -708,11 +708,11 @@ Friend Class validconfig3F
         frm = els5F
         ' Each tab's group is enabled only when its type is enabled in deviceF and
         ' ZUGRIFFSRECHT(10 + n) contains every bit of Rights_io.
-        frmX0.Enabled = frm(frm.mStamm_Typen(0)) AndAlso ((ZUGRIFFSRECHT(10) And Rights_io) = Rights_io)
-        frmX1.Enabled = frm(frm.mStamm_Typen(1)) AndAlso ((ZUGRIFFSRECHT(11) And Rights_io) = Rights_io)
-        frmX2.Enabled = frm(frm.mStamm_Typen(2)) AndAlso ((ZUGRIFFSRECHT(12) And Rights_io) = Rights_io)
-        frmX3.Enabled = frm(frm.mStamm_Typen(3)) AndAlso ((ZUGRIFFSRECHT(13) And Rights_io) = Rights_io)
-        frmX4.Enabled = frm(frm.mStamm_Typen(4)) AndAlso ((ZUGRIFFSRECHT(14) And Rights_io) = Rights_io)
+        frmX0.Enabled = frm(frm.mStamm_Typen(0)) AndAlso ((ZUGRIFFSRECHT(ZGR_STAMMTYP_0) And Rights_io) = Rights_io)
+        frmX1.Enabled = frm(frm.mStamm_Typen(1)) AndAlso ((ZUGRIFFSRECHT(ZGR_STAMMTYP_1) And Rights_io) = Rights_io)
+        frmX2.Enabled = frm(frm.mStamm_Typen(2)) AndAlso ((ZUGRIFFSRECHT(ZGR_STAMMTYP_2) And Rights_io) = Rights_io)
+        frmX3.Enabled = frm(frm.mStamm_Typen(3)) AndAlso ((ZUGRIFFSRECHT(ZGR_STAMMTYP_3) And Rights_io) = Rights_io)
+        frmX4.Enabled = frm(frm.mStamm_Typen(4)) AndAlso ((ZUGRIFFSRECHT(ZGR_STAMMTYP_4) And Rights_io) = Rights_io)
         frm = Nothing
         ' --------------------------------------------------------
         ' Rahmen beschriften
