@@ -962,20 +962,20 @@ Module FEIERTAG1
 
         Select Case IdxMode
             Case 0 ' insert
-                If Check_Access(4, 2) Then
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_INSERT) Then
                     ftagkalenderF.Tag = "insert" : ftagkalenderF.ShowDialog() : DoEvents(False)
                     ftagkalenderF.Unload()
                 End If
 
             Case 1 ' update
-                If Check_Access(4, 1) Then
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_SELECT) Then
 
                     Select Case SelectedKey
 
                         Case ""
                             BeepZ()
                         Case "multiselect"
-                            If Check_Access(4, 4) Then
+                            If Check_Access(ZGR_FEIERTAGE, ACCESS_UPDATE) Then
                                 MsgBox1(LG(153), MsgBoxStyle.Information, "")
                             End If
                         Case Else
@@ -989,7 +989,7 @@ Module FEIERTAG1
                 End If
 
             Case 5 ' delete
-                If Check_Access(4, 8) Then Delete_FTagKalender_lv(tv1, lv1, lv2)
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_DELETE) Then Delete_FTagKalender_lv(tv1, lv1, lv2)
 
         End Select
     End Sub
@@ -1018,19 +1018,19 @@ Module FEIERTAG1
         Select Case IdxMode
 
             Case 0 ' insert
-                If Check_Access(4, 2) Then
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_INSERT) Then
                     Insert_Feiertag(tv1)
                 End If
 
             Case 1 ' update
-                If Check_Access(4, 1) Then
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_SELECT) Then
 
                     Select Case SelectedKey
 
                         Case ""
                             BeepZ()
                         Case "multiselect"
-                            If Check_Access(4, 4) Then
+                            If Check_Access(ZGR_FEIERTAGE, ACCESS_UPDATE) Then
                                 MsgBox1(LG(153), MsgBoxStyle.Information, "")
                             End If
                         Case Else
@@ -1045,7 +1045,7 @@ Module FEIERTAG1
                 End If
             ' Holidays are not deleted here; only a message is shown.
             Case 5 ' delete
-                If Check_Access(4, 8) Then
+                If Check_Access(ZGR_FEIERTAGE, ACCESS_DELETE) Then
 
                     MsgBox1(LG(1203), MsgBoxStyle.Information, "")
                 End If
@@ -1064,14 +1064,14 @@ Module FEIERTAG1
                     MsgBox1(LG(475), MsgBoxStyle.Information, "")
                     Exit Sub
                 Else
-                    If Check_Access(5, 2) Then
+                    If Check_Access(ZGR_SOMMERZEIT, ACCESS_INSERT) Then
                         sommerzeitF.Tag = "insert" : sommerzeitF.ShowDialog() : DoEvents(False)
                         sommerzeitF.Unload()
                     End If
                 End If
 
             Case 1 ' update
-                If Check_Access(5, 1) Then
+                If Check_Access(ZGR_SOMMERZEIT, ACCESS_SELECT) Then
 
                     Select Case SelectedKey
 
@@ -1086,7 +1086,7 @@ Module FEIERTAG1
 
                 End If
             Case 5 ' delete
-                If Check_Access(5, 8) Then
+                If Check_Access(ZGR_SOMMERZEIT, ACCESS_DELETE) Then
 
                     ' The journal text is "start - end", taken from the selected row.
                     If Delete_Sommerzeit(lv2.SelectedItem.Text & " - " & lv2.SelectedItem.SubItems.Item(1).Text) = True Then

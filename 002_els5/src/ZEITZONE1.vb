@@ -21,7 +21,7 @@ Module ZEITZONE1
         Dim max As Integer, x As Integer, y As Integer, cnt As Integer, zz As Integer, z As Integer, errCnt As Integer
         Dim dblExist As Boolean
         '-------------------------------------
-        If (ZUGRIFFSRECHT(1) And 4) = 0 Then
+        If (ZUGRIFFSRECHT(ZGR_ZEITZONEN) And ACCESS_UPDATE) = 0 Then
             ' Without bit 4 of access group 1 the check is skipped and reported as passed.
             Check_Zeitzonen = True
             Exit Function
@@ -659,12 +659,12 @@ Module ZEITZONE1
         '-------------
         Select Case IdxMode
             Case 0  'neue Zeitzone
-                If Not Check_Access(1, 2) Then Exit Sub
+                If Not Check_Access(ZGR_ZEITZONEN, ACCESS_INSERT) Then Exit Sub
                 Insert_Zeitzone()
 
 
             Case 1  'Zeitzone ändern
-                If Not Check_Access(1, 1) Then Exit Sub
+                If Not Check_Access(ZGR_ZEITZONEN, ACCESS_SELECT) Then Exit Sub
                 Select Case SelectedKey
                     Case ""
                         BeepZ()
@@ -672,7 +672,7 @@ Module ZEITZONE1
                     Case "multiselect"
                         ' For a multi-selection the message is shown only to users who also hold
                         ' bit 4.
-                        If Not Check_Access(1, 4) Then Exit Sub
+                        If Not Check_Access(ZGR_ZEITZONEN, ACCESS_UPDATE) Then Exit Sub
                         MsgBox1(LG(153), MsgBoxStyle.Information, "")          '"bei Mehrfachauswahl nicht verfügbar"
                         Exit Sub
                 End Select
@@ -693,7 +693,7 @@ Module ZEITZONE1
 
 
             Case 5 'Zeitzone löschen
-                If Not Check_Access(1, 8) Then Exit Sub
+                If Not Check_Access(ZGR_ZEITZONEN, ACCESS_DELETE) Then Exit Sub
                 ' With a multi-selection zone 32 is not filtered here; Delete_Zeitzone refuses it
                 ' per row.
                 If SelectedKey <> "multiselect" Then

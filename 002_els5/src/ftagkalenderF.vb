@@ -262,7 +262,7 @@ labelErr:
             'with time
             lblLastChanged.Text = DateTimeDbToGr(ar(11)) & vbNewLine & ar(12)
             ' A value of 1 for right 4 makes the calendar read-only here.
-            If USER1.ZUGRIFFSRECHT(ZGR_FEIERTAGE) = 1 Then
+            If USER1.ZUGRIFFSRECHT(ZGR_FEIERTAGE) = ACCESS_SELECT Then
                 txtEdit(1).Enabled = False
                 txtEdit(1).BackColor = System.Drawing.ColorTranslator.FromOle(&HC0FFFF)
                 lvFTag.Enabled = False

@@ -360,7 +360,7 @@ Friend Class sommerzeitF
             'last changed
             lblLastChanged.Text = DateTimeDbToGr(ar(3)) & vbNewLine & ar(4)
 
-            If USER1.ZUGRIFFSRECHT(5) = 1 Then 'no change allowed
+            If USER1.ZUGRIFFSRECHT(ZGR_SOMMERZEIT) = ACCESS_SELECT Then 'no change allowed
                 txtEdit.Item(1).Enabled = False
                 ' This colour marks read-only mode. FormClosing tests for it to re-enable the
                 ' boxes.
