@@ -254,7 +254,7 @@ Module AcmRFNM
 
             Case Enums.AcmMode.AddNewAcmDevice 'add
                 'insert leser in domdb only
-                If USER1.Check_Access(MODULS.RFNetManager, 2) = False Then GoTo ex ' insert
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_INSERT) = False Then GoTo ex ' insert
 
                 Dummy = AddHk("2D")
                 ' The lines below read the inserted device back from ELS_5.Device.
@@ -281,7 +281,7 @@ Module AcmRFNM
                 DOMCOM1.PRO_SetSharedKey("", "", "", SharedKeyFlag, False, False)
 
             Case Enums.AcmMode.ChangeAcmDeviceData 'update 1
-                If USER1.Check_Access(MODULS.RFNetManager, 1) = False Then GoTo ex ' update
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_SELECT) = False Then GoTo ex ' update
 
                 Dim key As String = SelectedKey
                 If key = "" Then BeepZ() : GoTo ex
@@ -309,7 +309,7 @@ Module AcmRFNM
 
 
             Case Enums.AcmMode.DeleteAcmDevice 'delete
-                If USER1.Check_Access(MODULS.RFNetManager, 8) = False Then GoTo ex ' delete
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_DELETE) = False Then GoTo ex ' delete
 
                 DEVICE1.Delete_Devices_lv2(tv1, lv1, lv2)
 
@@ -371,7 +371,7 @@ ex:
 
             Case Enums.AcmMode.AddNewAcmDevice 'add
                 'insert leser in domdb only
-                If USER1.Check_Access(MODULS.RFNetManager, 2) = False Then GoTo ex ' insert
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_INSERT) = False Then GoTo ex ' insert
 
                 Dummy = AddHk("6D")
                 If DEVICE1.Insert_Device("", Dummy) = False Then GoTo ex 'insert ACM-Leser
@@ -396,7 +396,7 @@ ex:
                 DOMCOM1.PRO_SetSharedKey("", "", "", SharedKeyFlag, False, False)
 
             Case Enums.AcmMode.ChangeAcmDeviceData 'update 1
-                If USER1.Check_Access(MODULS.RFNetManager, 1) = False Then GoTo ex ' update
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_SELECT) = False Then GoTo ex ' update
 
                 Dim key As String = SelectedKey
                 If key = "" Then BeepZ() : GoTo ex
@@ -421,7 +421,7 @@ ex:
 
 
             Case Enums.AcmMode.DeleteAcmDevice 'delete
-                If USER1.Check_Access(MODULS.RFNetManager, 8) = False Then GoTo ex ' delete
+                If USER1.Check_Access(MODULS.RFNetManager, ACCESS_DELETE) = False Then GoTo ex ' delete
 
                 DEVICE1.Delete_Devices_lv2(tv1, lv1, lv2)
 

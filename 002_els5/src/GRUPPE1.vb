@@ -2366,7 +2366,7 @@ tget_Key:
                     Exit Sub
                 End If
                 '/
-                If Check_Access(2, 2) = False Then
+                If Check_Access(ZGR_GERAETE, ACCESS_INSERT) = False Then
                     GoTo ExitOk
                 End If
                 '/
@@ -2377,13 +2377,13 @@ tget_Key:
                 DoEvents(False)
 
             Case IMODE.UPD     ' update
-                If Check_Access(2, 1) = False Then
+                If Check_Access(ZGR_GERAETE, ACCESS_SELECT) = False Then
                     GoTo ExitOk
                 End If
                 If DataKey <> "" Then
                     If DataKey = "multiselect" Then
                         'ok
-                        If Check_Access(2, 4) = False Then
+                        If Check_Access(ZGR_GERAETE, ACCESS_UPDATE) = False Then
                             GoTo ExitOk
                         End If
                         MsgBox1(LG(153), MsgBoxStyle.Information, "")
@@ -2408,7 +2408,7 @@ tget_Key:
                 End If
 
             Case IMODE.DEL     ' delete
-                If Check_Access(2, 8) = False Then
+                If Check_Access(ZGR_GERAETE, ACCESS_DELETE) = False Then
                     GoTo ExitOk
                 End If
                 Delete_Gruppen_lv(tv1, lv1, lv2)

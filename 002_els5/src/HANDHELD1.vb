@@ -2100,7 +2100,7 @@ Module HANDHELD1
         Dim DeviceTyp, xDeviceNr, xDesc, lv1Key As String, DbError As Boolean
         Select Case IdxMode
             Case 0 'Neu
-                If Check_Access(2, 2) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_INSERT) = False Then Exit Sub
 
                 DeviceTyp = ""
 
@@ -2139,7 +2139,7 @@ Module HANDHELD1
                 End If
 
             Case 1 'Optionen
-                If Check_Access(2, 1) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_SELECT) = False Then Exit Sub
 
                 Select Case SelectedKey
                     Case ""
@@ -2178,7 +2178,7 @@ Module HANDHELD1
                 End Select
 
             Case 5 'Löschen
-                If Check_Access(2, 8) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_DELETE) = False Then Exit Sub
 
                 Delete_Devices_lv2(tv1, lv1, lv2)
 

@@ -1354,7 +1354,7 @@ Get_LineDevices_lvX_ERR2:
         Select Case IdxMode
 
             Case 0
-                If Check_Access(2, 2) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_INSERT) = False Then Exit Sub
                 '-------------------
                 If UserIsDBA = False Then
                     MsgBox1(LG(1124), MsgBoxStyle.Information, "") : Exit Sub
@@ -1367,12 +1367,12 @@ Get_LineDevices_lvX_ERR2:
                 lineF.Unload()
 
             Case 1
-                If Check_Access(2, 4) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_UPDATE) = False Then Exit Sub
                 '-------------------
                 xKey = SelectedKey
                 If xKey = "" Then BeepZ() : Exit Sub
                 If xKey = "multiselect" Then
-                    If Check_Access(2, 4) = False Then Exit Sub
+                    If Check_Access(ZGR_GERAETE, ACCESS_UPDATE) = False Then Exit Sub
                     MsgBox1(LG(153), MsgBoxStyle.Information, "") : Exit Sub
                 End If
                 If mandant.MandantSelected Then MsgBox1(LG(1104), MsgBoxStyle.Information, "") : Exit Sub
@@ -1384,7 +1384,7 @@ Get_LineDevices_lvX_ERR2:
                 lineF.Unload()
 
             Case 5
-                If Check_Access(2, 8) = False Then Exit Sub
+                If Check_Access(ZGR_GERAETE, ACCESS_DELETE) = False Then Exit Sub
                 '-------------------
                 If UserIsDBA = False Then
                     MsgBox1(LG(1124), MsgBoxStyle.Information, "") : Exit Sub

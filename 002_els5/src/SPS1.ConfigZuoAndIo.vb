@@ -296,7 +296,7 @@ Delete_SPS_Config_Exit:
 				.txtEdit(8 + j).Tag = .txtEdit(8 + j).Text
 			Next 
 			' Access level 1 makes all five fields read-only.
-			If ZUGRIFFSRECHT(2) = 1 Then
+			If ZUGRIFFSRECHT(ZGR_GERAETE) = ACCESS_SELECT Then
 				For j = 0 To 4
 					.txtEdit(8 + j).Enabled = (False)
 					.txtEdit(8 + j).BackColor = System.Drawing.ColorTranslator.FromOle(&HC0FFFF)
@@ -525,7 +525,7 @@ Check_PTG_IO_Config_deviceF_Exit:
 				.txtEdit(8 + j).Text = CStr(Value)
 				.txtEdit(8 + j).Tag = .txtEdit(8 + j).Text
 			Next 
-			If ZUGRIFFSRECHT(2) = 1 Then
+			If ZUGRIFFSRECHT(ZGR_GERAETE) = ACCESS_SELECT Then
 				For j = 0 To 4 Step 4
 					.txtEdit(8 + j).Enabled = (False)
 					.txtEdit(8 + j).BackColor = System.Drawing.ColorTranslator.FromOle(&HC0FFFF)
@@ -549,7 +549,7 @@ Check_PTG_IO_Config_deviceF_Exit:
 			.lblEdit(22).Text = LG(1451) & " :" 'tür2/tool/tot
 			
 			Dim ZT(2) As Boolean
-			ZT(0) = Not (ZUGRIFFSRECHT(2) = 1)
+			ZT(0) = Not (ZUGRIFFSRECHT(ZGR_GERAETE) = ACCESS_SELECT)
 			ZT(1) = (ZT(0) And UserIsDBA)
 			ZT(2) = (ZT(0) And UserIsDBA And IsProBSDevice)
 			' Only ZT(1) and ZT(2) are used. txtEdit(9) needs write access and DBA, and

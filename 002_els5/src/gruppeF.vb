@@ -944,7 +944,7 @@ Friend Class gruppeF
 			
 			lblLastChanged.Text = DateTimeDbToGr(ar(4)) & vbCrLf & ar(5)
 			' Access level 1 opens the group read-only. FormClosing undoes these settings.
-			If ZUGRIFFSRECHT(2) = 1 Then
+			If ZUGRIFFSRECHT(ZGR_GERAETE) = ACCESS_SELECT Then
 				SelectOnly = True
 				txtEdit(1).Enabled = False
 				txtEdit(1).BackColor = System.Drawing.ColorTranslator.FromOle(&HC0FFFF)

@@ -416,9 +416,9 @@ ExitProc:
 
             ' Buttons 1 and 2 need access right value exactly 15, and button 3 needs a value above
             ' 1. Buttons 4-6 are always enabled.
-            cmdAction(1).Enabled = (ZUGRIFFSRECHT(20) = 15) 'Smartcard programmieren
-            cmdAction(2).Enabled = (ZUGRIFFSRECHT(21) = 15) 'Bdg-Medium/ dom-Etuis
-            cmdAction(3).Enabled = (ZUGRIFFSRECHT(2) > 1) 'in Betrieb nehmen
+            cmdAction(1).Enabled = (ZUGRIFFSRECHT(ZGR_PROGDEV) = ACCESS_ALL) 'Smartcard programmieren
+            cmdAction(2).Enabled = (ZUGRIFFSRECHT(ZGR_EVENTDEV) = ACCESS_ALL) 'Bdg-Medium/ dom-Etuis
+            cmdAction(3).Enabled = (ZUGRIFFSRECHT(ZGR_GERAETE) > 1) 'in Betrieb nehmen
 
             f.Visible = True
             f = Nothing
