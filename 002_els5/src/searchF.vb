@@ -357,7 +357,7 @@ lblCancel:
         xFilter = "where EreignisDatum is not null"
         xOrder = "order by EreignisDatum desc"
         ' Without access right 26 only entries with StammNr = 0 are listed.
-        If USER1.ZUGRIFFSRECHT(26) = 0 Then
+        If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = 0 Then
             xFilter = xFilter & " and StammNr=0"
         End If
 
@@ -900,7 +900,7 @@ lblExit:
             .ItemData(Idx) = -2
 
             incrI(EventGroupIdx, 1)
-            If USER1.ZUGRIFFSRECHT(26) = 15 Then
+            If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then
                 Idx = .AddItem(LG(234), -1)
                 .ItemData(Idx) = -3
 
@@ -920,7 +920,7 @@ lblExit:
             .ItemData(Idx) = -6
 
             incrI(EventGroupIdx, 1)
-            If USER1.ZUGRIFFSRECHT(26) = 15 Then
+            If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then
                 If KOMGEH Then
                     Idx = .AddItem(LG(636), -1)
                     .ItemData(Idx) = -7
@@ -1095,13 +1095,13 @@ lblExit:
                     Case 105 'Peripheriemon
                         xEvt = (XXX_OEM_DEVICES Or XDeviceTypNrACM04)
                     Case 128 '---
-                        If USER1.ZUGRIFFSRECHT(26) = 15 Then xEvt = True
+                        If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then xEvt = True
                     Case 129 'Tuerzu Orientierung oder Suchen
-                        If USER1.ZUGRIFFSRECHT(26) = 15 Then xEvt = XXX_ELS_DEVICES
+                        If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then xEvt = XXX_ELS_DEVICES
                     Case 130 'Tuer auf
-                        If USER1.ZUGRIFFSRECHT(26) = 15 Then xEvt = XXX_ELS_DEVICES
+                        If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then xEvt = XXX_ELS_DEVICES
                     Case 131 'Hauptmenue
-                        If USER1.ZUGRIFFSRECHT(26) = 15 Then xEvt = XXX_ELS_DEVICES
+                        If USER1.ZUGRIFFSRECHT(ZGR_HISTORY_ZUTRITT) = ACCESS_ALL Then xEvt = XXX_ELS_DEVICES
                     Case 132 'DEVICE ENTSPERRT ODER WIEDER AKTIVIERT
                         xEvt = XXX_V10_DEVICES
                     Case 133 'SCHLIESSVERSUCH KO

@@ -872,7 +872,7 @@ ExitUpdate:
         chkEnableEdit.Text = LG(854)
 
         ' The Tag keeps this rights result, and later enable checks compare it to "1".
-        Me.cmdUpdate.Enabled = (ZUGRIFFSRECHT(23) = 15)
+        Me.cmdUpdate.Enabled = (ZUGRIFFSRECHT(ZGR_CARDDEV) = ACCESS_ALL)
         Me.cmdUpdate.Tag = CBoolToAbsS(Me.cmdUpdate.Enabled)
 
         chkEnableEdit.Enabled = Me.cmdUpdate.Enabled
