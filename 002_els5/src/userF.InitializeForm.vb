@@ -392,9 +392,9 @@ Schluss:
 
         If CStr(Me.Tag) = "update" Then
             ' Area 3 rights of the current user: updating needs flag 4, creating needs flag 2.
-            TabX.Enabled = ((ZUGRIFFSRECHT(3) And 4) > 0)
+            TabX.Enabled = ((ZUGRIFFSRECHT(ZGR_BEDIENER) And ACCESS_UPDATE) > 0)
         Else
-            TabX.Enabled = ((ZUGRIFFSRECHT(3) And 2) > 0)
+            TabX.Enabled = ((ZUGRIFFSRECHT(ZGR_BEDIENER) And ACCESS_INSERT) > 0)
         End If
 
         UserIsEditedUser = (bediener = ar(2))
@@ -427,7 +427,7 @@ Schluss:
         Else
             ' Below 2 means at most the "new" flag on area 3. Editing yourself locks name and
             ' description; editing someone else locks all four fields and OK.
-            If ZUGRIFFSRECHT(3) < 2 Then
+            If ZUGRIFFSRECHT(ZGR_BEDIENER) < 2 Then
                 If UserIsEditedUser Then
                     xf = 2 'zugriffsrecht
                 Else
@@ -657,8 +657,8 @@ Schluss:
 
         If TabX.Enabled Then
             ToolBar.Items(2).Enabled = ((ZUGRIFFSRECHT(wz) And 2) > 0) 'Lesen
-            ToolBar.Items(3).Enabled = ((ZUGRIFFSRECHT(wz) And 4) > 0) 'Ändern
-            ToolBar.Items(4).Enabled = ((ZUGRIFFSRECHT(wz) And 8) > 0) 'Löschen
+            ToolBar.Items(3).Enabled = ((ZUGRIFFSRECHT(wz) And ACCESS_UPDATE) > 0) 'Ändern
+            ToolBar.Items(4).Enabled = ((ZUGRIFFSRECHT(wz) And ACCESS_DELETE) > 0) 'Löschen
             If Not ToolBar.Items(2).Enabled Then ToolBar.Items(2).ImageIndex = 5 'read
             If Not ToolBar.Items(3).Enabled Then ToolBar.Items(3).ImageIndex = 5 'change
             If Not ToolBar.Items(4).Enabled Then ToolBar.Items(4).ImageIndex = 5 'delete
@@ -705,7 +705,7 @@ Schluss:
 
         ' 15 is 1+2+4+8. If any of read, change or delete is checked and the current user lacks
         ' one of the four rights, New gets locked.
-        If dd AndAlso (ZUGRIFFSRECHT(wz) And 15) <> 15 Then 'not fullaccess
+        If dd AndAlso (ZUGRIFFSRECHT(wz) And ACCESS_ALL) <> ACCESS_ALL Then 'not fullaccess
             ToolBar.Items(0).Enabled = False 'Neu
         End If
     End Sub

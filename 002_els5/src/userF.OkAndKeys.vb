@@ -286,7 +286,7 @@ X:
 
                     DisconnectQuadalin()
 
-                    If ZUGRIFFSRECHT(3) < 2 Then MousePointer = 0 : Me.Hide() : Exit Sub
+                    If ZUGRIFFSRECHT(ZGR_BEDIENER) < 2 Then MousePointer = 0 : Me.Hide() : Exit Sub
 
                     ss = using1S("update # ", xtable)
 
