@@ -183,7 +183,7 @@ Module AcmRFNM
             DevKey = "tvlv-rfnm_" & DeviceNr
 
             'with lv1 ========================================================================
-            lv1.ListItems.Add(DevKey, Desc, 74).SubItems.Add(LeserNr)
+            lv1.ListItems.Add(DevKey, Desc, ICON_ACM_RFNM).SubItems.Add(LeserNr)
 
             ' Handle_RFNM_* read the device number from character 6 of this key. "RF", a
             ' two-character type and "-" must stay 5 characters; for example, RF2D-15 gives 15.
@@ -191,7 +191,7 @@ Module AcmRFNM
             Liste = Using2s("#.#", DeviceTyp, DeviceSNr)
 
             'with lv2 ========================================================================
-            li = lv2.ListItems.Add(sDevN, Desc, 74)
+            li = lv2.ListItems.Add(sDevN, Desc, ICON_ACM_RFNM)
 
             li.SubItems.Add(DeviceNr)
             li.SubItems.Add(Liste)

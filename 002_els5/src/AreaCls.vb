@@ -98,8 +98,8 @@ Friend Class AreaCls
 			If ELS_5.USE_AREA_ZUO Then
 				Dim N1 As System.Windows.Forms.TreeNode
 				
-				N1 = RootNode.Nodes.Add("tvlv-area", NodeDesc, 27)
-				N1.SelectedImageIndex = 27
+				N1 = RootNode.Nodes.Add("tvlv-area", NodeDesc, ICON_AREAS)
+				N1.SelectedImageIndex = ICON_AREAS
 				' The placeholder child makes the node show as expandable before its devices are
 				' loaded.
 				N1.Nodes.Add("tvlv-area_x", "-")

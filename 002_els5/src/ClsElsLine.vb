@@ -41,8 +41,8 @@ Friend Class ElsRfnmCls
 
     Public Sub Class_Init(ByVal RootNode As System.Windows.Forms.TreeNode, ByVal NodeDesc As String)
         If Not DisplayUserOnly AndAlso ELSLINE_ONLINE2 AndAlso DEMO_VERSION = False Then
-            Me.nodeX = RootNode.Nodes.Add("tvlv-rfnm", NodeDesc, 74)
-            Me.nodeX.SelectedImageIndex = 74
+            Me.nodeX = RootNode.Nodes.Add("tvlv-rfnm", NodeDesc, ICON_ACM_RFNM)
+            Me.nodeX.SelectedImageIndex = ICON_ACM_RFNM
             If ELSLINE_ONLINE2 Then
                 ' Marking it inserted makes Class_Insert return False for this node.
                 Me.IsInserted = True
@@ -87,8 +87,8 @@ Friend Class EniqRfnmCls
 
     Public Sub Class_Init(ByVal RootNode As System.Windows.Forms.TreeNode, ByVal NodeDesc As String)
         If Not DisplayUserOnly AndAlso ELSLINE_ONLINE2 AndAlso DEMO_VERSION = False Then
-            Me.nodeX = RootNode.Nodes.Add("tvlv-rf6D", NodeDesc, 74)
-            Me.nodeX.SelectedImageIndex = 74
+            Me.nodeX = RootNode.Nodes.Add("tvlv-rf6D", NodeDesc, ICON_ACM_RFNM)
+            Me.nodeX.SelectedImageIndex = ICON_ACM_RFNM
             ' The node is kept in nodeX but taken out of the tree with IsInserted False, so only
             ' Class_Insert makes it visible.
             RootNode.Nodes.RemoveAt(Me.nodeX.Index)

@@ -156,8 +156,8 @@ Friend Class UserCls
     End Sub
     Public Sub Class_Init(ByVal RootNode As System.Windows.Forms.TreeNode, ByVal NodeDesc As String)
         ' The node is added unconditionally, so it appears even when DisplayUserOnly is set.
-        Dim nodeX As System.Windows.Forms.TreeNode = RootNode.Nodes.Add("tvlv-user", NodeDesc, 28)
-        nodeX.SelectedImageIndex = 28
+        Dim nodeX As System.Windows.Forms.TreeNode = RootNode.Nodes.Add("tvlv-user", NodeDesc, ICON_USERS)
+        nodeX.SelectedImageIndex = ICON_USERS
     End Sub
 End Class
 
@@ -185,8 +185,8 @@ Friend Class ZzoneCls
     Public Sub Class_Init(ByVal RootNode As System.Windows.Forms.TreeNode, ByVal NodeDesc As String)
         If Not DisplayUserOnly Then
             Dim nodeX As System.Windows.Forms.TreeNode
-            nodeX = RootNode.Nodes.Add("tvlv-zzone", NodeDesc, 2)
-            nodeX.SelectedImageIndex = 2
+            nodeX = RootNode.Nodes.Add("tvlv-zzone", NodeDesc, ICON_ZEITZONE)
+            nodeX.SelectedImageIndex = ICON_ZEITZONE
         End If
     End Sub
 End Class

@@ -327,7 +327,7 @@ Module FEIERTAG1
 
         For II = 1 To dRows
             key = "tvlv-ftagkl_" & data(II, 2)
-            lv1.ListItems.Add(key, data(II, 1), 42)
+            lv1.ListItems.Add(key, data(II, 1), ICON_KALENDER)
         Next II
 
         Erase data
@@ -400,7 +400,7 @@ Module FEIERTAG1
             ' Handle_FTagKalender read the number from character 6 onward, so the prefix must stay
             ' five characters long.
             key = "FTKL-" & str0S(data(II, F_FTAGKALENDERNR), 3)
-            item1 = lv2.ListItems.Add(key, data(II, 2), 42)
+            item1 = lv2.ListItems.Add(key, data(II, 2), ICON_KALENDER)
 
             ' Column positions are looked up only for the first row and then reused. A sub-item is
             ' added only if its column tag exists.
@@ -734,7 +734,7 @@ Module FEIERTAG1
         For II = 1 To dRows
             key = NodeKey & "_" & data(II, 1)
 
-            lv1.ListItems.Add(key, DATABASE.XDateGR(data(II, 3)), 12).SubItems.Add(data(II, 2))
+            lv1.ListItems.Add(key, DATABASE.XDateGR(data(II, 3)), ICON_FEIERTAG).SubItems.Add(data(II, 2))
         Next II
 
         Erase data
@@ -801,7 +801,7 @@ Module FEIERTAG1
             ' "FTAG-" prefix: Handle_Feiertage reads the number from character 6 onward.
             key = "FTAG-" & str0S(data(II, F_FEIERTAGNR), 3)
             txt = DATABASE.XDateGR(data(II, F_DATE))
-            item1 = lv2.ListItems.Add(key, txt, 12)
+            item1 = lv2.ListItems.Add(key, txt, ICON_FEIERTAG)
 
             ' Weekday gives Monday = 1, while wtagFull is indexed from 0, hence the -1.
             wtagX = Weekday(CDate(data(II, F_DATE)), FirstDayOfWeek.Monday)
@@ -864,7 +864,7 @@ Module FEIERTAG1
         ' has an entry.
         If (rows = 0) Then
             key = "tvlv-szeit_1"
-            lv1.ListItems.Add(key, "( " & LG(993) & " )", 13).SubItems.Add("( " & LG(994) & " )")
+            lv1.ListItems.Add(key, "( " & LG(993) & " )", ICON_SOMMERZEIT).SubItems.Add("( " & LG(994) & " )")
             Erase data
             Return True
         End If
@@ -880,7 +880,7 @@ Module FEIERTAG1
 
         key = "tvlv-szeit_1"
         ' Only the first row is shown.
-        lv1.ListItems.Add(key, DATABASE.XDateGR(data(1, 1)), 13).SubItems.Add(DATABASE.XDateGR(data(1, 2)))
+        lv1.ListItems.Add(key, DATABASE.XDateGR(data(1, 1)), ICON_SOMMERZEIT).SubItems.Add(DATABASE.XDateGR(data(1, 2)))
 
         Erase data
         Return True
@@ -940,7 +940,7 @@ Module FEIERTAG1
         If w1 = False Then Erase data : Return False
 
         key = "S-001"  ' = das einzig mögliche Element !
-        item1 = lv2.ListItems.Add(key, DATABASE.XDateGR(data(1, 1)), 13)
+        item1 = lv2.ListItems.Add(key, DATABASE.XDateGR(data(1, 1)), ICON_SOMMERZEIT)
         item1.SubItems.Add(DATABASE.XDateGR(data(1, 2)))
         item1.SubItems.Add(DATABASE.DateTimeDbToSort(data(1, 3)))
         item1.SubItems.Add(data(1, 4))

@@ -134,8 +134,8 @@ Friend Class FTagCls
         If DisplayUserOnly Then Exit Sub
         If XXX_FEIERTAGE = False Then Exit Sub
 
-        xNode = RootNode.Nodes.Add("tvlv-ftagkl", NodeDesc, 12)
-        xNode.SelectedImageIndex = 12
+        xNode = RootNode.Nodes.Add("tvlv-ftagkl", NodeDesc, ICON_FEIERTAG)
+        xNode.SelectedImageIndex = ICON_FEIERTAG
         xNode.Nodes.Add("tvlv-ftagkl_x", "-")
 
     End Sub
