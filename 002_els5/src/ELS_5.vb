@@ -423,7 +423,7 @@ End Function
     ''' Image index of a device in the tree and lists: the symbol of the tree's device branch.
     ''' </summary>
     Public Function IconIdx_Device(ByVal DeviceTyp As String, ByVal DeviceNr As Integer) As Integer
-        IconIdx_Device = 31
+        IconIdx_Device = ICON_GERAETE
     End Function
 
 

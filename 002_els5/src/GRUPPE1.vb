@@ -1455,7 +1455,7 @@ ErrorExit:
         '
         For rp = 1 To rowCount
             setTag = "tvlv-gruppe_" & ColDat(rp, 2)
-            nNode = lv1.ListItems.Add(setTag, ColDat(rp, 1), 18)
+            nNode = lv1.ListItems.Add(setTag, ColDat(rp, 1), ICON_GRUPPE)
             nNode.SubItems.Add(ColDat(rp, 3))
             If ShowMandant Then
                 nNode.SubItems.Add(ColDat(rp, 4))
@@ -1541,14 +1541,14 @@ ErrorExit:
             aNode = lv1.ListItems(ix_key)
             lv12_SetColumnText("desc", ColDat(1, 2), lv1, lv2, aNode, eNode)
         Else
-            aNode = lv1.ListItems.Add(ix_key, ColDat(1, 2), 18)
+            aNode = lv1.ListItems.Add(ix_key, ColDat(1, 2), ICON_GRUPPE)
         End If
 
         If lv2.ItemExists(gKey) = True Then
             eNode = lv2.ListItems.Item(gKey)
             lv12_SetColumnText("desc", ColDat(1, 2), lv1, lv2, aNode, eNode)
         Else
-            eNode = lv2.ListItems.Add(gKey, ColDat(1, 2), 18)
+            eNode = lv2.ListItems.Add(gKey, ColDat(1, 2), ICON_GRUPPE)
         End If
         lv12_SetColumnText("g_id", ColDat(1, 1), lv1, lv2, aNode, eNode)
         lv12_SetColumnText("grup", ColDat(1, 3), lv1, lv2, aNode, eNode)
@@ -1699,7 +1699,7 @@ ExitError:
         '
         For rp = 1 To cRows
             ix_key = "G-" & str0S(ColDat(rp, 1), 4)
-            nNode = lv2.ListItems.Add(ix_key, ColDat(rp, 2), 18)
+            nNode = lv2.ListItems.Add(ix_key, ColDat(rp, 2), ICON_GRUPPE)
             Handle_Refresh_lv2(2, lv2, nNode, IsRefresh)
             '
             If rp = 1 AndAlso lv2.GetColumnTagIndex("g_id", nCol) Then
@@ -1960,7 +1960,7 @@ ErrorExit:
             ' In intelligent mode, icon 26 changes to 65 only when DX_S4 is above 0 and the area
             ' has a valid group id.
             If PRO_TRSMODE_INTELLIGENT = True AndAlso _
-                        IconIdx = 26 Then  ' zeige id_btn
+                        IconIdx = ICON_AREA Then  ' zeige id_btn
                 Dim DeviceNr As Int32
                 Dim dxS4 As Int32
                 DeviceNr = valI(ColDat(rp, 2), False)
@@ -1973,7 +1973,7 @@ ErrorExit:
                             DbError)
                     If DbError Then GoTo ErrorExit
                     If GroupIdOk = True Then
-                        IconIdx = 65        ' zeige id_grp
+                        IconIdx = ICON_AREA_ITLG        ' zeige id_grp
                     End If
                 End If
             End If

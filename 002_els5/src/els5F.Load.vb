@@ -656,8 +656,8 @@ ErrorHandler:
         tv1.DisableNextSelectClick()
 
         ' treeview root node
-        RootNode = tv1.Nodes.Add("tvlv-root", AppTitle, 34)
-        RootNode.SelectedImageIndex = 34
+        RootNode = tv1.Nodes.Add("tvlv-root", AppTitle, ICON_ELS5)
+        RootNode.SelectedImageIndex = ICON_ELS5
 
         ' For a remote application the saved window state is not applied.
         If IsRemoteApplication Then

@@ -50,8 +50,8 @@ Partial Class els5F
                 clsLine.ShowInLv(xN, lvX, lv2)
                 With lvX
                     For iCAO = 0 To .ListItems.Count - 1
-                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, 33)
-                        xN0.selectedimageindex = 33
+                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, ICON_LINE)
+                        xN0.selectedimageindex = ICON_LINE
                     Next
                 End With
             ElseIf InStr(1, xN.Name, "tvlv-area", vbTextCompare) = 1 Then
@@ -149,8 +149,8 @@ Partial Class els5F
                 clsGruppe.ShowInLv(xN, lvX, lv2)
                 With lvX
                     For iCAO = 0 To .ListItems.Count - 1
-                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, 18)
-                        xN0.selectedimageindex = 18
+                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, ICON_GRUPPE)
+                        xN0.selectedimageindex = ICON_GRUPPE
                     Next
                 End With
             ElseIf InStr(1, xN.Name, "tvlv-ftagkl", vbTextCompare) = 1 Then
@@ -158,8 +158,8 @@ Partial Class els5F
                 clsFtag.ShowInLv(xN, lvX, lv2)
                 With lvX
                     For iCAO = 0 To .ListItems.Count - 1
-                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, 42)
-                        xN0.selectedimageindex = 42
+                        xN0 = xN.Nodes.Add(.ListItems(iCAO).name, .ListItems(iCAO).Text, ICON_KALENDER)
+                        xN0.selectedimageindex = ICON_KALENDER
                     Next
                 End With
             ElseIf InStr(1, xN.Name, "tvlv-trspndr", vbTextCompare) = 1 Then

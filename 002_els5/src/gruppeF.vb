@@ -1032,7 +1032,7 @@ Friend Class gruppeF
 		Dim Index As Short
 		
 		Dim ImgX As System.Drawing.Bitmap
-		ImgX = els5F.imgSmallIcons.Images(18)
+		ImgX = els5F.imgSmallIcons.Images(ICON_GRUPPE)
 		Me.Icon = IconOfBitmap(ImgX)
 		
 		pic1.Image = els5F.imgLargeIcons.Images(18)

@@ -63,7 +63,7 @@ Friend Class gruppezuoF
 		Me.CenterToParent()
 		Me.Text = ELS5_INFO & LG(1088) & "..."
 
-		bm = els5F.imgSmallIcons.Images(18) 'gruppe
+		bm = els5F.imgSmallIcons.Images(ICON_GRUPPE) 'gruppe
 		' Icon-Handle holen
 		icoX = IconOfBitmap(bm)
 		Me.Icon = icoX
