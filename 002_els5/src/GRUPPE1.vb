@@ -2770,34 +2770,34 @@ ExitOk:
                         ' by a removal restores the original icon. Unlisted icons become 7 here
                         ' and 8 there, and those do not map back.
                         Select Case lv2.ImageIndex
-                            Case 14
-                                lv2.ImageIndex = 3
-                            Case 15
-                                lv2.ImageIndex = 6
-                            Case 21
-                                lv2.ImageIndex = 20
-                            Case 25
-                                lv2.ImageIndex = 24
-                            Case 39
-                                lv2.ImageIndex = 38
-                            Case 44
-                                lv2.ImageIndex = 43
-                            Case 49
-                                lv2.ImageIndex = 48
-                            Case 58
-                                lv2.ImageIndex = 57
-                            Case 68
-                                lv2.ImageIndex = 67
-                            Case 73
-                                lv2.ImageIndex = 72
-                            Case 64
-                                lv2.ImageIndex = 63
+                            Case ICON_KNAUFZYL_ZE0
+                                lv2.ImageIndex = ICON_KNAUFZYL
+                            Case ICON_STG_MFS_ZE0
+                                lv2.ImageIndex = ICON_STG_MFS
+                            Case ICON_LESEREINHEIT_ZE0
+                                lv2.ImageIndex = ICON_LESEREINHEIT
+                            Case ICON_STG_V10_ZE0
+                                lv2.ImageIndex = ICON_STG_V10
+                            Case ICON_STG_OEM_ZE0
+                                lv2.ImageIndex = ICON_STG_OEM
+                            Case ICON_STG_BUT_ZE0
+                                lv2.ImageIndex = ICON_STG_BUT
+                            Case ICON_PTG_RDR_ZE0
+                                lv2.ImageIndex = ICON_PTG_RDR
+                            Case ICON_STG_ACM_ZE0
+                                lv2.ImageIndex = ICON_STG_ACM
+                            Case ICON_PELSAZO_ZE0
+                                lv2.ImageIndex = ICON_PELSAZO
+                            Case ICON_ZYL_ELS_47_ZE0
+                                lv2.ImageIndex = ICON_ZYL_ELS_47
+                            Case ICON_ZYL_PRO_ZE0
+                                lv2.ImageIndex = ICON_ZYL_PRO
                             Case 70
                                 lv2.ImageIndex = 69
-                            Case 76
-                                lv2.ImageIndex = 75
+                            Case ICON_GUARD_28_ZE0
+                                lv2.ImageIndex = ICON_GUARD_28
                             Case Else
-                                lv2.ImageIndex = 7
+                                lv2.ImageIndex = ICON_NEW
                         End Select
 
                         lv2.SubItems.Item(3).Text = ColDat(rpR, 2)
@@ -2922,34 +2922,34 @@ ExitError:
                             End If
 
                             Select Case lv2.ImageIndex
-                                Case 3
-                                    lv2.ImageIndex = 14
-                                Case 6
-                                    lv2.ImageIndex = 15
-                                Case 20
-                                    lv2.ImageIndex = 21
-                                Case 24
-                                    lv2.ImageIndex = 25
-                                Case 38
-                                    lv2.ImageIndex = 39
-                                Case 43
-                                    lv2.ImageIndex = 44
-                                Case 48
-                                    lv2.ImageIndex = 49
-                                Case 57
-                                    lv2.ImageIndex = 58
-                                Case 67
-                                    lv2.ImageIndex = 68
-                                Case 72
-                                    lv2.ImageIndex = 73
-                                Case 63
-                                    lv2.ImageIndex = 64
+                                Case ICON_KNAUFZYL
+                                    lv2.ImageIndex = ICON_KNAUFZYL_ZE0
+                                Case ICON_STG_MFS
+                                    lv2.ImageIndex = ICON_STG_MFS_ZE0
+                                Case ICON_LESEREINHEIT
+                                    lv2.ImageIndex = ICON_LESEREINHEIT_ZE0
+                                Case ICON_STG_V10
+                                    lv2.ImageIndex = ICON_STG_V10_ZE0
+                                Case ICON_STG_OEM
+                                    lv2.ImageIndex = ICON_STG_OEM_ZE0
+                                Case ICON_STG_BUT
+                                    lv2.ImageIndex = ICON_STG_BUT_ZE0
+                                Case ICON_PTG_RDR
+                                    lv2.ImageIndex = ICON_PTG_RDR_ZE0
+                                Case ICON_STG_ACM
+                                    lv2.ImageIndex = ICON_STG_ACM_ZE0
+                                Case ICON_PELSAZO
+                                    lv2.ImageIndex = ICON_PELSAZO_ZE0
+                                Case ICON_ZYL_ELS_47
+                                    lv2.ImageIndex = ICON_ZYL_ELS_47_ZE0
+                                Case ICON_ZYL_PRO
+                                    lv2.ImageIndex = ICON_ZYL_PRO_ZE0
                                 Case 69
                                     lv2.ImageIndex = 70
-                                Case 75
-                                    lv2.ImageIndex = 76
+                                Case ICON_GUARD_28
+                                    lv2.ImageIndex = ICON_GUARD_28_ZE0
                                 Case Else
-                                    lv2.ImageIndex = 8
+                                    lv2.ImageIndex = ICON_NEW_ZE0
                             End Select
                             lv2.SubItems.Item(3).Text = "---"
                             Exit For

@@ -114,37 +114,37 @@ Partial Friend Class stammF
                         ' becomes 8. The non-zero branch below maps the pairs back. A new pair
                         ' needs a case in both branches and in the multi-select copy.
                         Select Case itmDx.ImageIndex
-                            Case 3
-                                itmDx.ImageIndex = 14
-                            Case 6
-                                itmDx.ImageIndex = 15
-                            Case 20
-                                itmDx.ImageIndex = 21
-                            Case 24
-                                itmDx.ImageIndex = 25
-                            Case 38
-                                itmDx.ImageIndex = 39
+                            Case ICON_KNAUFZYL
+                                itmDx.ImageIndex = ICON_KNAUFZYL_ZE0
+                            Case ICON_STG_MFS
+                                itmDx.ImageIndex = ICON_STG_MFS_ZE0
+                            Case ICON_LESEREINHEIT
+                                itmDx.ImageIndex = ICON_LESEREINHEIT_ZE0
+                            Case ICON_STG_V10
+                                itmDx.ImageIndex = ICON_STG_V10_ZE0
+                            Case ICON_STG_OEM
+                                itmDx.ImageIndex = ICON_STG_OEM_ZE0
                                 cmdSBitsZuo.Enabled = False
-                            Case 43
-                                itmDx.ImageIndex = 44
-                            Case 48
-                                itmDx.ImageIndex = 49
-                            Case 57
-                                itmDx.ImageIndex = 58
-                            Case 67
-                                itmDx.ImageIndex = 68
-                            Case 72
-                                itmDx.ImageIndex = 73
+                            Case ICON_STG_BUT
+                                itmDx.ImageIndex = ICON_STG_BUT_ZE0
+                            Case ICON_PTG_RDR
+                                itmDx.ImageIndex = ICON_PTG_RDR_ZE0
+                            Case ICON_STG_ACM
+                                itmDx.ImageIndex = ICON_STG_ACM_ZE0
+                            Case ICON_PELSAZO
+                                itmDx.ImageIndex = ICON_PELSAZO_ZE0
+                            Case ICON_ZYL_ELS_47
+                                itmDx.ImageIndex = ICON_ZYL_ELS_47_ZE0
                                 cmdABZuo.Enabled = False
-                            Case 63
-                                itmDx.ImageIndex = 64
+                            Case ICON_ZYL_PRO
+                                itmDx.ImageIndex = ICON_ZYL_PRO_ZE0
                                 cmdABZuo.Enabled = False
                             Case 69
                                 itmDx.ImageIndex = 70
-                            Case 75
-                                itmDx.ImageIndex = 76
+                            Case ICON_GUARD_28
+                                itmDx.ImageIndex = ICON_GUARD_28_ZE0
                             Case Else
-                                itmDx.ImageIndex = 8
+                                itmDx.ImageIndex = ICON_NEW_ZE0
                         End Select
                         lvRechte.xSubItems(Kx, 3) = itmZz.SubItems(1).Text
                     End If
@@ -160,41 +160,41 @@ Partial Friend Class stammF
                         ' An index with no pair is left as it is here, unlike the Case Else in the
                         ' zone-0 branch.
                         Select Case itmDx.ImageIndex
-                            Case 14
-                                itmDx.ImageIndex = 3
-                            Case 15
-                                itmDx.ImageIndex = 6
-                            Case 21
-                                itmDx.ImageIndex = 20
-                            Case 25
-                                itmDx.ImageIndex = 24
-                            Case 39
-                                itmDx.ImageIndex = 38
+                            Case ICON_KNAUFZYL_ZE0
+                                itmDx.ImageIndex = ICON_KNAUFZYL
+                            Case ICON_STG_MFS_ZE0
+                                itmDx.ImageIndex = ICON_STG_MFS
+                            Case ICON_LESEREINHEIT_ZE0
+                                itmDx.ImageIndex = ICON_LESEREINHEIT
+                            Case ICON_STG_V10_ZE0
+                                itmDx.ImageIndex = ICON_STG_V10
+                            Case ICON_STG_OEM_ZE0
+                                itmDx.ImageIndex = ICON_STG_OEM
                                 If CStr(itmDx.Tag) = "---" Then
                                     cmdSBitsZuo.Enabled = False
                                 End If
-                            Case 44
-                                itmDx.ImageIndex = 43
-                            Case 49
-                                itmDx.ImageIndex = 48
-                            Case 58
-                                itmDx.ImageIndex = 57
-                            Case 68
-                                itmDx.ImageIndex = 67
-                            Case 73
-                                itmDx.ImageIndex = 72
+                            Case ICON_STG_BUT_ZE0
+                                itmDx.ImageIndex = ICON_STG_BUT
+                            Case ICON_PTG_RDR_ZE0
+                                itmDx.ImageIndex = ICON_PTG_RDR
+                            Case ICON_STG_ACM_ZE0
+                                itmDx.ImageIndex = ICON_STG_ACM
+                            Case ICON_PELSAZO_ZE0
+                                itmDx.ImageIndex = ICON_PELSAZO
+                            Case ICON_ZYL_ELS_47_ZE0
+                                itmDx.ImageIndex = ICON_ZYL_ELS_47
                                 If CStr(itmDx.Tag) = "---" Then
                                     cmdABZuo.Enabled = False
                                 End If
-                            Case 64
-                                itmDx.ImageIndex = 63
+                            Case ICON_ZYL_PRO_ZE0
+                                itmDx.ImageIndex = ICON_ZYL_PRO
                                 If CStr(itmDx.Tag) = "---" Then
                                     cmdABZuo.Enabled = False
                                 End If
                             Case 70
                                 itmDx.ImageIndex = 69
-                            Case 76
-                                itmDx.ImageIndex = 75
+                            Case ICON_GUARD_28_ZE0
+                                itmDx.ImageIndex = ICON_GUARD_28
                         End Select
                         lvRechte.xSubItems(Kx, 3) = itmZz.SubItems(1).Text
                     End If
@@ -212,37 +212,37 @@ Partial Friend Class stammF
                         If NewZeitzone = 0 Then
                             If Check_Zeitzone0_Ok(NewObj, StammNr, ErrCode) = True Then
                                 Select Case itmDx.ImageIndex
-                                    Case 3
-                                        itmDx.ImageIndex = 14
-                                    Case 6
-                                        itmDx.ImageIndex = 15
-                                    Case 20
-                                        itmDx.ImageIndex = 21
-                                    Case 24
-                                        itmDx.ImageIndex = 25
-                                    Case 38
-                                        itmDx.ImageIndex = 39
+                                    Case ICON_KNAUFZYL
+                                        itmDx.ImageIndex = ICON_KNAUFZYL_ZE0
+                                    Case ICON_STG_MFS
+                                        itmDx.ImageIndex = ICON_STG_MFS_ZE0
+                                    Case ICON_LESEREINHEIT
+                                        itmDx.ImageIndex = ICON_LESEREINHEIT_ZE0
+                                    Case ICON_STG_V10
+                                        itmDx.ImageIndex = ICON_STG_V10_ZE0
+                                    Case ICON_STG_OEM
+                                        itmDx.ImageIndex = ICON_STG_OEM_ZE0
                                         cmdSBitsZuo.Enabled = False
-                                    Case 43
-                                        itmDx.ImageIndex = 44
-                                    Case 48
-                                        itmDx.ImageIndex = 49
-                                    Case 57
-                                        itmDx.ImageIndex = 58
-                                    Case 67
-                                        itmDx.ImageIndex = 68
-                                    Case 72
-                                        itmDx.ImageIndex = 73
+                                    Case ICON_STG_BUT
+                                        itmDx.ImageIndex = ICON_STG_BUT_ZE0
+                                    Case ICON_PTG_RDR
+                                        itmDx.ImageIndex = ICON_PTG_RDR_ZE0
+                                    Case ICON_STG_ACM
+                                        itmDx.ImageIndex = ICON_STG_ACM_ZE0
+                                    Case ICON_PELSAZO
+                                        itmDx.ImageIndex = ICON_PELSAZO_ZE0
+                                    Case ICON_ZYL_ELS_47
+                                        itmDx.ImageIndex = ICON_ZYL_ELS_47_ZE0
                                         cmdABZuo.Enabled = False
-                                    Case 63
-                                        itmDx.ImageIndex = 64
+                                    Case ICON_ZYL_PRO
+                                        itmDx.ImageIndex = ICON_ZYL_PRO_ZE0
                                         cmdABZuo.Enabled = False
                                     Case 69
                                         itmDx.ImageIndex = 70
-                                    Case 75
-                                        itmDx.ImageIndex = 76
+                                    Case ICON_GUARD_28
+                                        itmDx.ImageIndex = ICON_GUARD_28_ZE0
                                     Case Else
-                                        itmDx.ImageIndex = 8
+                                        itmDx.ImageIndex = ICON_NEW_ZE0
                                 End Select
                                 lvRechte.xSubItems(Kx, 3) = itmZz.SubItems(1).Text
                             End If
@@ -257,41 +257,41 @@ Partial Friend Class stammF
                             End If
                             If PasteOk = True Then
                                 Select Case itmDx.ImageIndex
-                                    Case 14
-                                        itmDx.ImageIndex = 3
-                                    Case 15
-                                        itmDx.ImageIndex = 6
-                                    Case 21
-                                        itmDx.ImageIndex = 20
-                                    Case 25
-                                        itmDx.ImageIndex = 24
-                                    Case 39
-                                        itmDx.ImageIndex = 38
+                                    Case ICON_KNAUFZYL_ZE0
+                                        itmDx.ImageIndex = ICON_KNAUFZYL
+                                    Case ICON_STG_MFS_ZE0
+                                        itmDx.ImageIndex = ICON_STG_MFS
+                                    Case ICON_LESEREINHEIT_ZE0
+                                        itmDx.ImageIndex = ICON_LESEREINHEIT
+                                    Case ICON_STG_V10_ZE0
+                                        itmDx.ImageIndex = ICON_STG_V10
+                                    Case ICON_STG_OEM_ZE0
+                                        itmDx.ImageIndex = ICON_STG_OEM
                                         If CStr(itmDx.Tag) = "---" Then
                                             cmdSBitsZuo.Enabled = False
                                         End If
-                                    Case 44
-                                        itmDx.ImageIndex = 43
-                                    Case 49
-                                        itmDx.ImageIndex = 48
-                                    Case 58
-                                        itmDx.ImageIndex = 57
-                                    Case 68
-                                        itmDx.ImageIndex = 67
-                                    Case 73
-                                        itmDx.ImageIndex = 72
+                                    Case ICON_STG_BUT_ZE0
+                                        itmDx.ImageIndex = ICON_STG_BUT
+                                    Case ICON_PTG_RDR_ZE0
+                                        itmDx.ImageIndex = ICON_PTG_RDR
+                                    Case ICON_STG_ACM_ZE0
+                                        itmDx.ImageIndex = ICON_STG_ACM
+                                    Case ICON_PELSAZO_ZE0
+                                        itmDx.ImageIndex = ICON_PELSAZO
+                                    Case ICON_ZYL_ELS_47_ZE0
+                                        itmDx.ImageIndex = ICON_ZYL_ELS_47
                                         If CStr(itmDx.Tag) = "---" Then
                                             cmdABZuo.Enabled = False
                                         End If
-                                    Case 64
-                                        itmDx.ImageIndex = 63
+                                    Case ICON_ZYL_PRO_ZE0
+                                        itmDx.ImageIndex = ICON_ZYL_PRO
                                         If CStr(itmDx.Tag) = "---" Then
                                             cmdABZuo.Enabled = False
                                         End If
                                     Case 70
                                         itmDx.ImageIndex = 69
-                                    Case 76
-                                        itmDx.ImageIndex = 75
+                                    Case ICON_GUARD_28_ZE0
+                                        itmDx.ImageIndex = ICON_GUARD_28
                                 End Select
                                 lvRechte.xSubItems(Kx, 3) = itmZz.SubItems(1).Text
                             End If
