@@ -23,30 +23,30 @@ Partial Module STAMM1
         With selectF
             If (tTyp2 = TTYP_BUTLER) Then
                 selectF.Text = using1S(LG(1249), Format2(cid, KartenBez))
-                iImgIdx = 20
+                iImgIdx = SEL_ICON_TRSP_BUTLER
             Else
                 selectF.Text = using1S(LG(551), Format2(cid, KartenBez))
                 Select Case tTyp2
                     Case "00"
-                        iImgIdx = 25
+                        iImgIdx = SEL_ICON_TRSP_HITAG_2
                     Case "01"
-                        iImgIdx = 26
+                        iImgIdx = SEL_ICON_TRSP_HITAG_1
                     Case "02"
-                        iImgIdx = 22
+                        iImgIdx = SEL_ICON_TRSP_DEISTER
                     Case "03"
-                        iImgIdx = 23
+                        iImgIdx = SEL_ICON_TRSP_DEISTER_2
                     Case TTYP_HITAG_S
-                        iImgIdx = 27
+                        iImgIdx = SEL_ICON_TRSP_HITAG_S
                     Case TTYP_EM_1
-                        iImgIdx = 31
+                        iImgIdx = SEL_ICON_TRSP_EM_1
                     Case TTYP_EM_2
-                        iImgIdx = 32    'EM
+                        iImgIdx = SEL_ICON_TRSP_EM_2    'EM
                     Case TTYP_MIFARE_C
-                        iImgIdx = 22
+                        iImgIdx = SEL_ICON_TRSP_DEISTER
                     Case TTYP_MIFARE_D
-                        iImgIdx = 23
+                        iImgIdx = SEL_ICON_TRSP_DEISTER_2
                     Case Else
-                        iImgIdx = 5
+                        iImgIdx = SEL_ICON_TRSP_HITAG
                 End Select
             End If
 
@@ -65,7 +65,7 @@ Partial Module STAMM1
                         sfields = Space(16) & using1S(LG(552), xFeld(i2, 4))
                         StammNr = using2S("S-#-#-000000", str0(mandant.MandantNr, 3), str0(i2, 2))
 
-                        selectF.lvSelect.ListItems.Add(StammNr, sfields, 2)
+                        selectF.lvSelect.ListItems.Add(StammNr, sfields, SEL_ICON_NEW)
 
                         xname = AddByComma(xname, "'" & str0(i2, 2) & "'")
                         NofInfoFlds = NofInfoFlds + 1
