@@ -95,58 +95,58 @@ Partial Module DEVICE1
             'Lesen aller Device-Gruppen, die einen Transponder benötigen
             Select Case DeviceTyp
                 Case "04", "05" 'LI1, LI1IP3
-                    ImageKey = 4
+                    ImageKey = SEL_ICON_HANDHELD
                 Case "08", "09" 'FGX, ZMX
-                    ImageKey = 18
+                    ImageKey = SEL_ICON_PDA_OEM
                 Case "0A", "0B" 'SimCard, CardFps
-                    ImageKey = 7
+                    ImageKey = SEL_ICON_MODEM
                     cd = Check_DeviceZuo_ButPtg(devices_r(i1, 1))
                 Case "11"
-                    ImageKey = 3
+                    ImageKey = SEL_ICON_KNAUFZYL
                 Case "12"
-                    ImageKey = 6
+                    ImageKey = SEL_ICON_STG_MFS
                 Case "13"
-                    ImageKey = 10
+                    ImageKey = SEL_ICON_LESEREINHEIT
                 Case "15"
-                    ImageKey = 17
+                    ImageKey = SEL_ICON_STG_OEM
                 Case "16"
-                    ImageKey = 19
+                    ImageKey = SEL_ICON_STG_BUT
                 Case "21", "22"
-                    ImageKey = 35
+                    ImageKey = SEL_ICON_BSL_PRO
                 Case "26", "2D", "2E", "2F"
-                    ImageKey = 30
+                    ImageKey = SEL_ICON_STG_ACM
                 Case "32", "34", "36", "3E"
-                    ImageKey = 30
+                    ImageKey = SEL_ICON_STG_ACM
                 Case "3F"
-                    ImageKey = 34
+                    ImageKey = SEL_ICON_PELSAZO
                 Case "40", "41", "49", "4B", "4D", "4F"
-                    ImageKey = 33
+                    ImageKey = SEL_ICON_ZYL_PRO
                 Case "42"
                     DeviceNr = valI(devices_r(i1, 1), False)
                     DeviceTyp1 = ""
                     If Not Get_DeviceOtherData(DeviceNr, 300, "DeviceTyp", DeviceTyp1, "") Then Exit Sub
                     Select Case DeviceTyp1
                         Case "21", "22"
-                            ImageKey = 35
+                            ImageKey = SEL_ICON_BSL_PRO
                         Case "26"
-                            ImageKey = 30
+                            ImageKey = SEL_ICON_STG_ACM
                         Case "36"
-                            ImageKey = 30
+                            ImageKey = SEL_ICON_STG_ACM
                         Case "47"
-                            ImageKey = 37
+                            ImageKey = SEL_ICON_ZYL_ELS_47
                         Case "48"
-                            ImageKey = 37
+                            ImageKey = SEL_ICON_ZYL_ELS_47
                         Case "28", "29"
-                            ImageKey = 39
+                            ImageKey = SEL_ICON_GUARD_28
                         Case Else
-                            ImageKey = 33
+                            ImageKey = SEL_ICON_ZYL_PRO
                     End Select
                 Case "47"
-                    ImageKey = 37
+                    ImageKey = SEL_ICON_ZYL_ELS_47
                 Case "48"
-                    ImageKey = 37
+                    ImageKey = SEL_ICON_ZYL_ELS_47
                 Case "28", "29"
-                    ImageKey = 39
+                    ImageKey = SEL_ICON_GUARD_28
                 Case Else
                     cd = False
             End Select

@@ -140,33 +140,33 @@ Partial Module DEVICE1
                             Select Case k3
 
                                 Case "11"
-                                    IconNr = 3
+                                    IconNr = SEL_ICON_KNAUFZYL
                                 Case "12"
-                                    IconNr = 6
+                                    IconNr = SEL_ICON_STG_MFS
                                 Case "13"
-                                    IconNr = 10
+                                    IconNr = SEL_ICON_LESEREINHEIT
                                 Case "14"
-                                    IconNr = 11
+                                    IconNr = SEL_ICON_STG_V10
                                 Case "15"
-                                    IconNr = 17
+                                    IconNr = SEL_ICON_STG_OEM
                                 Case "16"
-                                    IconNr = 19
+                                    IconNr = SEL_ICON_STG_BUT
                                 Case "18"
-                                    IconNr = 24
+                                    IconNr = SEL_ICON_PTG_RDR
 
                                 Case "21", "22"
-                                    IconNr = 35
+                                    IconNr = SEL_ICON_BSL_PRO
 
                                 Case "26", "2E", "2F"
-                                    IconNr = 30
+                                    IconNr = SEL_ICON_STG_ACM
 
                                 Case "32", "34", "36", "3C", "3E"
-                                    IconNr = 30
+                                    IconNr = SEL_ICON_STG_ACM
 
                                 Case "3F"
-                                    IconNr = 34
+                                    IconNr = SEL_ICON_PELSAZO
                                 Case "40", "41", "49", "4B", "4D", "4F"
-                                    IconNr = 33
+                                    IconNr = SEL_ICON_ZYL_PRO
                                 Case "42"
                                     k7 = ""
                                     ' For type 42 the real device type is read from
@@ -178,33 +178,33 @@ Partial Module DEVICE1
                                     End If
                                     Select Case k7
                                         Case "21", "22"
-                                            IconNr = 35
+                                            IconNr = SEL_ICON_BSL_PRO
                                         Case "26"
-                                            IconNr = 30
+                                            IconNr = SEL_ICON_STG_ACM
                                         Case "36"
-                                            IconNr = 30
+                                            IconNr = SEL_ICON_STG_ACM
                                         Case "47"
-                                            IconNr = 37
+                                            IconNr = SEL_ICON_ZYL_ELS_47
                                         Case "48"
-                                            IconNr = 37
+                                            IconNr = SEL_ICON_ZYL_ELS_47
                                         Case "28", "29"
-                                            IconNr = 39
+                                            IconNr = SEL_ICON_GUARD_28
                                         Case Else
-                                            IconNr = 33
+                                            IconNr = SEL_ICON_ZYL_PRO
                                     End Select
                                 Case "47", "48"
-                                    IconNr = 37
+                                    IconNr = SEL_ICON_ZYL_ELS_47
                                 Case "28", "29"
-                                    IconNr = 39
+                                    IconNr = SEL_ICON_GUARD_28
                                 Case "50", "53", "58", "5C"
-                                    IconNr = 33
+                                    IconNr = SEL_ICON_ZYL_PRO
                                 Case "62"
-                                    IconNr = 30
+                                    IconNr = SEL_ICON_STG_ACM
                                 Case "71"
-                                    IconNr = 35
+                                    IconNr = SEL_ICON_BSL_PRO
 
                                 Case "FF"
-                                    IconNr = 12
+                                    IconNr = SEL_ICON_AREA
 
                                 Case Else
                                     selectOK = False

@@ -226,64 +226,64 @@ Partial Module DEVICE1
          For Index = 1 To Anzahl2
             Select Case DataArray(Index, 1)
                Case "04", "05", "06", "07"
-                  Icon_Index = 4
+                  Icon_Index = SEL_ICON_HANDHELD
                Case "08", "09"
-                  Icon_Index = 18
+                  Icon_Index = SEL_ICON_PDA_OEM
                Case "0A", "0B"
-                  Icon_Index = 7
+                  Icon_Index = SEL_ICON_MODEM
                Case "0E"
-                  Icon_Index = 19
+                  Icon_Index = SEL_ICON_STG_BUT
                Case "11"
-                  Icon_Index = 3
+                  Icon_Index = SEL_ICON_KNAUFZYL
                Case "12"
-                  Icon_Index = 6
+                  Icon_Index = SEL_ICON_STG_MFS
                Case "13"
-                  Icon_Index = 10
+                  Icon_Index = SEL_ICON_LESEREINHEIT
                Case "14"
-                  Icon_Index = 11
+                  Icon_Index = SEL_ICON_STG_V10
                Case "15"
-                  Icon_Index = 17
+                  Icon_Index = SEL_ICON_STG_OEM
                Case "16"
-                  Icon_Index = 19
+                  Icon_Index = SEL_ICON_STG_BUT
                Case "18"
-                  Icon_Index = 24
+                  Icon_Index = SEL_ICON_PTG_RDR
                Case "21"
                   ' Under a modem parent, type "21" gets icon 0, and the Icon_Index >= 2 test
                   ' below leaves it out of the list.
                   If ISA_DES Then
                      Icon_Index = 0
                   Else
-                     Icon_Index = 35
+                     Icon_Index = SEL_ICON_BSL_PRO
                   End If
                Case "31", "32", "3C", "3E"
-                  Icon_Index = 30
+                  Icon_Index = SEL_ICON_STG_ACM
                Case "3F"
-                  Icon_Index = 34
+                  Icon_Index = SEL_ICON_PELSAZO
                Case "42"
-                  Icon_Index = 36
+                  Icon_Index = SEL_ICON_CHAMELION_DEV
                Case "47", "48"
-                  Icon_Index = 37
+                  Icon_Index = SEL_ICON_ZYL_ELS_47
                   ' Index_CB is the list position the list scrolls to, plus one. Types "47", "48",
                   ' "28" and "29" overwrite it, while "53" only sets it when nothing was set before.
                   Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "28", "29"
-                  Icon_Index = 39
+                  Icon_Index = SEL_ICON_GUARD_28
                   Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "49"
-                  Icon_Index = 33
+                  Icon_Index = SEL_ICON_ZYL_PRO
                Case "53"
-                  Icon_Index = 33
+                  Icon_Index = SEL_ICON_ZYL_PRO
                   If Index_CB = 0 Then Index_CB = selectF.lvSelect.ListItems.Count + 1
                Case "58"
-                  Icon_Index = 33
+                  Icon_Index = SEL_ICON_ZYL_PRO
                Case "24", "26", "2E", "2F", "62", "63"
-                  Icon_Index = 30
+                  Icon_Index = SEL_ICON_STG_ACM
                Case "2D", "6D"
-                  Icon_Index = 38
+                  Icon_Index = SEL_ICON_ACM_RFNM
                Case "71"
-                  Icon_Index = 35
+                  Icon_Index = SEL_ICON_BSL_PRO
                Case Else
-                  Icon_Index = 2
+                  Icon_Index = SEL_ICON_NEW
             End Select
 
             If DataArray(Index, 1) = "26" Then
