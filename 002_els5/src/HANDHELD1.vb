@@ -614,17 +614,17 @@ Module HANDHELD1
         For r = 1 To rCnt
             ptgindiziert = 0
             Select Case fa(r, 3)
-                Case "04", "05", "06", "07" : IconIdx = 4
+                Case "04", "05", "06", "07" : IconIdx = ICON_HANDHELD
 
-                Case "08", "09" : IconIdx = 40
+                Case "08", "09" : IconIdx = ICON_PDA_OEMBUTACM
 
-                Case "0A", "0B" : IconIdx = 17
+                Case "0A", "0B" : IconIdx = ICON_MODEM
 
-                Case "0E" : IconIdx = 43
+                Case "0E" : IconIdx = ICON_STG_BUT
 
-                Case "31", "33", "35" : IconIdx = 57
+                Case "31", "33", "35" : IconIdx = ICON_STG_ACM
 
-                Case "24", "63" : IconIdx = 57
+                Case "24", "63" : IconIdx = ICON_STG_ACM
 
                 Case "FF" 'PDA
                     ptgindiziert = valI(fa(r, 8), True) 'MA_RF_Indizierbar
@@ -634,16 +634,16 @@ Module HANDHELD1
                         GroupOk = AreaHasValidGroupID(valI(fa(r, 2)), DbError)
                         If DbError Then Exit Function
                         If GroupOk Then
-                            IconIdx = 65
+                            IconIdx = ICON_AREA_ITLG
                         Else
-                            IconIdx = 26
+                            IconIdx = ICON_AREA
                         End If
                     Else
-                        IconIdx = 26
+                        IconIdx = ICON_AREA
                     End If
 
                 Case Else
-                    IconIdx = 7
+                    IconIdx = ICON_NEW
             End Select
 
             key = NodeKey & "_" & fa(r, 3) & "_" & fa(r, 2)
@@ -858,17 +858,17 @@ Module HANDHELD1
             stat_ = using2S("#.#", DeviceTyp, SerNr)
 
             Select Case DeviceTyp
-                Case "04", "05", "06", "07" : IconIdx = 4
+                Case "04", "05", "06", "07" : IconIdx = ICON_HANDHELD
 
-                Case "08", "09" : IconIdx = 40
+                Case "08", "09" : IconIdx = ICON_PDA_OEMBUTACM
 
-                Case "0A", "0B" : IconIdx = 17
+                Case "0A", "0B" : IconIdx = ICON_MODEM
 
-                Case "0E" : IconIdx = 43
+                Case "0E" : IconIdx = ICON_STG_BUT
 
-                Case "31", "33", "35" : IconIdx = 57
+                Case "31", "33", "35" : IconIdx = ICON_STG_ACM
 
-                Case "24", "63" : IconIdx = 57
+                Case "24", "63" : IconIdx = ICON_STG_ACM
 
                 Case "FF" 'PDA
                     PtgIndiziert = valI(fa(r, 12), True) 'MA_RF_Indizierbar
@@ -876,16 +876,16 @@ Module HANDHELD1
                         GroupOk = AreaHasValidGroupID(DeviceNr, DbError)
                         If DbError Then Exit Function
                         If GroupOk Then
-                            IconIdx = 65
+                            IconIdx = ICON_AREA_ITLG
                         Else
-                            IconIdx = 26
+                            IconIdx = ICON_AREA
                         End If
                     Else
-                        IconIdx = 26
+                        IconIdx = ICON_AREA
                     End If
 
                 Case Else
-                    IconIdx = 7
+                    IconIdx = ICON_NEW
             End Select
 
             ' Status "1" shows LG(249), and any other value shows LG(248).
@@ -2258,7 +2258,7 @@ Module HANDHELD1
             For r = 1 To rCnt
                 key = using2S("D-#-#", fa(r, 1), fa(r, 2))
                 Select Case fa(r, 1)
-                    Case "04", "05" : IconIdx = 4
+                    Case "04", "05" : IconIdx = SEL_ICON_HANDHELD
 
                     ' Types 08/09 are listed when DX_S3 is 0 or at least 21. Values from 1 to 20
                     ' hide the device.
@@ -2266,20 +2266,20 @@ Module HANDHELD1
                         XDSet = valI(fa(r, 6))
                         If XDSet < 21 Then
                             If XDSet = 0 Then
-                                IconIdx = 18
+                                IconIdx = SEL_ICON_PDA_OEM
                             Else
                                 IconIdx = 0
                             End If
                         Else
                             'StorageSet ">2.0"
-                            IconIdx = 18
+                            IconIdx = SEL_ICON_PDA_OEM
                         End If
 
                     Case "31", "33", "35"
-                        IconIdx = 30
+                        IconIdx = SEL_ICON_STG_ACM
 
                     Case "24", "63"
-                        IconIdx = 30
+                        IconIdx = SEL_ICON_STG_ACM
 
                     Case Else
                         IconIdx = 0
