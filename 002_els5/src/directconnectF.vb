@@ -533,7 +533,7 @@ ErrExit:
         xdev = Nothing
         xdev.Initialize()
 
-        Dim UserIcon As Bitmap = els5F.imgSmallIcons.Images(33)
+        Dim UserIcon As Bitmap = els5F.imgSmallIcons.Images(ICON_LINE)
         Me.Icon = IconOfBitmap(UserIcon)
         UserIcon.Dispose()
 

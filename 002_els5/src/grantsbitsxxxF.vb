@@ -677,7 +677,7 @@ ErrorHandler:
 
         fg1.Visible = False
 
-        Dim bmp As Bitmap = CType(els5F.imgSmallIcons.Images(38), Bitmap)
+        Dim bmp As Bitmap = CType(els5F.imgSmallIcons.Images(ICON_STG_OEM), Bitmap)
         Icon = System.Drawing.Icon.FromHandle(bmp.GetHicon())
 
         Text = Format2(LG(380), LG(1172) & " - " & LG(1276)) ' "Modul Gruppenberechtigung"

@@ -24,9 +24,9 @@ Partial Friend Class stammF
         ' The zones to assign, as granteditF lists them: "---" (no right) first, then each zone.
         lvZzone.Clear(False)
         If Get_Zeitzonen_cb(-2, cbZzone) Then
-            itmZz = lvZzone.ListItems.Add(LG(540), 9) : itmZz.SubItems.Add("---") : itmZz.Tag = "---"
+            itmZz = lvZzone.ListItems.Add(LG(540), ICON_INAKTIV) : itmZz.SubItems.Add("---") : itmZz.Tag = "---"
             For i = 0 To cbZzone.ListCount - 1
-                itmZz = lvZzone.ListItems.Add(Mid(cbZzone.List(i), 6), 2)
+                itmZz = lvZzone.ListItems.Add(Mid(cbZzone.List(i), 6), ICON_ZEITZONE)
                 itmZz.SubItems.Add(CStr(cbZzone.ItemData(i))) : itmZz.Tag = itmZz.SubItems(1).Text
             Next
         End If
