@@ -346,7 +346,7 @@ Friend Class conf_ipF
 			LabelNr = Hex2StringToString(Mid(FormatStr, 15, 22))
 			IP_Adresse = Mid(FormatStr, 37)
 			With selectF.lvSelect
-				li = .ListItems.Add(RenameIfRFOrITTNM(device.DeviceTyp2.Value, "ELS NetManager"), 29)
+				li = .ListItems.Add(RenameIfRFOrITTNM(device.DeviceTyp2.Value, "ELS NetManager"), SEL_ICON_DALLEVEX)
 				idx = li.Index
 				.xSubItems(idx, 1) = TypeStr
 				.xSubItems(idx, 2) = SNr
