@@ -62,7 +62,7 @@ Public Class HLIFCT4
         ' get the original text, because their SQL or credentials are cut out by position.
         Select Case CmdCount
             Case 0
-                rCode = wsqllasterror("", 0, -400)
+                rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 wsqlexec = rCode
                 Exit Function
 
@@ -71,35 +71,35 @@ Public Class HLIFCT4
                 Select Case CmdArray(0)
                     Case "COMMIT"
                         If xCon = 0 Then
-                            rCode = wsqllasterror("", 0, -74)
+                            rCode = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
                         Else
                             rCode = OdbcFctObj(xCon).CommitCommand("", "")
                         End If
 
                     Case "ROLLBACK"
                         If xCon = 0 Then
-                            rCode = wsqllasterror("", 0, -74)
+                            rCode = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
                         Else
                             rCode = OdbcFctObj(xCon).RollbackCommand("")
                         End If
 
                     Case "AUTOCOMMIT_ON"
                         If xCon = 0 Then
-                            rCode = wsqllasterror("", 0, -74)
+                            rCode = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
                         Else
                             rCode = OdbcFctObj(xCon).SwitchAutoCommit(True)
                         End If
 
                     Case "AUTOCOMMIT_OFF"
                         If xCon = 0 Then
-                            rCode = wsqllasterror("", 0, -74)
+                            rCode = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
                         Else
                             rCode = OdbcFctObj(xCon).SwitchAutoCommit(False)
                         End If
 
                     Case Else
                         ' An empty command splits into one empty token and ends here with -400.
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
 
@@ -118,7 +118,7 @@ Public Class HLIFCT4
                     Case "DESCRIBE"
                         rCode = Describe_Cursor(CmdArray(1))
                     Case Else
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
             Case 3
@@ -135,7 +135,7 @@ Public Class HLIFCT4
                     Case "SET"
                         rCode = Set_Connection(CmdArray)
                     Case Else
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
             Case 4
@@ -151,7 +151,7 @@ Public Class HLIFCT4
                     Case "SET"
                         rCode = Set_Identity(HliCmd)
                     Case Else
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
             Case 5
@@ -165,7 +165,7 @@ Public Class HLIFCT4
                     Case "SET"
                         rCode = Set_Identity(HliCmd)
                     Case Else
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
             Case Else
@@ -177,7 +177,7 @@ Public Class HLIFCT4
                     Case "START"
                         rCode = Start_Database(CmdArray, CmdCount, HliCmd)
                     Case Else
-                        rCode = wsqllasterror("", 0, -400)
+                        rCode = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
                 End Select
 
         End Select
@@ -194,7 +194,7 @@ Public Class HLIFCT4
 
         Dim FctError As Integer
         If xCon = 0 Then
-            wsqlgetfield = wsqllasterror("", 0, -74)
+            wsqlgetfield = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
@@ -204,17 +204,17 @@ Public Class HLIFCT4
         FctError = OdbcFctObj(xCon).GetField(Curs, Index, ind, buf, BufLen)
         If FctError = 0 Then
             wsqlgetfield = 0
-        ElseIf FctError = -170 Then
+        ElseIf FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            wsqlgetfield = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            wsqlgetfield = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            wsqlgetfield = wsqllasterror("", 0, -180)
-        ElseIf FctError = -188 Then
+            wsqlgetfield = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
+        ElseIf FctError = SQLE_NOT_ENOUGH_HOST_VARS Then
             '(cursor missing values)
-            wsqlgetfield = wsqllasterror("", 0, -188)
-        ElseIf FctError = 101 Then
-            wsqlgetfield = wsqllasterror("", 0, 101)
+            wsqlgetfield = wsqllasterror("", 0, SQLE_NOT_ENOUGH_HOST_VARS)
+        ElseIf FctError = SQLE_TRUNCATED Then
+            wsqlgetfield = wsqllasterror("", 0, SQLE_TRUNCATED)
         Else
             wsqlgetfield = FctError
         End If
@@ -227,28 +227,28 @@ Public Class HLIFCT4
 
         If Not USE_ODBC Then
             ' No native counterpart, so native mode reports -134.
-            wsqlgetfields = -134
+            wsqlgetfields = SQLE_NOT_IMPLEMENTED
             Exit Function
         End If
         If xCon = 0 Then
-            wsqlgetfields = wsqllasterror("", 0, -74)
+            wsqlgetfields = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
         Dim FctError As Integer = OdbcFctObj(xCon).GetFields(Curs, FieldCount, BufArray, BufLen)
         If FctError = 0 Then
             wsqlgetfields = 0
-        ElseIf FctError = -170 Then
+        ElseIf FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            wsqlgetfields = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            wsqlgetfields = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            wsqlgetfields = wsqllasterror("", 0, -180)
-        ElseIf FctError = -188 Then
+            wsqlgetfields = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
+        ElseIf FctError = SQLE_NOT_ENOUGH_HOST_VARS Then
             '(cursor missing values)
-            wsqlgetfields = wsqllasterror("", 0, -188)
-        ElseIf FctError = 101 Then
-            wsqlgetfields = wsqllasterror("", 0, 101)
+            wsqlgetfields = wsqllasterror("", 0, SQLE_NOT_ENOUGH_HOST_VARS)
+        ElseIf FctError = SQLE_TRUNCATED Then
+            wsqlgetfields = wsqllasterror("", 0, SQLE_TRUNCATED)
         Else
             wsqlgetfields = FctError
         End If
@@ -269,35 +269,35 @@ Public Class HLIFCT4
             Return InternalErr
         ElseIf InternalErr <> 0 Then
             Select Case InternalErr
-                Case -410
+                Case SQLE_HLI_CONNECTION_IN_USE
                     buf = "Connection in use" & Chr(0)
-                Case -402
+                Case SQLE_HLI_BAD_STATEMENT
                     buf = "Statement not found" & Chr(0)
-                Case -400
+                Case SQLE_HLI_BAD_SYNTAX
                     buf = "Invalid command syntax" & Chr(0)
-                Case -188
+                Case SQLE_NOT_ENOUGH_HOST_VARS
                     buf = "Not enough values for host variables" & Chr(0)
-                Case -180
+                Case SQLE_CURSOR_NOT_OPEN
                     buf = "Cursor not open" & Chr(0)
-                Case -172
+                Case SQLE_CURSOR_ALREADY_OPEN
                     buf = "Cursor already open" & Chr(0)
-                Case -170
+                Case SQLE_CURSOR_NOT_DECLARED
                     buf = "Cursor not declared" & Chr(0)
-                Case -134
+                Case SQLE_NOT_IMPLEMENTED
                     buf = "Function not implemented" & Chr(0)
-                Case -109
+                Case SQLE_STILL_ACTIVE_CONNECTIONS
                     buf = "Still active connections" & Chr(0)
-                Case -108
+                Case SQLE_CONNECTION_NOT_FOUND
                     buf = "Connection not found" & Chr(0)
-                Case -102
+                Case SQLE_TOO_MANY_CONNECTIONS
                     buf = "Too many connections" & Chr(0)
-                Case -101
+                Case SQLE_NOT_CONNECTED
                     buf = "Not connected" & Chr(0)
-                Case -86
+                Case SQLE_NO_MEMORY
                     buf = "No memory" & Chr(0)
-                Case -74
+                Case SQLE_DATABASE_NOT_ACTIVE
                     buf = "Database not active" & Chr(0)
-                Case 101
+                Case SQLE_TRUNCATED
                     buf = "Value truncated" & Chr(0)
 
                 Case Else
@@ -319,10 +319,10 @@ Public Class HLIFCT4
     End Function
     Public Function odbc32_SQLGetInfo(ByVal fInfoType As Short, ByRef InfoData As String) As Integer
         If Not USE_ODBC Then
-            odbc32_SQLGetInfo = -400
+            odbc32_SQLGetInfo = SQLE_HLI_BAD_SYNTAX
             Exit Function
         ElseIf xCon = 0 Then
-            odbc32_SQLGetInfo = wsqllasterror("", 0, -74)
+            odbc32_SQLGetInfo = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
@@ -332,28 +332,28 @@ Public Class HLIFCT4
     <ComVisible(False)> _
     Private Function Fetch_CursorAbsolute(ByVal CmdArray As String()) As Integer
         If CmdArray(1) <> "ABSOLUTE" Then
-            Fetch_CursorAbsolute = wsqllasterror("", 0, -400)
+            Fetch_CursorAbsolute = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         If xCon = 0 Then
-            Fetch_CursorAbsolute = wsqllasterror("", 0, -74)
+            Fetch_CursorAbsolute = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         ' Expects FETCH ABSOLUTE <row> <cursor>.
         Dim xCurs As String = CmdArray(3)
         Dim FetchValue As String = CmdArray(2)
         If Not IsNumeric(FetchValue) Then
-            Fetch_CursorAbsolute = wsqllasterror("", 0, -400)
+            Fetch_CursorAbsolute = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
 
         Dim FctError As Integer = OdbcFctObj(xCon).FetchCursorAbsolute(xCurs, Val(FetchValue))
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Fetch_CursorAbsolute = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            Fetch_CursorAbsolute = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            Fetch_CursorAbsolute = wsqllasterror("", 0, -180)
+            Fetch_CursorAbsolute = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
         Else
             Fetch_CursorAbsolute = FctError
         End If
@@ -363,16 +363,16 @@ Public Class HLIFCT4
     Private Function Fetch_Cursor(ByVal Curs As String) As Integer
         Dim FctError As Integer
         If xCon = 0 Then
-            Fetch_Cursor = wsqllasterror("", 0, -74)
+            Fetch_Cursor = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         FctError = OdbcFctObj(xCon).FetchCursor(Curs)
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Fetch_Cursor = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            Fetch_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            Fetch_Cursor = wsqllasterror("", 0, -180)
+            Fetch_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
         Else
             Fetch_Cursor = FctError
         End If
@@ -382,16 +382,16 @@ Public Class HLIFCT4
     Private Function Describe_Cursor(ByVal Curs As String) As Integer
         Dim FctError As Integer
         If xCon = 0 Then
-            Describe_Cursor = wsqllasterror("", 0, -74)
+            Describe_Cursor = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         FctError = OdbcFctObj(xCon).DescribeCursor(Curs)
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Describe_Cursor = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            Describe_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            Describe_Cursor = wsqllasterror("", 0, -180)
+            Describe_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
         Else
             Describe_Cursor = FctError
         End If
@@ -400,20 +400,20 @@ Public Class HLIFCT4
     <ComVisible(False)> _
     Private Function Drop_Statement(ByVal CmdArray As String()) As Integer
         If CmdArray(1) <> "STATEMENT" Then
-            Drop_Statement = wsqllasterror("", 0, -400)
+            Drop_Statement = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         If xCon = 0 Then
-            Drop_Statement = wsqllasterror("", 0, -74)
+            Drop_Statement = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         Dim FctError As Integer = OdbcFctObj(xCon).DropStatement(CmdArray(2))
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Drop_Statement = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            Drop_Statement = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            Drop_Statement = wsqllasterror("", 0, -180)
+            Drop_Statement = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
         Else
             Drop_Statement = FctError
         End If
@@ -423,16 +423,16 @@ Public Class HLIFCT4
     Private Function Close_Cursor(ByVal Curs As String) As Integer
         Dim FctError As Integer
         If xCon = 0 Then
-            Close_Cursor = wsqllasterror("", 0, -74)
+            Close_Cursor = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         FctError = OdbcFctObj(xCon).CloseCursor(Curs)
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Close_Cursor = wsqllasterror("", 0, -170)
-        ElseIf FctError = -180 Then
+            Close_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_NOT_OPEN Then
             '(cursor not open)
-            Close_Cursor = wsqllasterror("", 0, -180)
+            Close_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_OPEN)
         Else
             Close_Cursor = FctError
         End If
@@ -442,17 +442,17 @@ Public Class HLIFCT4
     Private Function Open_Cursor(ByVal Curs As String) As Integer
         Dim FctError As Integer
         If xCon = 0 Then
-            Open_Cursor = wsqllasterror("", 0, -74)
+            Open_Cursor = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
         FctError = OdbcFctObj(xCon).OpenCursor(Curs)
-        If FctError = -170 Then
+        If FctError = SQLE_CURSOR_NOT_DECLARED Then
             '(cursor not declared)
-            Open_Cursor = wsqllasterror("", 0, -170)
-        ElseIf FctError = -172 Then
+            Open_Cursor = wsqllasterror("", 0, SQLE_CURSOR_NOT_DECLARED)
+        ElseIf FctError = SQLE_CURSOR_ALREADY_OPEN Then
             '(cursor already open)
-            Open_Cursor = wsqllasterror("", 0, -172)
+            Open_Cursor = wsqllasterror("", 0, SQLE_CURSOR_ALREADY_OPEN)
         Else
             Open_Cursor = FctError
         End If
@@ -465,15 +465,15 @@ Public Class HLIFCT4
         Dim FctError As Integer
 
         If CmdArray(2) <> "CURSOR" Then
-            Declare_Cursor = wsqllasterror("", 0, -400)
+            Declare_Cursor = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         If CmdArray(3) <> "FOR" Then
-            Declare_Cursor = wsqllasterror("", 0, -400)
+            Declare_Cursor = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         If xCon = 0 Then
-            Declare_Cursor = wsqllasterror("", 0, -74)
+            Declare_Cursor = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
@@ -486,7 +486,7 @@ Public Class HLIFCT4
         If FctError = 0 Then
             ' DeclareCursor and PrepareStatement report failure as 0 and success as non-zero, the
             ' reverse of the codes returned to the caller.
-            Declare_Cursor = wsqllasterror("", 0, -402)
+            Declare_Cursor = wsqllasterror("", 0, SQLE_HLI_BAD_STATEMENT)
         Else
             Declare_Cursor = 0
         End If
@@ -502,20 +502,20 @@ Public Class HLIFCT4
         ' 17.
         Dim xPos As Integer = InStr(10, HliCmd, " FROM ")
         If xPos = 0 Then
-            Prepare_Statement = wsqllasterror("", 0, -400)
+            Prepare_Statement = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
 
         xPos = xPos + 6
         If xCon = 0 Then
-            Prepare_Statement = wsqllasterror("", 0, -74)
+            Prepare_Statement = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
         ' Cut from the original command, so the SQL keeps its own spacing.
         SqlCmd = Mid(HliCmd, xPos)
         If OdbcFctObj(xCon).PrepareStatement(Stmt, SqlCmd) = 0 Then
-            Prepare_Statement = wsqllasterror("", 0, -86)
+            Prepare_Statement = wsqllasterror("", 0, SQLE_NO_MEMORY)
         Else
             Prepare_Statement = 0
         End If
@@ -596,7 +596,7 @@ Public Class HLIFCT4
                 ' Option Compare Text makes this test case-insensitive, so names differing only in
                 ' case count as duplicates (-410).
                 If OdbcFctObj(xIndex).ConName = CmdArray(5) Then
-                    Start_Database = wsqllasterror("", 0, -410)
+                    Start_Database = wsqllasterror("", 0, SQLE_HLI_CONNECTION_IN_USE)
                     Exit Function
                 End If
             End If
@@ -635,11 +635,11 @@ Public Class HLIFCT4
         Next xIndex
 
         ' All MAX_XCON slots hold live connections.
-        Start_Database = wsqllasterror("", 0, -102)
+        Start_Database = wsqllasterror("", 0, SQLE_TOO_MANY_CONNECTIONS)
         Exit Function
 
 NoMatch:
-        Start_Database = wsqllasterror("", 0, -400)
+        Start_Database = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
 
     End Function
 
@@ -650,7 +650,7 @@ NoMatch:
         If CmdArray(1) = "USING" AndAlso CmdArray(2) = "DATABASE" Then
 
             If xCon = 0 Then
-                Stop_Database = wsqllasterror("", 0, -74)
+                Stop_Database = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
                 Exit Function
             End If
             ' Token 3 is the connection name, not the DSN.
@@ -662,7 +662,7 @@ NoMatch:
                         ' Only the current connection can be stopped. Naming another live one
                         ' gives -109.
                         If xIndex <> xCon Then
-                            Stop_Database = wsqllasterror("", 0, -109)
+                            Stop_Database = wsqllasterror("", 0, SQLE_STILL_ACTIVE_CONNECTIONS)
                             Exit Function
                         End If
                         Stop_Database = OdbcFctObj(xIndex).DisconnectDatabase
@@ -674,9 +674,9 @@ NoMatch:
                     End If
                 End If
             Next xIndex
-            Stop_Database = wsqllasterror("", 0, -108)
+            Stop_Database = wsqllasterror("", 0, SQLE_CONNECTION_NOT_FOUND)
         Else
-            Stop_Database = wsqllasterror("", 0, -400)
+            Stop_Database = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
         End If
     End Function
 
@@ -684,7 +684,7 @@ NoMatch:
     Private Function Set_Connection(ByVal CmdArray As String()) As Integer
         Dim ConName As String
         If CmdArray(1) <> "CONNECTION" Then
-            Set_Connection = wsqllasterror("", 0, -400)
+            Set_Connection = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         ConName = CmdArray(2)
@@ -699,14 +699,14 @@ NoMatch:
             End If
         Next xIndex
 
-        Set_Connection = wsqllasterror("", 0, -108)
+        Set_Connection = wsqllasterror("", 0, SQLE_CONNECTION_NOT_FOUND)
 
     End Function
 
     <ComVisible(False)> _
     Private Function Set_Identity(ByVal HliCmd As String) As Integer
         If xCon = 0 Then
-            Set_Identity = wsqllasterror("", 0, -74)
+            Set_Identity = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
         ' The whole SET command goes to the database unchanged.
@@ -720,12 +720,12 @@ NoMatch:
         ' "EXECUTE IMMEDIATE x" the match is at 8 and the SQL starts at 19.
         Dim xPos As Integer = InStr(8, HliCmd, " IMMEDIATE ")
         If xPos = 0 Then
-            Execute_Statement = wsqllasterror("", 0, -400)
+            Execute_Statement = wsqllasterror("", 0, SQLE_HLI_BAD_SYNTAX)
             Exit Function
         End If
         xPos = xPos + 11
         If xCon = 0 Then
-            Execute_Statement = wsqllasterror("", 0, -74)
+            Execute_Statement = wsqllasterror("", 0, SQLE_DATABASE_NOT_ACTIVE)
             Exit Function
         End If
 
