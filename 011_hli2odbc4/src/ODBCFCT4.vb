@@ -140,7 +140,7 @@ Friend Class ODBCFCT4
 
                                 Else
 
-                                    If errNat = -308 Then errNat = -101
+                                    If errNat = -308 Then errNat = SQLE_NOT_CONNECTED
                                 End If
                             End If
                             ' The driver gave no native code, so one is derived from the state.
@@ -149,9 +149,9 @@ Friend Class ODBCFCT4
                             If errNat = 0 Then
                                 Select Case errState
                                     Case "01S03"
-                                        errNat = 100
+                                        errNat = SQLE_NOTFOUND
                                     Case "01004"
-                                        errNat = 101
+                                        errNat = SQLE_TRUNCATED
                                     Case Else
                                         errNat = -1
                                 End Select
@@ -264,7 +264,7 @@ Friend Class ODBCFCT4
         Else
             ' A length at or above the bound size means the driver truncated the value.
             If rlen1 >= xlen1 Then
-                rc = 101
+                rc = SQLE_TRUNCATED
                 EbcBuf = xlen1
             Else
                 EbcBuf = rlen1
@@ -276,7 +276,7 @@ Friend Class ODBCFCT4
             EbcBuf = EbcBuf \ 2
         End If
         If EbcBuf > BufLen Then
-            rc = 101
+            rc = SQLE_TRUNCATED
             ' ind receives the needed character count, masked to 15 bits to fit a Short.
             ind = CShort(EbcBuf And 32767)
             EbcBuf = BufLen
@@ -334,14 +334,14 @@ Friend Class ODBCFCT4
                 Continue For
             Else
                 If rlen1 >= xlen1 Then
-                    rc = 101
+                    rc = SQLE_TRUNCATED
                     EbcBuf = xlen1
                 Else
                     EbcBuf = rlen1
                 End If
             End If
             If EbcBuf > BufLen Then
-                rc = 101
+                rc = SQLE_TRUNCATED
                 EbcBuf = BufLen
             End If
             CopyArrayToString(BufArray(i), SqlStmt(iStmt).buf(i).b, EbcBuf)
@@ -551,14 +551,14 @@ Friend Class ODBCFCT4
         StmtIndex = 1
         Do
             If SqlStmt(StmtIndex).Curs = Curs Then
-                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return -180 '"cursor not open",
+                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN '"cursor not open",
                 Exit Do
             End If
             StmtIndex = StmtIndex + 1
         Loop Until StmtIndex > MAX_STMT
-        If StmtIndex = MAX_STMT + 1 Then Return -170 'cursor defn not found
+        If StmtIndex = MAX_STMT + 1 Then Return SQLE_CURSOR_NOT_DECLARED 'cursor defn not found
         xField = Index + 1
-        If xField > SqlStmt(StmtIndex).Cols Then Return (-188)
+        If xField > SqlStmt(StmtIndex).Cols Then Return SQLE_NOT_ENOUGH_HOST_VARS
         Return ByteArrayToBuf(StmtIndex, xField, ind, buf, BufLen)
     End Function
 
@@ -567,14 +567,14 @@ Friend Class ODBCFCT4
         StmtIndex = 1
         Do
             If SqlStmt(StmtIndex).Curs = Curs Then
-                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return -180 '"cursor not open",
+                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN '"cursor not open",
                 Exit Do
             End If
             StmtIndex = StmtIndex + 1
         Loop Until StmtIndex > MAX_STMT
-        If StmtIndex = MAX_STMT + 1 Then Return -170 'cursor defn not found
+        If StmtIndex = MAX_STMT + 1 Then Return SQLE_CURSOR_NOT_DECLARED 'cursor defn not found
         ' The caller must request at least as many fields as the cursor has columns.
-        If FieldCount < SqlStmt(StmtIndex).Cols Then Return (-188)
+        If FieldCount < SqlStmt(StmtIndex).Cols Then Return SQLE_NOT_ENOUGH_HOST_VARS
         Return ByteArraysToBufArrays(StmtIndex, FieldCount, BufArray, BufLen)
     End Function
 
@@ -741,14 +741,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(StmtIndex).Curs = Curs Then
                 '-180 cursor not open
-                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return (-180) 'SQL CURSOR IS NOT OPEN
+                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN 'SQL CURSOR IS NOT OPEN
                 Exit Do
             End If
             StmtIndex = StmtIndex + 1
         Loop Until StmtIndex > MAX_STMT
         If StmtIndex = MAX_STMT + 1 Then 'cursor defn not found
             '-170 no Cursor match in SQL table
-            Return (-170)
+            Return SQLE_CURSOR_NOT_DECLARED
         End If
         ' Columns are bound again before every fetch, so buffers reallocated by OpenCursor or
         ' DescribeCursor are the ones filled.
@@ -769,14 +769,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(StmtIndex).Curs = Curs Then
                 '-180 cursor not open
-                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return (-180) 'curs not open
+                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN 'curs not open
                 Exit Do
             End If
             StmtIndex = StmtIndex + 1
         Loop Until StmtIndex > MAX_STMT
         If StmtIndex = MAX_STMT + 1 Then
             '-170 no Cursor match in SQL table
-            Return (-170) '' cursor defn not found
+            Return SQLE_CURSOR_NOT_DECLARED '' cursor defn not found
         End If
         SqlBind = BindColumns(StmtIndex)
         If SqlBind <> 0 Then Return (SqlBind)
@@ -794,14 +794,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(StmtIndex).Curs = Curs Then
                 '-180 cursor not open
-                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return (-180)
+                If SqlStmt(StmtIndex).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN
                 Exit Do
             End If
             StmtIndex = StmtIndex + 1
         Loop Until StmtIndex > MAX_STMT
         If StmtIndex = MAX_STMT + 1 Then
             '-170 no Cursor match in SQL table
-            Return (-170)
+            Return SQLE_CURSOR_NOT_DECLARED
         End If
         SqlRes = DescribeColumns(StmtIndex)
         If SqlRes <> 0 Then
@@ -819,14 +819,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(i).Stmt = Stmt Then
                 '-180 cursor not open
-                If SqlStmt(i).SqlStmt = 0 Then Return (-180)
+                If SqlStmt(i).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN
                 Exit Do
             End If
             i = i + 1
         Loop Until i > MAX_STMT
         If i = MAX_STMT + 1 Then
             '-170 no Cursor match in SQL table
-            Return (-170)
+            Return SQLE_CURSOR_NOT_DECLARED
         End If
         SqlRes = Sql_DropStmt(SqlStmt(i).SqlStmt)
         ReleasePins(i)
@@ -849,14 +849,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(i).Curs = Curs Then
                 '-180 cursor not open
-                If SqlStmt(i).SqlStmt = 0 Then Return (-180)
+                If SqlStmt(i).SqlStmt = 0 Then Return SQLE_CURSOR_NOT_OPEN
                 Exit Do
             End If
             i = i + 1
         Loop Until i > MAX_STMT
         If i = MAX_STMT + 1 Then
             '-170 no Cursor match in SQL table
-            Return (-170)
+            Return SQLE_CURSOR_NOT_DECLARED
         End If
         SqlStmt(i).Curs = ""
         Return (0)
@@ -879,14 +879,14 @@ Friend Class ODBCFCT4
         Do
             If SqlStmt(j).Curs = Curs Then
                 '-172 already open
-                If SqlStmt(j).SqlStmt <> 0 Then Return (-172)
+                If SqlStmt(j).SqlStmt <> 0 Then Return SQLE_CURSOR_ALREADY_OPEN
                 Exit Do
             End If
             j = j + 1
         Loop Until j > MAX_STMT
         If j = MAX_STMT + 1 Then
             '-170 no Cursor match in SQL table
-            Return (-170)
+            Return SQLE_CURSOR_NOT_DECLARED
         End If
         SqlRes = SQLAllocStmt(SqlDbc, SqlStmt(j).SqlStmt)
         If SqlRes <> 0 Then
@@ -1041,7 +1041,7 @@ Friend Class ODBCFCT4
         Dim SqlFct As String
         ' CType(True, Integer) is -1 and Abs turns it into 1. False gives 0.
         ValBuf = System.Math.Abs(CType(SwitchOn = True, Integer))
-        SqlRes = SQLSetConnectOption(SqlDbc, 102, ValBuf) '102 = Autocommit
+        SqlRes = SQLSetConnectOption(SqlDbc, SQL_AUTOCOMMIT, ValBuf) '102 = Autocommit
         Select Case SqlRes
             Case 0 'SQL_SUCCESS
                 Return 0
@@ -1202,7 +1202,7 @@ Friend Class ODBCFCT4
         DbConnected = True
 
         '-------- AUTOCOMMIT - nicht auto, damit der User selbst Commit/Rollback festlegt -----------------------
-        SqlRes = SQLSetConnectOption(SqlDbc, 102, 0)
+        SqlRes = SQLSetConnectOption(SqlDbc, SQL_AUTOCOMMIT, 0)
         If SqlRes <> 0 Then
             Set_ErrInfo(SqlRes, SqlDbc, SQL_NULL_STMT, "SQLSetConnectOption(SQL_AUTOCOMMIT=0)")
             DisconnectDatabase()
