@@ -534,10 +534,10 @@ ErrHandler:
                 ipaddr = ""
                 port = ""
             Else
-                msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+                msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
                 msg = msg & "(TCP: Login)"
                 ipaddr = Me.dallevex.IP_Addr
-                port = CStr(19000)
+                port = CStr(TH_CONFIG_PORT)
             End If
             AddList(msg)
             DallevexCmd = "I_"
@@ -598,10 +598,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & using1I("(TCP: Logout(#))", -SaveConfig)
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         Sparam = HexToPaddedString(-SaveConfig, 2)
@@ -660,10 +660,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & "(TCP: Get NetManager IP data)"
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         DallevexCmd = "H_"
@@ -750,10 +750,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & "(TCP: Set NetManager IP data)"
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         ' 12 bytes: IP, mask and gateway as 4 bytes each. The reply must echo type, serial and
@@ -812,10 +812,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & "(TCP: Get <ELS4 PSRV> IP data)"
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         DallevexCmd = "R_"
@@ -878,10 +878,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & "(TCP: Get device data)"
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         ' One parameter byte with value 1 is sent with "G_" here. SendDallevex_GetDeviceCmd sends
@@ -945,10 +945,10 @@ ErrHandler:
             ipaddr = ""
             port = ""
         Else
-            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & 19000 & " - "
+            msg = LocalHostIP & " -> " & Me.dallevex.IP_Addr & ":" & TH_CONFIG_PORT & " - "
             msg = msg & "(TCP: Get device data)"
             ipaddr = Me.dallevex.IP_Addr
-            port = CStr(19000)
+            port = CStr(TH_CONFIG_PORT)
         End If
         AddList(msg)
         ' No parameter bytes.
