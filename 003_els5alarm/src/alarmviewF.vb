@@ -712,7 +712,7 @@ exxx:
         Next
         ' Only "2" restores the maximized state. Closing while minimized saves 0, so the form
         ' never starts minimized.
-        If GetSetting(AppTitle, "Settings", "WindowState", CStr(0)) = CStr(2) Then
+        If GetSetting(AppTitle, "Settings", "WindowState", "0") = "2" Then
             WindowState = System.Windows.Forms.FormWindowState.Maximized
         End If
 
@@ -800,13 +800,13 @@ exitalarmviewF:
             If WindowState = System.Windows.Forms.FormWindowState.Normal Then
                 SaveSetting(AppTitle, "Settings", "Width", CStr(CTwipsX(Me.Width)))
                 SaveSetting(AppTitle, "Settings", "Height", CStr(CTwipsY(Me.Height)))
-                SaveSetting(AppTitle, "Settings", "WindowState", CStr(0))
+                SaveSetting(AppTitle, "Settings", "WindowState", "0")
             Else
                 If WindowState = System.Windows.Forms.FormWindowState.Minimized Then
-                    SaveSetting(AppTitle, "Settings", "WindowState", CStr(0))
+                    SaveSetting(AppTitle, "Settings", "WindowState", "0")
                 Else
                     If WindowState = System.Windows.Forms.FormWindowState.Maximized Then
-                        SaveSetting(AppTitle, "Settings", "WindowState", CStr(2))
+                        SaveSetting(AppTitle, "Settings", "WindowState", "2")
                     End If
                 End If
             End If
