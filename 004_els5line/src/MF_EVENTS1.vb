@@ -681,7 +681,7 @@ Module MF_EVENTS1
 
                 Select Case infV1
 
-                    Case &H0 : st = ">>" & lg(165) & " <> " & CStr(32) & "  + " & lg(373) & " " & lg(374)
+                    Case &H0 : st = ">>" & lg(165) & " <> 32  + " & lg(373) & " " & lg(374)
                     Case &H2 : EreignisNrELS = 150
                         st = ""
                     Case &H7 : st = "-> " & lg(454)

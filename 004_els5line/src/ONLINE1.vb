@@ -1508,7 +1508,7 @@ L1:
         WriteIniString(ELS5_Inifile, "Settings", "DeviceXX_ComPort", CStr(xComPort))
 
         If (InStr(XCMD, " /MIN ") > 0) Then
-            SaveSetting(AppTitle, "Settings", "onlineF_WindowState", CStr(1))
+            SaveSetting(AppTitle, "Settings", "onlineF_WindowState", "1")
         End If
 
         ' check /WAIT:xx

@@ -2978,7 +2978,7 @@ NormalAccess:
 
         If (PRO_TRSMODE_INTELLIGENT) AndAlso (TransponderTyp1 = "0C") Then
             ZeitzonenNr = 1
-            valS2 = CStr(-1)
+            valS2 = "-1"
             AutoSetup = True
         ElseIf (PRO_TRSMODE_INDIZIERT) AndAlso (TransponderTyp1 = "0C") Then
             ZeitzonenNr = 1

@@ -574,8 +574,8 @@ bye_on_error:
             lblTitle.Text = ".........."
 
             'ORIGA2
-            Me.Width = CPixelsX(valI(GetSetting(AppTitle, "Settings", "aufenthaltF_Width", CStr(9900))))
-            Me.Height = CPixelsY(valI(GetSetting(AppTitle, "Settings", "aufenthaltF_Height", CStr(6300))))
+            Me.Width = CPixelsX(valI(GetSetting(AppTitle, "Settings", "aufenthaltF_Width", "9900")))
+            Me.Height = CPixelsY(valI(GetSetting(AppTitle, "Settings", "aufenthaltF_Height", "6300")))
             If Me.Width < areaconfigF.Width Then
                 Me.Width = areaconfigF.Width
             End If
@@ -587,7 +587,7 @@ bye_on_error:
 
             Call CenterForm(Me)
 
-            Dim dummy As String = GetSetting(AppTitle, "Settings", "aufenthaltF_WindowState", CStr(0))
+            Dim dummy As String = GetSetting(AppTitle, "Settings", "aufenthaltF_WindowState", "0")
             'ORIGA2
             Me.WindowState = CFormWindowState(valI(dummy))
             lvStamms.SmallIcons = imgSmallIcons
