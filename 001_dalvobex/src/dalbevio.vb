@@ -528,10 +528,10 @@ Partial Public Class domcom
             ' The first byte holds the length plus 200, so "0123" gives 204 followed by 48, 49,
             ' 50, 51. A number longer than 55 characters pushes the value past 255, and the Byte
             ' assignment fails.
-            sendbuf(0) = CInt(j) + 200
+            sendbuf(0) = j + 200
             For i = 1 To j
                 ' Only the low byte of each character code is kept.
-                sendbuf(i) = CInt(Asc(Mid(Value, i, 1))) And 255
+                sendbuf(i) = Asc(Mid(Value, i, 1)) And 255
             Next i
         End Set
     End Property
