@@ -719,7 +719,7 @@ L1:
             Beep()
             Exit Sub
         End If
-        SendDeviceMKC.RemotePort = CInt(valI(s))
+        SendDeviceMKC.RemotePort = valI(s)
         If SendDeviceMKC.RemotePort = 0 Then
             SendDeviceMKC.RemoteHost = ""
             Beep()
@@ -728,7 +728,7 @@ L1:
         AutoConfirmAlarmMKC = 0
         s = SearchIniString(Alarm_IniFile, TCP_IP_ON_ALARM_MKC, "AutoConfirmAlarm", "@")
         If s <> "@" AndAlso s <> "0" Then
-            AutoConfirmAlarmMKC = CInt(valI(s))
+            AutoConfirmAlarmMKC = valI(s)
             If AutoConfirmAlarmMKC > 60 Then
                 AutoConfirmAlarmMKC = 60
             ElseIf AutoConfirmAlarmMKC < 2 Then
@@ -808,7 +808,7 @@ L1:
             Beep()
             Exit Sub
         End If
-        SendDevice.RemotePort = CInt(valI(s))
+        SendDevice.RemotePort = valI(s)
         If SendDevice.RemotePort = 0 Then
             SendDevice.SendWhat = ""
             SendDevice.RemoteHost = ""
@@ -881,7 +881,7 @@ L1:
         AutoConfirmAlarm = 0
         s = SearchIniString(Alarm_IniFile, TCP_IP_ON_ALARM, "AutoConfirmAlarm", "@")
         If s <> "@" AndAlso s <> "0" Then
-            AutoConfirmAlarm = CInt(valI(s))
+            AutoConfirmAlarm = valI(s)
             If AutoConfirmAlarm > 60 Then
                 AutoConfirmAlarm = 60
             ElseIf AutoConfirmAlarm < 2 Then
