@@ -139,10 +139,10 @@ Module DECLARES
     ''' &amp;H80000000 and the handles after it are kept as signed 32-bit values, for example
     ''' -2147483648. That fits the Integer hKey parameter of RegOpenKeyEx.
     ''' </summary>
-    Public Const HKEY_CLASSES_ROOT As Integer = CInt(&H80000000)
-    Public Const HKEY_CURRENT_USER As Integer = CInt(&H80000001)
-    Public Const HKEY_LOCAL_MACHINE As Integer = CInt(&H80000002)
-    Public Const HKEY_USERS As Integer = CInt(&H80000003)
+    Public Const HKEY_CLASSES_ROOT As Integer = &H80000000
+    Public Const HKEY_CURRENT_USER As Integer = &H80000001
+    Public Const HKEY_LOCAL_MACHINE As Integer = &H80000002
+    Public Const HKEY_USERS As Integer = &H80000003
 
     Private Const ERROR_SUCCESS As Integer = 0
     Private Const REG_SZ As Integer = 1

@@ -2804,7 +2804,7 @@ abc:
         Dim CpuHardware As Byte
         Dim vStr As String
 
-        CpuHardware = CByte(3)
+        CpuHardware = 3
         ' Interface data is "FFFFFFFF" followed by the UDP port as 4 hex digits, high first. For
         ' example 47138 gives "FFFFFFFFB822".
         vStr = "FFFFFFFF" & hex0(uprt, 4)

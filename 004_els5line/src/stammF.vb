@@ -58,7 +58,7 @@ L1:     Dim ErrNum, ErrDesc
         ReDim PicData(cRecords, cFelder)
         Tablename = "quadalin.Stamm_PicData"
         Felder = "picfile_len"
-        Where1 = "where StammNr=" & CInt(StammNr)
+        Where1 = "where StammNr=" & StammNr
         Suffix = ""
         If Not ReadXRowsXFields(Tablename, Felder, Where1, Suffix, cFelder, cRecords, PicData, 100, False, X, False, 0) Then
             Erase PicData : Exit Function
