@@ -928,7 +928,7 @@ NextIteration:
 		Dim s, y, s2 As String, xlen As Integer
 		
 		s = Space(512)
-		xlen = FormatMessage(&H1000, 0, CInt(ErrCode), 0, s, Len(s), 0)
+		xlen = FormatMessage(&H1000, 0, ErrCode, 0, s, Len(s), 0)
 		y = Left(s, xlen)
 		If Right(y, 2) = vbNewLine Then
 			s = Left(y, xlen - 2)
