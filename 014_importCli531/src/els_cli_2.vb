@@ -309,10 +309,10 @@ ErrCatch:
                     Select Case CryptMode
                         Case "4"
                             s = LOAD_LG.lg(45) & " " & LOAD_LG.lg(46)
-                            NewCrpt = CInt(&H80000000)
+                            NewCrpt = &H80000000
                         Case "5"
                             s = LOAD_LG.lg(47) & " " & LOAD_LG.lg(46)
-                            NewCrpt = CInt(&H40000000)
+                            NewCrpt = &H40000000
                         Case Else
                             s = LOAD_LG.lg(48)
                     End Select
@@ -325,7 +325,7 @@ ErrCatch:
                         Select Case sErr
                             Case 0
                                 ' An equal value means no write and no update count.
-                                If valI(s1) = NewCrpt Then wr = False Else OLDMODE = Left(hex0(CInt(valI(s1)), 8), 1)
+                                If valI(s1) = NewCrpt Then wr = False Else OLDMODE = Left(hex0(valI(s1), 8), 1)
                             Case Else
                                 Dim m As String = using2S("Get_StammFeldX(#) '#'", FldName, trsDsc)
                                 DisplayAppError(m, sErr)
