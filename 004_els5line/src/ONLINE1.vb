@@ -3335,7 +3335,7 @@ hell:   If (DisplayErrMsg) Then
                 tx = "SOFTWARE\Firebird Project\Firebird Server\Instances"
                 ' &H80000002 is HKEY_LOCAL_MACHINE. The server is looked for under the default
                 ' instance folder in bin\fbserver.exe.
-                GetKeyValue(&H80000002, tx, "DefaultInstance", SvrStarData)
+                GetKeyValue(HKEY_LOCAL_MACHINE, tx, "DefaultInstance", SvrStarData)
                 If (SvrStarData <> "") Then
                     tx = Add_BS(SvrStarData)
                     SvrStarData = tx & "bin\fbserver.exe"
