@@ -814,7 +814,7 @@ Update_Count:
 		d2 = Convert_DateTime(Datum_Gr & " 02:59:59")
 		xkey = xkey & " and " & using2S("(STOD_T1 between # and #)", d1, d2)
 		xkey = xkey & " and (STOD_C1 in (" & AreaCtrl_ReaderListAll & "))"
-		UpdateTodayHour2A = SQL_ExecUpdateStatement("quadalin.Stamm_OtherData", "", xkey, 100, ExecResult, _
+		UpdateTodayHour2A = SQL_ExecUpdateStatement("quadalin.Stamm_OtherData", "", xkey, IGNORE_ROWNOTFOUND, ExecResult, _
 			"", -1, True)
 	End Function
 	

@@ -93,7 +93,7 @@ Module DOMCOM1
         table = "quadalin.OnlineCmd_Failed"
         whereClause = "where DeviceNr=" & DeviceNr
         sqlStmt = using2S("delete from # #", table, whereClause)
-        If SQL_ExecDeleteStatement(table, "", sqlStmt, 100, False, "", -1, False) Then
+        If SQL_ExecDeleteStatement(table, "", sqlStmt, IGNORE_ROWNOTFOUND, False, "", -1, False) Then
             Return True
         End If
     End Function
@@ -333,7 +333,7 @@ Module DOMCOM1
 
         'Delete retried cmd:
         sqlStmt = using2S("delete from # #", table, whereDel)
-        If SQL_ExecDeleteStatement(table, "", sqlStmt, 100100, DummyFlag, "", -1, False) Then
+        If SQL_ExecDeleteStatement(table, "", sqlStmt, CHECK_ROWNOTFOUND, DummyFlag, "", -1, False) Then
             If DummyFlag AndAlso DebugOn Then    'No row found while deleting
                 msg = "Internal error (Row not found)" & _
                         vbNewLine & vbTab & sqlStmt

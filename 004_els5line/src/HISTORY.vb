@@ -526,7 +526,7 @@ LOKAL_ERR:
 
         xValue = EreignisInfoNr & "," & DeviceNr
         Dim xSql As String = using2S("insert into # values(#)", tabName, xValue)
-        erg1 = SQL_ExecInsertStatement(tabName, "", xSql, -194, False, "", -1, DoCommit)
+        erg1 = SQL_ExecInsertStatement(tabName, "", xSql, IGNORE_FOREIGNKEY_ERROR, False, "", -1, DoCommit)
         If Not erg1 Then Exit Function
 
         Insert_EreignisInfoDevice = True
@@ -578,7 +578,7 @@ LOKAL_ERR:
                 End If
                 s2 = s2 & s3 & "," & xs1 & "," & MandantNr
                 Dim xSql As String = using2S("insert into # values(#)", tabName, s2)
-                erg1 = SQL_ExecInsertStatement(TBL_EREIGNISINFO, "", xSql, -196, False, "", -1, False)
+                erg1 = SQL_ExecInsertStatement(TBL_EREIGNISINFO, "", xSql, IGNORE_UNIQUE_ERROR, False, "", -1, False)
                 If Not erg1 Then Exit Function
                 ' The new row's number is read back with the same where clause. An empty result
                 ' counts as failure.
@@ -600,7 +600,7 @@ LOKAL_ERR:
         Else
             s1 = s1 & ")"
         End If
-        erg1 = SQL_ExecUpdateStatement(TBL_EREIGNISINFO, "", s1, 100, False, "", -1, False)
+        erg1 = SQL_ExecUpdateStatement(TBL_EREIGNISINFO, "", s1, IGNORE_ROWNOTFOUND, False, "", -1, False)
         If Not erg1 Then Exit Function
 
         ' The info row is linked to the device even when it already existed.
@@ -2786,7 +2786,7 @@ ende1:
             vars1 = vars1 & xdev.DeviceMndt & ","
             vars1 = vars1 & "null"
             xSql = using2S("insert into # values(#)", tabName, vars1)
-            erg1 = SQL_ExecInsertStatement(TBL_EREIGNIS, "", xSql, -196, False, "", -1, False)
+            erg1 = SQL_ExecInsertStatement(TBL_EREIGNIS, "", xSql, IGNORE_UNIQUE_ERROR, False, "", -1, False)
             If Not erg1 Then GoTo out1
 
             If Not DoCommit OrElse Commit() Then

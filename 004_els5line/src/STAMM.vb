@@ -255,7 +255,7 @@ Module STAMM
             totStmt = "update " & selTable & " set " & _
                       updFields & selStmt
             If (SQL_ExecUpdateStatement(TBL_STAMMSATZ, "", totStmt, _
-                                        100100, DbError, "", _
+                                        CHECK_ROWNOTFOUND, DbError, "", _
                                         -1, False)) Then
                 If (Not always_gueltig) Then
                     always_gueltig = (Not DbError)
@@ -505,7 +505,7 @@ Check_StammGueltigVonErr:
                 totStmt = "delete from " & selTable & selStmt
 
                 If (SQL_ExecDeleteStatement(TBL_STAMMSATZ, "", _
-                                            totStmt, 100100, DbError, _
+                                            totStmt, CHECK_ROWNOTFOUND, DbError, _
                                             "", -1, False) = False) Then
                     Rollback()
                     Exit Sub
@@ -644,7 +644,7 @@ Check_StammGueltigVonErr:
 
 
             If (SQL_ExecUpdateStatement(TBL_ZUTRITTSRECHT, "", totStmt, _
-                                        100100, DbError, "", _
+                                        CHECK_ROWNOTFOUND, DbError, "", _
                                         -1, False) = False) Then
                 Erase selArray
                 Exit Sub
@@ -2244,7 +2244,7 @@ Insert_Stamm_Exit:
         xName = Get_KartenName50(StammNr) & " - " & DEVICE1.Get_LeserName50(DeviceNr) & " - " & lg(81) & ": " & ZeitzonenNr
 
         If (SQL_ExecInsertStatement(TBL_ZUTRITTSRECHT, xName, _
-                                    totStmt, -193, DbError, uid, _
+                                    totStmt, IGNORE_PRIMARYKEY_ERROR, DbError, uid, _
                                     DeviceMndt, DoCommit)) Then
             If (DbError) Then
                 totStmt = "ZeitzonenNr=" & ZeitzonenNr & ","
@@ -2918,7 +2918,7 @@ NormalAccess:
         totStmt = using2S("insert into # values(#)", insStmt, totStmt)
 
         If (SQL_ExecInsertStatement(TBL_AUFENTHALT, "", _
-                  totStmt, -193, DbError, "", _
+                  totStmt, IGNORE_PRIMARYKEY_ERROR, DbError, "", _
                                     -1, DoCommit)) Then
             If (DbError = True) Then
                 totStmt = "Datum=" & Convert_DateTime(erDatum) & ","
@@ -3041,7 +3041,7 @@ NormalAccess:
         xName = Format2(StammNr, xName1)
 
         If (SQL_ExecInsertStatement(TBL_STAMMSATZ, xName, _
-                  totStmt, -196, DbError, uid, _
+                  totStmt, IGNORE_UNIQUE_ERROR, DbError, uid, _
                                     DeviceMndt, DoCommit)) Then
             If (DbError = False) Then
                 If (AutoSetup) Then

@@ -120,23 +120,23 @@ Friend Class areaconfigF
 		values = values & "'Double access','Double access','Double access','Double access',"
 		values = values & "3,2,now(*),'DOM')"
 		
-		If SQL_ExecInsertStatement(table, "", fields & values, -193, DbError, "", -1, True) Then
+		If SQL_ExecInsertStatement(table, "", fields & values, IGNORE_PRIMARYKEY_ERROR, DbError, "", -1, True) Then
 			values = "228,'Doppelter Austritt','Double exit','Dubbel uitgaan','Double départ',"
 			values = values & "'Double exit','Double exit','Double exit','Double exit',"
 			values = values & "3,2,now(*),'DOM')"
-			If SQL_ExecInsertStatement(table, "", fields & values, -193, DbError, "", -1, True) Then
+			If SQL_ExecInsertStatement(table, "", fields & values, IGNORE_PRIMARYKEY_ERROR, DbError, "", -1, True) Then
 				values = "229,'Aufenthaltsdauer überschritten','Duration of stay exceeded','Tijdsduur verblijf overschreden','Durée du séjour est excéder',"
 				values = values & "'Duration of stay exceeded','Duration of stay exceeded','Duration of stay exceeded','Duration of stay exceeded',"
 				values = values & "3,2,now(*),'DOM')"
-				If SQL_ExecInsertStatement(table, "", fields & values, -193, DbError, "", -1, True) Then
+				If SQL_ExecInsertStatement(table, "", fields & values, IGNORE_PRIMARYKEY_ERROR, DbError, "", -1, True) Then
 					values = "230,'Trigger(+): Personenanzahl','Trigger(+): Number of persons','Trigger(+): Personen','Trigger(+): Personnes',"
 					values = values & "'Trigger(+): Number of persons','Trigger(+): Number of persons','Trigger(+): Number of persons','Trigger(+): Number of persons',"
 					values = values & "3,2,now(*),'DOM')"
-					If SQL_ExecInsertStatement(table, "", fields & values, -193, DbError, "", -1, True) Then
+					If SQL_ExecInsertStatement(table, "", fields & values, IGNORE_PRIMARYKEY_ERROR, DbError, "", -1, True) Then
 						values = "231,'Trigger(--): Personenanzahl','Trigger(--): Number of persons','Trigger(--): Personen','Trigger(--): Personnes',"
 						values = values & "'Trigger(--): Number of persons','Trigger(--): Number of persons','Trigger(--): Number of persons','Trigger(--): Number of persons',"
 						values = values & "3,2,now(*),'DOM')"
-						If SQL_ExecInsertStatement(table, "", fields & values, -193, DbError, "", -1, True) Then
+						If SQL_ExecInsertStatement(table, "", fields & values, IGNORE_PRIMARYKEY_ERROR, DbError, "", -1, True) Then
 							InsertNewAlarmEvents = True
 						End If
 					End If
@@ -156,7 +156,7 @@ Friend Class areaconfigF
         x_select = "delete from quadalin.Stamm_OtherData"
         x_select = x_select & " where (STOD_I1=" & xarea & ")"
         x_select = x_select & " and (STOD_C1 in (" & AreaCtrl_ReaderList(xarea) & "))"
-        If SQL_ExecDeleteStatement("quadalin.Stamm_OtherData", "", x_select, 100, DbError, "", -1, False) Then
+        If SQL_ExecDeleteStatement("quadalin.Stamm_OtherData", "", x_select, IGNORE_ROWNOTFOUND, DbError, "", -1, False) Then
             If Not Journalize_AreaDelete(xarea) Then
                 Rollback()
             Else
@@ -214,7 +214,7 @@ Friend Class areaconfigF
 		x_select = x_select & " where (STOD_I1=" & xarea & ")"
         x_select = x_select & " and (STOD_C1 in (" & SL_eAkt & "))"
 		x_select = x_select & " and not (STOD_C1 in (" & SL_NACH & "))"
-		If SQL_ExecDeleteStatement("quadalin.Stamm_OtherData", "", x_select, 100, DbError, "", -1, False) Then
+		If SQL_ExecDeleteStatement("quadalin.Stamm_OtherData", "", x_select, IGNORE_ROWNOTFOUND, DbError, "", -1, False) Then
             DeleteAreaDeviceList = Commit()
         End If
 	End Function
@@ -232,7 +232,7 @@ Friend Class areaconfigF
             x_select = "update quadalin.Stamm_OtherData set STOD_I2=" & Minuten
             x_select = x_select & " where (STOD_I1=" & xarea & ") and (STOD_I2 >0)"
             x_select = x_select & " and (STOD_C1 in (" & AreaCtrl_ReaderList(xarea) & "))"
-            SQL_ExecUpdateStatement("quadalin.Stamm_OtherData", "", x_select, 100, DbError, "", -1, True)
+            SQL_ExecUpdateStatement("quadalin.Stamm_OtherData", "", x_select, IGNORE_ROWNOTFOUND, DbError, "", -1, True)
         End If
     End Sub
 	
