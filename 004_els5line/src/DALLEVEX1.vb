@@ -1306,7 +1306,7 @@ uExit:
                         i4 = GetDCThreadResult(x)
                         ' A result of -1234 leaves DallevexOk(x) False, and the sequential pass
                         ' below handles the device.
-                        If i4 <> -1234 Then
+                        If i4 <> THREAD_RESULT_NONE Then
 
                             If i4 = 0 Then
 
