@@ -76,7 +76,7 @@ Module IMPMNDT
         For i = 1 To anzDone
             NextMndt = xarr(i, 1)
             wsql = wsqlc & NextMndt & ", 1)"
-            If SendWsqlExec(wsql, ergC, -193, xErr) Then
+            If SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, xErr) Then
                 iVal = i / iStep
                 With importF
                     ' The bar and DoEvents are touched only when the value changes. Values at or
@@ -153,7 +153,7 @@ exitX:
         For i = 1 To anzDone
             NextMndt = xarr(i, 1)
             wsql = wsqlc & NextMndt & ", 1)"
-            If Not SendWsqlExec(wsql, ergC, -193, xErr) Then GoTo exitX
+            If Not SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, xErr) Then GoTo exitX
         Next
         If Not Commit() Then
             Rollback()
@@ -351,7 +351,7 @@ exitX:
                             Message = NewDeviceNr & "," & xresult
                             wsql = "EXECUTE IMMEDIATE insert into quadalin.MandantenDevice"
                             wsql = wsql & " values (" & Message & ")"
-                            CopyOk = SendWsqlExec(wsql, ergC, -193, wErr)
+                            CopyOk = SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, wErr)
                         End If
                     End If
                     If CopyOk AndAlso OPT_HAENDLER Then
@@ -359,7 +359,7 @@ exitX:
                         Message = NewDeviceNr & "," & CStr(MandantNr)
                         wsql = "EXECUTE IMMEDIATE insert into quadalin.MandantenDevice"
                         wsql = wsql & " values (" & Message & ")"
-                        CopyOk = SendWsqlExec(wsql, ergC, -193, wErr)
+                        CopyOk = SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, wErr)
                     End If
                     NullOk = True
                     ' MandantNr is ByVal, so this only makes the $(MANDANTNR) replacement below
@@ -764,7 +764,7 @@ exitX:
                             Message = NewStammNr & "," & xresult
                             wsql = "EXECUTE IMMEDIATE insert into quadalin.MandantenStamm"
                             wsql = wsql & " values (" & Message & ")"
-                            CopyOk = SendWsqlExec(wsql, ergC, -193, wErr)
+                            CopyOk = SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, wErr)
                         End If
                     End If
                     If CopyOk AndAlso OPT_HAENDLER Then
@@ -772,7 +772,7 @@ exitX:
                         Message = NewStammNr & "," & CStr(MandantNr)
                         wsql = "EXECUTE IMMEDIATE insert into quadalin.MandantenStamm"
                         wsql = wsql & " values (" & Message & ")"
-                        CopyOk = SendWsqlExec(wsql, ergC, -193, wErr)
+                        CopyOk = SendWsqlExec(wsql, ergC, IGNORE_PRIMARYKEY_ERROR, wErr)
                     End If
                     NullOk = True
                     MandantNr = 0

@@ -121,7 +121,7 @@ Module IMPWSQL
             If ret = IgnoreRet Then
                 IgnoreRetDone = True
                 SendWsqlExec = True
-            ElseIf IgnoreRet = IGNORE_PRIMARYKEY_ERROR AndAlso (ret = -196 OrElse ret = IGNORE_FOREIGNKEY_ERROR) Then
+            ElseIf IgnoreRet = IGNORE_PRIMARYKEY_ERROR AndAlso (ret = IGNORE_UNIQUE_ERROR OrElse ret = IGNORE_FOREIGNKEY_ERROR) Then
                 IgnoreRetDone = True
                 SendWsqlExec = True
             ElseIf ret = IGNORE_ROWNOTFOUND AndAlso IsFetchCommand Then

@@ -190,7 +190,7 @@ L1:
         xsql = "OPEN C1"
         xcount = hli.wsqlexec(xsql)
         If xcount <> 0 Then
-            If xcount = -141 Then
+            If xcount = IGNORE_TABLE_NOT_FOUND Then
                 'Table not exists
                 ErrMsg_FB("", "", 0, False)
                 xcount = hli.wsqlexec("DROP STATEMENT S1")
@@ -697,10 +697,10 @@ L1:
 
         If ret <> 0 Then
             Select Case ret
-                Case -198, -196, -194
+                Case IGNORE_REFERENZ_ERROR, IGNORE_UNIQUE_ERROR, IGNORE_FOREIGNKEY_ERROR
                     If ret <> IgnoreRet Then
-                        If IgnoreRet = -193 Then
-                            ret = -193
+                        If IgnoreRet = IGNORE_PRIMARYKEY_ERROR Then
+                            ret = IGNORE_PRIMARYKEY_ERROR
                         End If
                     End If
             End Select
@@ -1018,7 +1018,7 @@ L1:
         bres = SendWsqlExec2("DECLARE C1 CURSOR FOR S1", xret, 0, bresFetchNotExp)
         If Not bres Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo L1
 
-        If IgnoreRet = -143 Then
+        If IgnoreRet = IGNORE_COLUMN_NOT_FOUND Then
 
             bres = SendWsqlExec2("OPEN C1", xret, IgnoreRet, bresFetchNotExp)
             If Not bres Then Call hli.wsqlexec("DROP STATEMENT S1") : GoTo L1
