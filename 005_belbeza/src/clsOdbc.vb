@@ -1052,7 +1052,7 @@ exitpoint:
         ' With IgnoreRet 100100 a count runs first. If it finds no rows, the delete is skipped and
         ' reported as done (True, IgnoreRetDone True), and a count error returns False without
         ' running the delete.
-        If IgnoreRet = 100100 Then
+        If IgnoreRet = CHECK_ROWNOTFOUND Then
             Dim c As String
             Dim xwhere As String = ""
             xtable = ""
@@ -1281,7 +1281,7 @@ exitpoint:
         Dim DbError As Boolean
         ' Same count-first rule as the delete: with IgnoreRet 100100, no matching rows means the
         ' update is skipped and reported as done.
-        If IgnoreRet = 100100 Then
+        If IgnoreRet = CHECK_ROWNOTFOUND Then
             Dim c As String
             Dim xwhere As String = ""
             xtable = ""
