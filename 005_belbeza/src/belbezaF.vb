@@ -118,12 +118,12 @@ Public Class belbezaF
                 ' Past 60000 characters the log is cut at the first line feed from position 20000
                 ' on. If that line feed is at 20013, the first 20013 characters go and the rest
                 ' starts on a new line. With no line feed there, the box is cleared.
-                If lenRtb2 > 60000 Then
+                If lenRtb2 > MAX_RTBTEXTLEN Then
 
                     rtb2.Visible = False
                     rtb2.ReadOnly = False
                     Dim xtext As String = rtb2.Text
-                    Dim posX As Integer = InStr(20000, xtext, vbLf, CompareMethod.Text)
+                    Dim posX As Integer = InStr(CLR_RTBTEXTLEN, xtext, vbLf, CompareMethod.Text)
                     If posX > 0 Then
                         rtb2.SelectionStart = 0
                         rtb2.SelectionLength = posX
