@@ -860,7 +860,7 @@ Stop_E:
             End If
 
             If fc Then
-                If IgnoreRet = -141 Then
+                If IgnoreRet = IGNORE_TABLE_NOT_FOUND Then
                     fc = DATABASE.SendWsqlExec("OPEN C1", rix, IgnoreRet, r, "")
                     If fc AndAlso r Then
                         ReadXRowsXFields = True
@@ -929,7 +929,7 @@ Stop_E:
 
         wherstr = ""
         ordbystr = ""
-        IgnoreRet = -143
+        IgnoreRet = IGNORE_COLUMN_NOT_FOUND
         i = 3
         ReDim MaxErr(n, i)
         Do
@@ -937,7 +937,7 @@ Stop_E:
                 Erase MaxErr
                 Exit Function
             End If
-            If Not (IgnoreRet = -143 And RetryDefault) Then Exit Do
+            If Not (IgnoreRet = IGNORE_COLUMN_NOT_FOUND And RetryDefault) Then Exit Do
             el = "EreignisNr,Beschreibung,EreignisLogNr"
             IgnoreRet = 0
         Loop
@@ -998,7 +998,7 @@ Stop_E:
         ordbystr = ""
         i = 2
         ReDim MaxErr(n, i)
-        If Not ReadXRowsXFields(Str, el, wherstr, ordbystr, i, n, MaxErr, 100, recfound, MoreThanExpected) Then
+        If Not ReadXRowsXFields(Str, el, wherstr, ordbystr, i, n, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) Then
             Erase MaxErr
             Exit Function
         End If
@@ -1047,7 +1047,7 @@ Stop_E:
         ordbystr = ""
         i = 2
         ReDim MaxErr(n, i)
-        If Not ReadXRowsXFields(Str, el, wherstr, ordbystr, i, n, MaxErr, 100, recfound, MoreThanExpected) Then
+        If Not ReadXRowsXFields(Str, el, wherstr, ordbystr, i, n, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) Then
             Erase MaxErr
             Exit Function
         End If
@@ -1118,7 +1118,7 @@ Stop_E:
         hun = 1
         ReDim MaxErr(hun, s)
 
-        If ReadXRowsXFields(xtable, Field, xwhere, ordby, s, hun, MaxErr, 100, recfound, MoreThanExpected) = False Then
+        If ReadXRowsXFields(xtable, Field, xwhere, ordby, s, hun, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) = False Then
             Erase MaxErr
             Get_CountError = True
             Return DefaultValue
@@ -1141,7 +1141,7 @@ Stop_E:
         hun = 1
         ReDim MaxErr(hun, 1)
 
-        If ReadXRowsXFields(xtable, xfield, xwhere, ordby, 1, hun, MaxErr, 100, recfound, MoreThanExpected) = False Then
+        If ReadXRowsXFields(xtable, xfield, xwhere, ordby, 1, hun, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) = False Then
             Erase MaxErr
             Get_ResultError = True
             Exit Function
@@ -1161,7 +1161,7 @@ Stop_E:
         hun = 1
         ReDim MaxErr(hun, 1)
 
-        If ReadXRowsXFields(xtable, xfield, xwhere, "", 1, hun, MaxErr, 100, recfound, MoreThanExpected) = False Then
+        If ReadXRowsXFields(xtable, xfield, xwhere, "", 1, hun, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) = False Then
             Erase MaxErr
             Get_FieldError = True
             Get_Field = ""
@@ -1654,7 +1654,7 @@ Stop_E:
         it = 2
 
         ReDim MaxErr(n, it)
-        If Not ReadXRowsXFields(tabnam, fields, wherstr, ordbystr, it, n, MaxErr, 100, recfound, MoreThanExpected) Then
+        If Not ReadXRowsXFields(tabnam, fields, wherstr, ordbystr, it, n, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) Then
             Erase MaxErr
             Get_xDeviceEventZuo = False
             Exit Function
@@ -1838,7 +1838,7 @@ Stop_E:
 
         wherstr = "where DeviceNr=" & CStr(DeviceNr)
         ordbystr = ""
-        If ReadXRowsXFields(tabnam, fields, wherstr, ordbystr, s, recfound, MaxErr, 100, recfound, MoreThanExpected) = False Or recfound = 0 Then
+        If ReadXRowsXFields(tabnam, fields, wherstr, ordbystr, s, recfound, MaxErr, IGNORE_ROWNOTFOUND, recfound, MoreThanExpected) = False Or recfound = 0 Then
             Get_LeserName20 = CStr(DeviceNr)
             Erase MaxErr
             Exit Function

@@ -174,7 +174,7 @@ Friend Class alarmviewF
 
         ReDim Values(1, 1)
         Fields = "max(LfdNr)"
-        If Not ReadXRowsXFields("quadalin.Ereignisse", Fields, "", "", 1, 1, Values, 100, Anz, False) Then
+        If Not ReadXRowsXFields("quadalin.Ereignisse", Fields, "", "", 1, 1, Values, IGNORE_ROWNOTFOUND, Anz, False) Then
             ' Timer1_Tick closes the form once CancelRequest is set.
             CancelRequest = True : GoTo exxx
         End If
@@ -219,7 +219,7 @@ Friend Class alarmviewF
         ReDim Values(Anz1, 11)
         ' On a failed read, Lfd_Nr is not advanced, so the next tick asks for the same range
         ' again. A failed first pass sets Lfd_Nr back to 0, so the next tick rebuilds the lists.
-        If Not ReadXRowsXFields("quadalin.VEreignisse", Fields, SuchFeld, SuchText, 11, Anz1, Values, 100, Anz, False) Then
+        If Not ReadXRowsXFields("quadalin.VEreignisse", Fields, SuchFeld, SuchText, 11, Anz1, Values, IGNORE_ROWNOTFOUND, Anz, False) Then
             If Sort_Desc Then Lfd_Nr = 0
             GoTo exxx
         End If

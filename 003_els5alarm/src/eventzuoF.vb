@@ -41,7 +41,7 @@ Friend Class eventzuoF
     ' Row and column 0 stay unused: rows run 1..mRecords and fields 1..5. The loop uses mXX, the
     ' number of rows actually read.
     ReDim AA(mRecords, mFieldCnt)
-    mVRA = ReadXRowsXFields(mSource, mFields, mCondition, mSort, mFieldCnt, mRecords, AA, 100, mXX, mCR)
+    mVRA = ReadXRowsXFields(mSource, mFields, mCondition, mSort, mFieldCnt, mRecords, AA, IGNORE_ROWNOTFOUND, mXX, mCR)
     If mVRA = False Then
       AA = Nothing
       Exit Function
