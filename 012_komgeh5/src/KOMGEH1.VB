@@ -539,7 +539,7 @@ ErrorHandler:
 		If Not success Then GoTo Finish
 		success = SendWsqlExec("DECLARE C1 CURSOR FOR S1", errno, 0, closed)
 		If Not success Then GoTo Finish
-		If IgnoreRet = -141 Then
+		If IgnoreRet = IGNORE_TABLE_NOT_FOUND Then
 			success = SendWsqlExec("OPEN C1", errno, IgnoreRet, closed)
 			If Not success Then GoTo Finish
 			If closed Then
@@ -598,7 +598,7 @@ Finish:
 		maxcol = 1
 		maxrec = 1
 		ReDim x(maxrec, maxcol)
-		success = ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, x, -141, recfound, IsEOF)
+		success = ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, x, IGNORE_TABLE_NOT_FOUND, recfound, IsEOF)
 		If Not success Then
 			x = Nothing
 			Get_CountError = True
@@ -631,7 +631,7 @@ Finish:
 		maxcol = 1
 		maxrec = 1
 		ReDim x(maxrec, maxcol)
-		success = ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, x, 100, recfound, IsEOF)
+		success = ReadXRowsXFields(xtable, xfield, xwhere, xorder, maxcol, maxrec, x, IGNORE_ROWNOTFOUND, recfound, IsEOF)
 		If Not success Then
 			x = Nothing
 			Get_ResultError = True
@@ -652,7 +652,7 @@ Finish:
 		maxcol = 1
 		maxrec = 1
 		ReDim x(maxrec, maxcol)
-		success = ReadXRowsXFields(xtable, xfield, xwhere, "", maxcol, maxrec, x, 100, recfound, IsEOF)
+		success = ReadXRowsXFields(xtable, xfield, xwhere, "", maxcol, maxrec, x, IGNORE_ROWNOTFOUND, recfound, IsEOF)
 		If Not success Then
 			x = Nothing
 			Get_FieldError = True

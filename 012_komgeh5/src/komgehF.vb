@@ -112,7 +112,7 @@ Friend Class komgehF
 
             ' If the read fails, the old list contents stay, but the labels are still restored and
             ' RefreshActive is cleared below.
-            If Not ReadXRowsXFields(Tabelle, Felder, where, OrderBy, k, RowsRead, q, 100, Anz, EOF) Then
+            If Not ReadXRowsXFields(Tabelle, Felder, where, OrderBy, k, RowsRead, q, IGNORE_ROWNOTFOUND, Anz, EOF) Then
                 q = Nothing
             Else
 
