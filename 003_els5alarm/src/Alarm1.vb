@@ -5,9 +5,9 @@ Module ALARM1
     Public Const MAX_SZ = 78    'For Textfile 2
     Public lg(MAX_SZ) As String
 
-    Public xEventDesc(299) As String
-    Public xLogNr(299) As Integer
-    Public xZEBucDesc(4) As String
+    Public xEventDesc(MAX_EREIGNISNR) As String
+    Public xLogNr(MAX_EREIGNISNR) As Integer
+    Public xZEBucDesc(MAX_ZE_BUCHUNG) As String
     Public xEventGroupDesc(4) As String
     Public xDeviceTypen(&H71) As String
 
@@ -944,13 +944,13 @@ Stop_E:
 
         System.Array.Clear(xEventDesc, 0, xEventDesc.Length)
         MidText = CheckSql(lg(48))
-        For i = 0 To 299
+        For i = 0 To MAX_EREIGNISNR
             xLogNr(i) = -1
         Next i
         For i = 1 To recfound
             pn = ValI16(MaxErr(i, 1))
             Select Case pn
-                Case 0 To 299
+                Case 0 To MAX_EREIGNISNR
                     Desc = "$(MID)"
                     WErr = MaxErr(i, 2)
                     If InStr(1, MaxErr(i, 2), Desc, CompareMethod.Text) > 0 Then
@@ -1007,7 +1007,7 @@ Stop_E:
         For i = 1 To recfound
             pn = ValI16(MaxErr(i, 1))
             Select Case pn
-                Case 0 To 4
+                Case 0 To MAX_ZE_BUCHUNG
                     WErr = MaxErr(i, 2)
                     xZEBucDesc(pn) = WErr
                 Case Else

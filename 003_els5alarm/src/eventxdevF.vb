@@ -217,7 +217,7 @@ Friend Class eventxdevF
 
             .Items.Clear()
 
-            For j = 0 To 299
+            For j = 0 To MAX_EREIGNISNR
                 If xEventDesc(j) <> "" Then
 
                     OK = False
