@@ -510,7 +510,7 @@ Module ONLINE1
         ' With IgnoreRet -143 the open may fail with that code. If SendWsqlExec then reports it as
         ' ignored, the function returns True with no rows fetched and recfound left at 0.
         ' Otherwise it fetches normally.
-        If (IgnoreRet = -143) Then ' "Eine Anweisung befindet sich in einem Statusfehler"
+        If (IgnoreRet = IGNORE_COLUMN_NOT_FOUND) Then ' "Eine Anweisung befindet sich in einem Statusfehler"
             If (Not _
                 SendWsqlExec("OPEN C1", wsqlret, IgnoreRet, IgnoreRetDone, "")) Then Exit Function
             If (Not IgnoreRetDone) Then GoTo L0
