@@ -319,7 +319,7 @@ Partial Module DEVICE1
         AnzR = 1
         ReDim DataX(AnzR, MaxF1)
 
-        If ReadXRowsXFields(TableName, d, a, b, MaxF1, AnzR, DataX, 100, _
+        If ReadXRowsXFields(TableName, d, a, b, MaxF1, AnzR, DataX, IGNORE_ROWNOTFOUND, _
                             DbError, AnzRows, EndOfFile, 1) = False Then
             DataX = Nothing
             Exit Function
@@ -347,7 +347,7 @@ Partial Module DEVICE1
         MaxF1 = 3
         AnzR = 1
         ReDim DataX(AnzR, MaxF1)
-        If ReadXRowsXFields(TableName, d, a, b, MaxF1, AnzR, DataX, 100, _
+        If ReadXRowsXFields(TableName, d, a, b, MaxF1, AnzR, DataX, IGNORE_ROWNOTFOUND, _
                             DbError, AnzRows, EndOfFile, 0) = False Then
             DataX = Nothing
             Exit Function
@@ -434,7 +434,7 @@ Partial Module DEVICE1
                 OrderBy = ""
             End If
             If ReadXRowsXFields(b, a, c, OrderBy, _
-                                MaxF1, AnzR, DataX, 100, DbError, _
+                                MaxF1, AnzR, DataX, IGNORE_ROWNOTFOUND, DbError, _
                                 AnzRows, EndOfFile, 1) = False Then
                 DataX = Nothing
                 Exit Function
@@ -681,7 +681,7 @@ Partial Module DEVICE1
                             "ZeitzonenNr", _
                             "", _
                             "order by ZeitzonenNr asc", _
-                            MaxF1, MaxR, DataX, 100, _
+                            MaxF1, MaxR, DataX, IGNORE_ROWNOTFOUND, _
                             DbError, AnzRows, EndOfFile, 0) = False Then
             DataX = Nothing
             Exit Function
@@ -727,7 +727,7 @@ Partial Module DEVICE1
 
         DFields = "DeviceTyp,LeserNr,Beschreibung"
         WhereClause = "where DeviceNr=" & DeviceNr
-        If ReadXRowsXFields("quadalin.Devices", DFields, WhereClause, "", MaxF1, MaxR, DataX, 100, DbError, AnzRows, EndOfFile, 0) = False Or _
+        If ReadXRowsXFields("quadalin.Devices", DFields, WhereClause, "", MaxF1, MaxR, DataX, IGNORE_ROWNOTFOUND, DbError, AnzRows, EndOfFile, 0) = False Or _
            AnzRows = 0 Then
             DataX = Nothing
             ' Falls back to the bare device number when the read fails or finds no row.

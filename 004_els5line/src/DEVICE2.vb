@@ -544,7 +544,7 @@ Fehler2:
 			Size = 4
 			ReDim Daten(RecCount, Size)
 			If Not ReadXRowsXFields(xkey, StammDesc, xwhere, xorder, _
-				Size, RecCount, Daten, 100, _
+				Size, RecCount, Daten, IGNORE_ROWNOTFOUND, _
 				FetchDone, p, ExecResult, 0) Then
 				GoTo Exit_Sub
 			End If
@@ -1122,7 +1122,7 @@ Update_Count:
 				Size = 6
 				' Rows and fields are used 1-based, and index 0 stays unused.
 				ReDim Daten(RecCount, Size)
-				If Not ReadXRowsXFields(Feld, StammDesc, Statement, xkey, Size, RecCount, Daten, 100, _
+				If Not ReadXRowsXFields(Feld, StammDesc, Statement, xkey, Size, RecCount, Daten, IGNORE_ROWNOTFOUND, _
 					FetchDone, p, ExecResult, 0) Then
 					GoTo Exit_Sub
 				End If
@@ -1840,7 +1840,7 @@ Exit_Sub:
 		ReDim Daten(RecCount, Size)
 		Dim EmtyResultErrorMsg As Boolean
 		If ReadXRowsXFields(xkey, dum, Feld, xorder, _
-			Size, RecCount, Daten, 100, _
+			Size, RecCount, Daten, IGNORE_ROWNOTFOUND, _
 			EmtyResultErrorMsg, p, ExecResult, 0) Then
 			
 			If p > 0 Then
@@ -2172,7 +2172,7 @@ Exit_Sub:
 		RecCount = 1
 		Size = 2
 		ReDim Daten(RecCount, Size)
-		If Not ReadXRowsXFields(xkey, fields, xwhere, xorder, Size, RecCount, Daten, 100, EmptyResult, p, ExecResult, 0) Then
+		If Not ReadXRowsXFields(xkey, fields, xwhere, xorder, Size, RecCount, Daten, IGNORE_ROWNOTFOUND, EmptyResult, p, ExecResult, 0) Then
 			GoTo Exit_Function
 		End If
 		

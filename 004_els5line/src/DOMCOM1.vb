@@ -207,7 +207,7 @@ Module DOMCOM1
         paraList = "Kommando,DeviceNr,StammNr,Parameter"
         whereX = "where LfdNr=" & LfdNr
         orderby = ""
-        If Not ReadXRowsXFields(table, paraList, whereX, orderby, uBnd, rows, valList, 100, DummyFlag, rowCount, ColFlag, 0) Then
+        If Not ReadXRowsXFields(table, paraList, whereX, orderby, uBnd, rows, valList, IGNORE_ROWNOTFOUND, DummyFlag, rowCount, ColFlag, 0) Then
             valList = Nothing
             Exit Function
         ElseIf DummyFlag Then   'No row read
@@ -2193,7 +2193,7 @@ EndFunc_Send_DomComX:
         uBnd = 14
         ReDim RowA(tt, uBnd)
         If ReadXRowsXFields(table, collist, whereClause, orderby, _
-                uBnd, tt, RowA, 100, Flag, rowCount, Flag2, 0) = False Then
+                uBnd, tt, RowA, IGNORE_ROWNOTFOUND, Flag, rowCount, Flag2, 0) = False Then
             RowA = Nothing
             Exit Function
         End If

@@ -53,7 +53,7 @@ Module HISTORY
         xSql = "TransponderTyp,TransponderSNr,KartenNr,Name,Vorname,StammTyp,ZE_Buchung_Ok,MandantNr"
         xWhere = "where StammNr=" & StammNr
         ReDim logRows(SuccessCount, cntStammCol)
-        If ReadXRowsXFields("quadalin.Stamms", xSql, xWhere, "", cntStammCol, SuccessCount, logRows, 100, XLGNameNotFound, SelRows, DbError, 0) Then
+        If ReadXRowsXFields("quadalin.Stamms", xSql, xWhere, "", cntStammCol, SuccessCount, logRows, IGNORE_ROWNOTFOUND, XLGNameNotFound, SelRows, DbError, 0) Then
             If SelRows > 0 Then
                 erg1 = Write_StammHistory(logRows(1, 1) & logRows(1, 2), logRows(1, 3), logRows(1, 4), logRows(1, 5), StammNr, logRows(1, 6), valI(logRows(1, 7)), uid, valI(logRows(1, 8)), DoCommit)
             End If
@@ -320,7 +320,7 @@ Module HISTORY
         xSql = "ZE_Buchung,Beschreibung"
         xWhere = "" : xOrder = "" : MaxColumn = 2
         ReDim logRows(SuccessCount, MaxColumn)
-        If Not ReadXRowsXFields(tabName, xSql, xWhere, xOrder, MaxColumn, SuccessCount, logRows, 100, XLGNameNotFound, SelRows, ReadError, 0) Then
+        If Not ReadXRowsXFields(tabName, xSql, xWhere, xOrder, MaxColumn, SuccessCount, logRows, IGNORE_ROWNOTFOUND, XLGNameNotFound, SelRows, ReadError, 0) Then
             Erase logRows
             Exit Function
         End If

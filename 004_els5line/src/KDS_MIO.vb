@@ -35,7 +35,7 @@ Module KDS_MIO
         where1 = "Datum"
         xConstr = using2S("where FTagKalenderNr=# and Datum = '#'", FTagKalenderNr, datum1)
         Orderby = ""
-        If Not ReadXRowsXFields(xtable, where1, xConstr, Orderby, cols, xRows, columns, 100, False, j, hasData, 0) Then
+        If Not ReadXRowsXFields(xtable, where1, xConstr, Orderby, cols, xRows, columns, IGNORE_ROWNOTFOUND, False, j, hasData, 0) Then
             columns = Nothing : Exit Function
         End If
         columns = Nothing
@@ -57,7 +57,7 @@ Module KDS_MIO
         xConstr = using1I("where FTagKalenderNr=#", FTagKalenderNr)
         xConstr += using2S(" and ((DatumVon <= '#') and (DatumBis >= '#'))", datum1, datum1)
         Orderby = ""
-        If Not ReadXRowsXFields(xtable, where1, xConstr, Orderby, cols, xRows, columns, 100, False, j, hasData, 0) Then
+        If Not ReadXRowsXFields(xtable, where1, xConstr, Orderby, cols, xRows, columns, IGNORE_ROWNOTFOUND, False, j, hasData, 0) Then
             columns = Nothing : Exit Function
         End If
         columns = Nothing
@@ -97,7 +97,7 @@ Module KDS_MIO
         Orderby = "order by ZeitzonenNr"
         cols = 2
         ReDim columns(zrows, cols)
-        If Not ReadXRowsXFields("quadalin.Zeitzonen", Where1, filter, Orderby, cols, zrows, columns, 100, False, xrows, hasData, 0) Then
+        If Not ReadXRowsXFields("quadalin.Zeitzonen", Where1, filter, Orderby, cols, zrows, columns, IGNORE_ROWNOTFOUND, False, xrows, hasData, 0) Then
             columns = Nothing
             Exit Function
         End If
@@ -179,7 +179,7 @@ Module KDS_MIO
 
         ' The fifth argument is the field count in every call here, so this reads two fields and
         ' up to four rows, one per output.
-        If Not ReadXRowsXFields("quadalin.IO_ZE_Device_Zuordnung", Where, Filter, orderby, rows, cols, columns, 100, False, xRows, hasData, 0) Then
+        If Not ReadXRowsXFields("quadalin.IO_ZE_Device_Zuordnung", Where, Filter, orderby, rows, cols, columns, IGNORE_ROWNOTFOUND, False, xRows, hasData, 0) Then
             columns = Nothing
             Exit Function
         End If
@@ -412,7 +412,7 @@ Module KDS_MIO
                     If xzelle(ie) = True Then
                         ' Anzahl der verbundenen Eingänge bestimmen
                         z_sql = "where I_DeviceNr=" & CStr(i_xdev.DeviceNr) & " and Eingang=" & CStr(ie)
-                        If Not ReadXRowsXFields("quadalin.IO_Device_Zuordnung", of_sql, z_sql, lz_sql, xcols, xrows, columns, 100, False, xrows2, hasData, 0) Then
+                        If Not ReadXRowsXFields("quadalin.IO_Device_Zuordnung", of_sql, z_sql, lz_sql, xcols, xrows, columns, IGNORE_ROWNOTFOUND, False, xrows2, hasData, 0) Then
                             columns = Nothing
                             Exit Sub
                         End If

@@ -247,7 +247,7 @@ L52:
         Dim FromStart As Boolean
         Dim MoreDataExists As Boolean
 
-        If Not ReadXRowsXFields(sFrom, sField, sWhere, sOrder, fields, rows, buf, 100, FromStart, RowCount, MoreDataExists, BufRows) Then
+        If Not ReadXRowsXFields(sFrom, sField, sWhere, sOrder, fields, rows, buf, IGNORE_ROWNOTFOUND, FromStart, RowCount, MoreDataExists, BufRows) Then
             buf = Nothing
             DbError = True
             Return 0
@@ -2408,7 +2408,7 @@ abc:
 
         ReDim xBuf(dRows, dFields)
 
-        If Not ReadXRowsXFields("quadalin.Zeitzonen", xstrQry, pz, po, dFields, dRows, xBuf, 100, xFrstStrt, ye, xMoreDataFlag, 0) Then
+        If Not ReadXRowsXFields("quadalin.Zeitzonen", xstrQry, pz, po, dFields, dRows, xBuf, IGNORE_ROWNOTFOUND, xFrstStrt, ye, xMoreDataFlag, 0) Then
             xBuf = Nothing
             Exit Function
         End If

@@ -872,7 +872,7 @@ Module PROTECTOR
         xcols = 8
         OrderBy = "order by ST_S2"
         ReDim xarray(xrows, xcols)
-        If ReadXRowsXFields("quadalin.VDevice_Rechte", ResultFields, Condition, OrderBy, xcols, xrows, xarray, 100, MoreRows, RowsRead, ReadAborted, 0) = False Then
+        If ReadXRowsXFields("quadalin.VDevice_Rechte", ResultFields, Condition, OrderBy, xcols, xrows, xarray, IGNORE_ROWNOTFOUND, MoreRows, RowsRead, ReadAborted, 0) = False Then
             Erase xarray
             Exit Sub
         End If
@@ -975,7 +975,7 @@ Module PROTECTOR
         OrderBy = "order by LetzteAenderung_am DESC"
         xcols = 1
         ReDim xarray(xrows, xcols)
-        If ReadXRowsXFields(tbl, ResultField, Condition, OrderBy, xcols, xrows, xarray, 100, MoreRows, RowsRead, ReadAborted, 0) = False Then
+        If ReadXRowsXFields(tbl, ResultField, Condition, OrderBy, xcols, xrows, xarray, IGNORE_ROWNOTFOUND, MoreRows, RowsRead, ReadAborted, 0) = False Then
             Erase xarray
             Exit Sub
         End If
@@ -1068,7 +1068,7 @@ Module PROTECTOR
                 OrderBy = "order by LetzteAenderung_am DESC"
                 xcols = 1
                 ReDim xarray(xrows, xcols)
-                If ReadXRowsXFields(tbl, ResultField, Condition, OrderBy, xcols, xrows, xarray, 100, MoreRows, RowsRead, ReadAborted, 0) = False Then
+                If ReadXRowsXFields(tbl, ResultField, Condition, OrderBy, xcols, xrows, xarray, IGNORE_ROWNOTFOUND, MoreRows, RowsRead, ReadAborted, 0) = False Then
                     Erase xarray
                     Exit Sub
                 End If

@@ -761,7 +761,7 @@ SendError:
 		ColCnt = 1
 		ReDim Tabs(RowCnt, ColCnt)
 		
-		If Not ReadXRowsXFields(stm, col, where, condition, ColCnt, RowCnt, Tabs, 100, noValueLst, fc, err0, 0) Then Exit Function
+		If Not ReadXRowsXFields(stm, col, where, condition, ColCnt, RowCnt, Tabs, IGNORE_ROWNOTFOUND, noValueLst, fc, err0, 0) Then Exit Function
 		' Bit 1 of UmStatus means this reader has followers; bit 2 means it follows another
 		' reader. Or followed by Xor clears bit 1 when no rows were found and leaves bit 2 as it
 		' was.

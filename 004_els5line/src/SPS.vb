@@ -331,7 +331,7 @@ Module SPS
         ReDim ReadBuf(Rows, nActive)
         ' ReadBuf is indexed from 1 for both row and field. A failed read returns Nothing, which
         ' is False here, and that stops the loops in Prog_SPS_Config.
-        If Not ReadXRowsXFields(Table, Fields, where, s, nActive, Rows, ReadBuf, 100, Reset, MemberValue, DbError, 0) Then
+        If Not ReadXRowsXFields(Table, Fields, where, s, nActive, Rows, ReadBuf, IGNORE_ROWNOTFOUND, Reset, MemberValue, DbError, 0) Then
             ReadBuf = Nothing
             Return Nothing
         End If
@@ -400,7 +400,7 @@ Module SPS
         s = ""
 
         ReDim ReadBuf(Rows, nActive)
-        If Not ReadXRowsXFields(Table, Fields, where, s, nActive, Rows, ReadBuf, 100, Reset, MemberValue, DbError, 0) Then
+        If Not ReadXRowsXFields(Table, Fields, where, s, nActive, Rows, ReadBuf, IGNORE_ROWNOTFOUND, Reset, MemberValue, DbError, 0) Then
             ReadBuf = Nothing
             Daten = Nothing
             Return Nothing
@@ -712,7 +712,7 @@ Module SPS
         Where = "where SPS_ConfigNr=" & SPS_ConfigNr
         s = ""
 
-        If Not ReadXRowsXFields(Table, Fields, Where, s, nActive, Rows, ReadBuf, 100, Reset, MemberValue, DbError, 0) Then
+        If Not ReadXRowsXFields(Table, Fields, Where, s, nActive, Rows, ReadBuf, IGNORE_ROWNOTFOUND, Reset, MemberValue, DbError, 0) Then
             ReadBuf = Nothing
             Return Nothing
         End If
@@ -763,7 +763,7 @@ Module SPS
         Where = "where DeviceNr=" & DeviceNr
         s = ""
 
-        If Not ReadXRowsXFields(Table, Fields, Where, s, nActive, Rows, ReadBuf, 100, Reset, MemberValue, DbError, 0) Then
+        If Not ReadXRowsXFields(Table, Fields, Where, s, nActive, Rows, ReadBuf, IGNORE_ROWNOTFOUND, Reset, MemberValue, DbError, 0) Then
             ReadBuf = Nothing
             Return Nothing
         End If

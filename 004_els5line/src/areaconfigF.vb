@@ -469,7 +469,7 @@ next_i:
 		AnzF = 8
 		ReDim DeviceFieldsArray(AnzR, AnzF)
 		
-		If Not ReadXRowsXFields(DeviceTable, DeviceFields, where_clause, order, AnzF, AnzR, DeviceFieldsArray, 100, False, AnzR, DbError, 0) Then
+		If Not ReadXRowsXFields(DeviceTable, DeviceFields, where_clause, order, AnzF, AnzR, DeviceFieldsArray, IGNORE_ROWNOTFOUND, False, AnzR, DbError, 0) Then
 			DeviceFieldsArray = Nothing
 			Exit Function
 		ElseIf AnzR = 0 Then 

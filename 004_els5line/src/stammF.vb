@@ -60,7 +60,7 @@ L1:     Dim ErrNum, ErrDesc
         Felder = "picfile_len"
         Where1 = "where StammNr=" & StammNr
         Suffix = ""
-        If Not ReadXRowsXFields(Tablename, Felder, Where1, Suffix, cFelder, cRecords, PicData, 100, False, X, False, 0) Then
+        If Not ReadXRowsXFields(Tablename, Felder, Where1, Suffix, cFelder, cRecords, PicData, IGNORE_ROWNOTFOUND, False, X, False, 0) Then
             Erase PicData : Exit Function
         End If
         ' X is the number of rows read; 0 means no picture for this StammNr.
