@@ -15,7 +15,7 @@ Partial Module DEVICE1
             sqlcmd = using2S("update # set # ", tp, val2 & " " & stmnt)
             ' The queued row is stamped before anything runs. If the update fails, the command
             ' stays in the table for a later pass.
-            If SQL_ExecUpdateStatement(TBL_KOMMANDO, "", sqlcmd, 100, rm, "", -1, True) = False Then Return False
+            If SQL_ExecUpdateStatement(TBL_KOMMANDO, "", sqlcmd, IGNORE_ROWNOTFOUND, rm, "", -1, True) = False Then Return False
             ' Under ODBC, whether the row is missing is decided by a count instead.
             If USE_ODBC Then rm = Get_Count(tp, stmnt, 0, qw) = 0
             ' A row that no longer exists counts as already handled, so the command is not run
@@ -177,7 +177,7 @@ Partial Module DEVICE1
             stmnt = stmnt & " and StammNr=" & StammNr
         End If
         sqlcmd = using2S("delete from # #", tp, stmnt)
-        If SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, 100100, rm, "", -1, True) = False Then
+        If SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, CHECK_ROWNOTFOUND, rm, "", -1, True) = False Then
             If LfdNr <> "" Then Rollback()
         Else
             ' If the delete hit no row, the handled row is already gone, so the transaction is
@@ -190,13 +190,13 @@ Partial Module DEVICE1
             If del_zz Then
                 stmnt = "where LineNr=" & xLineNr & " and Kommando='ZZ'"
                 sqlcmd = using2S("delete from # #", tp, stmnt)
-                SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, 100, rm, "", -1, True)
+                SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, IGNORE_ROWNOTFOUND, rm, "", -1, True)
             End If
             ' Programming a reader also removes the key-list rows still queued for it.
             If kommando = "PR" Then 'delete x.zu, x. pr
                 stmnt = "where LineNr=" & xLineNr & " and Kommando='ZU' and DeviceNr=" & DeviceNr
                 sqlcmd = using2S("delete from # #", tp, stmnt)
-                SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, 100, rm, "", -1, True)
+                SQL_ExecDeleteStatement(TBL_KOMMANDO, "", sqlcmd, IGNORE_ROWNOTFOUND, rm, "", -1, True)
             End If
             ShutDownRF = False : Return True
         End If

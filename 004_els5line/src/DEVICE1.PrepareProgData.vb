@@ -315,7 +315,7 @@ ENDE_L:
             Sorting = "order by Datum asc"
             Dim aus As Boolean
             Dim lEndNr As Integer
-            If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, y, FTagArray, 100, aus, lEndNr, lFehler, 0) Then
+            If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, y, FTagArray, IGNORE_ROWNOTFOUND, aus, lEndNr, lFehler, 0) Then
                 FTagArray = Nothing
                 Prepare_Feiertage = False : Exit Function
             Else
@@ -376,7 +376,7 @@ ENDE_L:
             Sorting = "order by DatumVon"
             Dim aus As Boolean
             Dim lEndNr As Integer
-            If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, y, FTagArray, 100, aus, lEndNr, lFehler, 0) Then
+            If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, y, FTagArray, IGNORE_ROWNOTFOUND, aus, lEndNr, lFehler, 0) Then
                 FTagArray = Nothing
                 Prepare_Ferien = False : Exit Function
             Else
@@ -439,7 +439,7 @@ ENDE_L:
         Sorting = ""
         Dim aus As Boolean
         Dim lEndNr As Integer
-        If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, rows, FTagArray, 100, aus, lEndNr, lFehler, 0) Then
+        If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, i, rows, FTagArray, IGNORE_ROWNOTFOUND, aus, lEndNr, lFehler, 0) Then
             FTagArray = Nothing
             Prepare_Sommerzeit = False : Exit Function
         End If
@@ -495,7 +495,7 @@ ENDE_L:
         Liste = "where ZeitzonenNr=" & zzone
         Sorting = ""
         Dim aus As Boolean
-        If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, d, rows, ZZoneArray, 100, aus, endNr, lFehler, 0) Then
+        If Not ReadXRowsXFields(tabakt, Fieldlist, Liste, Sorting, d, rows, ZZoneArray, IGNORE_ROWNOTFOUND, aus, endNr, lFehler, 0) Then
             ZZoneArray = Nothing
             Prepare_Zeitzone = False : Exit Function
         End If

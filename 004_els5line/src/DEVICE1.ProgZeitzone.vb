@@ -400,7 +400,7 @@ Dim TT2 As Boolean
                 s2 = "where DeviceNr=" & devNr
                 s3 = ""
                 ' If the read itself fails, the function returns False with no message.
-                If Not ReadXRowsXFields(dBDev, DBFlds, s2, s3, xAnz, MaxRowCount, DAR, 100, IsLastRecord, RecordCount, ER, 0) Then
+                If Not ReadXRowsXFields(dBDev, DBFlds, s2, s3, xAnz, MaxRowCount, DAR, IGNORE_ROWNOTFOUND, IsLastRecord, RecordCount, ER, 0) Then
                     DAR = Nothing
                 ElseIf RecordCount = 0 Then
                     onlineF.AddToText(TR1, 9, False, False) 'Config-Type Message

@@ -147,7 +147,7 @@ A1:
                 RowMax = ONLINE1.MAX_LESER
                 FldMax = 20
                 ReDim da2(RowMax, FldMax)
-                StatOK = ReadXRowsXFields(sFrom1, sFields1, sW1, sOrder1, FldMax, RowMax, da2, 100, OK4, ReadCnt, OK2, 0)
+                StatOK = ReadXRowsXFields(sFrom1, sFields1, sW1, sOrder1, FldMax, RowMax, da2, IGNORE_ROWNOTFOUND, OK4, ReadCnt, OK2, 0)
                 ' A failed read returns False and leaves xDevice as it was.
                 If Not StatOK Then da2 = Nothing : Exit Function
             End If

@@ -39,7 +39,7 @@ Partial Module DEVICE1
         ' Only row 1 is used. Columns 1..16 follow the XFields order, e.g. 14 = DX_C1, 15 = DX_S0,
         ' 16 = DX_C3.
         ReDim XValues(wXSize, wXFields)
-        wRes = ReadXRowsXFields(TABLE_Name, XFields, wXWhere, wXEnd, wXFields, wXSize, XValues, 100, False, RowCnt, NoData, 0)
+        wRes = ReadXRowsXFields(TABLE_Name, XFields, wXWhere, wXEnd, wXFields, wXSize, XValues, IGNORE_ROWNOTFOUND, False, RowCnt, NoData, 0)
         If Not wRes Then
             XValues = Nothing
             Refresh_Device = False

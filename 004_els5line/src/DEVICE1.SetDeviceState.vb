@@ -189,7 +189,7 @@ errXit:
         ' When the update fails, this block is skipped, so the function returns False and neither
         ' the insert nor the DX_S3 check runs.
         If IsEmpty OrElse _
-            SQL_ExecUpdateStatement(TBL_ONLINESTAT, "", updStat, 100100, RecRet, "", -1, DoCommit) _
+            SQL_ExecUpdateStatement(TBL_ONLINESTAT, "", updStat, CHECK_ROWNOTFOUND, RecRet, "", -1, DoCommit) _
         Then
             If RecRet Or IsEmpty Then
                 'There is NO Row found for Update, so Insert one
