@@ -139,7 +139,7 @@ A1:
                    "TCP_HostPort,Beschreibung,ZE_Buchung,SP_EreigLogs,SP_Ereignis,Max_Transponder," & _
                    "MandantNr,DX_S1,Status,FTagKalenderNr,DX_I4,DX_C1,DX_S0,DX_C3"
                 sW1 = using2S("where LineNr=# and DeviceTyp in (#)", CStr(ONLINE1.xLineNr), _
-                    "'0A','0B','11','12','13','15','16','18','22','26','2E','2F','32','34','36'," & _
+                    "'0A','0B','11','12','13','14','15','16','17','18','22','26','2E','2F','32','34','36'," & _
                     "'3C','3E','3F','42','47','48','28','4B','4F','50','53','58','5C','62','6E','71'")
                 ' Rows are numbered from 1 in this order, and a row's number becomes its index in
                 ' xDevice. A changed sort order therefore shifts device indexes.

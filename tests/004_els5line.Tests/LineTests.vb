@@ -121,6 +121,25 @@ Public Class LineTests
         Assert.True(IsZZoneActive(28, 7, 1439))
     End Sub
 
+    ' A lock of type 14 is put on the line, and els5 asks it to reread that device (RD): the line
+    ' loads it with its other devices, and the row is deleted.
+    <Fact>
+    Public Sub ANewLockOfTheLineIsLoadedByItsReread()
+        Exec("delete from quadalin.OnlineCmd where LfdNr=90407")
+        Exec("insert into quadalin.Devices (DeviceNr, DeviceTyp, DeviceSerienNr, LeserNr, TCP_HostAdresse, TCP_HostPort, Beschreibung, LineNr, Status, SP_EreigLogs, SP_Ereignis) values (90404, '14', '00904004', 'L4', '127.0.0.1', " & Port & ", 'Lock 4', 9, 1, repeat('1', 16), repeat('1', 255))")
+        Try
+            Exec("insert into quadalin.OnlineCmd (LfdNr, LineNr, Kommando, DeviceNr, StammNr, Prioritaet, Datum) values (90407, 9, 'RD', 90404, 0, 1, now())")
+            Execute_OnlineCmd("90407", "", "RD", 90404, 0, "")
+            Assert.Equal(0, Count("quadalin.OnlineCmd", "where LfdNr=90407"))
+            Assert.Equal(3, ActiveDevices)
+            Assert.Equal("14", xDevice(Get_DeviceIndex(90404)).DeviceTyp1.Value)
+        Finally
+            Exec("delete from quadalin.Devices where DeviceNr=90404")
+            Assert.True(Read_Devices(0, ""))
+        End Try
+        Assert.Equal(2, ActiveDevices)
+    End Sub
+
     ' A command for a device that is not polled on this line is deleted and logged as failed: for
     ' one that stands on the line (an offline type) it is queued in OnlineCmd_Failed, for one that
     ' no line holds it is only logged.
