@@ -1092,9 +1092,9 @@ Err_Hndl:
             TimeInfoToRefresh = True
             WriteIniString(LINE_Inifile, s0, s1, s2)
             ' AreaCtrl_ReaderList still holds the readers read before this save, because
-            ' ReadAreaInOutDevices runs only further down. The value passed is the saved text: -2
-            ' or the hhmm digits.
-            UpdateMinuten(xarea, valI(s2))
+            ' ReadAreaInOutDevices runs only further down. The saved hhmm digits are passed as
+            ' minutes, as ReadAreaInOutDevices reads them (0130 gives 90); -2 stays -2.
+            UpdateMinuten(xarea, (valI(s2) \ 100) * 60 + valI(s2) Mod 100)
         End If
         'TriggerPersons (Anzahl der Personen im Bereich, damit Area sperren) -------------------
         s1 = "TriggerPersons"

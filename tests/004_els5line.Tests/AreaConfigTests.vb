@@ -65,6 +65,26 @@ Partial Public Class LineTests
                                  End Sub)
     End Sub
 
+    ' A person is inside area 1 when its stay time goes from 01:30 to 02:15 (and its name to
+    ' Annex 90412): the person's limit becomes 135 minutes, as the line reads the saved time.
+    <Fact>
+    Public Sub AChangedStayTimeGivesThePersonsInsideItsMinutes()
+        Exec("delete from quadalin.Stamm_OtherData where StammNr=90412")
+        Try
+            AreaConfig("Hall 90412", Sub(f)
+                                         Exec("insert into quadalin.Stamm_OtherData (StammNr, STOD_I1, STOD_I2, STOD_T1, STOD_C1) values (90412, 1, 90, now(), '90401')")
+                                         f.txtDesc.Text = "Annex 90412"
+                                         f.txtTime.Text = "02:15"
+                                         f.cmdOk.PerformClick()
+                                         Assert.Equal("0215", SearchIniString(LINE_Inifile, "AREA_01", "TimeDuration", ""))
+                                     End Sub)
+            Assert.Equal(1, Count("quadalin.Stamm_OtherData", "where StammNr=90412 and STOD_I2=135"))
+        Finally
+            Exec("delete from quadalin.Stamm_OtherData where StammNr=90412")
+            Exec("delete from quadalin.Journal where Vorgang like '%Annex 90412'")
+        End Try
+    End Sub
+
     ' Areas ... opens the area's persons (aufenthaltF) modally; its toolbar Exit hides it, and the
     ' area window is usable again: its Close then closes it and commits the journal.
     <Fact>
