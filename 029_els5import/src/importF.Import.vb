@@ -1587,7 +1587,7 @@ SKIP_CHECK:
                                 tabInserted = True
                                 If tablename = "Users" Then
                                     If Val(flds(1)) > 1 Then
-                                        sqlstr2 = "EXECUTE IMMEDIATE grant connect to """ & Replace(flds(2), """", """""") & """ identified by ""1234"""
+                                        sqlstr2 = "EXECUTE IMMEDIATE grant connect to """ & Replace(flds(2), """", """""") & """ identified by """ & Replace(SearchIniString(ELS5_IniFile, "Settings", "ImportUserPassword", "1234"), """", """""") & """"
                                         If Not SendWsqlExec(sqlstr2, cnt, 0, exec_ret) Then GoTo DESTINATION_DISCONNECT
                                         cnt3 = cnt3 + 1
                                     End If

@@ -150,6 +150,23 @@ Public Class ImportTests
         Assert.Equal("10A'1", Sql(DstPort, "select KartenNr from Stamms where MandantNr = 2 and Name = 'Meier'"))
     End Sub
 
+    ' The copied program users log in to the destination with the password that els5.ini names
+    ' under ImportUserPassword (1234 without it).
+    <Fact>
+    Public Sub CopiedUsersGetThePasswordOfTheSetting()
+        NewDatabases()
+        SourceData()
+        Sql(SrcPort, "insert into users (UserNr, user_name) values (2, 'KASSE');")
+        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "els5.ini"), text As String = File.ReadAllText(ini)
+        Try
+            File.WriteAllText(ini, text.Replace("[Settings]", "[Settings]" & vbCrLf & "ImportUserPassword=Kasse7"))
+            RunImport()
+        Finally
+            File.WriteAllText(ini, text)
+        End Try
+        Assert.Equal("1", Run("mariadb", "-h 127.0.0.1 -P " & DstPort & " -u KASSE -pKasse7 -N -e ""select 1"""))
+    End Sub
+
     <Fact>
     Public Sub RefusesADestinationThatHoldsDevices()
         NewDatabases()
