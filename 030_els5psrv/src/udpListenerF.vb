@@ -280,6 +280,20 @@ L2:
         End If
     End Sub
 
+    ' True when ipaddr has sent this server an alive or event packet: SDATA and RDATA are
+    ' passed on to such a device only.
+    Private Function IsDeviceAddress(ByVal ipaddr As String) As Boolean
+        Dim i As Integer
+        SyncLock ObjArrayLock
+            If ObjArray Is Nothing Then Return False
+            For i = 0 To ObjArray.GetUpperBound(0)
+                If ObjArray(i)._1_IP_Address = ipaddr AndAlso _
+                    (ObjArray(i)._6_AliveCntTag IsNot Nothing OrElse ObjArray(i)._8_EventCntTag IsNot Nothing) Then Return True
+            Next
+        End SyncLock
+        Return False
+    End Function
+
     Private Sub AddToObjArray(ByVal Hostname As String, _
                               ByVal ipaddr As String, _
                               ByVal xport As String, ByVal status As String, _
@@ -1620,6 +1634,7 @@ L2:
                 AddToObjArray(hostname, senderAddress, senderPort, SDATA_PACKET, recvHex2, -2)
                 AddToLv(hostname, senderAddress, senderPort, SDATA_PACKET, recvHex2)
                 sIpAddr = ByteArrayToIP(receiveByte, 5)
+                If Not IsDeviceAddress(sIpAddr) Then Continue Do
                 sPort = CStr(ByteArrayToInt16(receiveByte, 9))
                 hostname = GetHostName(sIpAddr)
                 AddToObjArray(hostname, sIpAddr, sPort, SDATA_PACKET, recvHex1, ClientLvIndex)
@@ -1656,6 +1671,7 @@ L2:
                 recvHex1 = Mid(recvHex, 23, 10)
                 recvHex2 = Mid(recvHex, 33, 10)
                 sIpAddr = ByteArrayToIP(receiveByte, 5)
+                If Not IsDeviceAddress(sIpAddr) Then Continue Do
                 sPort = CStr(ByteArrayToInt16(receiveByte, 9))
                 hostname = GetHostName(sIpAddr)
                 hostinfo = "Sending RDATA to " + sIpAddr + _

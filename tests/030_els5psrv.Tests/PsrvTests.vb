@@ -166,6 +166,29 @@ Public Class PsrvTests
         Assert.Equal("AM", Text.Encoding.ASCII.GetString(r, 30, 2))
     End Sub
 
+    ' SDATA from a client names an address and port and carries the packet for them: the packet
+    ' goes on to the reader, which has sent this server its event, and to no other host.
+    <Fact>
+    Public Sub SDataGoesOnToADeviceOnly()
+        Dim n As Integer = PtrIn()
+        Dim payload() As Byte = {&H48, 0, 0, &H12, &H99, 1, 0, 0, 0, 7, 20, 1, &HAA}
+        Using dev As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0)), other As New UdpClient(New IPEndPoint(IPAddress.Parse("127.0.0.2"), 0)),
+              client As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim ev() As Byte = Packet(False, EventData(&H26))
+            dev.Send(ev, ev.Length, Srv)
+            Assert.True(Wait(Function() PtrIn() = n + 1, 5))
+            For Each target As UdpClient In {other, dev}
+                Dim ep As IPEndPoint = CType(target.Client.LocalEndPoint, IPEndPoint)
+                Dim p() As Byte = Text.Encoding.ASCII.GetBytes("SDATA").Concat(ep.Address.GetAddressBytes()).Concat({CByte(ep.Port >> 8), CByte(ep.Port And 255)}).Concat(payload).ToArray()
+                client.Send(p, p.Length, Srv)
+            Next
+            Assert.True(Wait(Function() dev.Available > 0, 5))
+            Dim from As IPEndPoint = Nothing
+            Assert.Equal(payload, dev.Receive(from))
+            Assert.Equal(0, other.Available)
+        End Using
+    End Sub
+
     ' Without debug mode, an alive from the known reader whose checksum is broken in transit is
     ' reported in the main window; nothing is stored or answered.
     <Fact>
