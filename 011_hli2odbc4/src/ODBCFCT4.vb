@@ -831,7 +831,7 @@ Friend Class ODBCFCT4
         SqlRes = Sql_DropStmt(SqlStmt(i).SqlStmt)
         ReleasePins(i)
         If SqlStmt(i).Cols <> 0 Then
-            If Not buf_8k.b Is Nothing Then Erase buf_8k.b
+            If Not buf_8k.b Is Nothing And SqlStmt(i).buf Is Nothing Then Erase buf_8k.b
             If Not SqlStmt(i).buf Is Nothing Then Erase SqlStmt(i).buf
             SqlStmt(i).Cols = 0
             SqlStmt(i).Stmt = ""

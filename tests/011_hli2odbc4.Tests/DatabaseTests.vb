@@ -38,6 +38,27 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub OneColumnC3CursorFetchesOnAfterAnotherStatementIsDropped()
+        Dim hli = Connect()
+        Assert.Equal(0, hli.wsqlexec("EXECUTE IMMEDIATE insert into quadalin.HliTest (Nr, Name) values (105, 'e'), (106, 'f')"))
+        Assert.Equal(0, hli.wsqlexec("PREPARE S3 FROM SELECT Name FROM quadalin.HliTest where Nr in (105, 106) order by Nr"))
+        Assert.Equal(0, hli.wsqlexec("DECLARE C3 CURSOR FOR S3"))
+        Assert.Equal(0, hli.wsqlexec("OPEN C3"))
+        Assert.Equal(0, hli.wsqlexec("FETCH C3"))
+        Assert.Equal("e", Field(hli, "C3", 0))
+        Assert.Equal(0, hli.wsqlexec("PREPARE S1 FROM SELECT Nr, Name FROM quadalin.HliTest where Nr = 105"))
+        Assert.Equal(0, hli.wsqlexec("DECLARE C1 CURSOR FOR S1"))
+        Assert.Equal(0, hli.wsqlexec("OPEN C1"))
+        Assert.Equal(0, hli.wsqlexec("FETCH C1"))
+        Assert.Equal(0, hli.wsqlexec("CLOSE C1"))
+        Assert.Equal(0, hli.wsqlexec("DROP STATEMENT S1"))
+        Assert.Equal(0, hli.wsqlexec("FETCH C3"))
+        Assert.Equal("f", Field(hli, "C3", 0))
+        hli.wsqlexec("ROLLBACK")
+        hli.QueryUnload()
+    End Sub
+
+    <Fact>
     Public Sub DuplicateKeyGivesMinus193()
         Dim hli = Connect()
         Assert.Equal(0, hli.wsqlexec("EXECUTE IMMEDIATE insert into quadalin.HliTest (Nr, Name) values (102, 'a')"))
