@@ -1067,6 +1067,7 @@ Imports Microsoft.VisualBasic.Compatibility
                         ODBC_Connect = True
                     Case SQL_SUCCESS_WITH_INFO
                         ODBC_ErrInfo(sqlrc, sqldbc, 0, "SQLConnect(" + odbcname + ")", sp_0)
+                        ODBC_Connect = True
                     Case Else
                         If ODBC_ErrInfo(sqlrc, sqldbc, 0, "SQLConnect(" + odbcname + ")", "28000") Then
                             ErrMsg1 = using2S("Anmeldung als '#' an '#' wurde abgelehnt.", uid, odbcname)
@@ -1114,6 +1115,7 @@ Imports Microsoft.VisualBasic.Compatibility
                         ODBC_Connect_X = True
                     Case SQL_SUCCESS_WITH_INFO
                         ODBC_ErrInfo(sqlrc, sqldbc, 0, "SQLConnect(" + odbcname + ")", sp_0)
+                        ODBC_Connect_X = True
                     Case Else
                         If ODBC_ErrInfo(sqlrc, sqldbc, 0, "SQLConnect(" + odbcname + ")", "28000") Then
                             ErrMsg1 = using2S("Anmeldung als '#' an '#' wurde abgelehnt.", uid, odbcname)
