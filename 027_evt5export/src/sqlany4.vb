@@ -506,7 +506,8 @@ ifend:
     End Function
 
     ''' <summary>
-    ''' Counts the columns from the first row of SELECT *, up to 256. An empty table gives 0.
+    ''' Counts the columns from the first row of SELECT *, up to 256. An empty table has its
+    ''' columns counted from the described cursor.
     ''' </summary>
     Public Function ColumnCount(ByVal xtable As String) As Integer
         Dim DataTrunc As Boolean
@@ -515,6 +516,9 @@ ifend:
         Dim MoreData As Boolean
         Dim recfound As Integer
         Dim record(1, 256) As String
+        Dim IgnoreCANCEL As Boolean
+        Dim xsqlind As Short
+        Dim x As String = New String(Chr(0), 258)
 
         Dim ret As Integer
 
@@ -526,6 +530,18 @@ ifend:
             RaiseError(ret, sqlerror)
         ElseIf recfound = 1 Then
             ColumnCount = maxcol
+        ElseIf SendWsqlExec("PREPARE STM1 FROM SELECT * FROM " & xtable, ret, WSQL_1, IgnoreCANCEL) Then
+            If SendWsqlExec(WSQL_C1_DECL, ret, IGNORE_NOTHING, IgnoreCANCEL) AndAlso SendWsqlExec(WSQL_C1_OPEN, ret, IGNORE_NOTHING, IgnoreCANCEL) Then
+                If SendWsqlExec("DESCRIBE " & WSQL_C1, ret, IGNORE_NOTHING, IgnoreCANCEL) Then
+                    Do While ColumnCount < maxcol
+                        ret = wsqlgetfield(WSQL_C1, ColumnCount, xsqlind, x, 256)
+                        If ret <> 0 And ret <> VALUE_TRUNCATED Then Exit Do
+                        ColumnCount = ColumnCount + 1
+                    Loop
+                End If
+                SendWsqlExec(WSQL_C1_CLOSE, ret, IGNORE_NOTHING, IgnoreCANCEL)
+            End If
+            SendWsqlExec(WSQL_C1_DROP, ret, IGNORE_NOTHING, IgnoreCANCEL)
         End If
     End Function
 

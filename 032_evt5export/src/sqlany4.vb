@@ -408,6 +408,8 @@ exit1:
         Dim record(1, maxcol) As String
         Dim recfound, ret As Integer
         Dim runok1, runok2, runok3 As Boolean
+        Dim fieldind As Short
+        Dim wsql As String = New String(vbNullChar, 258)
         'read info only
         If Not ReadXRowsXColumns(xtable, "*", "", "", maxcol, 1, True, record, IGNORE_NOTENOUGH_VALUES, recfound, runok1, runok2, runok3) Then
             'error
@@ -417,6 +419,20 @@ exit1:
             RaiseError(ret, sqlerror)
         Else
             If recfound = 1 Then ColumnCount = maxcol 'number of columns found
+            'no row to read the fields of: the described cursor has one field per column
+            If recfound = 0 AndAlso SendWsqlExec("PREPARE STM1 FROM SELECT * FROM " & xtable, ret, WSQL_1, runok1) Then
+                If SendWsqlExec(WSQL_C1_DECL, ret, IGNORE_NOTHING, runok1) AndAlso SendWsqlExec(WSQL_C1_OPEN, ret, IGNORE_NOTHING, runok1) Then
+                    If SendWsqlExec("DESCRIBE " & WSQL_C1, ret, IGNORE_NOTHING, runok1) Then
+                        Do While ColumnCount < maxcol
+                            ret = wsqlgetfield(WSQL_C1, ColumnCount, fieldind, wsql, 256)
+                            If ret <> 0 And ret <> VALUE_TRUNCATED Then Exit Do
+                            ColumnCount = ColumnCount + 1
+                        Loop
+                    End If
+                    SendWsqlExec(WSQL_C1_CLOSE, ret, IGNORE_NOTHING, runok1)
+                End If
+                SendWsqlExec(WSQL_C1_DROP, ret, IGNORE_NOTHING, runok1)
+            End If
         End If
     End Function
 

@@ -82,4 +82,24 @@ Public Class EvtExportTests
         Assert.Equal(10, CInt(Sql("ELSSRV-evt5", "select EreigCnt from " & old & "evt_config")))
     End Sub
 
+    ' sqlany4 counts a table's columns from its first row; an empty table has none to read them from.
+    <Fact>
+    Public Sub ColumnCountCountsTheColumnsOfAnEmptyTableAndOfAFilledOne()
+        AppDir = IO.Path.GetDirectoryName(GetType(evtexportF).Assembly.Location) & "/"
+        ELS5_IniFile = AppDir & "els5.ini"
+        DO_AUTOMODE = True
+        Assert.True(Start_els5db())
+        Assert.True(ConnectAsQuadalin())
+        Try
+            Sql("ELSSRV-els5", "create table if not exists quadalin.ColCountTest (Nr int primary key, Name varchar(40), Stamp datetime)")
+            Sql("ELSSRV-els5", "delete from quadalin.ColCountTest")
+            Dim db As New sqlany4
+            Assert.Equal(3, db.ColumnCount("quadalin.ColCountTest"))
+            Sql("ELSSRV-els5", "insert into quadalin.ColCountTest (Nr, Name) values (1, 'eins')")
+            Assert.Equal(3, db.ColumnCount("quadalin.ColCountTest"))
+        Finally
+            DisconnectQuadalin()
+        End Try
+    End Sub
+
 End Class
