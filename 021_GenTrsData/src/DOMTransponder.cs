@@ -835,9 +835,8 @@ namespace GenTrsData
                 // at least 3 bytes.
                 for (i = 0; i < 5; i++)
                 {
-                    // Valid TZ is 1..32. TZ=0 is not rejected; TZ-1 becomes -1 and the shift fills
-                    // the upper bits of the first byte.
-                    if (SINGLE_ID[i].TZ > 32)
+                    // Valid TZ is 1..32.
+                    if (SINGLE_ID[i].TZ == 0 || SINGLE_ID[i].TZ > 32)
                         return 0;
 
                     // Each entry takes 3 bytes: TZ-1 in the top 5 bits and the low 3 bits of

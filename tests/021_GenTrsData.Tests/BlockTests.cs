@@ -20,6 +20,10 @@ namespace GenTrsData.Tests
 
             Assert.Equal(1, new DOMTransponder().CreateSingleIDsBlock(ids, ref block, 7, Uid));
             Assert.Equal(new byte[] { 0x14, 0x30, 0x07, 0xBF, 0xAB, 0xCD, 0x20, 0x00, 0x01, 0x0F, 0xFF, 0xFF, 0x49, 0x02, 0x03, 0x09 }, block);
+
+            // Time zone 0 is out of range and must not be packed as time zone 32.
+            ids[2].TZ = 0;
+            Assert.Equal(0, new DOMTransponder().CreateSingleIDsBlock(ids, ref block, 7, Uid));
         }
 
         [Fact]
