@@ -75,7 +75,7 @@ Module USINGX
             r = Mid(s, 1, i1 - 1) & Space(d1) & Mid(s, i1)
             j = i
         End If
-        Mid$(r, i1, j) = p1
+        Mid$(r, i1, j) = LSet(p1, j)
         using1S = r
     End Function
     Public Function using2I16(ByVal u As String, ByVal p1 As Short, ByVal p2 As Short) As String
@@ -169,7 +169,7 @@ Module USINGX
             u = Mid(r, 1, i1 - 1) & Space(d1) & Mid(r, i1)
             j = i
         End If
-        Mid$(u, i1, j) = p1
+        Mid$(u, i1, j) = LSet(p1, j)
         k = k1
         j = 1
         If k < i1 Then
@@ -189,7 +189,7 @@ Module USINGX
             u = Mid(r, 1, k - 1) & Space(d1) & Mid(r, k)
             j = i
         End If
-        Mid$(u, k, j) = p2
+        Mid$(u, k, j) = LSet(p2, j)
         using2S = u
     End Function
 End Module

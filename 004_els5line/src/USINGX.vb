@@ -74,9 +74,8 @@ Module USINGX
             t0 = s : s = Mid$(t0, 1, i - 1) & Space(j) & Mid$(t0, i)
             len1 = X
         End If
-        ' Mid$ replaces only Len(p1) characters, so a shorter text leaves # behind: "A_##", "5"
-        ' gives "A_5#". An empty text leaves the run untouched.
-        Mid$(s, i, len1) = p1
+        ' A shorter text is padded with spaces to the run's width: "A_##", "5" gives "A_5 ".
+        Mid$(s, i, len1) = LSet(p1, len1)
         using1S = s
     End Function
 
@@ -175,8 +174,8 @@ Module USINGX
             t0 = s : s = Mid$(t0, 1, i - 1) & Space(k) & Mid$(t0, i)
             len1 = X
         End If
-        ' Both texts follow the same partial replacement rule as in using1S.
-        Mid$(s, i, len1) = p1
+        ' Both texts are padded as in using1S.
+        Mid$(s, i, len1) = LSet(p1, len1)
 
         'hier kommt der zweite Parameter hinein
         max1 = j : start1 = 1
@@ -194,7 +193,7 @@ Module USINGX
                 t0 = s : s = Mid$(t0, 1, max1 - 1) & Space(k) & Mid$(t0, max1)
                 start1 = X
             End If
-            Mid$(s, max1, start1) = p2
+            Mid$(s, max1, start1) = LSet(p2, start1)
             using2S = s
         Else
             using2S = s

@@ -79,7 +79,7 @@ Module USINGX
             du = Mid$(sx, 1, x - 1) & Space(diff) & Mid$(sx, x)
             ln = newln
         End If
-        Mid$(du, x, ln) = p1
+        Mid$(du, x, ln) = LSet(p1, ln)
         using1S = du
         Exit Function
     End Function
@@ -182,7 +182,7 @@ Module USINGX
             du = Mid$(sx, 1, x - 1) & Space(diff) & Mid$(sx, x)
             ln = newln
         End If
-        Mid$(du, x, ln) = p1
+        Mid$(du, x, ln) = LSet(p1, ln)
 
         Dim ln2, x2, nx2 As Integer
         x2 = xn
@@ -201,7 +201,7 @@ Module USINGX
                 du = Mid$(sx, 1, x2 - 1) & Space(diff) & Mid$(sx, x2)
                 ln2 = newln
             End If
-            Mid$(du, x2, ln2) = p2
+            Mid$(du, x2, ln2) = LSet(p2, ln2)
             using2S = du
         Else
             using2S = du

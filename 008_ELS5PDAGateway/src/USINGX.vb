@@ -65,7 +65,7 @@ Module USINGX
             ua = Mid$(ua, 1, p - 1) + Space(dl) + Mid$(ua, p)
             l1 = l2
         End If
-        Mid$(ua, p, l1) = p1
+        Mid$(ua, p, l1) = LSet(p1, l1)
         using1S = ua
     End Function
 
@@ -166,7 +166,7 @@ Module USINGX
             l1 = l2
         End If
 
-        Mid$(ua, p, l1) = p1
+        Mid$(ua, p, l1) = LSet(p1, l1)
 
         ip1 = pn 'position 1.
         ip2 = 1  'laenge  1.
@@ -185,7 +185,7 @@ Module USINGX
             ua = Mid$(ua, 1, ip1 - 1) + Space(dl) + Mid$(ua, ip1)
             ip2 = l2
         End If
-        Mid$(ua, ip1, ip2) = p2
+        Mid$(ua, ip1, ip2) = LSet(p2, ip2)
         using2S = ua
     End Function
 

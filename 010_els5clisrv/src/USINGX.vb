@@ -224,7 +224,7 @@ Module USINGX
                 us = Mid$(us, 1, upos3 - 1) & Space(aend2) & Mid$(us, upos3)
                 ksz2 = dsz2
             End If
-            Mid$(us, upos3, ksz2) = p2
+            Mid$(us, upos3, ksz2) = VB6.Format(p2, StringS("@", ksz2))
             using2S = us
             Exit Function
         End If

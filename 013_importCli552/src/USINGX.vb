@@ -60,7 +60,7 @@ Module USINGX
                 If InStr(spos, u, "#") <> spos Then Exit For
                 slen = slen + 1
             Next spos
-            ' Strings are inserted as given, without alignment.
+            ' Strings are inserted left-aligned; the rest of the run becomes spaces.
             slen1 = Len(p1)
             If slen1 > slen Then
                 anz = slen1 - slen
@@ -71,7 +71,7 @@ Module USINGX
                 slen = slen1
 
             End If
-            Mid(s1, so, slen) = p1
+            Mid(s1, so, slen) = LSet(p1, slen)
             using1S = s1
         End If
     End Function
@@ -175,7 +175,7 @@ Module USINGX
 
                 slen = slen1
             End If
-            Mid(s1, so, slen) = p1
+            Mid(s1, so, slen) = LSet(p1, slen)
             enp1 = spos2
             stp2 = 1
             If enp1 < so + slen Then
@@ -199,7 +199,7 @@ Module USINGX
                 stp2 = slen1
 
             End If
-            Mid(s1, enp1, stp2) = p2
+            Mid(s1, enp1, stp2) = LSet(p2, stp2)
             using2S = s1
         End If
     End Function

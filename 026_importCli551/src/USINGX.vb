@@ -81,7 +81,7 @@ Function using1S(ByVal u As String, ByVal p1 As String) As String
         s0b_Old = Mid(s0b_Neu, 1, uxNr - 1) & Space(k) & Mid(s0b_Neu, uxNr)
         infAnz = lTxt
     End If
-    Mid(s0b_Old, uxNr, infAnz) = p1
+    Mid(s0b_Old, uxNr, infAnz) = LSet(p1, infAnz)
 
     using1S = s0b_Old
     Exit Function
@@ -185,7 +185,7 @@ Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As S
         s0b_Old = Mid(s0b_Neu, 1, uxNr - 1) & Space(k) & Mid(s0b_Neu, uxNr)
         infAnz = lTxt
     End If
-    Mid(s0b_Old, uxNr, infAnz) = p1
+    Mid(s0b_Old, uxNr, infAnz) = LSet(p1, infAnz)
 
     uxNr12 = m
     uxNr2 = 1
@@ -205,7 +205,7 @@ Function using2S(ByVal u As String, ByVal p1 As String, ByVal p2 As String) As S
         s0b_Old = Mid(s0b_Neu, 1, uxNr12 - 1) & Space(k) & Mid(s0b_Neu, uxNr12)
         uxNr2 = lTxt2
     End If
-    Mid(s0b_Old, uxNr12, uxNr2) = p2
+    Mid(s0b_Old, uxNr12, uxNr2) = LSet(p2, uxNr2)
     using2S = s0b_Old
     Exit Function
 

@@ -81,9 +81,8 @@ Module USINGX
         End If
 
 
-        ' The Mid statement writes at most Len(p1) characters. If p1 is shorter than the run, the
-        ' remaining "#" stay in r.
-        Mid(r, sp, anz2) = p1
+        ' A p1 shorter than the run is padded with spaces to the run's width.
+        Mid(r, sp, anz2) = LSet(p1, anz2)
 
         Return r
     End Function
@@ -196,7 +195,7 @@ Module USINGX
             anz2 = anz3                     ' anzahl korrigieren
         End If
 
-        Mid(r, sp, anz2) = p1
+        Mid(r, sp, anz2) = LSet(p1, anz2)
 
         ' zweiten "#" suchen
         i = a
@@ -218,7 +217,7 @@ Module USINGX
             j = anz3                     ' anzahl korrigieren
         End If
 
-        Mid(r, i, j) = p2
+        Mid(r, i, j) = LSet(p2, j)
         Return r
 
     End Function

@@ -118,9 +118,8 @@ Module USINGX
 				i2 = i3 ' setzt i2 auf die neue Stellenanzahl...
 			End If
 			
-			' The Mid statement writes at most Len(p1) characters, so with a shorter or empty p1
-			' the trailing "#" of the run remain in the result.
-			Mid(x, i1, i2) = p1 ' eigentliche Funktion:
+			' A shorter or empty p1 is padded with spaces to the run's width.
+			Mid(x, i1, i2) = LSet(p1, i2) ' eigentliche Funktion:
 			using1S = x
 		End If
 	End Function
@@ -276,10 +275,8 @@ Module USINGX
 				i2 = i3 ' setzt i2 auf die neue Stellenanzahl...
 			End If
 			
-			' As in using1S, a p1 shorter than its run leaves the rest of that run as "#". These
-			' lie before i7, and the second run is counted from i7 on, so they are not taken as
-			' part of it.
-			Mid(x, i1, i2) = p1 ' eigentliche Funktion eins:
+			' As in using1S, a p1 shorter than its run is padded with spaces.
+			Mid(x, i1, i2) = LSet(p1, i2) ' eigentliche Funktion eins:
 			' Der Bereich zwischen den Platzhaltern wird nicht verändert.
 			' Ermittlung des 2. Platzhalters
 			i7 = i5
@@ -308,9 +305,8 @@ Module USINGX
 					i3 = i5 ' setzt i3 auf die neue Stellenanzahl...
 				End If
 				
-				' At most Len(p2) characters are written; a shorter p2 leaves the rest of the
-				' second run as "#".
-				Mid(x, i7, i3) = p2 ' eigentliche Funktion zwei:
+				' A shorter p2 is padded with spaces to the second run's width.
+				Mid(x, i7, i3) = LSet(p2, i3) ' eigentliche Funktion zwei:
 			End If
 			using2S = x ' und Fertig
 		End If

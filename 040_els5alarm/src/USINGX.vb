@@ -85,9 +85,8 @@ Module USINGX
             n = nm
         End If
 
-        ' Mid$ writes at most Len(p1) characters, so a shorter text leaves the rest of the run in
-        ' place.
-        Mid$(ds, s, n) = p1
+        ' A shorter text is padded with spaces to the run's width.
+        Mid$(ds, s, n) = LSet(p1, n)
         using1S = ds
 
     End Function
@@ -200,7 +199,7 @@ Module USINGX
             n = nm
         End If
 
-        Mid$(ds, s, n) = p1
+        Mid$(ds, s, n) = LSet(p1, n)
 
         ' 2.Parameter
         p3 = z
@@ -223,7 +222,7 @@ Module USINGX
                 n2 = nm
             End If
 
-            Mid$(ds, p3, n2) = p2
+            Mid$(ds, p3, n2) = LSet(p2, n2)
         End If
 
         using2S = ds

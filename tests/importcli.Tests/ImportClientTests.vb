@@ -101,6 +101,8 @@ Public Class ImportClientTests
                      "1A2B3C4D;00;1001;1;Hitag-2;Halle 1;Muster" & vbLf &
                      "1A2B3C4E;0C;1002;1;Hitag-S;Halle 1;Muster" & vbLf)
         Assert.Equal("1001 00" & vbLf & "1002 0C", Sql("select KartenNr, TransponderTyp from Stamms where TransponderSNr in ('1A2B3C4D', '1A2B3C4E') order by KartenNr;").Replace(vbTab, " "))
+        ' The journal's "old -> new" text shows the missing old number as blanks.
+        Assert.EndsWith(":   -> 1001", Sql("select Vorgang from journal where Vorgang like '%-> 1001' order by LfdNr desc limit 1;"))
     End Sub
 
     <Fact>
@@ -110,6 +112,7 @@ Public Class ImportClientTests
                      "00C01234;11;GTE-30;30;35;Knaufzylinder;Tür 1;Muster;1.0" & vbLf &
                      "00C01235;11;GTE-35;35;30;Knaufzylinder;Tür 2;Muster;1.0" & vbLf)
         Assert.Equal("11 00C01234" & vbLf & "11 00C01235", Sql("select DeviceTyp, DeviceSerienNr from Devices where DeviceSerienNr in ('00C01234', '00C01235') order by DeviceSerienNr;").Replace(vbTab, " "))
+        Assert.EndsWith(":   -> 30;35;30", Sql("select Vorgang from journal where Vorgang like '%-> 30;35;30' order by LfdNr desc limit 1;"))
     End Sub
 
     <Fact>

@@ -77,9 +77,8 @@ Module USINGX
             lenT = LenD
         End If
 
-        ' Mid replaces at most Len(p1) characters here, so a shorter p1 leaves the rest of the #
-        ' run in place.
-        Mid(retU, posStart, lenT) = p1
+        ' A shorter p1 is padded with spaces to the run's width.
+        Mid(retU, posStart, lenT) = LSet(p1, lenT)
         using1S = retU
     End Function
     Function using2I16(ByVal u As String, ByVal p1 As Short, ByVal p2 As Short) As String
@@ -184,7 +183,7 @@ Module USINGX
             lenT = LenD
         End If
 
-        Mid(retU, posStart, lenT) = p1
+        Mid(retU, posStart, lenT) = LSet(p1, lenT)
 
         preLen = zu
         posd11 = 1
@@ -206,8 +205,8 @@ Module USINGX
             retU = Mid(temp, 1, preLen - 1) & Space(posd) & Mid(temp, preLen)
             posd11 = LenD
         End If
-        ' As in using1S, a p2 shorter than its run leaves the remaining # characters.
-        Mid(retU, preLen, posd11) = p2
+        ' As in using1S, a p2 shorter than its run is padded with spaces.
+        Mid(retU, preLen, posd11) = LSet(p2, posd11)
 
         using2S = retU
     End Function
