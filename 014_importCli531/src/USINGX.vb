@@ -75,7 +75,7 @@ Module USINGX
 				Sstring = Mid(s, 1, pos - 1) & Space(k) & Mid(s, pos)
 				poLen = a
 			End If
-			Mid(Sstring, pos, poLen) = p1
+			Mid(Sstring, pos, poLen) = LSet(p1, poLen)
 			Return Sstring
 			'useX ohne #
 		Else
@@ -172,7 +172,7 @@ Module USINGX
 				Sstring = Mid(s, 1, pos - 1) & Space(k) & Mid(s, pos)
 				poLen = a
 			End If
-			Mid(Sstring, pos, poLen) = p1
+			Mid(Sstring, pos, poLen) = LSet(p1, poLen)
 			f = pos2
 			poLen2 = 1
 			If f < pos + poLen Then
@@ -190,7 +190,7 @@ Module USINGX
 					Sstring = Mid(s, 1, f - 1) & Space(k) & Mid(s, f)
 					poLen2 = a
 				End If
-				Mid(Sstring, f, poLen2) = p2
+				Mid(Sstring, f, poLen2) = LSet(p2, poLen2)
 				Return Sstring
 			End If
 			'useX ohne #

@@ -125,6 +125,18 @@ Public Class ImportClientTests
         Assert.Equal("Kessler Jörg P-901 Einkauf" & vbLf & "Lindner Anna P-902 Verkauf", Sql("select Name, Vorname, Feld1, Feld3 from Stamms where Name in ('Kessler', 'Lindner') order by Name;").Replace(vbTab, " "))
     End Sub
 
+    ' A card number given to a new person is journaled as "old -> new", the missing old number
+    ' as blanks.
+    <Fact>
+    Public Sub PersonCsvWithCardNumber_JournalsTheCardNumber()
+        Sql("delete from Stamms where Name = 'Hoffmann' or KartenNr = '90417';")
+        Mapping = {2, 3, 4, 1, 0, 0, 0}
+        RunImport(3, "PersNr;Nachname;Vorname;KartenNr" & vbLf &
+                     "P-903;Hoffmann;Eva;90417" & vbLf)
+        Assert.Equal("90417", Sql("select KartenNr from Stamms where Name = 'Hoffmann';"))
+        Assert.EndsWith(":   -> 90417", Sql("select Vorgang from journal where Vorgang like '%-> 90417' order by LfdNr desc limit 1;"))
+    End Sub
+
     ' A row without its last column is reported with its line number and skipped (OK); the
     ' other rows are imported.
     <Fact>
