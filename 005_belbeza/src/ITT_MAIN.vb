@@ -443,9 +443,9 @@ Err_StartProgram:
         End If
 
         ' The title contains the line number, so instances for different lines can run side by
-        ' side. Any window matching this title stops startup; in debug or display mode that window
-        ' is brought to the front first.
-        If FindWindowByEnum(AppTitle, hWnd, False) Then
+        ' side. Only a window titled exactly as belbezaF is titled stops startup; in debug or
+        ' display mode that window is brought to the front first.
+        If FindWindowByEnum(Format2(AppTitle, lg(1)), hWnd, True) Then
             If DO_DEBUGMODE OrElse IDE_ACTIVE Then
                 If IsIconic(hWnd) <> 0 Then
                     ' 9 restores a minimized window and 5 shows it as it is.
