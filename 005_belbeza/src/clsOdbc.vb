@@ -455,6 +455,7 @@ L1:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsOpenRequest = True
                 .xtable = ""
@@ -550,6 +551,7 @@ L1:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsCountRequest = True
                 .xtable = xtable
@@ -656,6 +658,7 @@ L1:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsFieldRequest = True
                 .xtable = xtable
@@ -833,6 +836,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsSelectRequest = True
                 .xtable = xtable
@@ -1011,6 +1015,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsDeleteRequest = True
                 .xtable = xtable
@@ -1143,6 +1148,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsInsertRequest = True
                 .xtable = xtable
@@ -1241,6 +1247,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsUpdateRequest = True
                 .xtable = xtable
@@ -1372,6 +1379,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsSqlRequest = True
                 .xtable = ""
@@ -1455,6 +1463,7 @@ exitpoint:
                 DoEvents(False)
             End While
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = New OdbcThreadDataStruc
             With OdbcThreadData
                 .IsCloseRequest = True
                 .xtable = ""
