@@ -425,6 +425,8 @@ L1:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsOpenRequest = True
                 .xtable = ""
@@ -454,6 +456,7 @@ L1:
                 OpenDatabase = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- not in thread, regular
@@ -565,6 +568,8 @@ L1:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsCountRequest = True
                 .xtable = xtable
@@ -598,6 +603,7 @@ L1:
                 recfound = .recfound
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- not in thread, regular
@@ -701,6 +707,8 @@ L1:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsFieldRequest = True
                 .xtable = xtable
@@ -736,6 +744,7 @@ L1:
                 Get_Field = .dest(1, 1)
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- not in thread, regular
@@ -871,6 +880,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsSelectRequest = True
                 .xtable = xtable
@@ -911,6 +922,7 @@ ExitPoint:
                 ReadXRowsXFields = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- not in thread, regular
@@ -1080,6 +1092,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsDeleteRequest = True
                 .xtable = xtable
@@ -1112,6 +1126,7 @@ ExitPoint:
                 ExecDeleteStatement = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- ExecDeleteStatement regular (not in thread)
@@ -1242,6 +1257,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsInsertRequest = True
                 .xtable = xtable
@@ -1274,6 +1291,7 @@ ExitPoint:
                 ExecInsertStatement = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- ExecInsertStatement regular (not in thread)
@@ -1375,6 +1393,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsUpdateRequest = True
                 .xtable = xtable
@@ -1407,6 +1427,7 @@ ExitPoint:
                 ExecUpdateStatement = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- ExecUpdateStatement regular (not in thread)
@@ -1535,6 +1556,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsSqlRequest = True
                 .xtable = ""
@@ -1567,6 +1590,7 @@ ExitPoint:
                 ExecSqlStatement = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- ExecSqlStatement regular (not in thread)
@@ -1708,6 +1732,8 @@ ExitPoint:
             Do While ThreadInProgress
                 System.Windows.Forms.Application.DoEvents()
             Loop
+            Dim PrevData As FUNCTIONS.SqlThreadDataStruc = SqlThreadData
+            SqlThreadData = New FUNCTIONS.SqlThreadDataStruc
             With SqlThreadData
                 .IsCloseRequest = True
                 .xtable = ""
@@ -1737,6 +1763,7 @@ ExitPoint:
                 CloseDatabase = .ok
             End With
             SqlThreadData.Dispose()
+            SqlThreadData = PrevData
         Else
             '
             ' --- in regular mode
