@@ -374,6 +374,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsOpenRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ConnectionString
@@ -465,6 +466,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsCountRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -566,6 +568,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsFieldRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -752,6 +755,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsSelectRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = xfield
@@ -929,6 +933,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsDeleteRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -1053,6 +1058,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsInsertRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -1157,6 +1163,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsUpdateRequest = True
             OdbcThreadData.xtable = xtable
             OdbcThreadData.xfield = ""
@@ -1287,6 +1294,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsSqlRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ""
@@ -1376,6 +1384,7 @@ L1:
                 DoEvents()
             Loop
             Dim PrevData As OdbcThreadDataStruc = OdbcThreadData
+            OdbcThreadData = Nothing
             OdbcThreadData.IsCloseRequest = True
             OdbcThreadData.xtable = ""
             OdbcThreadData.xfield = ""
