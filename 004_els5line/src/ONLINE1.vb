@@ -1380,10 +1380,10 @@ L1:
         End If
 
         AppTitle = "ELS5LINE-MAIN"
-        ' Looks for a window whose title contains the title of this line. If one is found, it is
-        ' restored (9) or shown (5) and brought to the front, and start-up ends, so only one
-        ' instance runs per line.
-        If (FindWindowByEnum(s3, hwnd)) Then
+        ' Looks for a window titled exactly as this line's window (ELS5 LINE1 is not ELS5 LINE10).
+        ' If one is found, it is restored (9) or shown (5) and brought to the front, and start-up
+        ' ends, so only one instance runs per line.
+        If (FindWindowByEnum(s3, hwnd, True)) Then
 
             If (IsIconic(hwnd) <> 0) Then
                 i = ShowWindow(hwnd, 9)
