@@ -255,9 +255,9 @@ Public Class ClientFunctions50
         End If
 
         If USE_MSSQL Or USE_FBSQL Then
-            cmd = "START USING DATABASE " & dbStart & " as " & xcon & " user " & pn & " identified by " & pw
+            cmd = "START USING DATABASE " & dbStart & " as " & xcon & " user {" & Replace(pn, "}", "}}") & "} identified by {" & Replace(pw, "}", "}}") & "}"
         Else
-            cmd = "START USING DATABASE " & dbStart & " as " & xcon & " user """ & pn & """ identified by """ & pw & """"
+            cmd = "START USING DATABASE " & dbStart & " as " & xcon & " user """ & Replace(pn, """", """""") & """ identified by """ & Replace(pw, """", """""") & """"
         End If
         If SendWsqlExec(cmd, DumErr, IgnoreRet, IgnoreRetDone, "") Then
             If Not IgnoreRetDone Then

@@ -412,9 +412,9 @@ ex_HLI2ODBC:
                 End If
             End If
             If USE_MSSQL Or USE_FBSQL Then
-                cmd = "START USING DATABASE " & xDbStart & " as " & UserConnName & " user " & pn & " identified by " & pw
+                cmd = "START USING DATABASE " & xDbStart & " as " & UserConnName & " user {" & Replace(pn, "}", "}}") & "} identified by {" & Replace(pw, "}", "}}") & "}"
             Else
-                cmd = "START USING DATABASE " & xDbStart & " as " & UserConnName & " user " & Chr(34) & pn & Chr(34) & " identified by " & Chr(34) & pw & Chr(34)
+                cmd = "START USING DATABASE " & xDbStart & " as " & UserConnName & " user " & Chr(34) & Replace(pn, Chr(34), Chr(34) & Chr(34)) & Chr(34) & " identified by " & Chr(34) & Replace(pw, Chr(34), Chr(34) & Chr(34)) & Chr(34)
             End If
             If SendWsqlExec(cmd, ret, IgnoreRet, IgnoreRetDone) Then
                 If IgnoreRetDone = False Then

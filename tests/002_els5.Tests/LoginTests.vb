@@ -28,6 +28,21 @@ Public Class LoginTests
         Assert.True(refused)
     End Sub
 
+    ' A password with a double quote (as userF grants one) logs in.
+    <Fact>
+    Public Sub APasswordWithAQuoteLogsIn()
+        Assert.True(Started)
+        Sql("drop user if exists 'TQUOTE'@'%'; create user 'TQUOTE'@'%' identified by 'pa""ss1'; grant select on quadalin.* to 'TQUOTE'@'%';")
+        Dim refused As Boolean
+        UserConnName = ConnectionName() & "Q"
+        Dim loggedIn = ConnectAsUser("TQUOTE", "pa""ss1", -103, refused)
+        Sql("drop user if exists 'TQUOTE'@'%';")
+        ' Refused, the admin logs in again, so that the tests after it start from a connection in use.
+        If Not loggedIn Then UserConnName = ConnectionName() & "QA" : ConnectAsUser("ADMIN", "els5admin", -103, New Boolean)
+        Assert.True(loggedIn)
+        Assert.False(refused)
+    End Sub
+
     ' No licence row ships: the licence load refuses (its message box, Mono's, is read and closed by a timer).
     <Fact>
     Public Sub WithoutALicenceRowTheLoginIsRefused()
