@@ -605,6 +605,9 @@ L1:
 
         If Not CheckConnect2(xErr) Then Get_StammFeldXI = "" : Exit Function
         If StammNr = -1 Then
+            For t As Integer = 0 To 4
+                If Not AccessCheck(ZGR_STAMMTYP_0 + t, ACCESS_SELECT, xErr) Then Get_StammFeldXI = "" : Exit Function
+            Next
             Dim i As Integer = InStr(xfield, " where ", CompareMethod.Text)
             If i = 0 Then
                 xwhere = ""
